@@ -1,0 +1,79 @@
+Imports MIRELIA.Common.DAL.Helpers
+Imports MIRELIA.Common.Helpers
+Namespace Silos.DBUser_TwoFactorEmailSent
+    ''' <summary>
+    ''' Empties the cached lists of the silos named below. Execute in this namespace calls it from
+    ''' its Finally, so it runs whether the procedure succeeded or failed.
+    ''' </summary>
+    Public Class CacheExpiry
+
+        ''' <summary>
+        ''' Each list is emptied completely, not just the entries for the affected user. The clears
+        ''' run one after another, so code reading at the same time can find some lists already
+        ''' empty and others not yet cleared. An exception from one clear skips every clear after
+        ''' it.
+        ''' </summary>
+        Public Shared Sub ExpireProcessRelatedCache()
+
+            'expire all relevant cache items
+            APSV.DataLayer.Client.CacheItemList.Clear()
+            APSV.DataLayer.Client_List.CacheItemList.Clear()
+            APSV.DataLayer.Client_Search.CacheItemList.Clear()
+            APSV.DataLayer.Client_SimpleList.CacheItemList.Clear()
+            APSV.DataLayer.ContactLog.CacheItemList.Clear()
+            APSV.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
+            ' Raised here alongside the contact log clears, and never lowered by this method.
+            APSV.IsRefreshMenuCount = True
+            APSV.DataLayer.ContactLog_ActionList.CacheItemList.Clear()
+            APSV.DataLayer.Engineer.CacheItemList.Clear()
+            APSV.DataLayer.Issue.CacheItemList.Clear()
+            APSV.DataLayer.Issue_List.CacheItemList.Clear()
+            APSV.DataLayer.Issue_SimpleList.CacheItemList.Clear()
+            APSV.DataLayer.IssueAction.CacheItemList.Clear()
+            APSV.DataLayer.IssueAction_List.CacheItemList.Clear()
+            APSV.DataLayer.Job.CacheItemList.Clear()
+            APSV.DataLayer.Job_FullDetails.CacheItemList.Clear()
+            APSV.DataLayer.Job_List.CacheItemList.Clear()
+            APSV.DataLayer.Job_SimpleList.CacheItemList.Clear()
+            APSV.DataLayer.JobEngineer.CacheItemList.Clear()
+            APSV.DataLayer.JobEngineer_List.CacheItemList.Clear()
+            APSV.DataLayer.JobIssueAction_Details.CacheItemList.Clear()
+            APSV.DataLayer.Machine.CacheItemList.Clear()
+            APSV.DataLayer.Machine_List.CacheItemList.Clear()
+            APSV.DataLayer.Machine_SimpleList.CacheItemList.Clear()
+            APSV.DataLayer.MachineIssue.CacheItemList.Clear()
+            APSV.DataLayer.Part_List.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrder.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrder_List.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrderLine.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
+            APSV.DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
+            APSV.DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
+            APSV.DataLayer.Timesheet.CacheItemList.Clear()
+            APSV.DataLayer.TimesheetList.CacheItemList.Clear()
+            APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
+            APSV.DataLayer.DBUser.CacheItemList.Clear()
+            APSV.DataLayer.DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
+            APSV.DataLayer.DBUser_IsTwoFactorEmailPending.CacheItemList.Clear()
+            APSV.DataLayer.DBUser_IsVerifyEmailPending.CacheItemList.Clear()
+            APSV.DataLayer.DBUser_List.CacheItemList.Clear()
+            APSV.DataLayer.DBUser_SimpleList.CacheItemList.Clear()
+            APSV.DataLayer.DBUser_SQLServerList.CacheItemList.Clear()
+            APSV.DataLayer.DBUserPermission.CacheItemList.Clear()
+            APSV.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
+            APSV.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
+            APSV.DataLayer.Permissions.CacheItemList.Clear()
+            APSV.DataLayer.Permissions_Web.CacheItemList.Clear()
+            APSV.DataLayer.SQLUser_Invalid.CacheItemList.Clear()
+            APSV.DataLayer.SQLUser_Missing.CacheItemList.Clear()
+            APSV.DataLayer.UnauthorisedSession.CacheItemList.Clear()
+            APSV.DataLayer.DBScheduleJob.CacheItemList.Clear()
+            APSV.DataLayer.WebsiteAction.CacheItemList.Clear()
+
+        End Sub
+
+    End Class
+End Namespace

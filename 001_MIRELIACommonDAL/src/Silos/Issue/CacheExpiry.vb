@@ -1,0 +1,8 @@
+Imports MIRELIA.Common.DAL.Framework
+
+Namespace Silos.Issue
+Partial Public Class CacheExpiry
+
+
+End Class
+End Namespace

@@ -1,0 +1,12 @@
+Namespace Silos.LoginSession
+  ''' <summary>
+  ''' Column names expected in the LoginSession result table.
+  ''' </summary>
+  Public Module Fields
+      Public ADDEDDATETIME As String = "ADDEDDATETIME"
+      Public DBUSERID As String = "DBUSERID"
+      Public PROCESSID As String = "PROCESSID"
+      Public SESSIONID As String = "SESSIONID"
+  End Module
+
+End Namespace

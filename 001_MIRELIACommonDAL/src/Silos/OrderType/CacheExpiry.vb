@@ -1,0 +1,8 @@
+Namespace Silos.OrderType
+''' <summary>
+''' Declares no members, so nothing is expired through it.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Silos.Part_Search
+''' <summary>
+''' Defines how MIRELIA data cache entries will expire
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

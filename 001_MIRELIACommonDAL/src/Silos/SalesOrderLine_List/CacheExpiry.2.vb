@@ -1,0 +1,7 @@
+Namespace Silos.SalesOrderLine_List
+
+Public Class CacheExpiry
+
+End Class
+
+End Namespace

@@ -1,0 +1,6 @@
+Namespace Silos.SalesOrderLine_List
+
+    Partial Class CacheExpiry
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Silos.SalesOrderLine_Machine
+''' <summary>
+''' Declares no members; expiry is checked against ExpiryDateTime in API.Get.
+''' </summary>
+Public Class CacheExpiry
+End Class
+End Namespace

@@ -1,0 +1,133 @@
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports MIRELIA.Common.DAL.Silos
+
+Namespace Client.Selector
+	''' <summary>
+	''' Builds the picker's controls and grid columns. The current ClientID and ClientName are what
+	''' the dialog hands back.
+	''' </summary>
+	Public Class Fields
+		Implements IFields
+
+		Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+
+		Public Property MainClearButton As Button Implements IFields.MainClearButton
+		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+
+		Public Property SearchTextBox_Label As Label Implements IFields.SearchTextBox_Label
+		Public Property SearchTextBox As NonMaskedTextBox Implements IFields.SearchTextBox
+		Public Property ClientID As Integer? = Nothing
+		Public Property ClientName As String = Nothing
+		Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements IFields.Grid
+		Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.Grid_Label
+
+		''' <summary>
+		''' These are Shared. Every new Fields reassigns them, and BusinessLogic reads them through
+		''' the type rather than through an instance.
+		''' </summary>
+		Friend Structure Grid_Columns
+			Public Shared Property ClientID As GridColumn
+			Public Shared Property ClientName As GridColumn
+
+			Public Shared Property SelectButton As GridColumn
+		End Structure
+
+		Public Sub New(ByVal configuration As Configuration)
+
+
+			HeaderPanelTitleLabel = New Label
+			With HeaderPanelTitleLabel
+				.Font = StyleHelper.GetFont(14, False, False)
+				.ForeColor = Color.White
+				.Caption = "Select Client"
+			End With
+
+			HeaderPanelSubTitleLabel = New Label
+			With HeaderPanelSubTitleLabel
+				.Font = StyleHelper.GetFont(12, False, False)
+				.ForeColor = Color.Yellow
+			End With
+
+			MainCancelButton = New Button
+			With MainCancelButton
+				.Caption = "&Cancel"
+				' Both buttons are built with DefaultTabStop False; Cancel is also reachable
+				' through Esc, which is set in ShowScreen.
+				.DefaultTabStop = False
+			End With
+
+			MainClearButton = New Button
+			With MainClearButton
+				.Caption = "C&lear"
+				.DefaultTabStop = False
+			End With
+
+			SearchTextBox_Label = New Label
+			With SearchTextBox_Label
+				.Caption = "Search:"
+				.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+			End With
+
+			SearchTextBox = New NonMaskedTextBox
+			With SearchTextBox
+				.Name = "SearchTextBox"
+				With .ControlPermissions
+					.SecurityGroup = "Universal Full Access"
+					.DesignPermissionType = PermissionType.ReadOnly
+				End With
+			End With
+
+			' The hidden ClientID column holds the key that the grid is built on and that
+			' SelectRow uses.
+			Grid_Columns.ClientID =
+			  New GridColumn(
+				Client_Search.Fields.CLIENTID,
+				ColumnType.Hidden,
+				PinnedColumnPosition:=Telerik.WinControls.UI.PinnedColumnPosition.Left,
+				permissionType:=PermissionType.None
+			  )
+
+			Grid_Columns.ClientName =
+			  New GridColumn(
+				Client_Search.Fields.CLIENTNAME,
+				ColumnType.Text,
+				"Client",
+				PinnedColumnPosition:=Telerik.WinControls.UI.PinnedColumnPosition.Left,
+				securityGroup:="Universal Full Access",
+				permissionType:=PermissionType.Modify
+			  )
+
+			' The name "GRID_SELECTBUTTON" is repeated as a literal in Grid_RowDoubleClick.
+			' ReadOnly permission meets the first branch of the double-click check there.
+			Grid_Columns.SelectButton =
+			 New GridColumn(
+			  "GRID_SELECTBUTTON",
+			  ColumnType.Button,
+			  "Select",
+			  55,
+			  Telerik.WinControls.UI.PinnedColumnPosition.Right,
+			  permissionType:=PermissionType.ReadOnly,
+			  isDataAction:=True,
+			  securityGroup:="Universal Full Access"
+			 )
+			' All columns are assigned above, before the Grid_Columns type is passed to the grid.
+			' CLIENTID is given as the row key.
+			Grid = New Grid(
+			  "Grid",
+			  GetType(Grid_Columns),
+			  Client_Search.Fields.CLIENTID,
+			  PermissionType.ReadOnly,
+			  securityGroup:="Universal Full Access"
+			)
+
+		End Sub
+
+	End Class
+End Namespace

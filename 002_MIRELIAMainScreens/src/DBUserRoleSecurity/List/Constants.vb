@@ -1,0 +1,12 @@
+Namespace DBUserRoleSecurity.List
+Module Constants
+    Public Const FILTER_DATA As String = "FILTER_DATA"
+    Public Const TAB_GRID As String = "Grid"
+    Public Const GRID As String = "Grid"
+
+    ''' <summary>
+    ''' A single grid button. This list defines no add button key.
+    ''' </summary>
+    Public Const GRID_EDITDBUSERROLESECURITYBUTTON As String = "GRID_EDITDBUSERROLESECURITYBUTTON"
+End Module
+End Namespace

@@ -1,0 +1,134 @@
+#Region "Imports"
+
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports System.Drawing
+Imports Telerik.WinControls.UI
+#End Region
+
+Namespace DeliveryOption.List
+
+	''' <summary>
+	''' Holds the header labels, tab, buttons and grid column definitions for the delivery option
+	''' list screen.
+	''' </summary>
+	Public Class Fields
+		Implements IFields
+
+		Private ReadOnly _cfg As Configuration
+
+#Region "Fields"
+
+#Region "General"
+		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+		Public Property AppScreenID As Integer? = 475 Implements ISpawnable.AppScreenID
+
+#End Region
+
+#Region "Tabs"
+		Public Property Tabs As TabStrip Implements IFields.Tabs
+
+#Region "Tab 1"
+		Public Property GridTab As Tab
+		Public Property GridSaveButton As Button
+		Public Property GridCancelButton As Button
+#End Region
+
+#End Region
+
+#Region "Grid"
+
+		''' <summary>
+		''' Grid receives this type rather than an instance, so the columns live in Shared
+		''' properties and each new Fields overwrites them.
+		''' </summary>
+		Friend Structure Grid_Columns
+
+#Region "Built-in Columns"
+			Public Shared Property COLUMN_ISVALID As GridColumn
+			Public Shared Property COLUMN_HASCHANGED As GridColumn
+			Public Shared Property COLUMN_ISDELETED As GridColumn
+
+			Public Shared Property COLUMN_ERRORFLAG As GridColumn
+			Public Shared Property COLUMN_ERRORBUTTON As GridColumn
+			Public Shared Property COLUMN_ERRORTEXT As GridColumn
+#End Region
+
+#Region "Custom Columns"
+			Public Shared Property DeliveryOptionID As GridColumn
+			Public Shared Property DeliveryOptionName As GridColumn
+			Public Shared Property DeliveryOptionShortName As GridColumn
+			Public Shared Property IsActive As GridColumn
+#End Region
+
+#Region "Grid Buttons"
+			Public Shared Property DeleteButton As GridColumn
+#End Region
+
+		End Structure
+
+		Public Property Grid As Grid
+
+#End Region
+
+#End Region
+
+		Public Sub New(ByVal configuration As Configuration)
+
+			_cfg = configuration
+
+			HeaderPanelTitleLabel = New Label() With {.Font = StyleHelper.GetFont(14), .ForeColor = Color.White, .Caption = "Delivery Options"}
+			HeaderPanelSubTitleLabel = New Label() With {.Font = StyleHelper.GetFont(12), .ForeColor = Color.Yellow}
+			' The user's name and role are read once here, so the caption shows whoever was signed
+			' in when the screen was built.
+			HeaderPanelUserInfoLabel = New Label() With {.Caption = WFSV.CurrentUser.DisplayName & " - " & WFSV.CurrentUser.UserRole, .AutoSize = False, .Font = StyleHelper.GetFont(8.25), .ForeColor = Color.White, .TextAlignment = ContentAlignment.TopRight}
+
+			GridTab = New Tab() With {.Name = "Grid", .Caption = "Delivery Options"}
+			' The tab and the Save button both use this group name, so the two strings must be
+			' kept in step.
+			GridTab.ControlPermissions.SecurityGroup = "Delivery Options"
+			GridCancelButton = New Button() With {.Name = "CancelButton", .Caption = "&Cancel", .Height = 29, .DefaultTabStop = False}
+			GridSaveButton = New Button() With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}
+			GridSaveButton.ControlPermissions.SecurityGroup = "Delivery Options"
+
+			Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
+			' This is the only built-in column pinned left, at a fixed width of 21.
+			Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.BuiltInColumn, Width:=21, ColumnPosition:=PinnedColumnPosition.Left, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.BuiltInColumn, ReorderableFreezable:=PermissionType.ReadOnly)
+
+			' This field must match the key field passed to Grid below.
+			Grid_Columns.DeliveryOptionID = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONID, ColumnType.IDField, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.DeliveryOptionName = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONNAME, , "Delivery Option", , , , , , , True, 100, GroupHeader:="Delivery Options")
+			' vbCrLf splits the header caption over two lines.
+			Grid_Columns.DeliveryOptionShortName = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONSHORTNAME, , "Delivery Option" & vbCrLf & "Short Name", , , , , , , , 30, GroupHeader:="Delivery Options")
+			Grid_Columns.IsActive = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.ISACTIVE, ColumnType.BooleanField, "Active?", 60, , , , , , , , , , "Delivery Options", , , , True, ContentAlignment.MiddleCenter)
+
+			' This column is pinned right and set with IsDeletedLogic, so users can delete rows
+			' from the grid.
+			Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.ButtonColumn, Width:=22, ColumnPosition:=PinnedColumnPosition.Right, IsDeletedLogic:=True, Caption:="X", GroupHeader:="Delivery Options")
+
+			' All Grid_Columns properties are assigned above this point, before the type is handed
+			' to Grid.
+			Grid = New Grid("Grid", GetType(Fields.Grid_Columns), Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONID, PermissionType.IsEditable, gridGroupHeader:="Delivery Options")
+			' "Grid" must match GridTab.Name.
+			Tabs = New TabStrip(New List(Of Tab)({GridTab}), "Grid")
+			Tabs.UseCustomKeyHandlers(_cfg)
+
+		End Sub
+
+	End Class
+
+End Namespace

@@ -1,0 +1,25 @@
+Namespace Machine.Editor
+''' <summary>
+''' Wires control events to BusinessLogic. Fields and BusinessLogic must already exist when this is
+''' constructed.
+''' </summary>
+Public Class Controller
+
+	Public Sub New(ByVal config As Configuration)
+
+		With config
+			' Main Save and Cancel Buttons
+			AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+			AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+
+			'Text Changed
+			AddHandler .Fields.ToClientIDSelector.TextChanged, AddressOf .BusinessLogic.ToClientIDSelector_TextChanged
+
+			'Button Click
+			AddHandler .Fields.ToClientIDSelector_Button.Click, AddressOf .BusinessLogic.ToClientIDSelectorButton_Click
+		End With
+
+	End Sub
+
+End Class
+End Namespace

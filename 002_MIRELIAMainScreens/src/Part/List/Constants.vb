@@ -1,0 +1,73 @@
+Namespace Part.List
+Module Constants
+#Region "Screen"
+
+#Region "Filters"
+Public Const FILTER_DATA As String = "FILTER_DATA"
+#End Region
+#Region "Tabs"
+    Public Const TAB_GRID As String = "Grid"
+#End Region
+#Region "Grids"
+    ''' <summary>
+    ''' Same value "Grid" as TAB_GRID above.
+    ''' </summary>
+    Public Const GRID As String = "Grid"
+#End Region
+#End Region
+
+
+#Region "API"
+
+#End Region
+
+
+#Region "Services"
+
+#End Region
+
+
+#Region "Queries"
+
+#End Region
+
+
+#Region "Triggers"
+
+#End Region
+
+
+#Region "Banners"
+
+#End Region
+
+#Region "Variables"
+
+#End Region
+
+#Region "Crud"
+#Region "Parameters"
+
+#End Region
+
+#End Region
+
+
+#Region "Commands"
+
+#Region "Grid"
+    ''' <summary>
+    ''' This one has no GRID_ prefix, unlike GRID_EDITPARTBUTTON, although both sit in the Grid
+    ''' region.
+    ''' </summary>
+    Public Const ADDPARTBUTTON As String = "ADDPARTBUTTON"
+    
+    Public Const GRID_EDITPARTBUTTON As String = "GRID_EDITPARTBUTTON"
+#End Region
+
+
+#End Region
+
+
+End Module
+End Namespace

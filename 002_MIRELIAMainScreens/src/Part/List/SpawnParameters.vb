@@ -1,0 +1,16 @@
+Namespace Part.List
+    Public Class SpawnParameters
+        Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
+        Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean
+        ''' <summary>
+        ''' Both flags start False and stay so unless a caller sets them.
+        ''' </summary>
+        Sub New()
+
+            HasSpawnCallValue = False
+            HasVisibleFilterSpawnCallValue = False
+
+        End Sub
+    End Class
+End Namespace

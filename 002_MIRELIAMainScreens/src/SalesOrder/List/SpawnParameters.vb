@@ -1,0 +1,18 @@
+Namespace SalesOrder.List
+Public Class SpawnParameters
+	Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
+
+	''' <summary>
+	''' Both flags stay False unless set after construction.
+	''' </summary>
+	Public Sub New()
+		HasSpawnCallValue = False
+		HasVisibleFilterSpawnCallValue = False
+	End Sub
+
+	Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+
+	Public Property HasVisibleFilterSpawnCallValue As Boolean
+
+End Class
+End Namespace

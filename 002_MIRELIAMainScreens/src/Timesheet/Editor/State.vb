@@ -1,0 +1,16 @@
+Namespace Timesheet.Editor
+    ''' <summary>
+    ''' Add and Edit are independent; nothing prevents both being set.
+    ''' </summary>
+    Public Structure State
+
+        Public ReadOnly Property Add As Boolean
+        Public ReadOnly Property Edit As Boolean
+
+        Public Sub New(ByVal Add As Boolean, ByVal Edit As Boolean)
+            Me.Add = Add
+            Me.Edit = Edit
+        End Sub
+
+    End Structure
+End Namespace
