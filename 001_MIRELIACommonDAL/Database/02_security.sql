@@ -1,0 +1,263 @@
+-- MIRELIA database, security area: users, roles, security groups and the role permissions per
+-- group, with the procedures that log a user in and load the role's permissions.
+-- An app user connects as the MariaDB account {Config.AppNamespace}_{DBUser.UserName}
+-- (SecurityHelper's login name); load.sh creates the seeded administrator's account.
+
+-- Tables --------------------------------------------------------------------------------------
+
+CREATE TABLE UserRole (
+  UserRoleID        INT          NOT NULL PRIMARY KEY,
+  UserRoleName      VARCHAR(50)  NOT NULL UNIQUE,
+  UserRoleAdminName VARCHAR(50)  NULL,
+  SQLRoleName       VARCHAR(50)  NOT NULL,
+  IsWebUser         BOOLEAN      NOT NULL DEFAULT FALSE,
+  IsSystem          BOOLEAN      NOT NULL DEFAULT FALSE
+);
+
+-- Enums.DBPermissionType
+CREATE TABLE PermissionType (
+  PermissionTypeID   INT         NOT NULL PRIMARY KEY,
+  PermissionTypeName VARCHAR(50) NOT NULL
+);
+
+-- Constants.SecurityGroup names; the IDs of Enums.DBSecurityGroup
+CREATE TABLE SecurityGroup (
+  SecurityGroupID   INT         NOT NULL PRIMARY KEY,
+  SecurityGroupName VARCHAR(50) NOT NULL UNIQUE
+);
+
+CREATE TABLE UserRoleSecurity (
+  UserRoleID       INT NOT NULL REFERENCES UserRole (UserRoleID),
+  SecurityGroupID  INT NOT NULL REFERENCES SecurityGroup (SecurityGroupID),
+  PermissionTypeID INT NOT NULL REFERENCES PermissionType (PermissionTypeID),
+  PRIMARY KEY (UserRoleID, SecurityGroupID)
+);
+
+-- Enums.DBUserStatus
+CREATE TABLE UserStatus (
+  UserStatusID   INT         NOT NULL PRIMARY KEY,
+  UserStatusName VARCHAR(80) NOT NULL
+);
+
+CREATE TABLE DBUser (
+  DBUserID              INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  UserName              VARCHAR(50)  NOT NULL UNIQUE,
+  DisplayName           VARCHAR(100) NOT NULL,
+  UserInitials          VARCHAR(10)  NULL,
+  EmailAddress          VARCHAR(255) NULL,
+  OfficePhone           VARCHAR(50)  NULL,
+  RegionID              INT          NULL,
+  UserRoleID            INT          NOT NULL REFERENCES UserRole (UserRoleID),
+  UserStatusID          INT          NOT NULL DEFAULT 7 REFERENCES UserStatus (UserStatusID),
+  IsActive              BOOLEAN      NOT NULL DEFAULT TRUE,
+  IsEngineer            BOOLEAN      NOT NULL DEFAULT FALSE,
+  IsRelationshipContact BOOLEAN      NOT NULL DEFAULT FALSE,
+  IsSingleSignOn        BOOLEAN      NOT NULL DEFAULT FALSE,
+  HasTwoFactor          BOOLEAN      NOT NULL DEFAULT FALSE,
+  IsTestSystemUser      BOOLEAN      NOT NULL DEFAULT FALSE,
+  TemporaryPassword     VARCHAR(128) NULL,
+  PasswordHash          CHAR(64)     NULL,
+  PasswordDateTime      DATETIME     NULL,
+  ForcedLogOutDateTime  DATETIME     NULL,
+  LogOutNotes           VARCHAR(500) NULL,
+  LastLoginDateTime     DATETIME     NULL
+);
+
+CREATE TABLE LoginSession (
+  SessionID        INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  DBUserID         INT          NOT NULL REFERENCES DBUser (DBUserID),
+  ProcessID        INT          NULL,
+  MachineName      VARCHAR(128) NULL,
+  IsTwoFactorLogin BOOLEAN      NOT NULL DEFAULT FALSE,
+  AddedDateTime    DATETIME     NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Seed rows -----------------------------------------------------------------------------------
+
+INSERT INTO UserRole (UserRoleID, UserRoleName, UserRoleAdminName, SQLRoleName, IsSystem) VALUES
+(1, 'Admin',  'Administrator', 'Admin',  FALSE),
+(2, 'System', 'System',        'System', TRUE);
+
+INSERT INTO PermissionType (PermissionTypeID, PermissionTypeName) VALUES
+(1, 'Full Access'), (2, 'Read Only'), (3, 'Access Denied');
+
+INSERT INTO SecurityGroup (SecurityGroupID, SecurityGroupName) VALUES
+(101, 'Actions'), (102, 'Clients'), (103, 'Contact Log'), (104, 'Contacts'), (105, 'Delivery Options'),
+(106, 'Issues'), (107, 'Jobs'), (108, 'Machine Control Systems'), (109, 'Machine Models'),
+(110, 'Machine Ranges'), (111, 'Machines'), (112, 'Parts'), (113, 'Regions'), (114, 'Sales'),
+(115, 'Suppliers'), (116, 'Timesheets'), (117, 'Titles'),
+(142, 'System'), (143, 'Universal Full Access'), (144, 'Admin');
+
+-- Both seeded roles have full access to every group.
+INSERT INTO UserRoleSecurity (UserRoleID, SecurityGroupID, PermissionTypeID)
+SELECT r.UserRoleID, g.SecurityGroupID, 1 FROM UserRole r CROSS JOIN SecurityGroup g;
+
+INSERT INTO UserStatus (UserStatusID, UserStatusName) VALUES
+(1, 'Verify Email Pending'), (2, 'Not Verified'), (3, 'Password Reset Email Pending'), (4, 'Two Factor Email Pending'),
+(5, 'Valid, No Password and Password Reset Email Pending'), (6, 'Valid, No Password'), (7, 'Valid'), (8, 'Locked'),
+(9, 'Locked, Password Reset Email Pending'), (10, 'Locked Until Password Reset'), (11, 'Unauthorised'), (12, 'Inactive'),
+(13, 'Single Sign On Confirmation Email Pending');
+
+-- The administrator; load.sh sets the user name and creates the MariaDB account.
+INSERT INTO DBUser (DBUserID, UserName, DisplayName, UserInitials, UserRoleID) VALUES
+(1, 'Admin', 'Administrator', 'ADM', 1);
+
+-- Procedures ----------------------------------------------------------------------------------
+DELIMITER $$
+
+-- The DBUserID of the account this session logged in as ({AppNamespace}_{UserName}), or NULL.
+CREATE FUNCTION fn_SessionDBUserID() RETURNS INT READS SQL DATA
+BEGIN
+  RETURN (SELECT u.DBUserID FROM DBUser u CROSS JOIN Config c
+          WHERE CONCAT(c.AppNamespace, '_', u.UserName) = SUBSTRING_INDEX(USER(), '@', 1)
+          ORDER BY c.ConfigID LIMIT 1);
+END$$
+
+-- The user columns the DBUser silos read. Filters: False (0) means no filter.
+CREATE PROCEDURE usp_Permissions_GetDBUser(IN DBUserID INT, IN IsActive BOOLEAN, IN IsNotSystem BOOLEAN)
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, u.DisplayName AS DISPLAYNAME, u.UserInitials AS USERINITIALS,
+         u.EmailAddress AS EMAILADDRESS, u.OfficePhone AS OFFICEPHONE, u.RegionID AS REGIONID,
+         u.UserRoleID AS USERROLEID, r.UserRoleName AS USERROLENAME, u.UserStatusID AS USERSTATUSID,
+         s.UserStatusName AS USERSTATUSNAME, u.IsActive AS ISACTIVE, u.IsEngineer AS ISENGINEER,
+         u.IsRelationshipContact AS ISRELATIONSHIPCONTACT, u.IsSingleSignOn AS ISSINGLESIGNON,
+         u.HasTwoFactor AS HASTWOFACTOR, r.IsWebUser AS ISWEBUSER, u.IsTestSystemUser AS ISTESTSYSTEMUSER,
+         u.TemporaryPassword AS TEMPORARYPASSWORD
+  FROM DBUser u
+  JOIN UserRole r ON r.UserRoleID = u.UserRoleID
+  JOIN UserStatus s ON s.UserStatusID = u.UserStatusID
+  WHERE (DBUserID IS NULL OR u.DBUserID = DBUserID)
+    AND (NOT IFNULL(IsActive, FALSE) OR u.IsActive)
+    AND (NOT IFNULL(IsNotSystem, FALSE) OR NOT r.IsSystem)
+  ORDER BY u.DisplayName;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetDBUser_ByUserName(IN UserName VARCHAR(50))
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, u.DisplayName AS DISPLAYNAME, u.UserInitials AS USERINITIALS,
+         u.EmailAddress AS EMAILADDRESS, u.UserRoleID AS USERROLEID, r.UserRoleName AS USERROLENAME,
+         u.UserStatusID AS USERSTATUSID, u.IsActive AS ISACTIVE, u.HasTwoFactor AS HASTWOFACTOR,
+         r.IsWebUser AS ISWEBUSER
+  FROM DBUser u
+  JOIN UserRole r ON r.UserRoleID = u.UserRoleID
+  WHERE u.UserName = UserName;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetDBUser_List(IN DBSearchText VARCHAR(100), IN IsNotSystem BOOLEAN, IN UserRoleID INT,
+  IN IsCompositeActive BOOLEAN)
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, u.DisplayName AS DISPLAYNAME, u.UserInitials AS USERINITIALS,
+         u.EmailAddress AS EMAILADDRESS, u.OfficePhone AS OFFICEPHONE, u.UserRoleID AS USERROLEID,
+         r.UserRoleName AS USERROLENAME, s.UserStatusName AS USERSTATUSNAME, u.IsActive AS ISACTIVE,
+         u.IsTestSystemUser AS ISTESTSYSTEMUSER
+  FROM DBUser u
+  JOIN UserRole r ON r.UserRoleID = u.UserRoleID
+  JOIN UserStatus s ON s.UserStatusID = u.UserStatusID
+  WHERE (NULLIF(DBSearchText, '') IS NULL
+         OR CONCAT_WS(' ', u.UserName, u.DisplayName, u.UserInitials, u.EmailAddress) LIKE CONCAT('%', DBSearchText, '%'))
+    AND (NOT IFNULL(IsNotSystem, FALSE) OR NOT r.IsSystem)
+    AND (UserRoleID IS NULL OR u.UserRoleID = UserRoleID)
+    AND (NOT IFNULL(IsCompositeActive, FALSE) OR (u.IsActive AND u.UserStatusID NOT IN (8, 9, 10, 11, 12)))
+  ORDER BY u.DisplayName;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetDBUser_SimpleList(IN IsActive BOOLEAN, IN IsEngineer BOOLEAN, IN IsRelationshipContact BOOLEAN)
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.DisplayName AS DISPLAYNAME, u.IsActive AS ISACTIVE, u.IsEngineer AS ISENGINEER,
+         u.IsRelationshipContact AS ISRELATIONSHIPCONTACT
+  FROM DBUser u
+  WHERE (NOT IFNULL(IsActive, FALSE) OR u.IsActive)
+    AND (NOT IFNULL(IsEngineer, FALSE) OR u.IsEngineer)
+    AND (NOT IFNULL(IsRelationshipContact, FALSE) OR u.IsRelationshipContact)
+  ORDER BY u.DisplayName;
+END$$
+
+-- Roles. IsNotCurrent: only roles whose SQL role does not exist yet on the server.
+CREATE PROCEDURE usp_Permissions_GetDBUserRole(IN IsNotCurrent BOOLEAN, IN IsNotSystem BOOLEAN, IN IsWebUser BOOLEAN, IN UserRoleID INT)
+BEGIN
+  SELECT r.UserRoleID AS USERROLEID, r.UserRoleName AS USERROLENAME, r.UserRoleAdminName AS USERROLEADMINNAME,
+         r.SQLRoleName AS SQLROLENAME, r.IsWebUser AS ISWEBUSER, r.IsSystem AS ISSYSTEM
+  FROM UserRole r
+  WHERE (UserRoleID IS NULL OR r.UserRoleID = UserRoleID)
+    AND (NOT IFNULL(IsNotSystem, FALSE) OR NOT r.IsSystem)
+    AND (NOT IFNULL(IsWebUser, FALSE) OR r.IsWebUser)
+    AND (NOT IFNULL(IsNotCurrent, FALSE)
+         OR NOT EXISTS (SELECT 1 FROM mysql.user m WHERE m.User = r.SQLRoleName AND m.is_role = 'Y'))
+  ORDER BY r.UserRoleName;
+END$$
+
+-- A row per role and security group; DBUSERID and USERNAME are the session's own user.
+CREATE PROCEDURE usp_Permissions_GetPermissions(IN UserRoleID INT)
+BEGIN
+  DECLARE sessionUserID INT DEFAULT fn_SessionDBUserID();
+  SELECT sessionUserID AS DBUSERID, u.UserName AS USERNAME, r.UserRoleID AS USERROLEID, r.UserRoleName AS USERROLENAME,
+         r.UserRoleAdminName AS USERROLEADMINNAME, r.SQLRoleName AS SQLROLENAME,
+         g.SecurityGroupID AS SECURITYGROUPID, g.SecurityGroupName AS SECURITYGROUPNAME,
+         p.PermissionTypeID AS PERMISSIONTYPEID, p.PermissionTypeName AS PERMISSIONTYPENAME,
+         fn_Bit(p.PermissionTypeID <> 3) AS ISNOTACCESSDENIED
+  FROM UserRoleSecurity rs
+  JOIN UserRole r ON r.UserRoleID = rs.UserRoleID
+  JOIN SecurityGroup g ON g.SecurityGroupID = rs.SecurityGroupID
+  JOIN PermissionType p ON p.PermissionTypeID = rs.PermissionTypeID
+  LEFT JOIN DBUser u ON u.DBUserID = sessionUserID
+  WHERE UserRoleID IS NULL OR rs.UserRoleID = UserRoleID
+  ORDER BY r.UserRoleID, g.SecurityGroupName;
+END$$
+
+-- Records a login of the session's user (or of DBUserID when given) and returns its DBUserID.
+CREATE PROCEDURE usp_Permissions_ProcessLogin(INOUT DBUserID INT, IN IsTwoFactorLogin BOOLEAN, IN MachineName VARCHAR(128),
+  IN ProcessID INT)
+BEGIN
+  DECLARE statusID INT;
+  DECLARE active BOOLEAN;
+  SET DBUserID = IFNULL(DBUserID, fn_SessionDBUserID());
+  SELECT u.UserStatusID, u.IsActive INTO statusID, active FROM DBUser u WHERE u.DBUserID = DBUserID;
+  IF statusID IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This login is not a MIRELIA user.';
+  ELSEIF NOT active OR statusID = 12 THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This user is not active.';
+  ELSEIF statusID IN (8, 9, 10, 11) THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This user is locked. Please ask an administrator to reset the password.';
+  END IF;
+  INSERT INTO LoginSession (DBUserID, ProcessID, MachineName, IsTwoFactorLogin)
+  VALUES (DBUserID, ProcessID, MachineName, IFNULL(IsTwoFactorLogin, FALSE));
+  UPDATE DBUser u SET u.LastLoginDateTime = NOW() WHERE u.DBUserID = DBUserID;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetLoginSession(IN DBUserID INT)
+BEGIN
+  SELECT s.SessionID AS SESSIONID, s.DBUserID AS DBUSERID, s.ProcessID AS PROCESSID, s.AddedDateTime AS ADDEDDATETIME
+  FROM LoginSession s
+  WHERE DBUserID IS NULL OR s.DBUserID = DBUserID
+  ORDER BY s.AddedDateTime DESC, s.SessionID DESC;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetDBUser_ForcedLogOut(IN DBUserID INT)
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.ForcedLogOutDateTime AS FORCEDLOGOUTDATETIME, u.LogOutNotes AS LOGOUTNOTES,
+         fn_Bit((SELECT c.IsDeploymentInProgress FROM Config c ORDER BY c.ConfigID LIMIT 1)) AS ISDEPLOYMENTINPROGRESS
+  FROM DBUser u
+  WHERE u.DBUserID = IFNULL(DBUserID, fn_SessionDBUserID());
+END$$
+
+-- Forces the user, or every user of the role, to log out from now on.
+CREATE PROCEDURE usp_Permissions_ProcessDBUser_ForcedLogOutDateTime(IN DBUserID INT, IN LogOutNotes VARCHAR(500), IN UserRoleID INT)
+BEGIN
+  UPDATE DBUser u SET u.ForcedLogOutDateTime = NOW(), u.LogOutNotes = LogOutNotes
+  WHERE u.DBUserID = DBUserID OR u.UserRoleID = UserRoleID;
+END$$
+
+CREATE PROCEDURE usp_Permissions_SaveDBUserPassword(INOUT DBUserID INT, IN UserPassword VARCHAR(128), IN WebUID INT)
+BEGIN
+  SET DBUserID = IFNULL(DBUserID, IFNULL(WebUID, fn_SessionDBUserID()));
+  IF NULLIF(UserPassword, '') IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a password.';
+  ELSEIF NOT EXISTS (SELECT 1 FROM DBUser u WHERE u.DBUserID = DBUserID) THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*The user could not be found.';
+  END IF;
+  UPDATE DBUser u SET u.PasswordHash = SHA2(CONCAT(u.UserName, ':', UserPassword), 256), u.PasswordDateTime = NOW(),
+                      u.TemporaryPassword = NULL
+  WHERE u.DBUserID = DBUserID;
+END$$
+
+DELIMITER ;
