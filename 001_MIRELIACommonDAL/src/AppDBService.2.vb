@@ -79,8 +79,8 @@ Partial Public Class AppDBService
                         Return False
                     End If
 
-                    IsLiveDatabase = .Data.Rows(0).Field(Of Boolean)(Config.Fields.ISLIVEDATABASE)
-                    IsLiveServer = .Data.Rows(0).Field(Of Boolean)(Config.Fields.ISLIVESERVER)
+                    IsLiveDatabase = .Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.ISLIVEDATABASE)
+                    IsLiveServer = .Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.ISLIVESERVER)
                 End With
 
                 _isInitialised = True
@@ -103,8 +103,8 @@ Partial Public Class AppDBService
         End If
 
         ' If no row matches or QUERYTIMEOUT is null, the default of 30 is used.
-        Dim row As DataRow = SafeRows(Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-        Dim val = row?.Field(Of Integer?)(DBProcData.Fields.QUERYTIMEOUT)
+        Dim row As DataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+        Dim val = row?.Field(Of Integer?)(Silos.DBProcData.Fields.QUERYTIMEOUT)
         Return If(val, ret)
     End Function
 
@@ -116,8 +116,8 @@ Partial Public Class AppDBService
             Return ret
         End If
 
-        Dim row As DataRow = SafeRows(Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-        Dim val = row?.Field(Of Integer?)(DBProcData.Fields.CACHEEXPIRYMINS)
+        Dim row As DataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+        Dim val = row?.Field(Of Integer?)(Silos.DBProcData.Fields.CACHEEXPIRYMINS)
         Return If(val, ret)
     End Function
 
@@ -129,8 +129,8 @@ Partial Public Class AppDBService
             Return ret
         End If
 
-        Dim row As DataRow = SafeRows(Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-        Dim val = row?.Field(Of Integer?)(DBProcData.Fields.MAXROWS)
+        Dim row As DataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+        Dim val = row?.Field(Of Integer?)(Silos.DBProcData.Fields.MAXROWS)
         Return If(val, ret)
     End Function
 
@@ -184,7 +184,7 @@ Partial Public Class AppDBService
             myProcResult.Finalise(Nothing, start, Nothing, ex, Nothing, False)
 
         Finally
-            myProcResult.Information = InfoMessage
+            myProcResult.Information = New StringBuilder(InfoMessage.ToString())
 
             ' The connection is closed after every command, whether it succeeded or failed.
             If Not Command.Connection Is Nothing Then

@@ -64,7 +64,7 @@ Partial Public Class AppDBService
                 execResult.Finalise(Nothing, starttime, Nothing, Nothing, ex1, False)
             End Try
         Finally
-            execResult.Information = InfoMessage
+            execResult.Information = New Text.StringBuilder(InfoMessage.ToString())
             If cmd.Connection IsNot Nothing Then
                 RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' The shared connection is closed after every script, even when it succeeds.

@@ -8,6 +8,15 @@ Imports MIRELIA.Common.Helpers
 
 Partial Public Class AppDBService
 
+    ''' <summary>
+    ''' The process-wide data layer (APSV.DataLayer), whose caches ExpireAllCache clears.
+    ''' </summary>
+    Private ReadOnly Property DataLayer As AppDBService
+        Get
+            Return APSV.DataLayer
+        End Get
+    End Property
+
 #Region " ActionFilter "
 
     ''' <summary>

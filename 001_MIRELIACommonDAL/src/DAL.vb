@@ -202,6 +202,7 @@ Namespace Framework
     ''' message texts built from them.
     ''' </summary>
     Public Class CacheItem
+        Implements IDisposable
 
         Public Property ProcName As String
         Public Property RootName As String
@@ -357,6 +358,13 @@ Namespace Framework
         Public Sub New()
 
         End Sub
+        ''' <summary>
+        ''' Releases the table; the item counts as empty afterwards.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            MasterData?.Dispose()
+            MasterData = Nothing
+        End Sub
         Public Sub New(ByVal table As DataTable)
             MasterData = table
         End Sub
@@ -476,6 +484,7 @@ Namespace Helpers
         ''' TryTake does not block. The loop runs until Count reaches 0, so items added during the
         ''' loop are removed as well.
         ''' </summary>
+        <Runtime.CompilerServices.Extension>
         Public Sub Clear(Of T)(blockingCollection As Concurrent.BlockingCollection(Of T))
             If blockingCollection Is Nothing Then
                 Throw New ArgumentNullException(NameOf(blockingCollection))
@@ -536,7 +545,7 @@ Namespace Helpers
             Return sb.ToString
         End Function
 
-        Public Function CreateParameter(fieldName As String, sqlType As SqlDbType, direction As ParameterDirection, Optional value As Object = Nothing) As SqlClient.SqlParameter
+        Public Function CreateParameter(fieldName As String, sqlType As SqlDbType, Optional direction As ParameterDirection = ParameterDirection.Input, Optional value As Object = Nothing) As SqlClient.SqlParameter
             Dim sqlParameter As New SqlClient.SqlParameter
             ' The @ is added here, so fieldName must be given without it: "UserID" becomes
             ' @UserID.

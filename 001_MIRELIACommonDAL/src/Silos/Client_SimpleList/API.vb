@@ -72,9 +72,9 @@ Namespace Silos.Client_SimpleList
     If retItem.MasterData Is Nothing Then ' Call DAL
      ' Ticks serve as the cache id, so two fetches within one tick would share an id.
      retItem.CacheItemID = Date.Now.Ticks
-     retItem.QueryTimeout = DataLayer.GetQueryTimeout(15111)
-     retItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(15111)
-     retItem.MaxRows = DataLayer.GetMaxRows(15111)
+     retItem.QueryTimeout = APSV.DataLayer.GetQueryTimeout(15111)
+     retItem.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(15111)
+     retItem.MaxRows = APSV.DataLayer.GetMaxRows(15111)
      Dim conn As New Connection
      Dim cmd As SqlClient.SqlCommand
      Dim da As New SqlClient.SqlDataAdapter

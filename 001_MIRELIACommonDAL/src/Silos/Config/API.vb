@@ -72,9 +72,9 @@ Namespace Silos.Config
     If retItem.MasterData Is Nothing Then ' Call DAL
      ' Ticks serve as the cache id, so fetches within one tick would collide.
      retItem.CacheItemID = Date.Now.Ticks
-     retItem.QueryTimeout = DataLayer.GetQueryTimeout(2236)
-     retItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(2236)
-     retItem.MaxRows = DataLayer.GetMaxRows(2236)
+     retItem.QueryTimeout = APSV.DataLayer.GetQueryTimeout(2236)
+     retItem.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(2236)
+     retItem.MaxRows = APSV.DataLayer.GetMaxRows(2236)
      Dim conn As New Connection
      Dim cmd As SqlClient.SqlCommand
      Dim da As New SqlClient.SqlDataAdapter
@@ -179,7 +179,7 @@ Namespace Silos.Config
      If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
       Throw New Exception(conn.ConnectionError)
      End If
-     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(2257), .CommandText = retProc.ProcName}
+     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2257), .CommandText = retProc.ProcName}
      cmd.Parameters.AddRange(parameters.ToArray)
      cmd.ExecuteNonQuery()
 

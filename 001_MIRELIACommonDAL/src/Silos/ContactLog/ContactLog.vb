@@ -95,9 +95,9 @@ Namespace Silos.ContactLog
           With RefItem
             ' The fetch time in ticks serves as the ID that CacheExists looks up.
             .CacheItemID = Date.Now.Ticks
-            .QueryTimeout = DataLayer.GetQueryTimeout(2325)
-            .CacheExpiryMins = DataLayer.GetCacheExpiryMins(2325)
-            .MaxRows = DataLayer.GetMaxRows(2325)
+            .QueryTimeout = APSV.DataLayer.GetQueryTimeout(2325)
+            .CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(2325)
+            .MaxRows = APSV.DataLayer.GetMaxRows(2325)
             Dim ADOConn As New Connection
             Dim SQLCommand As SqlClient.SqlCommand
             Dim DataAdapter As New SqlClient.SqlDataAdapter
@@ -219,7 +219,7 @@ Namespace Silos.ContactLog
                 SQLCommand = New SqlClient.SqlCommand
                 SQLCommand.Connection = ADOConn.Conn
                 SQLCommand.CommandType = CommandType.StoredProcedure
-                SQLCommand.CommandTimeout = DataLayer.GetQueryTimeout(2321)
+                SQLCommand.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2321)
                 SQLCommand.CommandText = ProcResult.ProcName
                 SQLCommand.Parameters.AddRange(ParamList.ToArray)
                 ' The row count is not read. Success is judged only by whether an exception was
@@ -261,45 +261,45 @@ Namespace Silos.ContactLog
     ''' caches is emptied. The next Get on any of them will query the database again.
     ''' </summary>
     Public Shared Sub ExpireDeleteRelatedCache()
-      DataLayer.Client.CacheItemList.Clear()
-      DataLayer.Client_List.CacheItemList.Clear()
-      DataLayer.Client_Search.CacheItemList.Clear()
-      DataLayer.Client_SimpleList.CacheItemList.Clear()
-      DataLayer.ContactLog.CacheItemList.Clear()
-      DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
+      APSV.DataLayer.Client.CacheItemList.Clear()
+      APSV.DataLayer.Client_List.CacheItemList.Clear()
+      APSV.DataLayer.Client_Search.CacheItemList.Clear()
+      APSV.DataLayer.Client_SimpleList.CacheItemList.Clear()
+      APSV.DataLayer.ContactLog.CacheItemList.Clear()
+      APSV.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
       ' Set together with clearing the action count cache, so the menu counts get reloaded.
       IsRefreshMenuCount = True
-      DataLayer.ContactLog_ActionList.CacheItemList.Clear()
-      DataLayer.Issue.CacheItemList.Clear()
-      DataLayer.Issue_List.CacheItemList.Clear()
-      DataLayer.Issue_SimpleList.CacheItemList.Clear()
-      DataLayer.IssueAction.CacheItemList.Clear()
-      DataLayer.IssueAction_List.CacheItemList.Clear()
-      DataLayer.Job.CacheItemList.Clear()
-      DataLayer.Job_FullDetails.CacheItemList.Clear()
-      DataLayer.Job_List.CacheItemList.Clear()
-      DataLayer.Job_SimpleList.CacheItemList.Clear()
-      DataLayer.JobIssueAction_Details.CacheItemList.Clear()
-      DataLayer.Machine.CacheItemList.Clear()
-      DataLayer.Machine_List.CacheItemList.Clear()
-      DataLayer.Machine_SimpleList.CacheItemList.Clear()
-      DataLayer.MachineIssue.CacheItemList.Clear()
-      DataLayer.Part_List.CacheItemList.Clear()
-      DataLayer.SalesOrder.CacheItemList.Clear()
-      DataLayer.SalesOrder_List.CacheItemList.Clear()
-      DataLayer.SalesOrderLine.CacheItemList.Clear()
-      DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
-      DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
-      DataLayer.SalesOrderLine_List.CacheItemList.Clear()
-      DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
-      DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
-      DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
-      DataLayer.Supplier.CacheItemList.Clear()
-      DataLayer.Supplier_List.CacheItemList.Clear()
-      DataLayer.Supplier_Search.CacheItemList.Clear()
-      DataLayer.Timesheet.CacheItemList.Clear()
-      DataLayer.TimesheetList.CacheItemList.Clear()
-      DataLayer.TimesheetSummary.CacheItemList.Clear()
+      APSV.DataLayer.ContactLog_ActionList.CacheItemList.Clear()
+      APSV.DataLayer.Issue.CacheItemList.Clear()
+      APSV.DataLayer.Issue_List.CacheItemList.Clear()
+      APSV.DataLayer.Issue_SimpleList.CacheItemList.Clear()
+      APSV.DataLayer.IssueAction.CacheItemList.Clear()
+      APSV.DataLayer.IssueAction_List.CacheItemList.Clear()
+      APSV.DataLayer.Job.CacheItemList.Clear()
+      APSV.DataLayer.Job_FullDetails.CacheItemList.Clear()
+      APSV.DataLayer.Job_List.CacheItemList.Clear()
+      APSV.DataLayer.Job_SimpleList.CacheItemList.Clear()
+      APSV.DataLayer.JobIssueAction_Details.CacheItemList.Clear()
+      APSV.DataLayer.Machine.CacheItemList.Clear()
+      APSV.DataLayer.Machine_List.CacheItemList.Clear()
+      APSV.DataLayer.Machine_SimpleList.CacheItemList.Clear()
+      APSV.DataLayer.MachineIssue.CacheItemList.Clear()
+      APSV.DataLayer.Part_List.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrder.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrder_List.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrderLine.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
+      APSV.DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
+      APSV.DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
+      APSV.DataLayer.Supplier.CacheItemList.Clear()
+      APSV.DataLayer.Supplier_List.CacheItemList.Clear()
+      APSV.DataLayer.Supplier_Search.CacheItemList.Clear()
+      APSV.DataLayer.Timesheet.CacheItemList.Clear()
+      APSV.DataLayer.TimesheetList.CacheItemList.Clear()
+      APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
 
     End Sub
 

@@ -82,7 +82,7 @@ Public Class API
 					Dim cmd As New SqlCommand With {
 						.Connection = c.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = DataLayer.GetQueryTimeout(15515),
+						.CommandTimeout = APSV.DataLayer.GetQueryTimeout(15515),
 						.CommandText = l.ProcName
 					}
 

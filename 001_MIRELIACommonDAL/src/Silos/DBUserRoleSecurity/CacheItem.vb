@@ -23,7 +23,7 @@ Namespace Silos.DBUserRoleSecurity
       Get
 
         SQLParameters = New List(Of Data.SqlClient.SqlParameter)
-        SQLParameters.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", Data.SqlDbType.Int, ParameterDirection.Input, UserRoleSecurityID))
+        SQLParameters.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", SqlDbType.Int, ParameterDirection.Input, UserRoleSecurityID))
 
       End Get
     End Property 'SQLParameters

@@ -23,8 +23,8 @@ Namespace Silos.DBUserRoleSecurity_IsFullAccess
       Get
 
         SQLParameters = New List(Of Data.SqlClient.SqlParameter)
-        SQLParameters.Add(ParameterHelper.CreateParameter("SecurityGroupID", Data.SqlDbType.Int, ParameterDirection.Input, SecurityGroupID))
-        SQLParameters.Add(ParameterHelper.CreateParameter("UserRoleID", Data.SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+        SQLParameters.Add(ParameterHelper.CreateParameter("SecurityGroupID", SqlDbType.Int, ParameterDirection.Input, SecurityGroupID))
+        SQLParameters.Add(ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
 
       End Get
     End Property 'SQLParameters

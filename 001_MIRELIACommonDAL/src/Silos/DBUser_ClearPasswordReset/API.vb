@@ -70,10 +70,10 @@ Public Class API
         procResult.Finalise(transaction, start)
 
       Catch ex As SqlClient.SqlException
-        procResult.Finalise(transaction, start, sqlEX:=ex)
+        procResult.Finalise(transaction, start, sqlException:=ex)
 
       Catch ex As Exception
-        procResult.Finalise(transaction, start, ex:=ex)
+        procResult.Finalise(transaction, start, exception:=ex)
 
       Finally
 

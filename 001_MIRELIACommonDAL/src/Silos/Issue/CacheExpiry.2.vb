@@ -6,7 +6,7 @@ Namespace Silos.Issue
     ''' Clears every cached issue, issue-action, job and timesheet result set, because a change to
     ''' an issue can alter rows in any of them.
     ''' </summary>
-    Public Class CacheExpiry
+    Partial Public Class CacheExpiry
 
         ''' <summary>
         ''' Call after an issue is saved. The next read of each cleared list goes back to the

@@ -4,7 +4,7 @@ Namespace Silos.Issue
     ''' <summary>
     ''' Cache key for a single issue. IssueID is the only parameter sent to the stored procedure.
     ''' </summary>
-    Public Class CacheItem : Inherits DAL.Framework.CacheItem
+    Partial Public Class CacheItem : Inherits DAL.Framework.CacheItem
 
         Public Property IssueID As Integer?
 

@@ -23,7 +23,7 @@ Public Class CacheItem : Inherits MIRELIA.Common.DAL.Framework.CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
             Dim result As New List(Of SqlClient.SqlParameter)
-            result.Add(ParameterHelper.CreateParameter("JobID", Data.SqlDbType.Int, Data.ParameterDirection.Input, Me.JobID))
+            result.Add(ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, Me.JobID))
 
             Return result
 

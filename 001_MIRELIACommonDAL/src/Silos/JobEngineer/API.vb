@@ -126,9 +126,9 @@ Public Class API
                 ' Ticks are 100-nanosecond units, so two calls in the same tick get equal IDs, and
                 ' CacheExists then reports False for both.
                 cacheResult.CacheItemID = Date.Now.Ticks
-                cacheResult.QueryTimeout = APSV.DataLayer.GetQueryTimeout(AppOperations.JobEngineer_Get)
-                cacheResult.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(AppOperations.JobEngineer_Get)
-                cacheResult.MaxRows = APSV.DataLayer.GetMaxRows(AppOperations.JobEngineer_Get)
+                cacheResult.QueryTimeout = APSV.DataLayer.GetQueryTimeout(2296)
+                cacheResult.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(2296)
+                cacheResult.MaxRows = APSV.DataLayer.GetMaxRows(2296)
 
                 Dim conn As New Connection
                 Dim sqlComm As SqlCommand
@@ -337,7 +337,7 @@ Public Class API
                 With sqlComm
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = APSV.DataLayer.GetQueryTimeout(AppOperations.JobEngineer_Save)
+                    .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2298)
                     .CommandText = procResult.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)
@@ -435,7 +435,7 @@ Public Class API
                 With sqlComm
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = APSV.DataLayer.GetQueryTimeout(AppOperations.JobEngineer_Delete)
+                    .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2294)
                     .CommandText = procResult.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)

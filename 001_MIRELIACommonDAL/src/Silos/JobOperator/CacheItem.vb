@@ -20,7 +20,7 @@ Public Property JobID As Integer?
 Public ReadOnly Property SQLParameters As List(Of System.Data.SqlClient.SqlParameter)
     Get
         Dim result As New List(Of SqlClient.SqlParameter)
-        result.Add(Helpers.ParameterHelper.CreateParameter("JobID", Data.SqlDbType.Int, Data.ParameterDirection.Input, Me.JobID))
+        result.Add(Helpers.ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, Me.JobID))
         Return result
     End Get
 End Property

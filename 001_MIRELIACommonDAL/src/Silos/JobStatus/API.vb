@@ -53,9 +53,9 @@ Public Class API
                 ' The id is the load time in ticks, so it is unique per load unless two loads
                 ' share a tick.
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(Code.SPRoc.usp_GetJobStatus)
-                cacheItem.CacheExpiryMins = Common.Helpers.APSV.DataLayer.GetCacheExpiryMins(Code.SPRoc.usp_GetJobStatus)
-                cacheItem.MaxRows = Common.Helpers.APSV.DataLayer.GetMaxRows(Code.SPRoc.usp_GetJobStatus)
+                cacheItem.QueryTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(2212)
+                cacheItem.CacheExpiryMins = Common.Helpers.APSV.DataLayer.GetCacheExpiryMins(2212)
+                cacheItem.MaxRows = Common.Helpers.APSV.DataLayer.GetMaxRows(2212)
 
                 Dim conn As New Framework.Connection
 

@@ -43,7 +43,7 @@ Namespace Silos.MachineControlSystem
 
 			Dim LastException As String = Nothing
 
-			Helpers.APSV.LastActivityDateTime = Date.Now
+			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
 			Try
 
@@ -58,7 +58,7 @@ Namespace Silos.MachineControlSystem
 
 				For Each item In CacheItemList.OrderByDescending(Function(x) x.ExpiryDateTime)
 					If item.IsMaxRows Then
-						If Helpers.GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso Helpers.GeneralHelpers.ExactMatch(item.MachineControlSystemID, MachineControlSystemID) Then
+						If Common.Helpers.GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.MachineControlSystemID, MachineControlSystemID) Then
 							currentCacheItem = item
 							Exit For
 						End If
@@ -71,7 +71,7 @@ Namespace Silos.MachineControlSystem
 						' An item fetched without an ID holds every record, so it can serve a
 						' request for any single ID.
 						If item.MachineControlSystemID.HasValue Then
-							If Not Helpers.GeneralHelpers.ExactMatch(item.MachineControlSystemID, MachineControlSystemID) Then
+							If Not Common.Helpers.GeneralHelpers.ExactMatch(item.MachineControlSystemID, MachineControlSystemID) Then
 								Continue For
 							End If
 						End If
@@ -86,9 +86,9 @@ Namespace Silos.MachineControlSystem
 					'Not in Local Cache, new data needs to be retrieved'
 
 					currentCacheItem.CacheItemID = Date.Now.Ticks
-					currentCacheItem.QueryTimeout = Helpers.APSV.DataLayer.GetQueryTimeout(2193)
-					currentCacheItem.CacheExpiryMins = Helpers.APSV.DataLayer.GetCacheExpiryMins(2193)
-					currentCacheItem.MaxRows = Helpers.APSV.DataLayer.GetMaxRows(2193)
+					currentCacheItem.QueryTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(2193)
+					currentCacheItem.CacheExpiryMins = Common.Helpers.APSV.DataLayer.GetCacheExpiryMins(2193)
+					currentCacheItem.MaxRows = Common.Helpers.APSV.DataLayer.GetMaxRows(2193)
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand
@@ -100,7 +100,7 @@ Namespace Silos.MachineControlSystem
 					currentCacheItem.Parameters = currentCacheItem.SQLParameters
 
 					Try
-						Helpers.APSV.ShowDALHourGlass?.Invoke()
+						Common.Helpers.APSV.ShowDALHourGlass?.Invoke()
 
 						If conn.OpenConn(_appDbCredentials.Server,
 						                        _appDbCredentials.Database,
@@ -168,7 +168,7 @@ Namespace Silos.MachineControlSystem
 
 				' This also runs on cache hits, so every read of a capped set reports it.
 				If currentCacheItem.IsMaxRows Then
-					Helpers.APSV.HandleDALIsMaxRows?.Invoke(currentCacheItem)
+					Common.Helpers.APSV.HandleDALIsMaxRows?.Invoke(currentCacheItem)
 				End If
 
 				Return currentCacheItem.ApplyLinq(
@@ -179,7 +179,7 @@ Namespace Silos.MachineControlSystem
 			Finally
 				' This runs on every exit, including cache hits where the hourglass was never
 				' shown.
-				Helpers.APSV.HideDALHourGlass?.Invoke()
+				Common.Helpers.APSV.HideDALHourGlass?.Invoke()
 
 			End Try
 
@@ -195,7 +195,7 @@ Namespace Silos.MachineControlSystem
 
 			Dim LastException As String = Nothing
 
-			Helpers.APSV.LastActivityDateTime = Date.Now
+			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
 			Try
 
@@ -214,7 +214,7 @@ Namespace Silos.MachineControlSystem
 
 				'Execute the stored procedure and set the return value
 
-				Helpers.APSV.ShowDALHourGlass?.Invoke()
+				Common.Helpers.APSV.ShowDALHourGlass?.Invoke()
 
 				Dim conn As New Connection
 				Dim cmd As SqlCommand
@@ -232,7 +232,7 @@ Namespace Silos.MachineControlSystem
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = Helpers.APSV.DataLayer.GetQueryTimeout(2195),
+						.CommandTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(2195),
 						.CommandText = res.ProcName
 					}
 
@@ -265,7 +265,7 @@ Namespace Silos.MachineControlSystem
 				Return res
 
 			Finally
-				Helpers.APSV.HideDALHourGlass?.Invoke()
+				Common.Helpers.APSV.HideDALHourGlass?.Invoke()
 
 			End Try
 
@@ -277,7 +277,7 @@ Namespace Silos.MachineControlSystem
 
 			Dim LastException As String = Nothing
 
-			Helpers.APSV.LastActivityDateTime = Date.Now
+			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
 			Try
 
@@ -294,7 +294,7 @@ Namespace Silos.MachineControlSystem
 
 				'Execute the stored procedure
 
-				Helpers.APSV.ShowDALHourGlass?.Invoke()
+				Common.Helpers.APSV.ShowDALHourGlass?.Invoke()
 
 				Dim conn As New Connection
 				Dim cmd As SqlCommand
@@ -312,7 +312,7 @@ Namespace Silos.MachineControlSystem
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = Helpers.APSV.DataLayer.GetQueryTimeout(2190),
+						.CommandTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(2190),
 						.CommandText = res.ProcName
 					}
 
@@ -337,7 +337,7 @@ Namespace Silos.MachineControlSystem
 				Return res
 
 			Finally
-				Helpers.APSV.HideDALHourGlass?.Invoke()
+				Common.Helpers.APSV.HideDALHourGlass?.Invoke()
 
 			End Try
 
@@ -352,34 +352,34 @@ Namespace Silos.MachineControlSystem
 
 		Public Shared Sub ExpireSaveRelatedCache()
 
-			Helpers.APSV.DataLayer.Issue.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Issue_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Issue_SimpleList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.IssueAction.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.IssueAction_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job_FullDetails.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job_SimpleList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.JobIssueAction_Details.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Machine.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Machine_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Machine_SimpleList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.MachineControlSystem.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.MachineIssue.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Part_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrder.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrder_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Timesheet.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.TimesheetList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Issue.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Issue_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Issue_SimpleList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.IssueAction.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.IssueAction_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job_FullDetails.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job_SimpleList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.JobIssueAction_Details.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Machine.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Machine_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Machine_SimpleList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.MachineControlSystem.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.MachineIssue.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Part_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrder.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrder_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Timesheet.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.TimesheetList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
 
 		End Sub
 
@@ -388,34 +388,34 @@ Namespace Silos.MachineControlSystem
 		''' </summary>
 		Public Shared Sub ExpireDeleteRelatedCache()
 
-			Helpers.APSV.DataLayer.Issue.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Issue_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Issue_SimpleList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.IssueAction.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.IssueAction_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job_FullDetails.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Job_SimpleList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.JobIssueAction_Details.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Machine.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Machine_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Machine_SimpleList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.MachineControlSystem.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.MachineIssue.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Part_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrder.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrder_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.Timesheet.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.TimesheetList.CacheItemList.Clear()
-			Helpers.APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Issue.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Issue_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Issue_SimpleList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.IssueAction.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.IssueAction_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job_FullDetails.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Job_SimpleList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.JobIssueAction_Details.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Machine.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Machine_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Machine_SimpleList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.MachineControlSystem.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.MachineIssue.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Part_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrder.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrder_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_AncillaryList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_Machine.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SalesOrderLine_SparePartList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.SaleType_BySalesOrder.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.Timesheet.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.TimesheetList.CacheItemList.Clear()
+			Common.Helpers.APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
 
 		End Sub
 

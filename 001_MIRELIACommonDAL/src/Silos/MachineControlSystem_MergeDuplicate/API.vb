@@ -87,7 +87,7 @@ Public Class API
 
         cmd.Connection = oConn.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = DataLayer.GetQueryTimeout(10758)
+        cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(10758)
         cmd.CommandText = r.ProcName
         cmd.Parameters.AddRange(params.ToArray)
         ' Reset on every call, so the result only carries server messages raised during this

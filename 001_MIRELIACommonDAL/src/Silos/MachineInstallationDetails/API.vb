@@ -97,9 +97,9 @@ Public Class API
 
         'Cached item has not yet been instantiated (or has expired), so fill it with data.
         item.CacheItemID = DateTime.Now.Ticks
-        item.QueryTimeout = DataLayer.GetQueryTimeout(2163)
-        item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(2163)
-        item.MaxRows = DataLayer.GetMaxRows(2163)
+        item.QueryTimeout = APSV.DataLayer.GetQueryTimeout(2163)
+        item.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(2163)
+        item.MaxRows = APSV.DataLayer.GetMaxRows(2163)
 
         Dim oConn As New Connection
         Dim cmd As SqlClient.SqlCommand

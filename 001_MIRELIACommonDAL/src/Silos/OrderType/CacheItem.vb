@@ -16,8 +16,8 @@ Public Class CacheItem
         Get
             Dim params As New List(Of SqlParameter)
 
-            params.Add(ParameterHelper.CreateParameter("IsNonMachine", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsNonMachine))
-            params.Add(ParameterHelper.CreateParameter("OrderTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, OrderTypeID))
+            params.Add(ParameterHelper.CreateParameter("IsNonMachine", SqlDbType.Bit, ParameterDirection.Input, IsNonMachine))
+            params.Add(ParameterHelper.CreateParameter("OrderTypeID", SqlDbType.Int, ParameterDirection.Input, OrderTypeID))
 
             Return params
         End Get

@@ -13,7 +13,7 @@ Public Class CacheItem : Inherits Common.DAL.Framework.CacheItem
 
   'This property defines what the SQL Parameters will be when the Cache Item is pulled. 
   'This is critical in ensuring that we only return a unique record - as the Parameters are defined in a very specific way.
-  Public Overrides ReadOnly Property SQLParameters() As List(Of SqlParameter)
+  Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
     Get
       Dim Rtn As New List(Of SqlParameter)
       ' IsActive is sent as a bit, so entries loaded with True and with False hold different row
@@ -23,7 +23,7 @@ Public Class CacheItem : Inherits Common.DAL.Framework.CacheItem
     End Get
   End Property
 
-  Public Overrides ReadOnly Property LinqParameters() As List(Of SqlParameter)
+  Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
     Get
       Dim Rtn As New List(Of SqlParameter)
       ' This mirrors SQLParameters, so the list always has one entry and ApplyLinq always takes

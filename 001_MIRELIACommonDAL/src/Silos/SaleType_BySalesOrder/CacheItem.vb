@@ -17,7 +17,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
             Dim params As New List(Of SqlParameter)
-            params.Add(ParameterHelper.CreateParameter("SalesOrderID", Data.SqlDbType.Int, Data.ParameterDirection.Input, SalesOrderID))
+            params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
             Return params
         End Get
     End Property

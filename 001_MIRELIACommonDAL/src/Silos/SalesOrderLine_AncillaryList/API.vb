@@ -44,7 +44,7 @@ Public Class API
         cacheItem.RootDisplayName = "SalesOrderLine_AncillaryList"
 
         Dim exMsg As String = Nothing
-        Helpers.APSV.LastActivityDateTime = DateTime.Now
+        Common.Helpers.APSV.LastActivityDateTime = DateTime.Now
 
         Try
             '### clear-out all expired cache items on this cache thread
@@ -57,12 +57,12 @@ Public Class API
                 ' A capped item holds only the first MaxRows rows, so it is reused only for
                 ' identical arguments; narrowing it would miss rows beyond the cap.
                 If c.IsMaxRows Then
-                    If Helpers.GeneralHelpers.ExactMatch(c.DBSearchText, DBSearchText) _
-                    AndAlso Helpers.GeneralHelpers.ExactMatch(c.FromDate, FromDate) _
-                    AndAlso Helpers.GeneralHelpers.ExactMatch(c.ToDate, ToDate) _
-                    AndAlso Helpers.GeneralHelpers.ExactMatch(c.ClientID, ClientID) _
-                    AndAlso Helpers.GeneralHelpers.ExactMatch(c.MachineID, MachineID) _
-                    AndAlso Helpers.GeneralHelpers.ExactMatch(c.MachineRangeID, MachineRangeID) _
+                    If Common.Helpers.GeneralHelpers.ExactMatch(c.DBSearchText, DBSearchText) _
+                    AndAlso Common.Helpers.GeneralHelpers.ExactMatch(c.FromDate, FromDate) _
+                    AndAlso Common.Helpers.GeneralHelpers.ExactMatch(c.ToDate, ToDate) _
+                    AndAlso Common.Helpers.GeneralHelpers.ExactMatch(c.ClientID, ClientID) _
+                    AndAlso Common.Helpers.GeneralHelpers.ExactMatch(c.MachineID, MachineID) _
+                    AndAlso Common.Helpers.GeneralHelpers.ExactMatch(c.MachineRangeID, MachineRangeID) _
                     Then
                         cacheItem = c
                         Exit For
@@ -72,11 +72,11 @@ Public Class API
                     ' Nothing client, machine or range means the item holds all of them, and
                     ' ApplyLinq narrows it later.
                     If c.DBSearchText = DBSearchText Then
-                        If Helpers.GeneralHelpers.ExactMatch(c.FromDate, FromDate) Then
-                            If Helpers.GeneralHelpers.ExactMatch(c.ToDate, ToDate) Then
-                                If If(c.ClientID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(c.ClientID, ClientID)) Then
-                                    If If(c.MachineID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(c.MachineID, MachineID)) Then
-                                        If If(c.MachineRangeID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(c.MachineRangeID, MachineRangeID)) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(c.FromDate, FromDate) Then
+                            If Common.Helpers.GeneralHelpers.ExactMatch(c.ToDate, ToDate) Then
+                                If If(c.ClientID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(c.ClientID, ClientID)) Then
+                                    If If(c.MachineID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(c.MachineID, MachineID)) Then
+                                        If If(c.MachineRangeID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(c.MachineRangeID, MachineRangeID)) Then
                                             cacheItem = c
                                             Exit For
                                         End If
@@ -96,9 +96,9 @@ Public Class API
                 cacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are read with the same key, so change it in all three
                 ' together.
-                cacheItem.QueryTimeout = Helpers.APSV.DataLayer.GetQueryTimeout(15861)
-                cacheItem.CacheExpiryMins = Helpers.APSV.DataLayer.GetCacheExpiryMins(15861)
-                cacheItem.MaxRows = Helpers.APSV.DataLayer.GetMaxRows(15861)
+                cacheItem.QueryTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(15861)
+                cacheItem.CacheExpiryMins = Common.Helpers.APSV.DataLayer.GetCacheExpiryMins(15861)
+                cacheItem.MaxRows = Common.Helpers.APSV.DataLayer.GetMaxRows(15861)
 
                 Dim conn As New Framework.Connection
                 Dim sqlCmd As SqlClient.SqlCommand
@@ -109,7 +109,7 @@ Public Class API
 
                 Try
                     '### fill memory with the entire Oracle/Sql dataset
-                    Helpers.APSV.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.APSV.ShowDALHourGlass?.Invoke()
                     If Not conn.OpenConn(_appDbCredentials.Server,_appDbCredentials.Database,_appDbCredentials.UserName,_appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     End If
@@ -166,13 +166,13 @@ Public Class API
             End If
             If cacheItem.IsMaxRows Then
                 ' Runs on cache hits too, so the caller hears of the cap on every call.
-                Helpers.APSV.HandleDALIsMaxRows?.Invoke(cacheItem)
+                Common.Helpers.APSV.HandleDALIsMaxRows?.Invoke(cacheItem)
             End If
             ' The caller gets a new item and table, so changes never reach the cached MasterData.
             Return cacheItem.ApplyLinq(ClientID,MachineID,MachineRangeID)
         Finally
             ' Runs on every exit, including cache hits where the hourglass was never shown.
-            Helpers.APSV.HideDALHourGlass?.Invoke()
+            Common.Helpers.APSV.HideDALHourGlass?.Invoke()
         End Try
 
     End Function

@@ -1,6 +1,6 @@
 Namespace Silos.SalesOrderLine_List
 
-Public Class CacheExpiry
+Partial Public Class CacheExpiry
 
 End Class
 

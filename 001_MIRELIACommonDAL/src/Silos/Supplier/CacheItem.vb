@@ -14,7 +14,7 @@ Namespace Silos.Supplier
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
                 Dim pDatas As New List(Of SqlParameter)
-                pDatas.Add(ParameterHelper.CreateParameter("SupplierID", Data.SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                pDatas.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
                 Return pDatas
             End Get
         End Property

@@ -69,7 +69,7 @@ Namespace AncillaryEquipment.List
                     If e.Alt And e.KeyCode = Keys.F Then
                         ' Alt+F is honoured only when the Filter button is ReadWrite, matching
                         ' what a mouse click allows.
-                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadWrite Then
+                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             ' Selecting the button first moves focus off the current filter, so a
                             ' date picker's Leave check runs and can null an out-of-range date
                             ' before FilterButton_Click reads the values. Nothing is passed for
@@ -81,7 +81,7 @@ Namespace AncillaryEquipment.List
                     End If
 
                     If e.Alt And e.KeyCode = Keys.L Then
-                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadWrite Then
+                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.FilterPanelClearButton.Select()
                             .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
                         End If
@@ -114,7 +114,7 @@ Namespace AncillaryEquipment.List
                 ' and no query runs.
                 If Not _cfg.IsInitialised OrElse .Grid.IsDirty OrElse Not Grid_DATA.IsValid() Then
                     _cfg.DataBinder.Refresh_Grid()
-                    .Grid.ControlPermissions.DependencyPermissionType = PermissionType.ReadWrite
+                    .Grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 End If
             End With
         End Sub
@@ -153,7 +153,7 @@ Namespace AncillaryEquipment.List
             With _cfg.Fields
 
                 ' Determine whether any of the buttons can be fired as a default action
-                If Fields.Grid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadWrite OrElse
+                If Fields.Grid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
                     (Fields.Grid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso Not Fields.Grid_Columns.EditSalesOrderLineButton.IsDataAction AndAlso Not Fields.Grid_Columns.EditSalesOrderLineButton.ControlPermissions.IsModal) Then
                     ' This literal must match the Case in Grid_ButtonClick. If they differ, the
                     ' double-click silently does nothing.
@@ -294,7 +294,7 @@ Namespace AncillaryEquipment.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid() Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
@@ -322,7 +322,7 @@ Namespace AncillaryEquipment.List
                         .MachineIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineID_CACHEITEM.Data, MIRELIA.Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEID, MIRELIA.Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEFULLNAME)
                         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
-                        .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadWrite
+                        .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                     Else
                         .MachineIDFilterComboBox.Clear()
                         .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
@@ -363,7 +363,7 @@ Namespace AncillaryEquipment.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid() Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
@@ -381,7 +381,7 @@ Namespace AncillaryEquipment.List
                         .MachineIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineID_CACHEITEM.Data, MIRELIA.Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEID, MIRELIA.Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEFULLNAME)
                         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
-                        .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadWrite
+                        .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                     Else
                         .MachineIDFilterComboBox.Clear()
                         .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
@@ -422,7 +422,7 @@ Namespace AncillaryEquipment.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid() Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
@@ -458,7 +458,7 @@ Namespace AncillaryEquipment.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid() Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
@@ -494,7 +494,7 @@ Namespace AncillaryEquipment.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid() Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
@@ -530,7 +530,7 @@ Namespace AncillaryEquipment.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid() Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If

@@ -21,8 +21,8 @@ Public Class DataBinder
 
             Grid_DATA.CacheItem = APSV.DataLayer.SalesOrderLine_AncillaryList.Get(
             .DBSearchTextFilterTextBox.Value,
-            DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value,
-            DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value,
+            DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value,
+            DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value,
             .ClientID, .MachineIDFilterComboBox.SelectedValue, .MachineRangeIDFilterComboBox.SelectedValue)
 
 
@@ -34,7 +34,7 @@ Public Class DataBinder
                 Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
             End If
 
-            .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+            .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
 
             'DEFINE RELEVANT VARIABLES 
@@ -106,22 +106,22 @@ Public Class DataBinder
                     Next
 
                 If BadRows.Count > 0 Then
-                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." & vbCrLf + vbCrLf + "Rows affected:" & vbCrLf + vbCrLf & String.Join(vbCrLf, BadRows.ToArray()), False)
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." & vbCrLf + vbCrLf + "Rows affected:" & vbCrLf + vbCrLf & String.Join(vbCrLf, BadRows.ToArray()), False)
                     End If
 
                 ' Example: with 3 error rows of which 1 is missing from the reloaded data, 3 > 1
                 ' and the error button is shown read-only. If all 3 are missing, 3 = 3 and the
                 ' button stays hidden, because no error is left on the grid to open.
                 If .Grid.ErrorData.Rows.Count > BadRows.Count Then
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.NotDisplayed
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If
                 ' Error rows now on the grid count as unsaved, so the grid is marked dirty. A
                 ' refresh with no errors marks it clean.
                 .Grid.IsDirty = True
             Else
-                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.NotDisplayed
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 .Grid.IsDirty = False
             End If
 
@@ -140,7 +140,7 @@ Public Class DataBinder
         With _cfg.Fields
             ' Events are suppressed while the filters are set in code and turned back on before
             ' the filter check below.
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
             ' Filters are reset and then filled from spawn parameters only on the first call.
             ' Later calls keep what the user chose.
@@ -148,8 +148,8 @@ Public Class DataBinder
                 .ClientID = Nothing
                 .MachineRangeIDFilterComboBox.SelectedValue = Nothing
                 .MachineIDFilterComboBox.SelectedValue = Nothing
-                DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
-                DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
+                DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
+                DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
                 .DBSearchTextFilterTextBox.Value = Nothing
             End If
 
@@ -176,13 +176,13 @@ Public Class DataBinder
 
             If Not _cfg.IsInitialised Then
                 If _cfg.SpawnParameters.HasSpawnCallValue Then
-                    DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value = _cfg.SpawnParameters.FromDate
+                    DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = _cfg.SpawnParameters.FromDate
                 End If
             End If
 
             If Not _cfg.IsInitialised Then
                 If _cfg.SpawnParameters.HasSpawnCallValue Then
-                    DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value = _cfg.SpawnParameters.ToDate
+                    DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = _cfg.SpawnParameters.ToDate
                 End If
             End If
 
@@ -201,21 +201,21 @@ Public Class DataBinder
                     End If
                 End If
 
-                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             Else
                 .MachineIDFilterComboBox.SelectedValue = Nothing
-                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             End If
 
             ClientIDFilterSelector_SetDisplayValue()
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
             'IF THE USER HAS ENTERED FILTERS DATA - ENABLE SEARCHING
             If _cfg.DataBinder.Filters_IsValid Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.NotDisplayed
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
         End With
     End Sub
@@ -226,11 +226,11 @@ Public Class DataBinder
     ''' </summary>
     Public Function Filters_IsValid() As Boolean
         With _cfg.Fields
-            If DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then Return False
-            If DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then Return False
+            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then Return False
+            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then Return False
 
-            If DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then Return False
-            If DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then Return False
+            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then Return False
+            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then Return False
 
             If Not Filters_IsSelected() Then Return False
 
@@ -248,8 +248,8 @@ Public Class DataBinder
             If .ClientID IsNot Nothing Then Return True
             If .MachineRangeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
             If .MachineIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
-            If DirectCast(.FromDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing Then Return True
-            If DirectCast(.ToDateFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing Then Return True
+            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing Then Return True
+            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing Then Return True
             If Not .DBSearchTextFilterTextBox.Value Is Nothing Then Return True
             .Filter_ValidationLabel.Caption = "Please select at least one filter"
             Return False

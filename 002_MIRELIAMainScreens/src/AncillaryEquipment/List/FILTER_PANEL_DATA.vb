@@ -12,7 +12,7 @@ Namespace AncillaryEquipment.List
     ''' </summary>
     Public Function IsValid(fields As Fields) As Boolean
 
-      If fields.MachineRangeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible Then
+      If fields.MachineRangeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
         If MachineRangeID_CACHEITEM Is Nothing Then Return False
         ' The first missing or stale lookup returns False at once, so the machine cache goes
         ' unchecked in that call.
@@ -22,7 +22,7 @@ Namespace AncillaryEquipment.List
         End If
       End If
 
-      If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible Then
+      If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
         If MachineID_CACHEITEM Is Nothing Then Return False
         If Not APSV.DataLayer.Machine_SimpleList.CacheExists(MachineID_CACHEITEM.CacheItemID) Or MachineID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           MachineID_CACHEITEM = Nothing

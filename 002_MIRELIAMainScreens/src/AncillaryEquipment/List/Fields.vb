@@ -28,53 +28,53 @@ Namespace AncillaryEquipment.List
 #Region " Form Layout "
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As Label
 
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
 
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Label
 
 #End Region
 
 #Region " Form Controls "
 
-        Public Property AppScreenID As Integer? = 472 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 472
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
+        Public Property Tabs As TabStrip
+        Public Property GridTab As Tab
 
-        Public Property AddSalesOrderButton As Button Implements IFields.AddSalesOrderButton
+        Public Property AddSalesOrderButton As Button
 
-        Public Property ClientIDFilterSelector As NonMaskedTextBox Implements IFields.ClientIDFilterSelector
+        Public Property ClientIDFilterSelector As NonMaskedTextBox
         ''' <summary>
         ''' This is held apart from ClientIDFilterSelector's text. It starts as Nothing, and nothing
         ''' in this class assigns it.
         ''' </summary>
-        Public Property ClientID As Integer? Implements IFields.ClientID
-        Public Property ClientIDFilterSelector_Button As Button Implements IFields.ClientIDFilterSelector_Button
-        Public Property ClientIDFilterSelector_Label As Label Implements IFields.ClientIDFilterSelector_Label
+        Public Property ClientID As Integer?
+        Public Property ClientIDFilterSelector_Button As Button
+        Public Property ClientIDFilterSelector_Label As Label
 
-        Public Property MachineRangeIDFilterComboBox As ComboBox Implements IFields.MachineRangeIDFilterComboBox
-        Public Property MachineRangeIDFilterComboBox_Label As Label Implements IFields.MachineRangeIDFilterComboBox_Label
+        Public Property MachineRangeIDFilterComboBox As ComboBox
+        Public Property MachineRangeIDFilterComboBox_Label As Label
 
-        Public Property MachineIDFilterComboBox As ComboBox Implements IFields.MachineIDFilterComboBox
-        Public Property MachineIDFilterComboBox_Label As Label Implements IFields.MachineIDFilterComboBox_Label
+        Public Property MachineIDFilterComboBox As ComboBox
+        Public Property MachineIDFilterComboBox_Label As Label
 
-        Public Property FromDateFilterDatePicker As DatePicker Implements IFields.FromDateFilterDatePicker
-        Public Property FromDateFilterDatePicker_Label As Label Implements IFields.FromDateFilterDatePicker_Label
+        Public Property FromDateFilterDatePicker As DatePicker
+        Public Property FromDateFilterDatePicker_Label As Label
 
-        Public Property ToDateFilterDatePicker As DatePicker Implements IFields.ToDateFilterDatePicker
-        Public Property ToDateFilterDatePicker_Label As Label Implements IFields.ToDateFilterDatePicker_Label
+        Public Property ToDateFilterDatePicker As DatePicker
+        Public Property ToDateFilterDatePicker_Label As Label
 
-        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox Implements IFields.DBSearchTextFilterTextBox
-        Public Property DBSearchTextFilterTextBox_Label As Label Implements IFields.DBSearchTextFilterTextBox_Label
+        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox
+        Public Property DBSearchTextFilterTextBox_Label As Label
 
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
 
 
 #End Region
@@ -167,9 +167,9 @@ Namespace AncillaryEquipment.List
             ' to the subtitle's Color.Yellow.
             Filter_ValidationLabel = New Label With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = Color.FromArgb(255, 247, 91)}
 
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Hidden
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Hidden
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             With Me
                 .GridTab = New Tab With {.Name = "Grid",
@@ -190,28 +190,28 @@ Namespace AncillaryEquipment.List
                                                                    .Height = 23}
                 ' The client selector and its label use Read, while every other filter control
                 ' here uses Hidden.
-                .ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.Read
+                .ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
                 .ClientIDFilterSelector_Label = New Label With {.ForeColor = Color.White,
                                                                   .Caption = "Client:"}
-                .ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.Read
+                .ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
                 .ClientIDFilterSelector_Button = New Button With {.Caption = ">>"}
 
                 .MachineRangeIDFilterComboBox = New ComboBox With {.Name = "MachineRangeIDFilterComboBox",
                                                                    .IsFilter = True,
                                                                    .Height = 23}
-                .MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                 .MachineRangeIDFilterComboBox_Label = New Label With {.ForeColor = Color.White,
                                                                   .Caption = "Machine Range:"}
-                .MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
                 .MachineIDFilterComboBox = New ComboBox With {.Name = "MachineIDFilterComboBox",
                                                                    .IsFilter = True,
                                                                    .Height = 23}
-                .MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                 .MachineIDFilterComboBox_Label = New Label With {.ForeColor = Color.White,
                                                                   .Caption = "Machine:"}
-                .MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
                 ' CDate parses both bounds with the current culture. They read the same under
                 ' day-first and month-first settings only because day and month are both 01.
@@ -223,10 +223,10 @@ Namespace AncillaryEquipment.List
                                                                  .MaxValue = CDate("01/01/2050"),
                                                                    .IsFilter = True,
                                                                    .Height = 23}
-                .FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                 .FromDateFilterDatePicker_Label = New Label With {.ForeColor = Color.White,
                                                                   .Caption = "Order From Date:"}
-                .FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
                 ' These are the same bounds as the From picker. Nothing in this class checks that
                 ' From is on or before To.
@@ -236,85 +236,85 @@ Namespace AncillaryEquipment.List
                                                                .MaxValue = CDate("01/01/2050"),
                                                                  .IsFilter = True,
                                                                  .Height = 23}
-                .ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                 .ToDateFilterDatePicker_Label = New Label With {.ForeColor = Color.White,
                                                                   .Caption = "Order To Date:"}
-                .ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
                 .DBSearchTextFilterTextBox = New NonMaskedTextBox With {.Name = "DBSearchTextFilterTextBox",
                                                   .IsFilter = True,
                                                   .Height = 23}
-                .DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
                 .DBSearchTextFilterTextBox_Label = New Label With {.ForeColor = Color.White,
                                     .Caption = "Search:"}
-                .DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+                .DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
 
             End With
 
             Grid_Columns.COLUMN_ISVALID = _
-                New GridColumn("COLUMN_ISVALID", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None)
+                New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None)
 
             Grid_Columns.COLUMN_HASCHANGED = _
-                New GridColumn("COLUMN_HASCHANGED", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None)
+                New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None)
 
             Grid_Columns.COLUMN_ISDELETED = _
-                New GridColumn("COLUMN_ISDELETED", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None)
+                New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None)
 
             Grid_Columns.COLUMN_ERRORFLAG = _
-                New GridColumn("COLUMN_ERRORFLAG", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None)
+                New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None)
             ' This is the only status column given a width (21) and pinned left. The edit button
             ' column is pinned right at 29, matching the 29 height of the panel buttons.
             Grid_Columns.COLUMN_ERRORBUTTON = _
-                New GridColumn("COLUMN_ERRORBUTTON", ColumnType.String, Nothing, 21, PinnedColumnPosition.Left)
+                New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left)
             Grid_Columns.COLUMN_ERRORTEXT = _
-                New GridColumn("COLUMN_ERRORTEXT", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None)
+                New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None)
 
             ' The four ID columns use the short constructor with no caption, unlike the display
             ' columns below.
             Grid_Columns.ClientID = _
-                New GridColumn(SalesOrderLine_AncillaryList.Fields.CLIENTID, ColumnType.NullableInteger)
+                New GridColumn(SalesOrderLine_AncillaryList.Fields.CLIENTID, ColumnType.Integer)
 
             Grid_Columns.MachineID = _
-                New GridColumn(SalesOrderLine_AncillaryList.Fields.MACHINEID, ColumnType.NullableInteger)
+                New GridColumn(SalesOrderLine_AncillaryList.Fields.MACHINEID, ColumnType.Integer)
 
             Grid_Columns.MachineRangeID = _
-                New GridColumn(SalesOrderLine_AncillaryList.Fields.MACHINERANGEID, ColumnType.NullableInteger)
+                New GridColumn(SalesOrderLine_AncillaryList.Fields.MACHINERANGEID, ColumnType.Integer)
 
             Grid_Columns.SalesOrderLineID = _
-                New GridColumn(SalesOrderLine_AncillaryList.Fields.SALESORDERLINEID, ColumnType.NullableInteger)
+                New GridColumn(SalesOrderLine_AncillaryList.Fields.SALESORDERLINEID, ColumnType.Integer)
 
             Grid_Columns.PartCode = _
-            New GridColumn(SalesOrderLine_AncillaryList.Fields.PARTCODE, ColumnType.String,
+            New GridColumn(SalesOrderLine_AncillaryList.Fields.PARTCODE, ColumnType.Text,
                            "Part Code", Nothing, PinnedColumnPosition.None,
-                           PermissionType.Read, False, False, False, False,
+                           PermissionType.ReadOnly, False, False, False, False,
                            50, Nothing, Nothing, "Sales")
 
             Grid_Columns.PartName = _
-            New GridColumn(SalesOrderLine_AncillaryList.Fields.PARTNAME, ColumnType.String,
+            New GridColumn(SalesOrderLine_AncillaryList.Fields.PARTNAME, ColumnType.Text,
                            "Part Description", Nothing, PinnedColumnPosition.None,
-                           PermissionType.Read, False, False, False, False,
+                           PermissionType.ReadOnly, False, False, False, False,
                            100, Nothing, Nothing, "Sales")
 
             Grid_Columns.ClientName = _
-            New GridColumn(SalesOrderLine_AncillaryList.Fields.CLIENTNAME, ColumnType.String,
+            New GridColumn(SalesOrderLine_AncillaryList.Fields.CLIENTNAME, ColumnType.Text,
                            "Client", Nothing, PinnedColumnPosition.None,
-                           PermissionType.Read, False, False, False, False,
+                           PermissionType.ReadOnly, False, False, False, False,
                            100, Nothing, Nothing, "Sales")
 
             Grid_Columns.OrderNo = _
-           New GridColumn(SalesOrderLine_AncillaryList.Fields.ORDERNO, ColumnType.String,
+           New GridColumn(SalesOrderLine_AncillaryList.Fields.ORDERNO, ColumnType.Text,
                           "Order No", Nothing, PinnedColumnPosition.None,
-                          PermissionType.Read, False, False, False, False,
+                          PermissionType.ReadOnly, False, False, False, False,
                           30, Nothing, Nothing, "Sales")
 
             ' HH gives a 24-hour clock and MMM the culture's abbreviated month name, so the text
             ' varies with the user's locale. Here the width, 140, is given in the fourth argument,
             ' unlike the plain text columns.
             Grid_Columns.OrderDateTime = _
-            New GridColumn(SalesOrderLine_AncillaryList.Fields.ORDERDATETIME, ColumnType.String,
+            New GridColumn(SalesOrderLine_AncillaryList.Fields.ORDERDATETIME, ColumnType.Text,
                            "Order Date", 140, PinnedColumnPosition.None,
-                           PermissionType.Read, False, False, False, False,
+                           PermissionType.ReadOnly, False, False, False, False,
                            Nothing, Nothing, Nothing, "Sales", Nothing, Nothing, False, Nothing,
                 ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy HH:mm", "dd MMM yyyy HH:mm")
 
@@ -322,42 +322,42 @@ Namespace AncillaryEquipment.List
             ' and grouping. So 1250 shows as £1,250.00 under en-GB and $1,250.00 under en-US.
             ' vbCrLf splits the header over two lines within the 90 width.
             Grid_Columns.SupplierUnitPrice =
-             New GridColumn(SalesOrderLine_AncillaryList.Fields.SUPPLIERUNITPRICE, ColumnType.NullableInteger,
+             New GridColumn(SalesOrderLine_AncillaryList.Fields.SUPPLIERUNITPRICE, ColumnType.Decimal,
                             "Supplier" & vbCrLf & "Unit Price", 90, PinnedColumnPosition.None,
-                            PermissionType.Read, False, False, False, False,
+                            PermissionType.ReadOnly, False, False, False, False,
                             Nothing, Nothing, Nothing, "Sales", Nothing, Nothing, False, Nothing,
                             ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2")
 
             ' This uses the same layout as the supplier price; keep the two in step so the columns
             ' line up.
             Grid_Columns.CustomerUnitPrice =
-             New GridColumn(SalesOrderLine_AncillaryList.Fields.CUSTOMERUNITPRICE, ColumnType.NullableInteger,
+             New GridColumn(SalesOrderLine_AncillaryList.Fields.CUSTOMERUNITPRICE, ColumnType.Decimal,
                             "Customer" & vbCrLf & "Unit Price", 90, PinnedColumnPosition.None,
-                            PermissionType.Read, False, False, False, False,
+                            PermissionType.ReadOnly, False, False, False, False,
                             Nothing, Nothing, Nothing, "Sales", Nothing, Nothing, False, Nothing,
                             ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2")
 
             Grid_Columns.MachineModelName = _
-           New GridColumn(SalesOrderLine_AncillaryList.Fields.MACHINEMODELNAME, ColumnType.String,
+           New GridColumn(SalesOrderLine_AncillaryList.Fields.MACHINEMODELNAME, ColumnType.Text,
                           "Machine Model", Nothing, PinnedColumnPosition.None,
-                          PermissionType.Read, False, False, False, False,
+                          PermissionType.ReadOnly, False, False, False, False,
                           202, Nothing, Nothing, "Sales")
 
             Grid_Columns.SerialNumber =
-                       New GridColumn(SalesOrderLine_AncillaryList.Fields.SERIALNUMBER, ColumnType.String,
+                       New GridColumn(SalesOrderLine_AncillaryList.Fields.SERIALNUMBER, ColumnType.Text,
                               "Serial Number", Nothing, PinnedColumnPosition.None,
-                              PermissionType.Read, False, False, False, False,
+                              PermissionType.ReadOnly, False, False, False, False,
                               50, Nothing, Nothing, "Sales")
 
             Grid_Columns.DeliveryOptionName =
-                       New GridColumn(SalesOrderLine_AncillaryList.Fields.DELIVERYOPTIONNAME, ColumnType.String,
+                       New GridColumn(SalesOrderLine_AncillaryList.Fields.DELIVERYOPTIONNAME, ColumnType.Text,
                               "Delivery Option", Nothing, PinnedColumnPosition.None,
-                              PermissionType.Read, False, False, False, False,
+                              PermissionType.ReadOnly, False, False, False, False,
                               100, Nothing, Nothing, "Sales")
 
             Grid_Columns.EditSalesOrderLineButton = _
             New GridColumn("GRID_EDITSALESORDERLINEBUTTON", ColumnType.Button, ">>", _
-                         29, PinnedColumnPosition.Right, PermissionType.Hidden, True,
+                         29, PinnedColumnPosition.Right, PermissionType.Enabled, True,
                          False, False, False, Nothing, Nothing, Nothing, "Sales")
 
             ' Every Grid_Columns property is assigned above this point, because the Grid receives
@@ -367,7 +367,7 @@ Namespace AncillaryEquipment.List
                 New Grid("Grid",
                          GetType(Grid_Columns),
                          SalesOrderLine_AncillaryList.Fields.SALESORDERLINEID,
-                         PermissionType.Hidden, False, False, False, False, False, False, "Sales")
+                         PermissionType.Enabled, False, False, False, False, False, False, "Sales")
 
             ' The second argument repeats GridTab's Name, "Grid"; if the tab is renamed, change
             ' this string too. GridTab must already be created, or the list would hold Nothing.

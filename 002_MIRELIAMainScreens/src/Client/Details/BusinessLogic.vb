@@ -72,7 +72,7 @@ Namespace Client.Details
 		            .MainAddressID = addressFields.AddressID
 		            _cfg.BusinessLogic.MainAddressID_TextChanged(sender, e)
 		            _cfg.DataBinder.IsDirty = True
-		        	_cfg.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+		        	_cfg.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 		        End If
 		    End With
 		    
@@ -86,7 +86,7 @@ Namespace Client.Details
 		            .InvoiceAddressID = addressFields.AddressID
 		            _cfg.BusinessLogic.InvoiceAddressID_TextChanged(sender, e)
 		            _cfg.DataBinder.IsDirty = True
-		        	_cfg.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+		        	_cfg.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 		        End If
 		    End With
 		    
@@ -147,13 +147,13 @@ Namespace Client.Details
 						End If			
 
 			        ElseIf e.Alt And e.KeyCode = Keys.S Then
-		                If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Available AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+		                If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
 		                    .Fields.MainSaveButton.Select
 							.BusinessLogic.MainSaveButton_Click(Nothing,Nothing)
 		                End If
 						' Each check tests both the permission and the tab, so at most one save
 						' runs per key press.
-						If .Fields.ContactSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Available AndAlso .Fields.Tabs.SelectedTab = "Contact" Then
+						If .Fields.ContactSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Contact" Then
 		                    .Fields.ContactSaveButton.Select
 							.BusinessLogic.ContactSaveButton_Click(Nothing,Nothing)
 						End If
@@ -167,13 +167,13 @@ Namespace Client.Details
 						End If
 						
 					ElseIf e.Alt And e.KeyCode = Keys.C Then
-		                If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Available AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+		                If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
 		                    .Fields.MainCancelButton.Select
 			                ' Both tabs share one cancel handler, which acts on the whole client
 			                ' record.
 			                .BusinessLogic.CancelButton_Click(Nothing, Nothing)
 		                End If
-						If .Fields.ContactCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Available AndAlso .Fields.Tabs.SelectedTab = "Contact" Then
+						If .Fields.ContactCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Contact" Then
 		                    .Fields.ContactCancelButton.Select
 							.BusinessLogic.CancelButton_Click(Nothing, Nothing)
 						End If
@@ -212,7 +212,7 @@ Namespace Client.Details
 			End If
 
 			_cfg.DataBinder.Refresh_ContactGrid()
-			_cfg.Fields.ContactGrid.ControlPermissions.DependencyPermissionType = PermissionType.Available
+			_cfg.Fields.ContactGrid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
 
 		End Sub
@@ -234,14 +234,14 @@ Namespace Client.Details
 				End If
 
 				_cfg.DataBinder.Refresh_ContactLogGrid()
-				_cfg.Fields.ContactLogGrid.ControlPermissions.DependencyPermissionType = PermissionType.Available
+				_cfg.Fields.ContactLogGrid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
 
 			Else
 				' With invalid filters the grid is emptied and made unavailable, so rows from an
 				' earlier filter are not shown.
 				_cfg.Fields.ContactLogGrid.Clear()
-				_cfg.Fields.ContactLogGrid.ControlPermissions.DependencyPermissionType = PermissionType.Unavailable
+				_cfg.Fields.ContactLogGrid.ControlPermissions.DependencyPermissionType = PermissionType.Disabled
 			End If
 
 		End Sub
@@ -253,7 +253,7 @@ Namespace Client.Details
 			If row IsNot Nothing Then row.Value(Fields.ContactGrid_Columns.COLUMN_ISVALID) = Me.ContactGrid_RowIsValid(row)
             
             'Call screen permissions sub but pass the grid name.
-            Me.Contact_RefreshControlPermissions(UserInteractionType.OnFormGrid, _cfg.Fields.ContactGrid.Name)
+            Me.Contact_RefreshControlPermissions(UserInteractionType.Grid, _cfg.Fields.ContactGrid.Name)
         
         End Sub
         
@@ -349,7 +349,7 @@ Namespace Client.Details
 					With _cfg.Fields
                         ' Double-click acts as the edit button. It is allowed when the button is
                         ' available, or when it is read-only and neither a data action nor modal.
-                        If Fields.ContactGrid_Columns.EditContactButton.ControlPermissions.CurrentPermissionType = PermissionType.Available _
+                        If Fields.ContactGrid_Columns.EditContactButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled _
                         OrElse (Fields.ContactGrid_Columns.EditContactButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly _
                         AndAlso Not Fields.ContactGrid_Columns.EditContactButton.IsDataAction _
                         AndAlso Not Fields.ContactGrid_Columns.EditContactButton.ControlPermissions.IsModal) Then Me.ContactGrid_ButtonClick(sender, "CONTACTGRID_EDITCONTACTBUTTON", row)
@@ -362,7 +362,7 @@ Namespace Client.Details
 			
 					With _cfg.Fields
                         ' Same double-click rule as the contact grid.
-                        If Fields.ContactLogGrid_Columns.EditContactLog_ClientButton.ControlPermissions.CurrentPermissionType = PermissionType.Available _
+                        If Fields.ContactLogGrid_Columns.EditContactLog_ClientButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled _
                         OrElse (Fields.ContactLogGrid_Columns.EditContactLog_ClientButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly _
                         AndAlso Not Fields.ContactLogGrid_Columns.EditContactLog_ClientButton.IsDataAction _
                         AndAlso Not Fields.ContactLogGrid_Columns.EditContactLog_ClientButton.ControlPermissions.IsModal) Then Me.ContactLogGrid_ButtonClick(sender, "CONTACTLOGGRID_EDITCONTACTLOG_CLIENTBUTTON", row)
@@ -530,7 +530,7 @@ Namespace Client.Details
                     ' Any edit marks the screen dirty and refreshes permissions. The first edit
                     ' switches the main form into modal mode and locks other windows.
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -550,7 +550,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -570,7 +570,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -590,7 +590,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -610,7 +610,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -630,7 +630,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -650,7 +650,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -670,7 +670,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -690,7 +690,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -710,7 +710,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -730,7 +730,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -750,7 +750,7 @@ Namespace Client.Details
 				With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-					Me.Main_RefreshControlPermissions(UserInteractionType.OnForm, Nothing)
+					Me.Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
 
 				End With
 			Catch ex As Common.Structures.ScreenDataException
@@ -772,13 +772,13 @@ Namespace Client.Details
 		Optional ByVal gridName As String = Nothing)
 		
 			Const MODAL_PERMISSIONTYPE_WHEN_ISDIRTY As PermissionType = PermissionType.ReadOnly
-			Const MODAL_PERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Available
+			Const MODAL_PERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Enabled
 
-			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_VALID As PermissionType = PermissionType.Available
-			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_NOTVALID As PermissionType = PermissionType.Unavailable
+			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_VALID As PermissionType = PermissionType.Enabled
+			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_NOTVALID As PermissionType = PermissionType.Disabled
 
-			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_ISDIRTY As PermissionType = PermissionType.Available
-			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Unavailable
+			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_ISDIRTY As PermissionType = PermissionType.Enabled
+			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Disabled
 
 			' The flag persists between calls, so the window-locking block below runs only when
 			' the dirty state flips. It starts False, so a first call on a clean screen leaves
@@ -810,10 +810,10 @@ Namespace Client.Details
 					' Add Client are unavailable. Once clean, all of them are available again.
 					If currentIsModal = True Then
 		                modalPermissionType = MODAL_PERMISSIONTYPE_WHEN_ISDIRTY
-						controlsavePermissionType = PermissionType.Unavailable
+						controlsavePermissionType = PermissionType.Disabled
 					Else
 		                modalPermissionType = MODAL_PERMISSIONTYPE_WHEN_NOTDIRTY
-						controlsavePermissionType = PermissionType.Available
+						controlsavePermissionType = PermissionType.Enabled
 					End If
 		
 					'disable mainform windows
@@ -860,13 +860,13 @@ Namespace Client.Details
 		Optional ByVal gridName As String = Nothing) 
 			
 			Const MODAL_PERMISSIONTYPE_WHEN_ISDIRTY As PermissionType = PermissionType.ReadOnly
-			Const MODAL_PERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Available
+			Const MODAL_PERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Enabled
 
-			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_VALID As PermissionType = PermissionType.Available
-			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_NOTVALID As PermissionType = PermissionType.Unavailable
+			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_VALID As PermissionType = PermissionType.Enabled
+			Const MODAL_CONTROLSAVEPERMISSIONTYPE_WHEN_ISDIRTY_AND_NOTVALID As PermissionType = PermissionType.Disabled
 
-			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_ISDIRTY As PermissionType = PermissionType.Available
-			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Unavailable
+			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_ISDIRTY As PermissionType = PermissionType.Enabled
+			Const MODAL_CONTROLCANCELPERMISSIONTYPE_WHEN_NOTDIRTY As PermissionType = PermissionType.Disabled
 
 			' This flag is kept apart from the Main tab's flag, so each tab tracks its own last
 			' dirty state. Both methods write App.MainForm.IsModal.
@@ -896,10 +896,10 @@ Namespace Client.Details
 					
 					If currentIsModal = True Then
 		                modalPermissionType = MODAL_PERMISSIONTYPE_WHEN_ISDIRTY
-						controlsavePermissionType = PermissionType.Unavailable
+						controlsavePermissionType = PermissionType.Disabled
 					Else
 		                modalPermissionType = MODAL_PERMISSIONTYPE_WHEN_NOTDIRTY
-						controlsavePermissionType = PermissionType.Available
+						controlsavePermissionType = PermissionType.Enabled
 					End If
 		
 					'disable mainform windows
@@ -995,7 +995,7 @@ Namespace Client.Details
 			With _cfg.Fields
 			
 				'If the grid is unavailable or has no data, then always return true.
-				If .ContactGrid.ControlPermissions.CurrentPermissionType = PermissionType.Unavailable OrElse .ContactGrid.Data Is Nothing
+				If .ContactGrid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse .ContactGrid.Data Is Nothing
 					Return True
 				End If	
 			
@@ -1091,7 +1091,7 @@ Namespace Client.Details
 			        ' off falls back to the default tab.
 			        If _currentState.Add Then
 			            'Overide default state per tab.
-			            .ContactTab.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+			            .ContactTab.ControlPermissions.StatePermissionType = PermissionType.Disabled
 	
 						If .Tabs.SelectedTab = .ContactTab.Name Then
 			                'Set the selected tab to the default tab if the state of the control has been switched off.
@@ -1099,13 +1099,13 @@ Namespace Client.Details
 						End If
 			
 						If .Tabs.SelectedTab = .ContactTab.Name Then
-							.ContactSaveButton.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+							.ContactSaveButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 						End If
 					End If
 		            
 			        If _currentState.Add Then
 			            'Overide default state per tab.
-			            .ContactLogTab.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+			            .ContactLogTab.ControlPermissions.StatePermissionType = PermissionType.Disabled
 	
 						If .Tabs.SelectedTab = .ContactLogTab.Name Then
 			                'Set the selected tab to the default tab if the state of the control has been switched off.
@@ -1117,28 +1117,28 @@ Namespace Client.Details
 			        If _currentState.Add Then
 	
 				        'Overide default state per control.
-				        .DeleteButton.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+				        .DeleteButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 			
 					End If
 						
 			        If _currentState.Add Then
 	
 				        'Overide default state per control.
-				        .AddClientButton.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+				        .AddClientButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 			
 					End If
 						
 			        If _currentState.Add Then
 	
 				        'Overide default state per control.
-				        .Main_EditMainAddressButton.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+				        .Main_EditMainAddressButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 			
 					End If
 						
 			        If _currentState.Add Then
 	
 				        'Overide default state per control.
-				        .Main_EditInvoiceAddressButton.ControlPermissions.StatePermissionType = PermissionType.Unavailable
+				        .Main_EditInvoiceAddressButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 			
 					End If
 						
@@ -1196,7 +1196,7 @@ Namespace Client.Details
 			With _cfg.Fields
 				
 				'If the save button is not enabled then return.
-				If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Available Then Return
+				If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then Return
 				
 				'If the presave event on the data binder is successful, then continue.
 				If _cfg.DataBinder.Main_PreSave() = False Then Return
@@ -1234,7 +1234,7 @@ Namespace Client.Details
 			With _cfg.Fields
 				
 				'If the save button is not enabled then return.
-				If .ContactSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Available Then Return
+				If .ContactSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then Return
 				
 				' result is always True at this point, so the grid save always runs. Its return
 				' value alone decides between a full refresh and a grid-only reload.
@@ -1287,7 +1287,7 @@ Namespace Client.Details
 		        ' modal mode and other windows are unlocked before the close.
 		        If .ClientID Is Nothing Then
 		            _cfg.DataBinder.IsDirty = False
-		            Me.Main_RefreshControlPermissions(UserInteractionType.Cancelled, Nothing)
+		            Me.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing)
 		            App.MainForm.CloseScreen(_cfg)
 		        Else
 		            ' An existing client is reloaded, which discards unsaved edits.

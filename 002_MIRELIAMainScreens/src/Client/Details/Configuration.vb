@@ -92,7 +92,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ExceptionType.Generic, Nothing, ex, Nothing, Nothing, Nothing)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If MyBase.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me)
@@ -230,7 +230,7 @@ Public Class Configuration
 
             Select Case Me.Fields.Tabs.SelectedTab
                 Case "Main"
-                    Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Row)
+                    Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
 
 
                 Case "Contact"
@@ -239,7 +239,7 @@ Public Class Configuration
                         BusinessLogic.RefreshGrids_ContactTab(Nothing, Nothing)
                     End If
 
-                    BusinessLogic.Contact_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Row, Nothing)
+                    BusinessLogic.Contact_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
 
                 Case "ContactLog"
                     '' SuspendDrawing called earlier
@@ -289,13 +289,13 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ExceptionType.Generic, Nothing, ex, Nothing, Nothing, Nothing)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             ' On abort, IsDirty is cleared and Main tab permissions are reapplied, whatever tab is
             ' showing, before the critical error is raised.
             If MyBase.IsAbortAndClose Then
                 Me.DataBinder.IsDirty = False
-                Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Row)
+                Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
                 MainForm.ScreenCriticalError(Me)
             End If
         End Try

@@ -314,7 +314,7 @@ Public Class DataBinder
                     Next
 
                     'Report all errors that couldn't be merged back as they failed to load
-                    If errorList.Count > 0 Then Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, errorList.ToArray)), False)
+                    If errorList.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, errorList.ToArray)), False)
 
 
                     'Disable the error link
@@ -322,9 +322,9 @@ Public Class DataBinder
                         ' The error button stays visible when at least one error row made it back
                         ' onto the grid. For example, 3 error rows with 1 unmatched gives 3 > 1,
                         ' so Read. 2 error rows with 2 unmatched hides it.
-                        Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Read
+                        Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                     Else
-                        Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+                        Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                     End If
                     ' Marked dirty so the merged rows are sent again on the next ContactGrid_Save,
                     ' which skips a grid that is not dirty.
@@ -333,7 +333,7 @@ Public Class DataBinder
                 Else
 
                     'Disable the error link
-                    Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+                    Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
 
                     ' Freshly loaded data has nothing to save, so a later save skips the grid.
                     .ContactGrid.IsDirty = False
@@ -352,7 +352,7 @@ Public Class DataBinder
 
 
             Else
-                .ContactGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+                .ContactGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
             End If
             ' Applied on both paths so the Enabled or Hidden setting above takes effect.
             .ContactGrid.ControlPermissions.ApplyPermissionType()
@@ -440,16 +440,16 @@ Public Class DataBinder
                     Next
 
                     'Report all errors that couldn't be merged back as they failed to load
-                    If errorList.Count > 0 Then Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, errorList.ToArray)), False)
+                    If errorList.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, errorList.ToArray)), False)
 
 
                     'Disable the error link
                     If .ContactLogGrid.ErrorData.Rows.Count > errorList.Count Then
                         ' Visible only when some error rows were merged back onto the grid, using
                         ' the same rule as the contact grid.
-                        Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Read
+                        Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                     Else
-                        Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+                        Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                     End If
                     ' Kept dirty so merged rows are saved again.
                     .ContactLogGrid.IsDirty = True
@@ -457,7 +457,7 @@ Public Class DataBinder
                 Else
 
                     'Disable the error link
-                    Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+                    Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
 
                     .ContactLogGrid.IsDirty = False
 
@@ -474,7 +474,7 @@ Public Class DataBinder
 
 
             Else
-                .ContactLogGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+                .ContactLogGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
             End If
             ' Applied on both paths so the Enabled or Hidden setting takes effect.
             .ContactLogGrid.ControlPermissions.ApplyPermissionType()
@@ -520,7 +520,7 @@ Public Class DataBinder
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
             ' Any other exception is recorded as the screen not being initialised.
-            _cfg.SetAbortAndClose(CloudStreet.Common.ErrorTypes.ScreenNotInitialised, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             ' This runs on every exit path. It also reports an abort already flagged before this
             ' method ran.
@@ -582,7 +582,7 @@ Public Class DataBinder
             If Not .NumberOfEmployeesTextBox.Value Is Nothing AndAlso .NumberOfEmployeesTextBox.Value < .NumberOfEmployeesTextBox.MinValue Then errorList.Add(String.Format("* Number of Employees is less than the minimum value ({0})", .NumberOfEmployeesTextBox.MinValue))
 
             'Report all validation errors
-            If errorList.Count > 0 Then Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, errorList), False)
+            If errorList.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, errorList), False)
 
             Return errorList.Count = 0
 
@@ -615,7 +615,7 @@ Public Class DataBinder
                 If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
 
                 'Show the error message to the user
-                Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage(Nothing, Nothing), False)
+                CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage(Nothing, Nothing), False)
 
             End If
 
@@ -724,7 +724,7 @@ Public Class DataBinder
             If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
 
             'Show the error message to the user
-            Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage(Nothing, Nothing), False)
+            CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage(Nothing, Nothing), False)
 
             Return False
 

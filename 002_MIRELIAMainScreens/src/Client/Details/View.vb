@@ -1,6 +1,6 @@
 Imports MIRELIA.Main.Screens.Client.Details
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Layout.Views
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Views
 Imports MAINFORMSV = MIRELIA.Main.BaseForms.MainForm
 
 Namespace Client.Details
@@ -61,7 +61,7 @@ Namespace Client.Details
 
             ' The header rows total 93 pixels (32 + 32 + 29). With this column's 10-pixel top and
             ' bottom padding that is 113 of the section's 118.
-            views(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+            views(0).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 
             ' ViewRows(n) below refers to rows by the order AddViewRow was called. Inserting a row
             ' means renumbering every later index in the same column.
@@ -82,7 +82,7 @@ Namespace Client.Details
             views(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell)
 
             views.Add(New ViewSection)
-            views(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
+            views(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 
             ' These names are the keys SelectTab uses, as in Initialise. The same three calls
             ' build each tab's panel.
@@ -94,7 +94,7 @@ Namespace Client.Details
             ' itself within it.
             views(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
-            Return New LayoutPanel(views) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(views) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
         End Function
 

@@ -115,7 +115,7 @@ Namespace Client.List
                     ElseIf e.Alt = True And e.KeyCode = Keys.F Then
                         ' The shortcut runs the same handler as the button, and only while the
                         ' button's permission is ENABLED.
-                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.ENABLED Then
+                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.FilterPanelFilterButton.Select()
                             .BusinessLogic.FilterButton_Click(Nothing, Nothing)
                         End If
@@ -123,7 +123,7 @@ Namespace Client.List
                     ElseIf e.Alt = True And e.KeyCode = Keys.L Then
                         ' As with Alt+F, the shortcut is ignored unless the Clear button is
                         ' ENABLED.
-                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.ENABLED Then
+                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.FilterPanelClearButton.Select()
                             .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
                         End If
@@ -152,7 +152,7 @@ Namespace Client.List
             ' when Grid_DATA is not valid; otherwise the cached rows are kept.
             If Not (_cfg.IsInitialised AndAlso Not _cfg.Fields.Grid.IsDirty) OrElse Not Grid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_Grid()
-                _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = PermissionType.ENABLED
+                _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
             End If
         End Sub
 
@@ -175,7 +175,7 @@ Namespace Client.List
                 ' AndAlso binds tighter than OrElse, so an ENABLED button always opens the row,
                 ' while ENABLED_READONLY opens it only when the button is neither a data action
                 ' nor modal.
-                If Fields.Grid_Columns.EditClientButton.ControlPermissions.CurrentPermissionType = PermissionType.ENABLED OrElse Fields.Grid_Columns.EditClientButton.ControlPermissions.CurrentPermissionType = PermissionType.ENABLED_READONLY AndAlso Not Fields.Grid_Columns.EditClientButton.IsDataAction AndAlso _
+                If Fields.Grid_Columns.EditClientButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse Fields.Grid_Columns.EditClientButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso Not Fields.Grid_Columns.EditClientButton.IsDataAction AndAlso _
                         Not Fields.Grid_Columns.EditClientButton.ControlPermissions.IsModal Then Grid_ButtonClick(sender, "GRID_EDITCLIENTBUTTON", row)
             End With
         End Sub
@@ -223,9 +223,9 @@ Namespace Client.List
                 With _cfg.Fields
                     ' The Filter button stays hidden while the filter values fail validation.
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.HIDDEN
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Dropping the cache makes GetState report no grid data, which hides the list
@@ -252,9 +252,9 @@ Namespace Client.List
             Try
                 With _cfg.Fields
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.HIDDEN
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     Grid_DATA.CacheItem = Nothing
@@ -278,9 +278,9 @@ Namespace Client.List
             Try
                 With _cfg.Fields
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.HIDDEN
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     Grid_DATA.CacheItem = Nothing
@@ -333,7 +333,7 @@ Namespace Client.List
                     ' becomes visible again once data exists.
                     .ExportClientListReportButton.ControlPermissions.ResetState()
                     ' The list export is hidden when there are no rows to export.
-                    If _currentState.HasNoGridData Then .ExportClientListReportButton.ControlPermissions.StatePermissionType = PermissionType.HIDDEN
+                    If _currentState.HasNoGridData Then .ExportClientListReportButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 
                     'Posssibly an external screen has locked the screen? - Call ApplyPermissionType to ensure that contraints are bubbled to all buttons etc
                     .ExportClientListReportButton.ControlPermissions.ApplyPermissionType()

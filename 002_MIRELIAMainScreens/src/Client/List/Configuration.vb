@@ -143,7 +143,7 @@ Namespace Client.List
 
       Catch ex As Exception
 
-        SetAbortAndClose(GeneralExceptionType.Undefined, Nothing, ex, Nothing, Nothing, Nothing)
+        SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
 
@@ -275,7 +275,7 @@ Namespace Client.List
 
       Catch ex As Exception
 
-        SetAbortAndClose(GeneralExceptionType.Undefined, Nothing, ex, Nothing, Nothing, Nothing)
+        SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
 
@@ -361,12 +361,12 @@ Namespace Client.List
 
           ' The collapse button is usable only while the content is visible. Otherwise it is
           ' hidden.
-          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
 
         Else
 
-          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
         End If
 

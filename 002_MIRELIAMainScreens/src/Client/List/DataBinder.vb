@@ -35,7 +35,7 @@ Namespace Client.List
         'VALIDATION CHECK
         If Not Grid_DATA.CacheItem.Success Then Throw New Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
 
-        .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+        .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         Dim gridTable = Grid_DATA.CacheItem.Data
 
@@ -78,11 +78,11 @@ Namespace Client.List
           If .Grid.ErrorData.Rows.Count > failedCheckClientIDList.Count Then
             Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           Else
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
           End If
           .Grid.IsDirty = True
         Else
-          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
           .Grid.IsDirty = False
         End If
 
@@ -131,9 +131,9 @@ Namespace Client.List
 
         ' The Filter button is hidden while the filters are invalid.
         If Not _cfg.DataBinder.Filters_IsValid() Then
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Else
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         End If
 
 

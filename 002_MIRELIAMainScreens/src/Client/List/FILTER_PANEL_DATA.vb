@@ -12,7 +12,7 @@ Module FILTER_PANEL_DATA
   ''' </summary>
   Public Function IsValid(fields As Fields) As Boolean
 
-	If fields.RelationshipContactUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.PermissionList Then
+	If fields.RelationshipContactUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 		If (RelationshipContactUID_CACHEITEM Is Nothing) Then Return False
 
 		If Not [Common].Helpers.APSV.DataLayer.DBUser_SimpleList.CacheExists(RelationshipContactUID_CACHEITEM.CacheItemID) OrElse
@@ -25,7 +25,7 @@ Module FILTER_PANEL_DATA
 
 	' Returns at the first stale filter, so the region cache is not checked when the contact cache
 	' has failed.
-	If fields.MainRegionIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.PermissionList Then
+	If fields.MainRegionIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 		If (MainRegionID_CACHEITEM Is Nothing) Then Return False
 
 		If Not [Common].Helpers.APSV.DataLayer.Region.CacheExists(MainRegionID_CACHEITEM.CacheItemID) OrElse

@@ -1,21 +1,20 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports Telerik.WinControls.UI
 
 Namespace Client.List
 ''' <summary>
-''' Builds every control of the client list screen in the constructor and exposes them through
-''' IFields. Nothing here wires events or loads data.
+''' Builds every control of the client list screen in the constructor. Nothing here wires events or loads data.
 ''' </summary>
 Public Class Fields
   Implements IFields
@@ -28,24 +27,24 @@ Public Class Fields
 #Region " Header Panel "
   Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-  Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+  Public Property HeaderPanelUserInfoLabel As Label
 #End Region
 #Region " Filter Panel "
-  Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-  Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-  Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-  Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-  Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-  Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-  Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+  Public Property FilterPanelClearButton As Button
+  Public Property FilterPanelFilterButton As Button
+  Public Property FilterPanelExpandedFilterLabel As Label
+  Public Property FilterPanelCollapsedFilterLabel As Label
+  Public Property FilterPanelCollapseButton As Button
+  Public Property FilterPanelExpandButton As Button
+  Public Property Filter_ValidationLabel As Label
 #End Region
 #Region " Tabs Panel "
   ''' <summary>
   ''' The initializer runs before the constructor body, so this value is set before any control is
   ''' built.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 471 Implements IFields.AppScreenID
-  Public Property Tabs As TabStrip Implements IFields.Tabs
+  Public Property AppScreenID As Integer? = 471
+  Public Property Tabs As TabStrip
   Public Property GridTab As Tab
   Public Property AddClientButton As Button
   Public Property ExportClientReportButton As Button
@@ -159,9 +158,9 @@ Public Class Fields
 
     ' The filter panel labels, filter inputs and their captions all share the RowActive design
     ' permission.
-    FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.RowActive
-    FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.RowActive
-    Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+    FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+    Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
     GridTab = New Tab With {
       .Name = "Grid",
@@ -200,133 +199,133 @@ Public Class Fields
       .IsFilter = True
     }
     RelationshipContactUIDFilterComboBox.Height = 23
-    RelationshipContactUIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    RelationshipContactUIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
     RelationshipContactUIDFilterComboBox_Label = New Label With {
       .ForeColor = System.Drawing.Color.White,
       .Caption = "Relationship:"
     }
-    RelationshipContactUIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    RelationshipContactUIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
     MainRegionIDFilterComboBox = New ComboBox With {
       .Name = "MainRegionIDFilterComboBox",
       .IsFilter = True
     }
     MainRegionIDFilterComboBox.Height = 23
-    MainRegionIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    MainRegionIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
     MainRegionIDFilterComboBox_Label = New Label With {
       .ForeColor = System.Drawing.Color.White,
       .Caption = "Region:"
     }
-    MainRegionIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    MainRegionIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
     DBSearchTextFilterTextBox = New NonMaskedTextBox With {
       .Name = "DBSearchTextFilterTextBox",
       .IsFilter = True
     }
     DBSearchTextFilterTextBox.Height = 23
-    DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
     DBSearchTextFilterTextBox_Label = New Label With {
       .ForeColor = System.Drawing.Color.White,
       .Caption = "Search:"
     }
-    DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.RowActive
+    DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
-    Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView)
-    Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView)
-    Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView)
-    Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView)
-    Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.String, Nothing, 21, PinnedColumnPosition.Left, PermissionType.RowView)
-    Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView)
+    Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
+    Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
+    Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
+    Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
+    Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden)
+    Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
 
     Grid_Columns.ClientID = New GridColumn( _
         MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTID, ColumnType.Integer, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.MainRegionID = New GridColumn( _
         MIRELIA.Common.DAL.Silos.Client_List.Fields.MAINREGIONID, ColumnType.Integer, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.RelationshipContactUID = New GridColumn( _
         MIRELIA.Common.DAL.Silos.Client_List.Fields.RELATIONSHIPCONTACTUID, ColumnType.Integer, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     ' Only the client name, relationship contact name and region name columns get a caption,
     ' RowViewDesign and the "Clients" group. The ID and detail columns stay caption-less with
     ' RowView.
     Grid_Columns.ClientName = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTNAME, ColumnType.String, _
-        "Client", Nothing, PinnedColumnPosition.None, PermissionType.RowViewDesign, False, False, False, False, 100, Nothing, Nothing, _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTNAME, ColumnType.Text, _
+        "Client", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, _
         "Clients" _
     )
 
     Grid_Columns.RelationshipContactUserDisplayName = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.RELATIONSHIPCONTACTUSERDISPLAYNAME, ColumnType.String, _
-        "Relationship Contact", Nothing, PinnedColumnPosition.None, PermissionType.RowViewDesign, False, False, False, False, 30, Nothing, Nothing, _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.RELATIONSHIPCONTACTUSERDISPLAYNAME, ColumnType.Text, _
+        "Relationship Contact", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, _
         "Clients" _
     )
 
     Grid_Columns.MainRegionName = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.MAINREGIONNAME, ColumnType.String, _
-        "Region", Nothing, PinnedColumnPosition.None, PermissionType.RowViewDesign, False, False, False, False, 50, Nothing, Nothing, _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.MAINREGIONNAME, ColumnType.Text, _
+        "Region", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, _
         "Clients" _
     )
 
     Grid_Columns.ClientReferenceNumber = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTREFERENCENUMBER, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTREFERENCENUMBER, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.NatureOfBusiness = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.NATUREOFBUSINESS, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.NATUREOFBUSINESS, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.NumberOfEmployees = New GridColumn( _
         MIRELIA.Common.DAL.Silos.Client_List.Fields.NUMBEROFEMPLOYEES, ColumnType.Integer, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.ApplicationCode = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.APPLICATIONCODE, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.APPLICATIONCODE, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.BusinessCode = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.BUSINESSCODE, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.BUSINESSCODE, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.MaterialCode = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.MATERIALCODE, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.MATERIALCODE, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     ' This is the only Boolean column. NumberOfEmployees and the three ID columns are Integer, and
     ' the rest are String.
     Grid_Columns.IsRepeatCustomer = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.ISREPEATCUSTOMER, ColumnType.Boolean, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.ISREPEATCUSTOMER, ColumnType.CheckBox, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.ClientNotes = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTNOTES, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTNOTES, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     Grid_Columns.VATNumber = New GridColumn( _
-        MIRELIA.Common.DAL.Silos.Client_List.Fields.VATNUMBER, ColumnType.String, _
-        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.RowView _
+        MIRELIA.Common.DAL.Silos.Client_List.Fields.VATNUMBER, ColumnType.Text, _
+        Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden _
     )
 
     ' The per-row edit button column is pinned right and shows ">>". Unlike the data columns, it
     ' uses RowActive.
-    Grid_Columns.EditClientButton = New GridColumn("GRID_EDITCLIENTBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.RowActive, True, False, False, False, Nothing, Nothing, Nothing, "Clients")
+    Grid_Columns.EditClientButton = New GridColumn("GRID_EDITCLIENTBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Clients")
 
     ' The grid receives the Grid_Columns type rather than values, so every column above must be
     ' assigned before this line. The client ID field constant is passed alongside it.
     Grid = New Grid("Grid", GetType(Fields.Grid_Columns), Common.DAL.Silos.Client_List.Fields.CLIENTID,
-                    PermissionType.RowActive, False, False, False, False, False, False, "Clients")
+                    PermissionType.Enabled, False, False, False, False, False, False, "Clients")
 
     ' "Grid" must match GridTab.Name. Renaming the tab means changing both.
     Tabs = New TabStrip(New List(Of Tab)({GridTab}), "Grid")

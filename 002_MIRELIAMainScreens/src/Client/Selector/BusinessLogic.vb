@@ -40,7 +40,7 @@ Namespace Client.Selector
 									  upEx.UserErrorMessage
 									  )
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(CSEnum.ErrorTypes.PresentationLogic,
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException,
 									  Nothing,
 									  ex
 									  )
@@ -79,7 +79,7 @@ Namespace Client.Selector
 									  upEx.UserErrorMessage
 									  )
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(CSEnum.ErrorTypes.PresentationLogic,
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException,
 									  Nothing,
 									  ex
 									  )
@@ -112,8 +112,8 @@ Namespace Client.Selector
 			With _cfg.Fields
 				' AndAlso binds tighter than OrElse, so this reads as ReadOnly, or else Modify
 				' with neither data action nor modal. Fields creates SelectButton as ReadOnly.
-				If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly OrElse
-					Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.Modify AndAlso
+				If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
+					Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
 					Not Fields.Grid_Columns.SelectButton.IsDataAction AndAlso
 					Not Fields.Grid_Columns.SelectButton.ControlPermissions.IsModal Then
 					' This literal must equal the name given to SelectButton in Fields, or the

@@ -89,7 +89,7 @@ Namespace Client.Selector
 								 upEx.UserErrorMessage
 								 )
 			Catch ex As Exception
-				SetAbortAndClose(CSEnum.ErrorTypes.Initialisation,
+				SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException,
 								 , ex)
 			Finally
 				If IsAbortAndClose Then
@@ -143,7 +143,7 @@ Namespace Client.Selector
 								 upEx.UserErrorMessage
 								 )
 			Catch ex As Exception
-				SetAbortAndClose(CSEnum.ErrorTypes.PresentationLogic,
+				SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException,
 								 Nothing, ex
 						)
 			Finally

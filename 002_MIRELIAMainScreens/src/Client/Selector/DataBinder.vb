@@ -26,11 +26,11 @@ Namespace Client.Selector
 			With _cfg.Fields
 				.Grid.ControlPermissions.ResetState()
 				' With no client, no search text and IsDisplayOnLoad off, the grid gets
-				' PermissionType.None and no query runs.
+				' PermissionType.Hidden and no query runs.
 				If Not .ClientID.HasValue And .SearchTextBox.Value Is Nothing And Not _cfg.IsDisplayOnLoad Then
-					.Grid.ControlPermissions.RuntimePermissionType = PermissionType.None
+					.Grid.ControlPermissions.RuntimePermissionType = PermissionType.Hidden
 				Else
-					.Grid.ControlPermissions.RuntimePermissionType = PermissionType.ReadOnly
+					.Grid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
 
 					If (.ClientID.HasValue OrElse .SearchTextBox.Value IsNot Nothing OrElse _cfg.IsInitialised) OrElse
 					_cfg.IsDisplayOnLoad Then

@@ -18,15 +18,15 @@ Namespace Client.Selector
 		Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
-		Public Property MainClearButton As Button Implements IFields.MainClearButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+		Public Property MainClearButton As Button
+		Public Property MainCancelButton As Button
 
-		Public Property SearchTextBox_Label As Label Implements IFields.SearchTextBox_Label
-		Public Property SearchTextBox As NonMaskedTextBox Implements IFields.SearchTextBox
+		Public Property SearchTextBox_Label As Label
+		Public Property SearchTextBox As NonMaskedTextBox
 		Public Property ClientID As Integer? = Nothing
 		Public Property ClientName As String = Nothing
-		Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements IFields.Grid
-		Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.Grid_Label
+		Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
+		Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label
 
 		''' <summary>
 		''' These are Shared. Every new Fields reassigns them, and BusinessLogic reads them through
@@ -72,7 +72,7 @@ Namespace Client.Selector
 			SearchTextBox_Label = New Label
 			With SearchTextBox_Label
 				.Caption = "Search:"
-				.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+				.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 			End With
 
 			SearchTextBox = New NonMaskedTextBox
@@ -80,7 +80,7 @@ Namespace Client.Selector
 				.Name = "SearchTextBox"
 				With .ControlPermissions
 					.SecurityGroup = "Universal Full Access"
-					.DesignPermissionType = PermissionType.ReadOnly
+					.DesignPermissionType = PermissionType.Enabled
 				End With
 			End With
 
@@ -89,9 +89,9 @@ Namespace Client.Selector
 			Grid_Columns.ClientID =
 			  New GridColumn(
 				Client_Search.Fields.CLIENTID,
-				ColumnType.Hidden,
+				ColumnType.Text,
 				PinnedColumnPosition:=Telerik.WinControls.UI.PinnedColumnPosition.Left,
-				permissionType:=PermissionType.None
+				permissionType:=PermissionType.Hidden
 			  )
 
 			Grid_Columns.ClientName =
@@ -101,7 +101,7 @@ Namespace Client.Selector
 				"Client",
 				PinnedColumnPosition:=Telerik.WinControls.UI.PinnedColumnPosition.Left,
 				securityGroup:="Universal Full Access",
-				permissionType:=PermissionType.Modify
+				permissionType:=PermissionType.ReadOnly
 			  )
 
 			' The name "GRID_SELECTBUTTON" is repeated as a literal in Grid_RowDoubleClick.
@@ -113,7 +113,7 @@ Namespace Client.Selector
 			  "Select",
 			  55,
 			  Telerik.WinControls.UI.PinnedColumnPosition.Right,
-			  permissionType:=PermissionType.ReadOnly,
+			  permissionType:=PermissionType.Enabled,
 			  isDataAction:=True,
 			  securityGroup:="Universal Full Access"
 			 )
@@ -123,7 +123,7 @@ Namespace Client.Selector
 			  "Grid",
 			  GetType(Grid_Columns),
 			  Client_Search.Fields.CLIENTID,
-			  PermissionType.ReadOnly,
+			  PermissionType.Enabled,
 			  securityGroup:="Universal Full Access"
 			)
 

@@ -97,10 +97,10 @@ Namespace Config.Editor
                 End With
             Catch ex As ScreenDataException
                 ' A ScreenDataException carries its own error type and user message. Any other
-                ' exception is reported as Unrecoverable with the exception attached.
+                ' exception is reported as ScreenUnhandledException with the exception attached.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 ' This runs even when the abort flag was set before this handler ran, so any
                 ' pending abort is reported as soon as a key is pressed.
@@ -125,12 +125,12 @@ Namespace Config.Editor
                     ' IsDirty must be set before the refresh below, because the refresh reads it
                     ' to decide whether Save is enabled and which Cancel caption to show.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -145,12 +145,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -167,12 +167,12 @@ Namespace Config.Editor
                     ' The date picker reports itself as a text box change, so it follows the same
                     ' dirty and permission rules as the text fields.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -188,12 +188,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -208,12 +208,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -228,12 +228,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -248,12 +248,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -268,12 +268,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -288,12 +288,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -308,12 +308,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -328,12 +328,12 @@ Namespace Config.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.TextBoxChanged)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -371,7 +371,7 @@ Namespace Config.Editor
                     dataBinderPreviousDirty = dataBinderPreviousDirtyState
                     If dataBinderPreviousDirtyState = True Then
                         modeEnable = PermissionType.ReadOnly
-                        modeCancel = PermissionType.DisabledDisplay
+                        modeCancel = PermissionType.Disabled
                     Else
                         modeEnable = PermissionType.Enabled
                         modeCancel = PermissionType.Enabled
@@ -385,7 +385,7 @@ Namespace Config.Editor
                     ' A freshly loaded record with no edits keeps Save disabled.
                     .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledDisplay
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
 
                 'Main Cancel -------------------------------------------------------------------------
@@ -473,7 +473,7 @@ Namespace Config.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Enums.ErrorType.Unrecoverable, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)

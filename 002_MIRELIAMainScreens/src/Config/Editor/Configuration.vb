@@ -85,7 +85,7 @@ Namespace Config.Editor
             Catch ex1 As ScreenDataException
                 SetAbortAndClose(ex1.ErrorType, ex1.Message, parameterText:=ex1.ParameterText, userErrorMessage:=ex1.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ErrorTypeEnum.General, ex:=ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
             Finally
                 ' Runs on success too. It reports only when a catch above has set the abort flag,
                 ' which ClearAbortAndClose reset at the start.
@@ -154,7 +154,7 @@ Namespace Config.Editor
                 IsContentShowing = True
 
                 'REFRESH SCREEN CONTROLS STATE
-                _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ScreenState)
+                _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
                 _businessLogic.RefreshState()
                 SelectInitialControl()
 
@@ -164,7 +164,7 @@ Namespace Config.Editor
             Catch ex1 As ScreenDataException
                 SetAbortAndClose(ex1.ErrorType, ex1.Message, parameterText:=ex1.ParameterText, userErrorMessage:=ex1.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ErrorTypeEnum.General, ex:=ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

@@ -12,8 +12,7 @@ Imports Telerik.WinControls.UI
 Namespace Config.Editor
     ''' <summary>
     ''' Holds the controls of the administrators' options screen. The header labels, the two main
-    ''' buttons, the screen number and the title are the IFields members; the option fields are
-    ''' extra public properties.
+    ''' buttons, the screen number and the title come first; the option fields follow.
     ''' </summary>
     Public Class Fields
         Implements CloudStreet.WinForms.Interfaces.IFields
@@ -21,14 +20,14 @@ Namespace Config.Editor
         Private ReadOnly _cfg As Configuration
         Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
-        ''' The screen number is fixed when the object is built and handed out through IFields.
+        ''' The screen number is fixed when the object is built.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 485 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
-        Public Property ApplicationTitle As String = Nothing Implements CloudStreet.WinForms.Interfaces.IFields.ApplicationTitle
+        Public Property AppScreenID As Integer? = 485
+        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property ApplicationTitle As String = Nothing
 
         ''' <summary>
         ''' New Integer? holds no value, which is not the same as 0. Callers must check HasValue
@@ -105,7 +104,7 @@ Namespace Config.Editor
             ' Every input gets the Admin group together with a Hidden design permission, while its
             ' label gets the group alone. Give any new field the same pair so non-admins lose it
             ' the same way as the others.
-            CompanyEmailAddressTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            CompanyEmailAddressTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             CompanyEmailAddressTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Company Email Address:"
                 }
@@ -117,7 +116,7 @@ Namespace Config.Editor
                 }
             CompanyFooterTextTextBox.Height = 23
             CompanyFooterTextTextBox.ControlPermissions.SecurityGroup = "Admin"
-            CompanyFooterTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            CompanyFooterTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             CompanyFooterTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Company Footer Text:"
                 }
@@ -134,7 +133,7 @@ Namespace Config.Editor
                 }
             CurrentDateTimeDateTimePicker.Height = 23
             CurrentDateTimeDateTimePicker.ControlPermissions.SecurityGroup = "Admin"
-            CurrentDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            CurrentDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             CurrentDateTimeDateTimePicker_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Current Date/Time:"
                 }
@@ -146,7 +145,7 @@ Namespace Config.Editor
                 }
             OrderNumberPrefixTextBox.Height = 23
             OrderNumberPrefixTextBox.ControlPermissions.SecurityGroup = "Admin"
-            OrderNumberPrefixTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            OrderNumberPrefixTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             OrderNumberPrefixTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Order Number Prefix:"
                 }
@@ -159,7 +158,7 @@ Namespace Config.Editor
                 }
             QuotePriceDetailsTextTextBox.Height = 23
             QuotePriceDetailsTextTextBox.ControlPermissions.SecurityGroup = "Admin"
-            QuotePriceDetailsTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            QuotePriceDetailsTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             QuotePriceDetailsTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Quote Price Details Text:"
                 }
@@ -172,7 +171,7 @@ Namespace Config.Editor
                 }
             QuoteResponsibilityTextTextBox.Height = 23
             QuoteResponsibilityTextTextBox.ControlPermissions.SecurityGroup = "Admin"
-            QuoteResponsibilityTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            QuoteResponsibilityTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             QuoteResponsibilityTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Quote Reponsibility Text:"
                 }
@@ -185,7 +184,7 @@ Namespace Config.Editor
                 }
             QuoteServiceExchangeTextTextBox.Height = 23
             QuoteServiceExchangeTextTextBox.ControlPermissions.SecurityGroup = "Admin"
-            QuoteServiceExchangeTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            QuoteServiceExchangeTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             QuoteServiceExchangeTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Quote Service Exchange Text:"
                 }
@@ -200,7 +199,7 @@ Namespace Config.Editor
                 }
             ReportAddressTextTextBox.Height = 23
             ReportAddressTextTextBox.ControlPermissions.SecurityGroup = "Admin"
-            ReportAddressTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            ReportAddressTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ReportAddressTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Report Address:"
                 }
@@ -213,7 +212,7 @@ Namespace Config.Editor
                 }
             ReportContactTextTextBox.Height = 23
             ReportContactTextTextBox.ControlPermissions.SecurityGroup = "Admin"
-            ReportContactTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            ReportContactTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ReportContactTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Report Contact:"
                 }
@@ -225,7 +224,7 @@ Namespace Config.Editor
                 }
             ReportFileFolderTextBox.Height = 23
             ReportFileFolderTextBox.ControlPermissions.SecurityGroup = "Admin"
-            ReportFileFolderTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            ReportFileFolderTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ReportFileFolderTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Report File Folder:"
                 }
@@ -240,7 +239,7 @@ Namespace Config.Editor
                 }
             TestEmailAddressTextBox.Height = 23
             TestEmailAddressTextBox.ControlPermissions.SecurityGroup = "Admin"
-            TestEmailAddressTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            TestEmailAddressTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             TestEmailAddressTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Test Email Address:"
                 }

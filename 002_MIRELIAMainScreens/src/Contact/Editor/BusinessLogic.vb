@@ -69,7 +69,7 @@ Public Class BusinessLogic
           ' The shortcut acts only when Save currently has Write permission; any other permission
           ' type makes it do nothing. MainSaveButton_Click has no Try of its own, so exceptions
           ' from a save started here are handled by the catches of this method.
-          If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Write Then
+          If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
             .Fields.MainSaveButton.Select()
             ' The click handler does not read sender or e, so Nothing is passed.
             .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
@@ -79,7 +79,7 @@ Public Class BusinessLogic
           _cfg.Fields.MainCancelButton.Highlight()
           Exit Sub
         ElseIf e.Alt And e.KeyCode = System.Windows.Forms.Keys.C Then 'Cancel
-          If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Write Then
+          If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
             .Fields.MainCancelButton.Select()
             ' Closes with DialogResult Cancel straight away; pending edits are neither saved nor
             ' confirmed first.
@@ -117,7 +117,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -134,7 +134,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -151,7 +151,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -168,7 +168,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -185,7 +185,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -202,7 +202,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -219,7 +219,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -236,7 +236,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -253,7 +253,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -270,7 +270,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -287,7 +287,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -304,7 +304,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -321,7 +321,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -338,7 +338,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -355,7 +355,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -372,7 +372,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -389,7 +389,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Other)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
       End With
     Catch exp As MIRELIA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(CInt(exp.ErrorType), exp.Message, Nothing, exp.ParameterText, exp.UserErrorMessage, Nothing)
@@ -418,11 +418,11 @@ Public Class BusinessLogic
         Dim modeCancel As CloudStreet.WinForms.Security.PermissionType
         _isDirty = _cfg.DataBinder.IsDirty
         If _cfg.DataBinder.IsDirty Then
-          modeSave = CloudStreet.WinForms.Security.PermissionType.Hidden
-          modeCancel = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+          modeSave = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+          modeCancel = CloudStreet.WinForms.Security.PermissionType.Disabled
         Else
-          modeSave = CloudStreet.WinForms.Security.PermissionType.Write
-          modeCancel = CloudStreet.WinForms.Security.PermissionType.Write
+          modeSave = CloudStreet.WinForms.Security.PermissionType.Enabled
+          modeCancel = CloudStreet.WinForms.Security.PermissionType.Enabled
         End If
       End If
 
@@ -433,13 +433,13 @@ Public Class BusinessLogic
       If _cfg.DataBinder.IsDirty Then
         If setReadonly Then
           ' Dirty: Save is given Write modal permission.
-          .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+          .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Else
-          .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+          .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         End If
       Else
         ' Clean: Save stays read-only until an edit marks the form dirty.
-        .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+        .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
       End If
 
       'The CANCEL button caption also changes when we are 'dirty':
@@ -453,13 +453,13 @@ Public Class BusinessLogic
 
 
       'Delete button is enabled if we are not new:
-      .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+      .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       ' Delete needs an existing record; a new record has no ContactID, so its Delete stays
       ' read-only. Cancel, set just above, is writable in both cases.
       If .ContactID.HasValue Then
-        .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+        .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       Else
-        .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+        .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
       End If
     End With
   End Sub
@@ -523,7 +523,7 @@ Public Class BusinessLogic
     Dim _actionEach As Boolean = True
     Dim _readytoClose As Boolean = False
     With _cfg.Fields
-      If _cfg.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Write Then Exit Sub
+      If _cfg.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then Exit Sub
       If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
       ' Main_Save's result decides everything after it; False leaves the form open with its edits.
       _actionBulk = _cfg.DataBinder.Main_Save()       ' execute and pass back status for bulk item

@@ -47,7 +47,7 @@ Namespace ContactLog_Client.Editor
                     ElseIf e.KeyCode = Keys.F12 Then
                         _cfg.Fields.MainSaveButton.Highlight()
                     ElseIf e.Alt And e.KeyCode = Keys.S Then
-                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Available Then
+                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             ' Focus moves to the button before the click handler runs, so the
                             ' control being edited loses focus and its validation events can fire
                             ' first.
@@ -57,7 +57,7 @@ Namespace ContactLog_Client.Editor
                     ElseIf e.KeyCode = Keys.F11 Then
                         _cfg.Fields.MainCancelButton.Highlight()
                     ElseIf e.Alt And e.KeyCode = Keys.C Then
-                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Available Then
+                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.MainCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
@@ -66,7 +66,7 @@ Namespace ContactLog_Client.Editor
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -79,7 +79,7 @@ Namespace ContactLog_Client.Editor
                     ' list.
                     .ContactIDComboBox.SelectedValue = Nothing
                     If .ClientID.HasValue Then
-                        .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Available
+                        .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                         ' The contact list is loaded for the new client. The second argument is
                         ' True only when adding a new log. A failed load throws, and the screen is
                         ' aborted below.
@@ -92,7 +92,7 @@ Namespace ContactLog_Client.Editor
                         WFSV.IsSuppressEvents = False
                     Else
                         ' Without a client there is no contact list, so the combo is set Modal.
-                        .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Modal
+                        .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                     End If
                     If .ClientID.HasValue Then
                         ' Looks up the client name again each time the ID changes; with no client
@@ -105,7 +105,7 @@ Namespace ContactLog_Client.Editor
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -117,12 +117,12 @@ Namespace ContactLog_Client.Editor
                     ' Every edit marks the screen dirty, then recalculates which buttons are
                     ' enabled.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -132,12 +132,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -147,12 +147,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -162,12 +162,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -177,12 +177,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -192,12 +192,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -207,12 +207,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -222,12 +222,12 @@ Namespace ContactLog_Client.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(UserInteractionType.Available, Nothing)
+                    Main_RefreshControlPermissions(UserInteractionType.Entry, Nothing)
                 End With
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -248,7 +248,7 @@ Namespace ContactLog_Client.Editor
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -265,7 +265,7 @@ Namespace ContactLog_Client.Editor
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -294,11 +294,11 @@ Namespace ContactLog_Client.Editor
                 Else
                     IsDirtyPrevious = isDirty
                     If isDirty Then
-                        saveButtonState = PermissionType.Modal
-                        cancelButtonState = PermissionType.NotAvailable
+                        saveButtonState = PermissionType.ReadOnly
+                        cancelButtonState = PermissionType.Disabled
                     Else
-                        saveButtonState = PermissionType.Available
-                        cancelButtonState = PermissionType.Available
+                        saveButtonState = PermissionType.Enabled
+                        cancelButtonState = PermissionType.Enabled
                     End If
                     ' The complete button follows the cancel state: not available while edits are
                     ' unsaved, available again once the screen is clean.
@@ -308,11 +308,11 @@ Namespace ContactLog_Client.Editor
                 ' Save is offered only when there are unsaved edits and the required fields pass
                 ' Main_IsValid.
                 If Not isDirty Then
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.NotAvailable
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 ElseIf Not isMainValid Then
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.NotAvailable
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Available
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 End If
 
                 ' A dirty screen shows "&Cancel", so Alt+C works as its mnemonic; a clean one goes
@@ -322,14 +322,14 @@ Namespace ContactLog_Client.Editor
                 Else
                     .MainCancelButton.Caption = "&Cancel"
                 End If
-                .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Available
+                .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 
                 ' Delete needs an existing record; a log that has not been saved yet has no ID to
                 ' delete.
                 If .ContactLogID.HasValue Then
-                    .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Available
+                    .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
-                    .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.NotAvailable
+                    .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
 
             End With
@@ -393,7 +393,7 @@ Namespace ContactLog_Client.Editor
                     .Main_CompleteContactLogButton.ControlPermissions.ResetState()
 
                     '  4.   Enforce security permissions based on state
-                    If _CurrentState.Add Then .Main_CompleteContactLogButton.ControlPermissions.StatePermissionType = PermissionType.NotAvailable
+                    If _CurrentState.Add Then .Main_CompleteContactLogButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 
                     '  5.   Apply state permission types
                     .Main_CompleteContactLogButton.ControlPermissions.ApplyPermissionType()
@@ -405,7 +405,7 @@ Namespace ContactLog_Client.Editor
             Catch se As ScreenDataException
                 _cfg.SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MainFormErrorType.ScreenError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
             End Try
@@ -428,7 +428,7 @@ Namespace ContactLog_Client.Editor
             With _cfg.Fields
 
                 '  1.   Preliminaries and setup variables and UI
-                If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Available Then
+                If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then
                     ' This statement prevents saving if save permission is not available:
                     Exit Sub
                 End If

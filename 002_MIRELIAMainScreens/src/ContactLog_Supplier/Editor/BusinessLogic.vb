@@ -2,12 +2,12 @@
 
 Option Explicit On
 
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports MIRELIA.Common.DAL.Framework
 Imports MIRELIA.Common.DAL.Silos
 Imports MIRELIA.Common.Helpers
@@ -75,10 +75,10 @@ Public Class BusinessLogic
             End With
         Catch ex As ScreenDataException
             ' ScreenDataException carries its own error type and user message. Any other exception
-            ' is reported as BUSL0003.
+            ' is reported as ScreenUnhandledException.
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             ' This checks the abort flag rather than the exception, so any earlier abort also
             ' shows the critical error.
@@ -109,7 +109,7 @@ Public Class BusinessLogic
                     .ContactIDComboBox.Initialize(SCREENDATA.ContactIDComboBox_CACHEITEM.Data, Contact_SimpleList.Fields.CONTACTID, Contact_SimpleList.Fields.CONTACTSHORTNAME)
                     WFSV.IsSuppressEvents = False
                 Else
-                    .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled
+                    .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
                 If .SupplierID IsNot Nothing Then
                     .SupplierNameTextBox.Value = APSV.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(Supplier.Fields.SUPPLIERNAME)
@@ -121,7 +121,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="SupplierID_TextChanged")
@@ -140,7 +140,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="ActionByUIDComboBox_SelectedValueChanged")
@@ -157,7 +157,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="ActionDateDatePicker_ValueChanged")
@@ -174,7 +174,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="ActionPriorityIDComboBox_SelectedValueChanged")
@@ -191,7 +191,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="CompletedByUIDComboBox_SelectedValueChanged")
@@ -208,7 +208,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="CompletedDateTimeDateTimePicker_ValueChanged")
@@ -225,7 +225,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="NotesTextBox_TextChanged")
@@ -242,7 +242,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="SubjectTextBox_TextChanged")
@@ -259,7 +259,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="ContactIDComboBox_SelectedValueChanged")
@@ -280,7 +280,7 @@ Public Class BusinessLogic
         Catch ssex As ScreenDataException
             _cfg.SetAbortAndClose(ssex.ErrorType, ssex.Message, , ssex.ParameterText, ssex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="ActionDateDatePicker_Validated")
@@ -300,7 +300,7 @@ Public Class BusinessLogic
         Catch ssex As ScreenDataException
             _cfg.SetAbortAndClose(ssex.ErrorType, ssex.Message, , ssex.ParameterText, ssex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="CompletedDateTimeDateTimePicker_Validated")
@@ -335,8 +335,8 @@ Public Class BusinessLogic
                 Dim saveButtonPermissionType As PermissionType
 
                 If isDirty Then
-                    controlPermissionType = PermissionType.Disabled
-                    saveButtonPermissionType = PermissionType.ReadOnly
+                    controlPermissionType = PermissionType.ReadOnly
+                    saveButtonPermissionType = PermissionType.Disabled
                 Else
                     controlPermissionType = PermissionType.Enabled
                     saveButtonPermissionType = PermissionType.Enabled
@@ -353,7 +353,7 @@ Public Class BusinessLogic
             If isDirty AndAlso isValid Then
                 .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.ReadOnly
+                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             If Not isDirty Then
@@ -369,7 +369,7 @@ Public Class BusinessLogic
             If .ContactLogID IsNot Nothing Then
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.ReadOnly
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
 
@@ -422,7 +422,7 @@ Public Class BusinessLogic
                 ' forced read-only by state.
                 If _currentState.Add Then
 
-                    .Main_CompleteContactLogButton.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
+                    .Main_CompleteContactLogButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 
                 End If
 
@@ -436,7 +436,7 @@ Public Class BusinessLogic
         Catch ssex As ScreenDataException
             _cfg.SetAbortAndClose(ssex.ErrorType, ssex.Message, , ssex.ParameterText, ssex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrorCodes.BUSL0003, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(config:=_cfg, resumeId:="RefreshState")

@@ -118,7 +118,7 @@ Namespace DBUser.Editor
                 ' exception is reported as an initialise failure.
                 SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(APPEXception.ErrorTypes.InitialiseScreen, , ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 ' Finally runs after either Catch, so the critical error is raised once whichever
                 ' step failed.
@@ -190,7 +190,7 @@ Namespace DBUser.Editor
 
                 IsContentShowing = True
 
-                _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Refresh)
+                _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Both)
 
                 Fields.HeaderPanelSubTitleLabel.Caption = _DataBinder.GetScreenSubTitle()
 
@@ -204,7 +204,7 @@ Namespace DBUser.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(APPEXception.ErrorTypes.CriticalScreenException, , ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

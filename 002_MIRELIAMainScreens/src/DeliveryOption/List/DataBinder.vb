@@ -35,7 +35,7 @@ Namespace DeliveryOption.List
             '  populated by a non-CRUD sproc.
             'Set Is_Insertable=False will allow for the removal of the
             '  new record row at the bottom of the grid.
-            screenFields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.PartialEnable
+            screenFields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             Dim data = Grid_DATA.CacheItem.Data
 
@@ -84,7 +84,7 @@ Namespace DeliveryOption.List
                 If screenFields.Grid.ErrorData.Rows.Count > keysNotFound.Count() Then
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If
 
                 ' While failed rows are pending, new inserts are blocked and the grid is marked
@@ -92,7 +92,7 @@ Namespace DeliveryOption.List
                 screenFields.Grid.IsInsertable = False
                 screenFields.Grid.IsDirty = True
             Else
-                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 screenFields.Grid.IsInsertable = True
                 screenFields.Grid.IsDirty = False
             End If

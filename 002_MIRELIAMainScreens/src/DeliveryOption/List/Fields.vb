@@ -30,13 +30,13 @@ Namespace DeliveryOption.List
 #Region "General"
 		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
-		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label
 		Public Property AppScreenID As Integer? = 475 Implements ISpawnable.AppScreenID
 
 #End Region
 
 #Region "Tabs"
-		Public Property Tabs As TabStrip Implements IFields.Tabs
+		Public Property Tabs As TabStrip
 
 #Region "Tab 1"
 		Public Property GridTab As Tab
@@ -101,28 +101,28 @@ Namespace DeliveryOption.List
 			GridSaveButton = New Button() With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}
 			GridSaveButton.ControlPermissions.SecurityGroup = "Delivery Options"
 
-			Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
-			Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
-			Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
-			Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.BuiltInColumn, ColumnPosition:=PinnedColumnPosition.None, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, pinnedColumnPosition:=PinnedColumnPosition.None, permissionType:=PermissionType.Hidden)
+			Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, pinnedColumnPosition:=PinnedColumnPosition.None, permissionType:=PermissionType.Hidden)
+			Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, pinnedColumnPosition:=PinnedColumnPosition.None, permissionType:=PermissionType.Hidden)
+			Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, pinnedColumnPosition:=PinnedColumnPosition.None, permissionType:=PermissionType.Hidden)
 			' This is the only built-in column pinned left, at a fixed width of 21.
-			Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.BuiltInColumn, Width:=21, ColumnPosition:=PinnedColumnPosition.Left, ReorderableFreezable:=PermissionType.ReadOnly)
-			Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.BuiltInColumn, ReorderableFreezable:=PermissionType.ReadOnly)
+			Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Width:=21, pinnedColumnPosition:=PinnedColumnPosition.Left, permissionType:=PermissionType.Hidden)
+			Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, permissionType:=PermissionType.Hidden)
 
 			' This field must match the key field passed to Grid below.
-			Grid_Columns.DeliveryOptionID = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONID, ColumnType.IDField, ReorderableFreezable:=PermissionType.ReadOnly)
-			Grid_Columns.DeliveryOptionName = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONNAME, , "Delivery Option", , , , , , , True, 100, GroupHeader:="Delivery Options")
+			Grid_Columns.DeliveryOptionID = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONID, ColumnType.Integer, permissionType:=PermissionType.Hidden)
+			Grid_Columns.DeliveryOptionName = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONNAME, , "Delivery Option", , , , , , , True, 100, securityGroup:="Delivery Options")
 			' vbCrLf splits the header caption over two lines.
-			Grid_Columns.DeliveryOptionShortName = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONSHORTNAME, , "Delivery Option" & vbCrLf & "Short Name", , , , , , , , 30, GroupHeader:="Delivery Options")
-			Grid_Columns.IsActive = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.ISACTIVE, ColumnType.BooleanField, "Active?", 60, , , , , , , , , , "Delivery Options", , , , True, ContentAlignment.MiddleCenter)
+			Grid_Columns.DeliveryOptionShortName = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONSHORTNAME, , "Delivery Option" & vbCrLf & "Short Name", , , , , , , , 30, securityGroup:="Delivery Options")
+			Grid_Columns.IsActive = New GridColumn(Common.DAL.Silos.DeliveryOption.Fields.ISACTIVE, ColumnType.CheckBox, "Active?", 60, , , , , , , , , , "Delivery Options", , , , True, ContentAlignment.MiddleCenter)
 
 			' This column is pinned right and set with IsDeletedLogic, so users can delete rows
 			' from the grid.
-			Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.ButtonColumn, Width:=22, ColumnPosition:=PinnedColumnPosition.Right, IsDeletedLogic:=True, Caption:="X", GroupHeader:="Delivery Options")
+			Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, Width:=22, pinnedColumnPosition:=PinnedColumnPosition.Right, IsDeletedLogic:=True, Caption:="X", securityGroup:="Delivery Options")
 
 			' All Grid_Columns properties are assigned above this point, before the type is handed
 			' to Grid.
-			Grid = New Grid("Grid", GetType(Fields.Grid_Columns), Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONID, PermissionType.IsEditable, gridGroupHeader:="Delivery Options")
+			Grid = New Grid("Grid", GetType(Fields.Grid_Columns), Common.DAL.Silos.DeliveryOption.Fields.DELIVERYOPTIONID, PermissionType.Enabled, securityGroup:="Delivery Options")
 			' "Grid" must match GridTab.Name.
 			Tabs = New TabStrip(New List(Of Tab)({GridTab}), "Grid")
 			Tabs.UseCustomKeyHandlers(_cfg)

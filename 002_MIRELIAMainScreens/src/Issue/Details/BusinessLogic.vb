@@ -33,7 +33,7 @@ Private _currentState As State
             ' The new issue's details screen opens only when the editor was not cancelled and
             ' returned an IssueID.
             If (screenResult.Result <> DialogResult.Cancel) AndAlso (editorFields.IssueID.HasValue) Then
-                MIRELIA.Main.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With {.IssueID = editorFields.IssueID}, False)
+                MIRELIA.Main.BaseForms.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With {.IssueID = editorFields.IssueID}, False)
             End If
         End With
     End Sub
@@ -89,14 +89,14 @@ Try
             ElseIf e.Alt And e.KeyCode = System.Windows.Forms.Keys.S Then
                 ' Selecting the button first moves focus off the field being edited, as a mouse
                 ' click on it would.
-                If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Edit AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+                If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
                     .Fields.MainSaveButton.Select()
                     .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
                 End If
             ElseIf e.KeyCode = System.Windows.Forms.Keys.F11 Then
                 If .Fields.Tabs.SelectedTab = "Main" Then _cfg.Fields.MainCancelButton.Select()
             ElseIf e.Alt And e.KeyCode = System.Windows.Forms.Keys.C Then
-                If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Edit AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+                If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
                     .Fields.MainCancelButton.Select()
                     .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                 End If
@@ -108,9 +108,9 @@ Catch ex As Structures.ScreenDataException
     _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
 Catch ex As System.Exception
-    _cfg.SetAbortAndClose(ErrorType.Unidentified, , ex)
+    _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 Finally
-    If _cfg.IsAbortAndClose Then MIRELIA.Main.MainForm.ScreenCriticalError(_cfg)
+    If _cfg.IsAbortAndClose Then MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(_cfg)
 End Try
     End Sub
 
@@ -130,7 +130,7 @@ End Try
         If Not (_cfg.IsInitialised AndAlso Not _cfg.Fields.IssueActionGrid.IsDirty AndAlso IssueActionGrid_DATA.IsValid()) Then
             _cfg.DataBinder.Refresh_IssueActionGrid()
             'ACTION GRID PERMISSIONS
-            _cfg.Fields.IssueActionGrid.ControlPermissions.DependencyPermissionType = PermissionType.Edit
+            _cfg.Fields.IssueActionGrid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
         End If
     End Sub
     Public Sub IssueActionGrid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
@@ -151,7 +151,7 @@ End Try
         With _cfg.Fields
             ' Double-click opens the editor when the edit button is editable, or when it is
             ' read-only but neither a data action nor modal.
-            If (Fields.IssueActionGrid_Columns.EditIssueActionButton.ControlPermissions.CurrentPermissionType = PermissionType.Edit) OrElse (Fields.IssueActionGrid_Columns.EditIssueActionButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso Not Fields.IssueActionGrid_Columns.EditIssueActionButton.IsDataAction AndAlso Not Fields.IssueActionGrid_Columns.EditIssueActionButton.ControlPermissions.IsModal) Then
+            If (Fields.IssueActionGrid_Columns.EditIssueActionButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) OrElse (Fields.IssueActionGrid_Columns.EditIssueActionButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso Not Fields.IssueActionGrid_Columns.EditIssueActionButton.IsDataAction AndAlso Not Fields.IssueActionGrid_Columns.EditIssueActionButton.ControlPermissions.IsModal) Then
                 IssueActionGrid_ButtonClick(sender, "ISSUEACTIONGRID_EDITISSUEACTIONBUTTON", row)
             End If
         End With
@@ -162,60 +162,60 @@ End Try
             With _cfg.Fields
                 ' Any change to a bound field marks the screen dirty and recomputes permissions.
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(UserInteractionType.TextChange)
+                Main_RefreshControlPermissions(UserInteractionType.Entry)
             End With
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ErrorType.Unidentified, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
-            If _cfg.IsAbortAndClose Then MIRELIA.Main.MainForm.ScreenCriticalError(_cfg)
+            If _cfg.IsAbortAndClose Then MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(_cfg)
         End Try
     End Sub
     Public Sub DueDateDatePicker_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(UserInteractionType.TextChange)
+                Main_RefreshControlPermissions(UserInteractionType.Entry)
             End With
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ErrorType.Unidentified, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
-            If _cfg.IsAbortAndClose Then MIRELIA.Main.MainForm.ScreenCriticalError(_cfg)
+            If _cfg.IsAbortAndClose Then MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(_cfg)
         End Try
     End Sub
     Public Sub IssueDetailsTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(UserInteractionType.TextChange)
+                Main_RefreshControlPermissions(UserInteractionType.Entry)
             End With
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ErrorType.Unidentified, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
-            If _cfg.IsAbortAndClose Then MIRELIA.Main.MainForm.ScreenCriticalError(_cfg)
+            If _cfg.IsAbortAndClose Then MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(_cfg)
         End Try
     End Sub
     Public Sub IssueTitleTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(UserInteractionType.TextChange)
+                Main_RefreshControlPermissions(UserInteractionType.Entry)
             End With
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ErrorType.Unidentified, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
-            If _cfg.IsAbortAndClose Then MIRELIA.Main.MainForm.ScreenCriticalError(_cfg)
+            If _cfg.IsAbortAndClose Then MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(_cfg)
         End Try
     End Sub
 #Region "PERMISSIONS"
@@ -251,8 +251,8 @@ End Try
                     dirtyPermissionType = PermissionType.ReadOnly
                     validPermissionType = PermissionType.Disabled
                 Else
-                    dirtyPermissionType = PermissionType.Edit
-                    validPermissionType = PermissionType.Edit
+                    dirtyPermissionType = PermissionType.Enabled
+                    validPermissionType = PermissionType.Enabled
                 End If
                 'SET NON-ACTIVE WINDOW PERMISSIONS
                 CloudStreet.WinForms.Base.App.MainForm.SetNonActiveWindows(dirtyPermissionType)
@@ -281,8 +281,8 @@ End Try
                         End With
                     ' Left empty so typing never changes field permissions, which keeps the field
                     ' being edited editable.
-                    Case UserInteractionType.TextChange
-                    Case UserInteractionType.CancelButton
+                    Case UserInteractionType.Entry
+                    Case UserInteractionType.Both
                         With _cfg.Fields
                             .ActionPriorityIDComboBox.ControlPermissions.ModalPermissionType = dirtyPermissionType
                             .AddedByUserDisplayNameTextBox.ControlPermissions.ModalPermissionType = dirtyPermissionType
@@ -305,14 +305,14 @@ End Try
             ' Save is re-evaluated on every call, not only on a dirty flip, because validity can
             ' change with each keystroke while the dirty flag stays True.
             If isDirty AndAlso isValid Then
-                _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
+                _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
                 _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
             ' Cancel stays enabled for a new record with no IssueID even when nothing has changed,
             ' because it is the way to close that screen.
             If isDirty OrElse Not _cfg.Fields.IssueID.HasValue Then
-                _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
+                _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
                 _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
@@ -387,9 +387,9 @@ Catch ex As Structures.ScreenDataException
     _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
 Catch ex As System.Exception
-    _cfg.SetAbortAndClose(ErrorType.Unidentified, , ex)
+    _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 Finally
-    If _cfg.IsAbortAndClose Then MIRELIA.Main.MainForm.ScreenCriticalError(_cfg)
+    If _cfg.IsAbortAndClose Then MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(_cfg)
 End Try
     End Sub
 #End Region
@@ -400,7 +400,7 @@ End Try
         With _cfg.Fields
             ' The Alt+S shortcut also calls this handler, so the button permission is checked
             ' again here.
-            If Not (.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Edit) Then Exit Sub
+            If Not (.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) Then Exit Sub
 
             ' A False result from PreSave stops the save with nothing written.
             If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
@@ -416,7 +416,7 @@ End Try
             If Not .IssueID.HasValue Then
                 'THERE IS NO RECORD ID - CLOSE SCREEN
                 _cfg.DataBinder.IsDirty = False
-                Main_RefreshControlPermissions(UserInteractionType.CancelButton)
+                Main_RefreshControlPermissions(UserInteractionType.Both)
                 CloudStreet.WinForms.Base.App.MainForm.CloseScreen(_cfg)
             Else
                 'REFRESH SCREEN INSTEAD OF CLOSING
@@ -467,7 +467,7 @@ End Try
                     isSuccess = False
                     ' Only non-validation failures are logged, but the user always sees the
                     ' message.
-                    If procResult.IsNotValidation Then MIRELIA.Main.MainForm.LogScreenProcResultError(procResult)
+                    If procResult.IsNotValidation Then MIRELIA.Main.BaseForms.MainForm.LogScreenProcResultError(procResult)
                     MessageBoxHelper.ShowOK(procResult.UserErrorMessage())
 
                 End If
@@ -476,7 +476,7 @@ End Try
                 procResult = APSV.DataLayer.Issue_ReOpen.Execute(.IssueID)
                 If Not (procResult.Success) Then
                     isSuccess = False
-                    If procResult.IsNotValidation Then MIRELIA.Main.MainForm.LogScreenProcResultError(procResult)
+                    If procResult.IsNotValidation Then MIRELIA.Main.BaseForms.MainForm.LogScreenProcResultError(procResult)
                     MessageBoxHelper.ShowOK(procResult.UserErrorMessage())
 
                 End If

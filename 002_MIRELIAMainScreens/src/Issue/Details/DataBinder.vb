@@ -247,7 +247,7 @@ Namespace Issue.Details
                         Throw New ScreenDataException(IssueActionGrid_DATA.CacheItem)
                     Else
 
-                        .IssueActionGrid.ControlPermissions.RuntimePermissionType = WinForms.Security.PermissionType.Enforced
+                        .IssueActionGrid.ControlPermissions.RuntimePermissionType = WinForms.Security.PermissionType.Enabled
 
                         ' Add the extra columns - IsValid, IsDeleted, HasChanged, ErrorFlag, ErrorText
                         ' Take a reference to the alterable datatable
@@ -317,7 +317,7 @@ Namespace Issue.Details
                             ' If at least one error row found its place on the grid, the error
                             ' button becomes read-only. Otherwise it is disabled. For example, 3
                             ' error rows with 3 orphaned leaves it disabled.
-                            If .IssueActionGrid.ErrorData.Rows.Count > errorList.Count Then Fields.IssueActionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.EnforcedButReadOnly Else Fields.IssueActionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.EnforcedButDisabled
+                            If .IssueActionGrid.ErrorData.Rows.Count > errorList.Count Then Fields.IssueActionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.ReadOnly Else Fields.IssueActionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Disabled
 
                             ' The restored rows hold unsaved edits, so the grid stays dirty until
                             ' they are saved.
@@ -325,7 +325,7 @@ Namespace Issue.Details
 
                         Else
 
-                            Fields.IssueActionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.EnforcedButDisabled
+                            Fields.IssueActionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Disabled
                             .IssueActionGrid.IsDirty = False
 
                         End If
@@ -335,13 +335,13 @@ Namespace Issue.Details
                         ' ErrorData was cleared just above, so restored error rows are applied
                         ' only once. A later refresh shows only database rows.
                         .IssueActionGrid.RefreshGrid(IssueActionGrid_DATA.CacheItem.Data, Nothing)
-                        .IssueActionGrid.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Enforced
+                        .IssueActionGrid.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Enabled
 
                     End If
 
                 Else
                     ' A new issue has no IssueID to load actions for, so the grid is disabled.
-                    .IssueActionGrid.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.EnforcedButDisabled
+                    .IssueActionGrid.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Disabled
                 End If
 
                 ' This applies the permissions set in whichever branch ran.

@@ -17,8 +17,7 @@ Imports CloudStreet.WinForms.Interfaces
 
 Namespace Issue.Details
     ''' <summary>
-    ''' Builds every control and grid column for the issue details screen and exposes them through
-    ''' IFields. All security groups, permission types, formats and captions for the screen are set
+    ''' Builds every control and grid column for the issue details screen. All security groups, permission types, formats and captions for the screen are set
     ''' here.
     ''' </summary>
     Public Class Fields
@@ -26,65 +25,64 @@ Namespace Issue.Details
 
         Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label
 
         ''' <summary>
-        ''' This is the only value property that does not implement IFields, so code holding the
-        ''' screen as IFields cannot reach it.
+        ''' The screen's number, fixed here.
         ''' </summary>
         Public Property AppScreenID As Integer? = 1028
 
-        Public Property Tabs As Layout.Tabs.TabStrip Implements IFields.Tabs
-        Public Property MainTab As Layout.Tabs.Tab Implements IFields.MainTab
-        Public Property MainSaveButton As Controls.Buttons.Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Controls.Buttons.Button Implements IFields.MainCancelButton
-        Public Property DeleteButton As Controls.Buttons.Button Implements IFields.DeleteButton
-        Public Property AddIssueButton As Controls.Buttons.Button Implements IFields.AddIssueButton
-        Public Property CloseIssueButton As Controls.Buttons.Button Implements IFields.CloseIssueButton
-        Public Property Main_AddIssueActionButton As Controls.Buttons.Button Implements IFields.Main_AddIssueActionButton
+        Public Property Tabs As Layout.Tabs.TabStrip
+        Public Property MainTab As Layout.Tabs.Tab
+        Public Property MainSaveButton As Controls.Buttons.Button
+        Public Property MainCancelButton As Controls.Buttons.Button
+        Public Property DeleteButton As Controls.Buttons.Button
+        Public Property AddIssueButton As Controls.Buttons.Button
+        Public Property CloseIssueButton As Controls.Buttons.Button
+        Public Property Main_AddIssueActionButton As Controls.Buttons.Button
 
         ''' <summary>
         ''' These hold the record context, not controls. All start as Nothing until something
         ''' assigns them.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property ClientID As Integer? = Nothing
         ''' <summary>
         ''' IsComplete and IsNotComplete are separate nullable values, both starting as Nothing.
         ''' This class never derives one from the other.
         ''' </summary>
-        Public Property IsComplete As Boolean? = Nothing Implements IFields.IsComplete
-        Public Property IsNotComplete As Boolean? = Nothing Implements IFields.IsNotComplete
-        Public Property IssueFullTitle As String = Nothing Implements IFields.IssueFullTitle
-        Public Property IssueID As Integer? = Nothing Implements IFields.IssueID
-        Public Property MachineID As Integer? = Nothing Implements IFields.MachineID
-        Public Property TrafficLightID As Integer? = Nothing Implements IFields.TrafficLightID
+        Public Property IsComplete As Boolean? = Nothing
+        Public Property IsNotComplete As Boolean? = Nothing
+        Public Property IssueFullTitle As String = Nothing
+        Public Property IssueID As Integer? = Nothing
+        Public Property MachineID As Integer? = Nothing
+        Public Property TrafficLightID As Integer? = Nothing
 
-        Public Property ActionPriorityIDComboBox_Label As Controls.Labels.Label Implements IFields.ActionPriorityIDComboBox_Label
-        Public Property ActionPriorityIDComboBox As Controls.ComboBoxes.ComboBox Implements IFields.ActionPriorityIDComboBox
-        Public Property AddedByUserDisplayNameTextBox_Label As Controls.Labels.Label Implements IFields.AddedByUserDisplayNameTextBox_Label
-        Public Property AddedByUserDisplayNameTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.AddedByUserDisplayNameTextBox
-        Public Property AddedDateTimeTextBox_Label As Controls.Labels.Label Implements IFields.AddedDateTimeTextBox_Label
-        Public Property AddedDateTimeTextBox As Controls.TextBoxes.MaskedDateTimeTextBox(Of Date?) Implements IFields.AddedDateTimeTextBox
-        Public Property ClientNameTextBox_Label As Controls.Labels.Label Implements IFields.ClientNameTextBox_Label
-        Public Property ClientNameTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.ClientNameTextBox
-        Public Property CompletedByUserDisplayNameTextBox_Label As Controls.Labels.Label Implements IFields.CompletedByUserDisplayNameTextBox_Label
-        Public Property CompletedByUserDisplayNameTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.CompletedByUserDisplayNameTextBox
-        Public Property CompletedDateTextBox_Label As Controls.Labels.Label Implements IFields.CompletedDateTextBox_Label
-        Public Property CompletedDateTextBox As Controls.TextBoxes.MaskedDateTimeTextBox(Of Date?) Implements IFields.CompletedDateTextBox
-        Public Property DueDateDatePicker_Label As Controls.Labels.Label Implements IFields.DueDateDatePicker_Label
-        Public Property DueDateDatePicker As Controls.DateTimePickers.DatePicker Implements IFields.DueDateDatePicker
-        Public Property IssueDetailsTextBox_Label As Controls.Labels.Label Implements IFields.IssueDetailsTextBox_Label
-        Public Property IssueDetailsTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.IssueDetailsTextBox
-        Public Property IssueNumberTextBox_Label As Controls.Labels.Label Implements IFields.IssueNumberTextBox_Label
-        Public Property IssueNumberTextBox As Controls.TextBoxes.MaskedNumericTextBox(Of Integer) Implements IFields.IssueNumberTextBox
-        Public Property IssueStatusNameTextBox_Label As Controls.Labels.Label Implements IFields.IssueStatusNameTextBox_Label
-        Public Property IssueStatusNameTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.IssueStatusNameTextBox
-        Public Property IssueTitleTextBox_Label As Controls.Labels.Label Implements IFields.IssueTitleTextBox_Label
-        Public Property IssueTitleTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.IssueTitleTextBox
-        Public Property MachineFullNameTextBox_Label As Controls.Labels.Label Implements IFields.MachineFullNameTextBox_Label
-        Public Property MachineFullNameTextBox As Controls.TextBoxes.NonMaskedTextBox Implements IFields.MachineFullNameTextBox
-        Public Property IssueActionGrid As Controls.Grids.Grid Implements IFields.IssueActionGrid
-        Public Property IssueActionGrid_Label As Controls.Labels.Label Implements IFields.IssueActionGrid_Label
+        Public Property ActionPriorityIDComboBox_Label As Controls.Labels.Label
+        Public Property ActionPriorityIDComboBox As Controls.ComboBoxes.ComboBox
+        Public Property AddedByUserDisplayNameTextBox_Label As Controls.Labels.Label
+        Public Property AddedByUserDisplayNameTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property AddedDateTimeTextBox_Label As Controls.Labels.Label
+        Public Property AddedDateTimeTextBox As Controls.TextBoxes.MaskedDateTimeTextBox(Of Date?)
+        Public Property ClientNameTextBox_Label As Controls.Labels.Label
+        Public Property ClientNameTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property CompletedByUserDisplayNameTextBox_Label As Controls.Labels.Label
+        Public Property CompletedByUserDisplayNameTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property CompletedDateTextBox_Label As Controls.Labels.Label
+        Public Property CompletedDateTextBox As Controls.TextBoxes.MaskedDateTimeTextBox(Of Date?)
+        Public Property DueDateDatePicker_Label As Controls.Labels.Label
+        Public Property DueDateDatePicker As Controls.DateTimePickers.DatePicker
+        Public Property IssueDetailsTextBox_Label As Controls.Labels.Label
+        Public Property IssueDetailsTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property IssueNumberTextBox_Label As Controls.Labels.Label
+        Public Property IssueNumberTextBox As Controls.TextBoxes.MaskedNumericTextBox(Of Integer)
+        Public Property IssueStatusNameTextBox_Label As Controls.Labels.Label
+        Public Property IssueStatusNameTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property IssueTitleTextBox_Label As Controls.Labels.Label
+        Public Property IssueTitleTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property MachineFullNameTextBox_Label As Controls.Labels.Label
+        Public Property MachineFullNameTextBox As Controls.TextBoxes.NonMaskedTextBox
+        Public Property IssueActionGrid As Controls.Grids.Grid
+        Public Property IssueActionGrid_Label As Controls.Labels.Label
 
         ''' <summary>
         ''' The columns are Shared properties, so there is one set per process, not one per screen.
@@ -194,18 +192,18 @@ Namespace Issue.Details
                 .IsRequired = True,
                 .Height = 23}
             ActionPriorityIDComboBox.ControlPermissions.SecurityGroup = "Issues"
-            ActionPriorityIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            ActionPriorityIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ActionPriorityIDComboBox_Label = New Label With {
                 .Caption = "Priority: *"} 'Needed for resizing.
             ActionPriorityIDComboBox_Label.ControlPermissions.SecurityGroup = "Issues"
 
-            ' Only priority, due date, issue details and issue title get PermissionType.Edit. The
+            ' Only priority, due date, issue details and issue title get PermissionType.Enabled. The
             ' other fields, starting with this one, get PartialView.
             AddedByUserDisplayNameTextBox = New NonMaskedTextBox() With {
                 .Name = "AddedByUserDisplayNameTextBox",
                 .Height = 23}
             AddedByUserDisplayNameTextBox.ControlPermissions.SecurityGroup = "Issues"
-            AddedByUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            AddedByUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             AddedByUserDisplayNameTextBox_Label = New Label With {
                 .Caption = "Added By:"} 'Needed for resizing.
             AddedByUserDisplayNameTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -216,7 +214,7 @@ Namespace Issue.Details
                 .FormatString = "ddd dd MMM yyyy",
                 .Height = 23}
             AddedDateTimeTextBox.ControlPermissions.SecurityGroup = "Issues"
-            AddedDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            AddedDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             AddedDateTimeTextBox_Label = New Label With {
                 .Caption = "Date:"} 'Needed for resizing.
             AddedDateTimeTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -225,7 +223,7 @@ Namespace Issue.Details
                 .Name = "ClientNameTextBox",
                 .Height = 23}
             ClientNameTextBox.ControlPermissions.SecurityGroup = "Issues"
-            ClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            ClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientNameTextBox_Label = New Label With {
                 .Caption = "Client:"} 'Needed for resizing.
             ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -234,7 +232,7 @@ Namespace Issue.Details
                 .Name = "CompletedByUserDisplayNameTextBox",
                 .Height = 23}
             CompletedByUserDisplayNameTextBox.ControlPermissions.SecurityGroup = "Issues"
-            CompletedByUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            CompletedByUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             CompletedByUserDisplayNameTextBox_Label = New Label With {
                 .Caption = "Completed By:"} 'Needed for resizing.
             CompletedByUserDisplayNameTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -243,7 +241,7 @@ Namespace Issue.Details
                 .FormatString = "dd MMM yyyy",
                 .Height = 23}
             CompletedDateTextBox.ControlPermissions.SecurityGroup = "Issues"
-            CompletedDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            CompletedDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             CompletedDateTextBox_Label = New Label With {
                 .Caption = "Date:"} 'Needed for resizing.
             CompletedDateTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -259,7 +257,7 @@ Namespace Issue.Details
                 .FormatString = "dd/MM/yyyy",
                 .Height = 23}
             DueDateDatePicker.ControlPermissions.SecurityGroup = "Issues"
-            DueDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            DueDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             DueDateDatePicker_Label = New Label With {
                 .Caption = "Due Date:"} 'Needed for resizing.
             DueDateDatePicker_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -272,7 +270,7 @@ Namespace Issue.Details
                 .IsMultiLine = True,
                 .Height = 23}
             IssueDetailsTextBox.ControlPermissions.SecurityGroup = "Issues"
-            IssueDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            IssueDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             IssueDetailsTextBox_Label = New Label With {
                 .Caption = "Issue Details:"} 'Needed for resizing.
             IssueDetailsTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -285,7 +283,7 @@ Namespace Issue.Details
                 .FormatString = "d0",
                 .Height = 23}
             IssueNumberTextBox.ControlPermissions.SecurityGroup = "Issues"
-            IssueNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            IssueNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             IssueNumberTextBox_Label = New Label With {
                 .Caption = "Issue No:"} 'Needed for resizing.
             IssueNumberTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -294,7 +292,7 @@ Namespace Issue.Details
                 .Name = "IssueStatusNameTextBox",
                 .Height = 23}
             IssueStatusNameTextBox.ControlPermissions.SecurityGroup = "Issues"
-            IssueStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            IssueStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             IssueStatusNameTextBox_Label = New Label With {
                 .Caption = "Status:"} 'Needed for resizing.
             IssueStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -307,7 +305,7 @@ Namespace Issue.Details
                 .MaxLength = 500,
                 .Height = 23}
             IssueTitleTextBox.ControlPermissions.SecurityGroup = "Issues"
-            IssueTitleTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            IssueTitleTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             IssueTitleTextBox_Label = New Label With {
                 .Caption = "Issue Title: *"} 'Needed for resizing.
             IssueTitleTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -316,7 +314,7 @@ Namespace Issue.Details
                 .Name = "MachineFullNameTextBox",
                 .Height = 23}
             MachineFullNameTextBox.ControlPermissions.SecurityGroup = "Issues"
-            MachineFullNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.PartialView
+            MachineFullNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             MachineFullNameTextBox_Label = New Label With {
                 .Caption = "Machine:"} 'Needed for resizing.
             MachineFullNameTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -371,32 +369,32 @@ Namespace Issue.Details
             ' These give day, abbreviated month, four-digit year and 24-hour time. It is the only
             ' centred column, and at width 140 it is the widest one given a fixed width.
             IssueActionGrid_Columns.AddedDateTime = New Controls.Grids.GridColumn(Common.DAL.Silos.IssueAction_List.Fields.ADDEDDATETIME, Controls.Grids.ColumnType.Text, "Action Date", 140,
-                                                                                  Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PartialView,
+                                                                                  Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                                                   False, False, False, False, Nothing, Nothing, Nothing, "Issues",
                                                                                   Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
                                                                                   Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing,
                                                                                   "dd MMM yyyy HH:mm", "dd MMM yyyy HH:mm", Nothing)
             IssueActionGrid_Columns.AddedByUserDisplayName = New Controls.Grids.GridColumn(Common.DAL.Silos.IssueAction_List.Fields.ADDEDBYUSERDISPLAYNAME, Controls.Grids.ColumnType.Text, "Action By", Nothing,
-                                                                                           Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PartialView,
+                                                                                           Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                                                            False, False, False, False, 30, Nothing, Nothing, "Issues",
                                                                                            Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
                                                                                            Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             IssueActionGrid_Columns.IssueStatusName = New Controls.Grids.GridColumn(Common.DAL.Silos.IssueAction_List.Fields.ISSUESTATUSNAME, Controls.Grids.ColumnType.Text, "Status", Nothing,
-                                                                                    Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PartialView,
+                                                                                    Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                                                     False, False, False, False, 30, Nothing, Nothing, "Issues",
                                                                                     Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
                                                                                     Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             IssueActionGrid_Columns.ShortActionDetails = New Controls.Grids.GridColumn(Common.DAL.Silos.IssueAction_List.Fields.SHORTACTIONDETAILS, Controls.Grids.ColumnType.Text, "Action", Nothing,
-                                                                                       Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PartialView,
+                                                                                       Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                                                        False, False, False, False, 80, Nothing, Nothing, "Issues",
                                                                                        Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
                                                                                        Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The grid's edit button takes its permissions from the Sales group, like the Add
             ' Action button above. All other visible columns use Issues. It is the only column
-            ' typed as a button and the only one given PermissionType.Edit. It is pinned right at
+            ' typed as a button and the only one given PermissionType.Enabled. It is pinned right at
             ' width 29, so it stays in view when the grid scrolls sideways.
             IssueActionGrid_Columns.EditIssueActionButton = New Controls.Grids.GridColumn("ISSUEACTIONGRID_EDITISSUEACTIONBUTTON", Controls.Grids.ColumnType.Button, ">>", 29,
-                                                                                          Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Edit,
+                                                                                          Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Enabled,
                                                                                           True, False, False, False, Nothing, Nothing, Nothing, "Sales",
                                                                                           Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
                                                                                           Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -407,7 +405,7 @@ Namespace Issue.Details
             IssueActionGrid = New Controls.Grids.Grid("IssueActionGrid",
                                                       GetType(IssueActionGrid_Columns),
                                                       Common.DAL.Silos.IssueAction_List.Fields.ACTIONID,
-                                                      PermissionType.Edit,
+                                                      PermissionType.Enabled,
                                                       False, False, False, False, False, False,
                                                       "Issues",
                                                       False, Nothing, Nothing, Nothing, False, False)

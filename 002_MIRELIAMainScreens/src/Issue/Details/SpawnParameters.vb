@@ -1,10 +1,10 @@
 Imports MIRELIA.Common.Interfaces
 Namespace Issue.Details
 
-  Public Class SpawnParameters : Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+  Public Class SpawnParameters : Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
-    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+    Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _IssueID As Integer? = Nothing
     Public Property IssueID As Integer?

@@ -66,7 +66,7 @@ Partial Public Class Configuration
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      SetAbortAndClose(ErrorTypes.ScreenLoadError, Nothing, ex, Nothing, Nothing, Nothing)
+      SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       ' This runs after either Catch, so the main form is told about the failure only when one of
       ' them set the abort flag.
@@ -178,7 +178,7 @@ Partial Public Class Configuration
           If Me.IsContentShowing Then Me._businessLogic.RefreshGrids_MainTab(Nothing, Nothing) 'Load grid data.
 
           'Refresh the control permissions.
-          Me._businessLogic.Main_RefreshControlPermissions(UserInteractionType.Initialisation, Nothing)
+          Me._businessLogic.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing)
 
         Case Else
 
@@ -202,11 +202,11 @@ Partial Public Class Configuration
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      SetAbortAndClose(ErrorTypes.ScreenLoadError, Nothing, ex, Nothing, Nothing, Nothing)
+      SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       ' On abort the dirty flag is cleared and Main permissions are reapplied before the critical
       ' error is reported.
-      If Me.IsAbortAndClose Then Me.DataBinder.IsDirty = False : Me.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Initialisation, Nothing) : My.Forms.MainForm.ScreenCriticalError(Me, Nothing)
+      If Me.IsAbortAndClose Then Me.DataBinder.IsDirty = False : Me.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing) : My.Forms.MainForm.ScreenCriticalError(Me, Nothing)
     End Try
 
   End Sub

@@ -35,7 +35,7 @@ Namespace Issue.Editor
                     ElseIf e.Alt And e.KeyCode = Keys.S Then
                         ' Alt+S does nothing unless Save is currently Activated, so the shortcut
                         ' cannot save what the button itself would refuse.
-                        If (.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Activated) Then
+                        If (.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled) Then
                             .Fields.MainSaveButton.Select()
                             ' Sender and args are Nothing here, so the click handlers must not
                             ' read them.
@@ -44,7 +44,7 @@ Namespace Issue.Editor
                     ElseIf e.KeyCode = Keys.F11 Then
                         _cfg.Fields.MainCancelButton.Highlight()
                     ElseIf e.Alt And e.KeyCode = Keys.C Then
-                        If (.Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Activated) Then
+                        If (.Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled) Then
                             .Fields.MainCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
@@ -98,7 +98,7 @@ Namespace Issue.Editor
                 With _cfg.Fields
                     .MachineIDComboBox.SelectedValue = Nothing
                     If .ClientID IsNot Nothing Then
-                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Activated
+                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                         SCREENDATA.MachineIDComboBox_CACHEITEM = Common.Helpers.APSV.DataLayer.Machine_SimpleList.Get((.ClientID), True, , )
                         ' A failed load becomes a ScreenDataException, which the Catch below turns
                         ' into an abort of the screen.
@@ -108,12 +108,12 @@ Namespace Issue.Editor
                         .MachineIDComboBox.Initialize(SCREENDATA.MachineIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEID, Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEFULLNAME)
                         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
                     Else
-                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Deactivated
+                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                     End If
                     ' This runs even when the combo was just deactivated, so clearing the client
                     ' still counts as a change.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ,
@@ -131,7 +131,7 @@ Namespace Issue.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ,
@@ -149,7 +149,7 @@ Namespace Issue.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ,
@@ -183,16 +183,16 @@ Namespace Issue.Editor
                     Dim parentControlPTsave As CloudStreet.WinForms.Security.PermissionType
                     Dim parentControlPTdisplay As CloudStreet.WinForms.Security.PermissionType
                     If IsDirty Then
-                        parentControlPTsave = CloudStreet.WinForms.Security.PermissionType.Deactivated
-                        parentControlPTdisplay = CloudStreet.WinForms.Security.PermissionType.View
+                        parentControlPTsave = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                        parentControlPTdisplay = CloudStreet.WinForms.Security.PermissionType.Disabled
                     Else
-                        parentControlPTsave = CloudStreet.WinForms.Security.PermissionType.Activated
-                        parentControlPTdisplay = CloudStreet.WinForms.Security.PermissionType.Activated
+                        parentControlPTsave = CloudStreet.WinForms.Security.PermissionType.Enabled
+                        parentControlPTdisplay = CloudStreet.WinForms.Security.PermissionType.Enabled
                     End If
                 End If
-                If IsDirty AndAlso IsValid Then .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Activated Else .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
+                If IsDirty AndAlso IsValid Then .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Else .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 If IsDirty Then .MainCancelButton.Caption = "&Cancel" Else .MainCancelButton.ResetCaption()
-                .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Activated
+                .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End With
         End Sub
 
@@ -246,7 +246,7 @@ Namespace Issue.Editor
             Dim IsChildEditsSuccess As Boolean = True
             Dim IsSaveSuccess As Boolean = False
             With _cfg.Fields
-                If (.MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Activated) Then Exit Sub
+                If (.MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled) Then Exit Sub
                 If _cfg.DataBinder.Main_PreSave() = False Then Exit Sub
                 IsParentEditSuccess = _cfg.DataBinder.Main_Save()
                 If IsParentEditSuccess Then IsSaveSuccess = True

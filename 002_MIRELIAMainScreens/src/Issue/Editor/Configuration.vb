@@ -131,7 +131,7 @@ Namespace Issue.Editor
                 If (Me.IsInitialised = False OrElse Me._dataBinder.IsDirty) OrElse Not SCREENDATA.IsValid() Then Me._dataBinder.RefreshControls()
 
                 MyBase.IsContentShowing = True
-                Me._businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Initialisation)
+                Me._businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
                 ' Runs after the permission refresh because it resets and reapplies the Save
                 ' permission.
                 Me._businessLogic.RefreshState()

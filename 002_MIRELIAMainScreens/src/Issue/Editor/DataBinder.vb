@@ -139,7 +139,7 @@ Public Class DataBinder
             ' list is not reloaded.
             If .ClientID.HasValue Then
 
-                .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
+                .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
                 SCREENDATA.MachineIDComboBox_CACHEITEM =
                     Common.Helpers.APSV.DataLayer.Machine_SimpleList.Get(.ClientID, True, Nothing, Nothing)
@@ -151,7 +151,7 @@ Public Class DataBinder
 
             Else
 
-                .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+                .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
             End If
 

@@ -76,7 +76,7 @@ Public Class Fields
         ClientIDSelector.ControlPermissions.SecurityGroup = "Issues"
         ' Unlike the title and machine controls, the client text box gets design permission None;
         ' the binder fills it with the client's name from ClientID.
-        ClientIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+        ClientIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
         ClientIDSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client: *"}
         ClientIDSelector_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -95,7 +95,7 @@ Public Class Fields
         IssueTitleTextBox = IssueTitleTextBoxTextBox
 
         IssueTitleTextBox.ControlPermissions.SecurityGroup = "Issues"
-        IssueTitleTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
+        IssueTitleTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         IssueTitleTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Issue Title: *"}
         IssueTitleTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -114,7 +114,7 @@ Public Class Fields
         MachineIDComboBox.ControlPermissions.SecurityGroup = "Issues"
         ' Design permission is Full, but the binder sets a dependency permission of None while no
         ' client is chosen, and Full once one is.
-        MachineIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
+        MachineIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         MachineIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Machine: *"}
         MachineIDComboBox_Label.ControlPermissions.SecurityGroup = "Issues"
@@ -129,13 +129,13 @@ Public Class Fields
 
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-    Public Property AppScreenID As Integer? = 1021 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 1021
 
-    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
 #End Region
 

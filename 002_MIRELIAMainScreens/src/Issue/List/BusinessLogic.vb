@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Security
 Imports MIRELIA.Main.Screens.Issue
 Imports MIRELIA.Main.Screens.Job
 Imports MIRELIA.Main.Screens.Client
@@ -81,7 +81,7 @@ Namespace Issue.List
         ' reported as Unknown.
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         ' Runs after either catch, so any failure that set the abort flag ends in the
         ' critical-error path for this screen.
@@ -103,7 +103,7 @@ Namespace Issue.List
       End If
     End Sub
 
-    Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As CloudStreet.WinForms.Controls.Grids.GridRow)
       With _cfg.Fields
         Select Case buttonName
           Case "GRID_EDITISSUEBUTTON"
@@ -130,7 +130,7 @@ Namespace Issue.List
       End With
     End Sub
 
-    Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Friend Sub Grid_RowDoubleClick(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
       With _cfg.Fields
         ' AndAlso binds tighter than OrElse. An Enabled button always qualifies, and the
         ' IsDataAction and IsModal checks apply only to the ReadOnly case.
@@ -228,9 +228,9 @@ Namespace Issue.List
             If Not FILTER_PANEL_DATA.MachineID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.MachineID_CACHEITEM, False, False)
             ' Events are suppressed while the combo box is refilled, so loading the list does not
             ' run the change handlers.
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
             .MachineIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineID_CACHEITEM.Data, Machine_SimpleList.Fields.MACHINEID, Machine_SimpleList.Fields.MACHINEFULLNAME)
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
             .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
           Else
             .MachineIDFilterComboBox.Clear()
@@ -249,7 +249,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -273,7 +273,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -297,7 +297,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -321,7 +321,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -345,7 +345,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -369,7 +369,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -393,7 +393,7 @@ Namespace Issue.List
       Catch uEx As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(CType(uEx.ErrorType, Int32), uEx.Message, Nothing, uEx.ParameterText, uEx.UserErrorMessage)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try

@@ -67,11 +67,11 @@ Public Class Configuration
 
         Catch dataException As ScreenDataException
             ' A ScreenDataException carries its own error type and user message. Any other
-            ' exception is reported as the generic ERROR_LOADING_DATA with the exception attached.
+            ' exception is reported as ScreenUnhandledException with the exception attached.
             SetAbortAndClose(dataException.ErrorType, dataException.Message, Nothing, dataException.ParameterText, dataException.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            SetAbortAndClose(ERROR_LOADING_DATA, Nothing, ex, Nothing, Nothing, Nothing)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             ' Runs on success as well, but only reports when one of the handlers above set the
@@ -180,7 +180,7 @@ Public Class Configuration
             SetAbortAndClose(dataException.ErrorType, dataException.Message, Nothing, dataException.ParameterText, dataException.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            SetAbortAndClose(ERROR_LOADING_DATA, Nothing, ex, Nothing, Nothing, Nothing)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If IsAbortAndClose Then
@@ -277,7 +277,7 @@ Public Class Configuration
             ' the Collapse button when the filter panel is already collapsed
             ' (or an equivalent situation for hidden panels in other screens, etc.)
             If isVisible Then
-                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
                 ' The collapse button is disabled while the content is hidden, so the filter panel
                 ' cannot be collapsed when there are no results to show instead.

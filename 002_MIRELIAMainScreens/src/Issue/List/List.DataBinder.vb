@@ -86,15 +86,15 @@ Namespace Issue.List
                     ' True when at least one error row was put back, either matched or new. For
                     ' example, 3 error rows with 1 missing leaves 2 on the grid.
                     If .Grid.ErrorData.Rows.Count > errorList.Count Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.PreventView
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
                     Else
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.PreventAccess
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                     End If
 
                     ' Rows that were put back still hold unsaved changes, so the grid stays dirty.
                     .Grid.IsDirty = True
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.PreventAccess
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                     .Grid.IsDirty = False
                 End If
 
@@ -188,7 +188,7 @@ Namespace Issue.List
                     .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 Else
                     .MachineIDFilterComboBox.SelectedValue = Nothing
-                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.PreventView
+                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
 
                 ' ClientID Filter Selector
@@ -200,7 +200,7 @@ Namespace Issue.List
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.PreventAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
             End With
         End Sub

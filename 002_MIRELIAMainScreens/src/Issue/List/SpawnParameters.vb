@@ -8,7 +8,7 @@ Public Class SpawnParameters
   ''' </summary>
   Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
   Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
-  Public Property ClientID As Integer? Implements ISpawnParameters.ClientID
+  Public Property ClientID As Integer?
     Get
       Return _ClientID
     End Get
@@ -22,7 +22,7 @@ Public Class SpawnParameters
   End Property
   Private _ClientID As Integer? = Nothing
 
-  Public Property MachineID As Integer? Implements ISpawnParameters.MachineID
+  Public Property MachineID As Integer?
     Get
       Return _MachineID
     End Get

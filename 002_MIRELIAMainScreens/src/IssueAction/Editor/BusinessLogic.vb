@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports MIRELIA.Common.DAL
 Imports MIRELIA.Common.DAL.CACHE
 Imports MIRELIA.Common.DAL.Framework
@@ -80,7 +80,7 @@ Public Class BusinessLogic
             ' error and closes the screen.
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -103,7 +103,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -120,7 +120,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -135,7 +135,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -164,7 +164,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -190,7 +190,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -227,7 +227,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -242,7 +242,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -267,7 +267,7 @@ Public Class BusinessLogic
                 _isDirty = currentIsDirty
                 If currentIsDirty Then
                     newDirtyPermissionType = PermissionType.ReadOnly
-                    newSavePermissionType = PermissionType.Hidden
+                    newSavePermissionType = PermissionType.Disabled
                 Else
                     newDirtyPermissionType = PermissionType.Enabled
                     newSavePermissionType = PermissionType.Enabled
@@ -278,7 +278,7 @@ Public Class BusinessLogic
             If currentIsDirty AndAlso isAlreadySaved Then
                 .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
+                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             '--------------------------------------
@@ -295,7 +295,7 @@ Public Class BusinessLogic
             If .ActionID IsNot Nothing Then
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
         End With
@@ -351,7 +351,7 @@ Public Class BusinessLogic
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Constants.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try

@@ -104,7 +104,7 @@ Namespace IssueAction.Editor
 			Catch sdex As Structures.ScreenDataException
 				Me.SetAbortAndClose(sdex.ErrorType, sdex.Message, Nothing, sdex.ParameterText, sdex.UserErrorMessage)
 			Catch ex As Exception
-				Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ScreenAbortType.Generic, Nothing, ex)
+				Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 			Finally
 				' Runs for both catch paths, so any failure during creation is reported as a
 				' critical screen error.
@@ -184,7 +184,7 @@ Namespace IssueAction.Editor
 			Catch sdex As Structures.ScreenDataException
 				Me.SetAbortAndClose(sdex.ErrorType, sdex.Message, Nothing, sdex.ParameterText, sdex.UserErrorMessage)
 			Catch ex As Exception
-				Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ScreenAbortType.Generic, Nothing, ex)
+				Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 			Finally
 				If Me.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(Me)

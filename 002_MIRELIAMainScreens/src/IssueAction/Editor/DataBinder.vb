@@ -167,7 +167,7 @@ Namespace IssueAction.Editor
 					' Engineers depend on the chosen job; with no job the list is disabled and not
 					' loaded.
 					If (.JobIDComboBox.SelectedValue Is Nothing) Then
-						.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled
+						.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 					Else
 						.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 						SCREENDATA.AddedByUIDComboBox_CACHEITEM = APSV.DataLayer.JobEngineer_List.Get(.JobIDComboBox.SelectedValue)

@@ -22,31 +22,31 @@ Public Class Fields : Implements IFields
 
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As Label
 
-    Public Property AppScreenID As Integer? = 1044 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 1044
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
 
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainDeleteButton As Button
 
     ''' <summary>
     ''' These keys start as Nothing, so an unset key stays distinct from a real ID of zero.
     ''' </summary>
-    Public Property ActionID As Integer? = Nothing Implements IFields.ActionID
-    Public Property IssueID As Integer? = Nothing Implements IFields.IssueID
-    Public Property IsComplete As Boolean? = Nothing Implements IFields.IsComplete
-    Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-    Public Property MachineID As Integer? = Nothing Implements IFields.MachineID
-    Public Property ActionDetailsTextBox_Label As Label Implements IFields.ActionDetailsTextBox_Label
-    Public Property ActionDetailsTextBox As NonMaskedTextBox Implements IFields.ActionDetailsTextBox
-    Public Property Close_IssueCheckBox_Label As Label Implements IFields.Close_IssueCheckBox_Label
-    Public Property Close_IssueCheckBox As CheckBox Implements IFields.Close_IssueCheckBox
-    Public Property JobIDComboBox_Label As Label Implements IFields.JobIDComboBox_Label
-    Public Property JobIDComboBox As ComboBox Implements IFields.JobIDComboBox
-    Public Property AddedByUIDComboBox_Label As Label Implements IFields.AddedByUIDComboBox_Label
-    Public Property AddedByUIDComboBox As ComboBox Implements IFields.AddedByUIDComboBox
+    Public Property ActionID As Integer? = Nothing
+    Public Property IssueID As Integer? = Nothing
+    Public Property IsComplete As Boolean? = Nothing
+    Public Property ClientID As Integer? = Nothing
+    Public Property MachineID As Integer? = Nothing
+    Public Property ActionDetailsTextBox_Label As Label
+    Public Property ActionDetailsTextBox As NonMaskedTextBox
+    Public Property Close_IssueCheckBox_Label As Label
+    Public Property Close_IssueCheckBox As CheckBox
+    Public Property JobIDComboBox_Label As Label
+    Public Property JobIDComboBox As ComboBox
+    Public Property AddedByUIDComboBox_Label As Label
+    Public Property AddedByUIDComboBox As ComboBox
     ''' <summary>
     ''' The controls are built with fixed captions and heights, and each one is tied to the "Sales"
     ''' security group. The configuration is only stored here.
@@ -82,25 +82,25 @@ Public Class Fields : Implements IFields
         ActionDetailsTextBox.ControlPermissions.SecurityGroup = "Sales"
         ' Only the four input controls are marked Required. Their labels just share the security
         ' group.
-        ActionDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Required
+        ActionDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         ActionDetailsTextBox_Label = New Label With {.Caption = "Action Details:"}
         ActionDetailsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
         Close_IssueCheckBox = New CheckBox With {.Name = "Close_IssueCheckBox", .Height = 23}
         Close_IssueCheckBox.ControlPermissions.SecurityGroup = "Sales"
-        Close_IssueCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Required
+        Close_IssueCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Close_IssueCheckBox_Label = New Label With {.Caption = "Close Issue?:"}
         Close_IssueCheckBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
         JobIDComboBox = New ComboBox With {.Name = "JobIDComboBox", .Height = 23}
         JobIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-        JobIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Required
+        JobIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         JobIDComboBox_Label = New Label With {.Caption = "Service Call No:"}
         JobIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
         AddedByUIDComboBox = New ComboBox With {.Name = "AddedByUIDComboBox", .Height = 23}
         AddedByUIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-        AddedByUIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Required
+        AddedByUIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         AddedByUIDComboBox_Label = New Label With {.Caption = "Action By:"}
         AddedByUIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
 

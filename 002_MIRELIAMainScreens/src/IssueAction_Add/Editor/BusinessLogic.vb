@@ -52,10 +52,10 @@ Public Class BusinessLogic
 
     Catch ex As Common.Structures.ScreenDataException
       ' A ScreenDataException keeps its own error type and user message. Any other exception is
-      ' reported as a LogicError.
+      ' reported as a ScreenUnhandledException.
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       ' The critical-error screen is shown whenever the abort flag is set, even if it was set
       ' before this handler ran.
@@ -84,13 +84,13 @@ Public Class BusinessLogic
             WFSV.IsSuppressEvents = False
           End If
         Else
-          .AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled
+          .AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
         End If
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -114,13 +114,13 @@ Public Class BusinessLogic
             WFSV.IsSuppressEvents = False
           End If
         Else
-          .PrevIssueIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled
+          .PrevIssueIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
         End If
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -132,12 +132,12 @@ Public Class BusinessLogic
       With _cfg.Fields
         ' Any edit marks the screen dirty. There is no check that the value actually changed.
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -148,12 +148,12 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -164,12 +164,12 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -180,12 +180,12 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -196,12 +196,12 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -212,12 +212,12 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
       End With
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -228,7 +228,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         _cfg.DataBinder.IsDirty = True
-        Main_RefreshControlPermissions(Constants.UserInteractionType.ValueChanged)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Entry)
         ' The custom method runs after the permissions are refreshed. A ScreenDataException result
         ' aborts the screen, and any other message is shown but does not stop the flow.
         _cfg.CustomMethodResult = _cfg.CustomMethods.PrevIssueIDComboBox_SelectedValueChanged(sender, e)
@@ -243,7 +243,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -255,7 +255,7 @@ Public Class BusinessLogic
   '- is used to create the overall screen data state to get the most updated values of the control fields based on user action
   '- is being observed by all property changes and all control specific user interaction
   '- alike with refresh state, it cannot change security/permission settings of the control
-  Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+  Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
     ' Save is enabled only when the screen is both dirty and valid. Cancel is always enabled, and
     ' its caption changes with the dirty flag.
@@ -277,8 +277,8 @@ Public Class BusinessLogic
         RefreshControlPermissions_Cached_IsDirty = isDirtyBefore
 
         If isDirtyBefore Then
-          currentSaveCancelPermission = PermissionType.Disabled
-          currentDefaultPermission = PermissionType.Locked
+          currentSaveCancelPermission = PermissionType.ReadOnly
+          currentDefaultPermission = PermissionType.Disabled
 
         Else
           currentSaveCancelPermission = PermissionType.Enabled
@@ -291,7 +291,7 @@ Public Class BusinessLogic
       If isDirtyBefore AndAlso isScreenValid Then
         .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
       Else
-        .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Locked
+        .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
       End If
 
       'MAIN CANCEL BUTTON
@@ -353,13 +353,13 @@ Public Class BusinessLogic
         ' When the action belongs to an existing issue, the issue's priority, title and details
         ' cannot be edited here.
         If _currentState.HasIssueID Then
-          .ActionPriorityIDComboBox.ControlPermissions.StatePermissionType = PermissionType.Disabled
+          .ActionPriorityIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
         End If
         If _currentState.HasIssueID Then
-          .IssueDetailsTextBox.ControlPermissions.StatePermissionType = PermissionType.Disabled
+          .IssueDetailsTextBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
         End If
         If _currentState.HasIssueID Then
-          .IssueTitleTextBox.ControlPermissions.StatePermissionType = PermissionType.Disabled
+          .IssueTitleTextBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
         End If
 
         'Apply permissions
@@ -373,7 +373,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As System.Exception
-      _cfg.SetAbortAndClose(ProcResult.ResultType.LogicError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)

@@ -120,12 +120,12 @@ Namespace IssueAction_Add.Editor
                 SetAbortAndClose(ex)
 
             Catch ex As Exception
-                SetAbortAndClose(AbortAndCloseError.UnexpectedError, Nothing, ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
             Finally
                 ' Always runs. If either catch recorded an abort, the main form handles it, and no
                 ' exception reaches the caller.
-                If IsAbortAndClose Then MainForm.ScreenCriticalError(Configuration:=Me)                'Screen Critical Error - Main Form Handling
+                If IsAbortAndClose Then MainForm.ScreenCriticalError(config:=Me)                'Screen Critical Error - Main Form Handling
 
             End Try
 
@@ -214,7 +214,7 @@ Namespace IssueAction_Add.Editor
                 IsContentShowing = True
 
                 'Refresh Control Permissions
-                _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ScreeenRefresh, Nothing)
+                _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
 
                 'Update the Screen SubTitle
                 Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
@@ -232,10 +232,10 @@ Namespace IssueAction_Add.Editor
                 SetAbortAndClose(ex)
 
             Catch ex As Exception
-                SetAbortAndClose(AbortAndCloseError.UnexpectedError, Nothing, ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
             Finally
-                If IsAbortAndClose Then MainForm.ScreenCriticalError(Configuration:=Me)                'Screen Critical Error - Main Form Handling
+                If IsAbortAndClose Then MainForm.ScreenCriticalError(config:=Me)                'Screen Critical Error - Main Form Handling
 
             End Try
 
@@ -648,20 +648,20 @@ Namespace IssueAction_Add.Editor
                 ' Item values are engineer UIDs, displayed by the engineer's display name.
                 f.AddedByUIDComboBox.Initialize(SCREENDATA.AddedByUIDComboBox_CACHEITEM.Data, JobEngineer.Fields.ENGINEERUID, JobEngineer.Fields.ENGINEERUSERDISPLAYNAME)
             Else
-                f.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+                f.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             End If
             If f.ActionID IsNot Nothing Then
                 f.AddedByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of System.Nullable(Of Integer))(IssueAction.Fields.ADDEDBYUID, True) 'AddedByUID [AddedByUIDComboBox_Field]
             End If
-            ' Previous issues are looked up by machine, with JobID passed as Nothing. Without a
+            ' Previous issues are looked up by machine, all but the complete ones. Without a
             ' MachineID the combo is disabled and left unpopulated.
             If f.MachineID IsNot Nothing Then
                 f.PrevIssueIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
-                SCREENDATA.PrevIssueIDComboBox_CACHEITEM = APSV.DataLayer.Issue_SimpleList.Get(JobID:=Nothing, MachineID:=f.MachineID, IssueID:=-1)
+                SCREENDATA.PrevIssueIDComboBox_CACHEITEM = APSV.DataLayer.Issue_SimpleList.Get(IssueID:=Nothing, MachineID:=f.MachineID, FilterIssueStatusID:=-1)
                 If Not SCREENDATA.PrevIssueIDComboBox_CACHEITEM.Success Then Throw New MIRELIA.Common.Structures.ScreenDataException(SCREENDATA.PrevIssueIDComboBox_CACHEITEM)
                 f.PrevIssueIDComboBox.Initialize(SCREENDATA.PrevIssueIDComboBox_CACHEITEM.Data, Issue_SimpleList.Fields.ISSUEID, Issue_SimpleList.Fields.ISSUEFULLTITLE)
             Else
-                f.PrevIssueIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+                f.PrevIssueIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             End If
             If f.ActionID IsNot Nothing Then
                 ' The previous-issue selection is read from the action's ISSUEID field, the same

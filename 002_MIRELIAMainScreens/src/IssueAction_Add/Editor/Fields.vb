@@ -47,43 +47,43 @@ Namespace IssueAction_Add.Editor
             ' 23-pixel height as the single-line inputs.
             ActionDetailsTextBox = New NonMaskedTextBox With {.Name = "ActionDetailsTextBox", .MaxLength = 2000, .IsMultiLine = True, .Height = 23}
             ActionDetailsTextBox.ControlPermissions.SecurityGroup = "Issues"
-            ActionDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            ActionDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ActionDetailsTextBox_Label = New Label With {.Caption = "Action Details:"}
             ActionDetailsTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
             ' Priority is the only input marked required, and only its label carries the asterisk;
             ' keep the two in step.
             ActionPriorityIDComboBox = New ComboBox With {.Name = "ActionPriorityIDComboBox", .IsRequired = True, .Height = 23}
             ActionPriorityIDComboBox.ControlPermissions.SecurityGroup = "Issues"
-            ActionPriorityIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            ActionPriorityIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ActionPriorityIDComboBox_Label = New Label With {.Caption = "Issue Priority: *"}
             ActionPriorityIDComboBox_Label.ControlPermissions.SecurityGroup = "Issues"
             IssueDetailsTextBox = New NonMaskedTextBox With {.Name = "IssueDetailsTextBox", .MaxLength = 2500, .IsMultiLine = True, .Height = 23}
             IssueDetailsTextBox.ControlPermissions.SecurityGroup = "Issues"
-            IssueDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            IssueDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             IssueDetailsTextBox_Label = New Label With {.Caption = "Issue Details:"}
             IssueDetailsTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
             ' A new issue title is capped at 500 characters and its details at 2500.
             IssueTitleTextBox = New NonMaskedTextBox With {.Name = "IssueTitleTextBox", .MaxLength = 500, .Height = 23}
             IssueTitleTextBox.ControlPermissions.SecurityGroup = "Issues"
-            IssueTitleTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            IssueTitleTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' The "OR" caption offers a new issue title as the alternative to picking an existing
             ' issue in PrevIssueIDComboBox.
             IssueTitleTextBox_Label = New Label With {.Caption = "OR New Issue:"}
             IssueTitleTextBox_Label.ControlPermissions.SecurityGroup = "Issues"
             Close_IssueCheckBox = New CheckBox With {.Name = "Close_IssueCheckBox", .Height = 23}
             Close_IssueCheckBox.ControlPermissions.SecurityGroup = "Issues"
-            Close_IssueCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            Close_IssueCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Close_IssueCheckBox_Label = New Label With {.Caption = "Close Issue?:"}
             Close_IssueCheckBox_Label.ControlPermissions.SecurityGroup = "Issues"
             AddedByUIDComboBox = New ComboBox With {.Name = "AddedByUIDComboBox", .Height = 23}
             AddedByUIDComboBox.ControlPermissions.SecurityGroup = "Issues"
-            AddedByUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            AddedByUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             AddedByUIDComboBox_Label = New Label With {.Caption = "Action By:"}
             AddedByUIDComboBox_Label.ControlPermissions.SecurityGroup = "Issues"
             ' Not marked required, in line with the "OR" wording on the new-issue label.
             PrevIssueIDComboBox = New ComboBox With {.Name = "PrevIssueIDComboBox", .Height = 23}
             PrevIssueIDComboBox.ControlPermissions.SecurityGroup = "Issues"
-            PrevIssueIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            PrevIssueIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             PrevIssueIDComboBox_Label = New Label With {.Caption = "Machine Issue:"}
             PrevIssueIDComboBox_Label.ControlPermissions.SecurityGroup = "Issues"
 
@@ -95,41 +95,41 @@ Namespace IssueAction_Add.Editor
         ''' <summary>
         ''' Not created in the constructor, so it stays Nothing until assigned elsewhere.
         ''' </summary>
-        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As Label
 
         'Declare and initialize every variable that comes in from the spawning screen (gather)
-        Public Property AppScreenID As Integer? = 1043 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 1043
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         ''' <summary>
         ''' These IDs start as Nothing, meaning no value was passed in for them.
         ''' </summary>
-        Public Property ActionID As Integer? = Nothing Implements IFields.ActionID
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-        Public Property IssueID As Integer? = Nothing Implements IFields.IssueID
-        Public Property JobID As Integer? = Nothing Implements IFields.JobID
-        Public Property MachineID As Integer? = Nothing Implements IFields.MachineID
+        Public Property ActionID As Integer? = Nothing
+        Public Property ClientID As Integer? = Nothing
+        Public Property IssueID As Integer? = Nothing
+        Public Property JobID As Integer? = Nothing
+        Public Property MachineID As Integer? = Nothing
 
-        Public Property SubtitleText As String = Nothing Implements IFields.SubtitleText
-        Public Property DueDate As Date? = Nothing Implements IFields.DueDate
+        Public Property SubtitleText As String = Nothing
+        Public Property DueDate As Date? = Nothing
 
-        'The definition for IFields
-        Public Property ActionDetailsTextBox_Label As Label Implements IFields.ActionDetailsTextBox_Label
-        Public Property ActionDetailsTextBox As NonMaskedTextBox Implements IFields.ActionDetailsTextBox
-        Public Property ActionPriorityIDComboBox_Label As Label Implements IFields.ActionPriorityIDComboBox_Label
-        Public Property ActionPriorityIDComboBox As ComboBox Implements IFields.ActionPriorityIDComboBox
-        Public Property IssueDetailsTextBox_Label As Label Implements IFields.IssueDetailsTextBox_Label
-        Public Property IssueDetailsTextBox As NonMaskedTextBox Implements IFields.IssueDetailsTextBox
-        Public Property IssueTitleTextBox_Label As Label Implements IFields.IssueTitleTextBox_Label
-        Public Property IssueTitleTextBox As NonMaskedTextBox Implements IFields.IssueTitleTextBox
-        Public Property Close_IssueCheckBox_Label As Label Implements IFields.Close_IssueCheckBox_Label
-        Public Property Close_IssueCheckBox As CheckBox Implements IFields.Close_IssueCheckBox
-        Public Property AddedByUIDComboBox_Label As Label Implements IFields.AddedByUIDComboBox_Label
-        Public Property AddedByUIDComboBox As ComboBox Implements IFields.AddedByUIDComboBox
-        Public Property PrevIssueIDComboBox_Label As Label Implements IFields.PrevIssueIDComboBox_Label
-        Public Property PrevIssueIDComboBox As ComboBox Implements IFields.PrevIssueIDComboBox
+        'The field controls
+        Public Property ActionDetailsTextBox_Label As Label
+        Public Property ActionDetailsTextBox As NonMaskedTextBox
+        Public Property ActionPriorityIDComboBox_Label As Label
+        Public Property ActionPriorityIDComboBox As ComboBox
+        Public Property IssueDetailsTextBox_Label As Label
+        Public Property IssueDetailsTextBox As NonMaskedTextBox
+        Public Property IssueTitleTextBox_Label As Label
+        Public Property IssueTitleTextBox As NonMaskedTextBox
+        Public Property Close_IssueCheckBox_Label As Label
+        Public Property Close_IssueCheckBox As CheckBox
+        Public Property AddedByUIDComboBox_Label As Label
+        Public Property AddedByUIDComboBox As ComboBox
+        Public Property PrevIssueIDComboBox_Label As Label
+        Public Property PrevIssueIDComboBox As ComboBox
 
     End Class
 End Namespace

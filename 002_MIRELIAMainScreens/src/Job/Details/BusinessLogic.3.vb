@@ -399,8 +399,8 @@ Namespace Job.Details
             With _cfg.Fields
                 ' Double-click acts only when the button would be usable. That means Modify
                 ' permission, or UpdateOnly when the button is neither a data action nor modal.
-                If Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.CurrentPermissionType = PermissionType.Modify OrElse _
-                    (Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.CurrentPermissionType = PermissionType.UpdateOnly _
+                If Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse _
+                    (Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly _
                     AndAlso Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.IsDataAction = False _
                     AndAlso Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.IsModal = False) Then
 
@@ -417,8 +417,8 @@ Namespace Job.Details
         ''' </summary>
         Friend Sub MachineIssueGrid_RowDoubleClick(sender As Object, row As GridRow)
             With _cfg.Fields
-                If Fields.MachineIssueGrid_Columns.EditIssueButton.ControlPermissions.CurrentPermissionType = PermissionType.Modify OrElse _
-                    (Fields.MachineIssueGrid_Columns.EditIssueButton.ControlPermissions.CurrentPermissionType = PermissionType.UpdateOnly _
+                If Fields.MachineIssueGrid_Columns.EditIssueButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse _
+                    (Fields.MachineIssueGrid_Columns.EditIssueButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly _
                     AndAlso Fields.MachineIssueGrid_Columns.EditIssueButton.IsDataAction = False _
                     AndAlso Fields.MachineIssueGrid_Columns.EditIssueButton.ControlPermissions.IsModal = False) Then
 

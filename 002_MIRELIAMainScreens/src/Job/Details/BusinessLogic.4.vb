@@ -131,15 +131,15 @@ Namespace Job.Details
 
          Catch ex As Common.Structures.ScreenDataException
             ' A ScreenDataException passes on its own error type, parameter text and user message.
-            ' Any other exception is recorded as NotDefined with the exception attached.
+            ' Any other exception is recorded as ScreenUnhandledException with the exception attached.
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             ' Checked in Finally, so the screen is closed whenever the abort flag is set,
             ' whichever path set it.
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -162,7 +162,7 @@ Namespace Job.Details
                If .ClientID.HasValue Then
                   ' The contact combo only gets Write permission while a client is set. Without a
                   ' client it gets None and its list is not reloaded.
-                  .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+                  .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                   ' The second argument is True only while JobID has no value.
                   SCREENDATA. _
                    AcceptanceCustomerContactIDComboBox_CACHEITEM = _
@@ -184,7 +184,7 @@ Namespace Job.Details
 
                   CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
                Else
-                  .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+                  .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                End If
 
             End With
@@ -192,10 +192,10 @@ Namespace Job.Details
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -213,17 +213,17 @@ Namespace Job.Details
             With Me._cfg.Fields
 
                Me._cfg.DataBinder.IsDirty = True
-               Main_RefreshControlPermissions(UserInteractionType.Modification)
+               Main_RefreshControlPermissions(UserInteractionType.Entry)
 
             End With
 
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -238,17 +238,17 @@ Namespace Job.Details
 
 
                Me._cfg.DataBinder.IsDirty = True
-               Main_RefreshControlPermissions(UserInteractionType.Modification)
+               Main_RefreshControlPermissions(UserInteractionType.Entry)
 
             End With
 
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -263,7 +263,7 @@ Namespace Job.Details
             With Me._cfg.Fields
 
                Me._cfg.DataBinder.IsDirty = True
-               Main_RefreshControlPermissions(UserInteractionType.Modification)
+               Main_RefreshControlPermissions(UserInteractionType.Entry)
 
                RefreshState()
 
@@ -282,10 +282,10 @@ Namespace Job.Details
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -299,17 +299,17 @@ Namespace Job.Details
             With Me._cfg.Fields
 
                Me._cfg.DataBinder.IsDirty = True
-               Main_RefreshControlPermissions(UserInteractionType.Modification)
+               Main_RefreshControlPermissions(UserInteractionType.Entry)
 
             End With
 
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -324,7 +324,7 @@ Namespace Job.Details
             With Me._cfg.Fields
 
                Me._cfg.DataBinder.IsDirty = True
-               Main_RefreshControlPermissions(UserInteractionType.Modification)
+               Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 
             End With
@@ -332,10 +332,10 @@ Namespace Job.Details
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -349,17 +349,17 @@ Namespace Job.Details
             With Me._cfg.Fields
 
                Me._cfg.DataBinder.IsDirty = True
-               Main_RefreshControlPermissions(UserInteractionType.Modification)
+               Main_RefreshControlPermissions(UserInteractionType.Entry)
 
             End With
 
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -375,17 +375,17 @@ Namespace Job.Details
                Me._cfg.DataBinder.IsDirty = True
                ' COA number and ladder edits refresh the machine control permissions, not the main
                ' ones.
-               Machine_RefreshControlPermissions(UserInteractionType.Modification)
+               Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
             End With
 
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try
@@ -399,17 +399,17 @@ Namespace Job.Details
             With Me._cfg.Fields
 
                Me._cfg.DataBinder.IsDirty = True
-               Machine_RefreshControlPermissions(UserInteractionType.Modification)
+               Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
             End With
 
          Catch ex As Common.Structures.ScreenDataException
             Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
          Catch ex As Exception
-            Me._cfg.SetAbortAndClose(userInfoMgr.ErrorAction.NotDefined, Nothing, ex)
+            Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
             If Me._cfg.IsAbortAndClose Then
-               MIRELIA.Main.MainForm.ScreenCriticalError(Me._cfg)
+               MIRELIA.Main.BaseForms.MainForm.ScreenCriticalError(Me._cfg)
             End If
 
          End Try

@@ -37,7 +37,7 @@ Partial Public Class BusinessLogic
             ' be reported as a generic event-handler error.
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             ' This checks the shared flag rather than which Catch ran. The screen is closed
             ' whenever the flag is set, including by an earlier handler.
@@ -54,7 +54,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -69,7 +69,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -84,7 +84,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -99,7 +99,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -114,7 +114,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -137,7 +137,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -152,7 +152,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -167,7 +167,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -182,7 +182,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -197,7 +197,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -212,7 +212,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -249,7 +249,7 @@ Partial Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrNum.EventHandlerError, ex:=ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

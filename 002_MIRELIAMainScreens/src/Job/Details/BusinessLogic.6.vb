@@ -71,11 +71,11 @@ Namespace Job.Details
                 ' While modal, navigation and entry controls get Inherited and action controls get
                 ' Denied. Leaving modal sets both to AllowAccess.
                 If isModal Then
-                    allowNonModalPermissionType = Security.PermissionType.Inherited
-                    allowModalPermissionType = Security.PermissionType.Denied
+                    allowNonModalPermissionType = Security.PermissionType.ReadOnly
+                    allowModalPermissionType = Security.PermissionType.Disabled
                 Else
-                    allowNonModalPermissionType = Security.PermissionType.AllowAccess
-                    allowModalPermissionType = Security.PermissionType.AllowAccess
+                    allowNonModalPermissionType = Security.PermissionType.Enabled
+                    allowModalPermissionType = Security.PermissionType.Enabled
                 End If
 
                 ' Change security of controls on screen.
@@ -155,17 +155,17 @@ Namespace Job.Details
                 ' Save needs pending edits and valid data. For example, a dirty tab with valid
                 ' data gets AllowAccess. A clean tab is Denied even when valid, and a dirty tab
                 ' with invalid data is also Denied.
-                _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
-                _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             ' Cancel is allowed while edits are pending, or when JobID has no value (a job not yet
             ' saved), even with nothing dirty. For a saved job with no edits it is Denied.
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
-                _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             ' Assign PermissionType values and update existing values
@@ -205,11 +205,11 @@ Namespace Job.Details
                 Dim allowModalPermissionType As PermissionType
 
                 If isModal Then
-                    allowNonModalPermissionType = Security.PermissionType.Inherited
-                    allowModalPermissionType = Security.PermissionType.Denied
+                    allowNonModalPermissionType = Security.PermissionType.ReadOnly
+                    allowModalPermissionType = Security.PermissionType.Disabled
                 Else
-                    allowNonModalPermissionType = Security.PermissionType.AllowAccess
-                    allowModalPermissionType = Security.PermissionType.AllowAccess
+                    allowNonModalPermissionType = Security.PermissionType.Enabled
+                    allowModalPermissionType = Security.PermissionType.Enabled
                 End If
 
                 ' Change security of controls on screen.
@@ -231,15 +231,15 @@ Namespace Job.Details
             If Not isModal OrElse Not modelIsValid Then
                 ' modelIsValid is never set to False in this method, so Save here depends only on
                 ' the binder being dirty.
-                _cfg.Fields.MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
-                _cfg.Fields.MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
-                _cfg.Fields.MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                _cfg.Fields.MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
 
@@ -282,11 +282,11 @@ Namespace Job.Details
                 Dim allowModalPermissionType As PermissionType
 
                 If isModal Then
-                    allowNonModalPermissionType = Security.PermissionType.Inherited
-                    allowModalPermissionType = Security.PermissionType.Denied
+                    allowNonModalPermissionType = Security.PermissionType.ReadOnly
+                    allowModalPermissionType = Security.PermissionType.Disabled
                 Else
-                    allowNonModalPermissionType = Security.PermissionType.AllowAccess
-                    allowModalPermissionType = Security.PermissionType.AllowAccess
+                    allowNonModalPermissionType = Security.PermissionType.Enabled
+                    allowModalPermissionType = Security.PermissionType.Enabled
                 End If
 
                 ' Change security of controls on screen.
@@ -308,15 +308,15 @@ Namespace Job.Details
 
             ' Update save / cancel button permission types.
             If Not isModal OrElse Not modelIsValid Then
-                _cfg.Fields.JobPmServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.JobPmServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
-                _cfg.Fields.JobPmServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.JobPmServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
-                _cfg.Fields.JobPmServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.JobPmServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                _cfg.Fields.JobPmServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.JobPmServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             ' Assign PermissionType values and update existing values
@@ -374,11 +374,11 @@ Namespace Job.Details
                 Dim allowModalPermissionType As PermissionType
 
                 If isModal Then
-                    allowNonModalPermissionType = Security.PermissionType.Inherited
-                    allowModalPermissionType = Security.PermissionType.Denied
+                    allowNonModalPermissionType = Security.PermissionType.ReadOnly
+                    allowModalPermissionType = Security.PermissionType.Disabled
                 Else
-                    allowNonModalPermissionType = Security.PermissionType.AllowAccess
-                    allowModalPermissionType = Security.PermissionType.AllowAccess
+                    allowNonModalPermissionType = Security.PermissionType.Enabled
+                    allowModalPermissionType = Security.PermissionType.Enabled
                 End If
 
                 ' Change security of controls on screen.
@@ -422,15 +422,15 @@ Namespace Job.Details
 
             ' Update save / cancel button permission types.
             If Not isModal OrElse Not modelIsValid Then
-                _cfg.Fields.InstallationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.InstallationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
-                _cfg.Fields.InstallationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.InstallationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
-                _cfg.Fields.InstallationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.InstallationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                _cfg.Fields.InstallationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.InstallationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             ' Assign PermissionType values and update existing values
@@ -492,11 +492,11 @@ Namespace Job.Details
                 Dim allowModalPermissionType As PermissionType
 
                 If isModal Then
-                    allowNonModalPermissionType = Security.PermissionType.Inherited
-                    allowModalPermissionType = Security.PermissionType.Denied
+                    allowNonModalPermissionType = Security.PermissionType.ReadOnly
+                    allowModalPermissionType = Security.PermissionType.Disabled
                 Else
-                    allowNonModalPermissionType = Security.PermissionType.AllowAccess
-                    allowModalPermissionType = Security.PermissionType.AllowAccess
+                    allowNonModalPermissionType = Security.PermissionType.Enabled
+                    allowModalPermissionType = Security.PermissionType.Enabled
                 End If
 
                 ' Change security of controls on screen.
@@ -538,15 +538,15 @@ Namespace Job.Details
 
             ' Update save / cancel button permission types.
             If Not isModal OrElse Not modelIsValid Then
-                _cfg.Fields.DemonstrationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.DemonstrationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
-                _cfg.Fields.DemonstrationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.DemonstrationSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
-                _cfg.Fields.DemonstrationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.DemonstrationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                _cfg.Fields.DemonstrationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.DemonstrationCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             ' Assign PermissionType values and update existing values
@@ -590,11 +590,11 @@ Namespace Job.Details
                 Dim allowModalPermissionType As PermissionType
 
                 If isModal Then
-                    allowNonModalPermissionType = Security.PermissionType.Inherited
-                    allowModalPermissionType = Security.PermissionType.Denied
+                    allowNonModalPermissionType = Security.PermissionType.ReadOnly
+                    allowModalPermissionType = Security.PermissionType.Disabled
                 Else
-                    allowNonModalPermissionType = Security.PermissionType.AllowAccess
-                    allowModalPermissionType = Security.PermissionType.AllowAccess
+                    allowNonModalPermissionType = Security.PermissionType.Enabled
+                    allowModalPermissionType = Security.PermissionType.Enabled
                 End If
 
                 ' Change security of controls on screen.
@@ -618,15 +618,15 @@ Namespace Job.Details
 
             ' Update save / cancel button permission types.
             If Not isModal OrElse Not modelIsValid Then
-                _cfg.Fields.ServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.ServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
-                _cfg.Fields.ServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.ServiceSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
-                _cfg.Fields.ServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.AllowAccess
+                _cfg.Fields.ServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                _cfg.Fields.ServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                _cfg.Fields.ServiceCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
 
@@ -762,7 +762,7 @@ Namespace Job.Details
         Public Function TimesheetSummaryGrid_IsValid() As Boolean
 
             ' Ignore models with no data entered.
-            If _cfg.Fields.TimesheetSummaryGrid.ControlPermissions.CurrentPermissionType = PermissionType.Denied OrElse
+            If _cfg.Fields.TimesheetSummaryGrid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse
                _cfg.Fields.TimesheetSummaryGrid.Data Is Nothing Then
                 Return True
             End If

@@ -1,8 +1,8 @@
 Imports System.Data
-Imports RalnoRo
+Imports CloudStreet
 Imports MIRELIA.Common.Extensions
 Imports MIRELIA.Common.Helpers
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Grids
 
 Namespace Job.Details
     Partial Public Class BusinessLogic
@@ -235,8 +235,8 @@ Namespace Job.Details
                                 Or8:=ExactMatch(.JobTypeID, 2),
                                 Or9:=ExactMatch(.JobTypeID, 1),
                                 Or10:=ExactMatch(.JobTypeID, 5),
-                                Or11:=Not (RalnoRo.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 1 OrElse
-                                           RalnoRo.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 2),
+                                Or11:=Not (CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 1 OrElse
+                                           CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 2),
                                 Or12:=ExactMatch(.JobTypeID, 5) AndAlso Not .IsSoftwareUpgradeCheckBox.IsChecked)
             End With
         End Function

@@ -83,115 +83,115 @@ Namespace Job.Details
             ' Every rule below only moves a control to Read_Only or Hidden and never back to
             ' editable. Any one true flag is enough, and the order of the If blocks does not
             ' matter. To undo a lock, remove or narrow its rule; a later rule cannot override it.
-            .ClientOrderNumberTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .ClientOrderNumberTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           ' IsRepair and IsSoftwareUpgrade lock for interim PM, demonstration and installation
           ' jobs, as well as when the job is closed or complete.
           If _currentState.InterimPmService Then
-            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobTypeID_Demonstration Then
-            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobTypeID_Installation Then
-            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsRepairCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.InterimPmService Then
-            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobTypeID_Demonstration Then
-            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobTypeID_Installation Then
-            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsSoftwareUpgradeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .IsWarrantyCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsWarrantyCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .JobDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .JobDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           ' Notes lock only on Closed, not on ClosedOrComplete, so they stay editable on a
           ' complete job that is not yet closed.
           If _currentState.JobStatusID_Closed Then
-            .NotesTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .NotesTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .COANoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .COANoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .LadderTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .LadderTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .MainASoftwareTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .MainASoftwareTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .MainBSoftwareTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .MainBSoftwareTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .NCControlUnitTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .NCControlUnitTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .NCModelTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .NCModelTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .NCSerialNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .NCSerialNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.ClosedOrComplete Then
-            .OEMNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .OEMNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           ' The acceptance fields from here down lock when no engineer is assigned or the job is
           ' closed. Unlike the machine fields above, they stay editable on a complete job.
           If _currentState.HasNoEngineerUID Then
-            .AcceptanceCustomerContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .AcceptanceCustomerContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobStatusID_Closed Then
-            .AcceptanceCustomerContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .AcceptanceCustomerContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.HasNoEngineerUID Then
-            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobStatusID_Closed Then
-            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           ' Customer remarks also lock for installation and service jobs, while engineer remarks
           ' do not.
           If _currentState.JobTypeID_Installation Then
-            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobTypeID_Service Then
-            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .CustomerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
 
           If _currentState.HasNoEngineerUID Then
-            .EngineerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .EngineerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobStatusID_Closed Then
-            .EngineerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .EngineerRemarksTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.HasNoEngineerUID Then
-            .IsMachineFullyOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsMachineFullyOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobStatusID_Closed Then
-            .IsMachineFullyOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsMachineFullyOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.HasNoEngineerUID Then
-            .IsSafetyFunctionsOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsSafetyFunctionsOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobStatusID_Closed Then
-            .IsSafetyFunctionsOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .IsSafetyFunctionsOperationalCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.HasNoEngineerUID Then
-            .ReportIssueDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .ReportIssueDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
           If _currentState.JobStatusID_Closed Then
-            .ReportIssueDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
+            .ReportIssueDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           End If
 
           ' A new job hides every tab except MainTab, which this method never hides.

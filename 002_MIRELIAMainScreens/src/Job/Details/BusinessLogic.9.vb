@@ -12,7 +12,7 @@ Partial Public Class BusinessLogic
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
             ' Saving needs Edit permission; without it the click is ignored without a message.
-            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then
+            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
             'Pre-Save Custom Code Goes Here
@@ -56,7 +56,7 @@ Partial Public Class BusinessLogic
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
             ' Saving needs Edit permission; without it the click is ignored without a message.
-            If .MachineSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then
+            If .MachineSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
             'Pre-Save Custom Code Goes Here
@@ -79,7 +79,7 @@ Partial Public Class BusinessLogic
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
             ' Saving needs Edit permission; without it the click is ignored without a message.
-            If .JobPmServiceSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then
+            If .JobPmServiceSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
             If success Then
@@ -114,7 +114,7 @@ Partial Public Class BusinessLogic
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
             ' Saving needs Edit permission; without it the click is ignored without a message.
-            If .InstallationSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then
+            If .InstallationSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
             If success Then
@@ -174,7 +174,7 @@ Partial Public Class BusinessLogic
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
             ' Saving needs Edit permission; without it the click is ignored without a message.
-            If .DemonstrationSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then
+            If .DemonstrationSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
             If success Then
@@ -228,7 +228,7 @@ Partial Public Class BusinessLogic
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
             ' Saving needs Edit permission; without it the click is ignored without a message.
-            If .ServiceSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then
+            If .ServiceSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
             'Pre-Save Custom Code Goes Here
@@ -255,7 +255,7 @@ Partial Public Class BusinessLogic
                 ' The dirty flag is cleared before closing so the discarded edits are not treated
                 ' as pending changes.
                 _cfg.DataBinder.IsDirty = False
-                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Cancel, Nothing)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
                 CloudStreet.WinForms.Base.App.MainForm.CloseScreen(_cfg)
             Else
                 ' For a saved job, cancelling reloads the stored values over the edits.

@@ -222,29 +222,29 @@ Namespace Job.Details
                         Exit Sub
                     ElseIf e.Alt And e.KeyCode = Keys.S Then
                         'run code if visible/enabled and in correct tabpage.
-                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
                             ' The button is selected before its handler is called, so focus moves
                             ' the same way a mouse click would move it.
                             .Fields.MainSaveButton.Select()
                             .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.MachineSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Machine" Then
+                        If .Fields.MachineSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Machine" Then
                             .Fields.MachineSaveButton.Select()
                             .BusinessLogic.MachineSaveButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.JobPmServiceSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "JobPmService" Then
+                        If .Fields.JobPmServiceSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "JobPmService" Then
                             .Fields.JobPmServiceSaveButton.Select()
                             .BusinessLogic.JobPmServiceSaveButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.InstallationSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Installation" Then
+                        If .Fields.InstallationSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Installation" Then
                             .Fields.InstallationSaveButton.Select()
                             .BusinessLogic.InstallationSaveButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.DemonstrationSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Demonstration" Then
+                        If .Fields.DemonstrationSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Demonstration" Then
                             .Fields.DemonstrationSaveButton.Select()
                             .BusinessLogic.DemonstrationSaveButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.ServiceSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Service" Then
+                        If .Fields.ServiceSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Service" Then
                             .Fields.ServiceSaveButton.Select()
                             .BusinessLogic.ServiceSaveButton_Click(Nothing, Nothing)
                         End If
@@ -260,27 +260,27 @@ Namespace Job.Details
                         Exit Sub
                     ElseIf e.Alt And e.KeyCode = Keys.C Then
                         'run code if visible/enabled and in correct tabpage.
-                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
                             .Fields.MainCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.MachineCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Machine" Then
+                        If .Fields.MachineCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Machine" Then
                             .Fields.MachineCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.JobPmServiceCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "JobPmService" Then
+                        If .Fields.JobPmServiceCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "JobPmService" Then
                             .Fields.JobPmServiceCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.InstallationCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Installation" Then
+                        If .Fields.InstallationCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Installation" Then
                             .Fields.InstallationCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.DemonstrationCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Demonstration" Then
+                        If .Fields.DemonstrationCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Demonstration" Then
                             .Fields.DemonstrationCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
-                        If .Fields.ServiceCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled AndAlso .Fields.Tabs.SelectedTab = "Service" Then
+                        If .Fields.ServiceCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Service" Then
                             .Fields.ServiceCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
@@ -294,7 +294,7 @@ Namespace Job.Details
                 ' UnHandledException and lose its parameter text and user message.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MIRELIA.Common.Enums.ErrorTypeEnum.UnHandledException, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 ' This runs on every path, not only after an exception here. If IsAbortAndClose
                 ' was already set before this key press, the critical-error handling still
@@ -321,7 +321,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.TimesheetSummaryGrid.IsDirty OrElse Not TimesheetSummaryGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_TimesheetSummaryGrid()
                 'set state
-                _cfg.Fields.TimesheetSummaryGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.TimesheetSummaryGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
         End Sub
 
@@ -339,7 +339,7 @@ Namespace Job.Details
                 If Not _cfg.IsInitialised OrElse _cfg.Fields.JobPmServiceGrid.IsDirty OrElse Not JobPmServiceGrid_DATA.IsValid Then
                     _cfg.DataBinder.Refresh_JobPmServiceGrid()
                     'set state
-                    _cfg.Fields.JobPmServiceGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                    _cfg.Fields.JobPmServiceGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                 End If
             Else
                 ' With invalid filters the grid is emptied and hidden rather than loaded with an
@@ -362,7 +362,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.JobCheckList_ItemsCheckedGrid.IsDirty OrElse Not JobCheckList_ItemsCheckedGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_JobCheckList_ItemsCheckedGrid()
                 'set state
-                _cfg.Fields.JobCheckList_ItemsCheckedGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.JobCheckList_ItemsCheckedGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
             'ensure init
             If Not _cfg.Fields.MachineInstallation_LatheGrid.IsInitialised Then _cfg.Fields.MachineInstallation_LatheGrid.Initialise()
@@ -372,7 +372,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.MachineInstallation_LatheGrid.IsDirty OrElse Not MachineInstallation_LatheGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_MachineInstallation_LatheGrid()
                 'set state
-                _cfg.Fields.MachineInstallation_LatheGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.MachineInstallation_LatheGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
             'ensure init
             If Not _cfg.Fields.MachineInstallation_MachiningCentreGrid.IsInitialised Then _cfg.Fields.MachineInstallation_MachiningCentreGrid.Initialise()
@@ -382,7 +382,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.MachineInstallation_MachiningCentreGrid.IsDirty OrElse Not MachineInstallation_MachiningCentreGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_MachineInstallation_MachiningCentreGrid()
                 'set state
-                _cfg.Fields.MachineInstallation_MachiningCentreGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.MachineInstallation_MachiningCentreGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
         End Sub
 
@@ -399,7 +399,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.AdditionalDemoItemGrid.IsDirty OrElse Not AdditionalDemoItemGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_AdditionalDemoItemGrid()
                 'set state
-                _cfg.Fields.AdditionalDemoItemGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.AdditionalDemoItemGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
             'ensure init
             If Not _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.IsInitialised Then _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.Initialise()
@@ -409,7 +409,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.IsDirty OrElse Not JobCheckList_ItemsDemonstratedGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_JobCheckList_ItemsDemonstratedGrid()
                 'set state
-                _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
             'ensure init
             If Not _cfg.Fields.JobOperatorGrid.IsInitialised Then _cfg.Fields.JobOperatorGrid.Initialise()
@@ -419,7 +419,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.JobOperatorGrid.IsDirty OrElse Not JobOperatorGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_JobOperatorGrid()
                 'set state
-                _cfg.Fields.JobOperatorGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.JobOperatorGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
         End Sub
 
@@ -435,7 +435,7 @@ Namespace Job.Details
             If Not _cfg.IsInitialised OrElse _cfg.Fields.MachineIssueGrid.IsDirty OrElse Not MachineIssueGrid_DATA.IsValid Then
                 _cfg.DataBinder.Refresh_MachineIssueGrid()
                 'set state
-                _cfg.Fields.MachineIssueGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                _cfg.Fields.MachineIssueGrid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             End If
         End Sub
 
@@ -472,7 +472,7 @@ Namespace Job.Details
                 ' way as the keyboard handler.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(MIRELIA.Common.Enums.ErrorTypeEnum.UnHandledException, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg, Nothing)

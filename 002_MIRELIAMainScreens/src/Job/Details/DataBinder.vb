@@ -423,7 +423,7 @@ Namespace Job.Details
                     ' The contact list depends on the job's client, so it needs ClientID, which
                     ' was read from the job row above. With no client the combo stays at View
                     ' permission and is not filled.
-                    .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Manage
+                    .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
                     ' The second argument is True only for a new job, so the contact list is
                     ' fetched differently for a new job than for an existing one.
                     SCREENDATA.AcceptanceCustomerContactIDComboBox_CACHEITEM = DataLayer.Contact_SimpleList.Get(.ClientID, (.JobID Is Nothing), Nothing)
@@ -437,7 +437,7 @@ Namespace Job.Details
                     End If
 
                 Else
-                    .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.View
+                    .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
                 End If
 
                 ' The selected contact is applied after the combo has been initialised with the
@@ -484,7 +484,7 @@ Namespace Job.Details
 
                     If TimesheetSummaryGrid_DATA.CacheItem.Success = True Then
 
-                        .TimesheetSummaryGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .TimesheetSummaryGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         ' The cache item's DataTable is used directly as the grid source, and the
                         ' status columns are added to that same table.
                         Dim gridData As DataTable = TimesheetSummaryGrid_DATA.CacheItem.Data
@@ -561,9 +561,9 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .TimesheetSummaryGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             ' The merged rows still hold unsaved changes, so the grid stays dirty
@@ -571,7 +571,7 @@ Namespace Job.Details
                             .TimesheetSummaryGrid.IsDirty = True
 
                         Else
-                            Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             ' No earlier failures, so the reloaded data has nothing unsaved in it.
                             .TimesheetSummaryGrid.IsDirty = False
                         End If
@@ -583,7 +583,7 @@ Namespace Job.Details
                         ' RefreshGrid is given the table only after all error rows are merged, so
                         ' the grid shows the merged state in one pass.
                         .TimesheetSummaryGrid.RefreshGrid(gridData, Nothing)
-                        .TimesheetSummaryGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .TimesheetSummaryGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(TimesheetSummaryGrid_DATA.CacheItem, False, False)
@@ -591,7 +591,7 @@ Namespace Job.Details
 
                 Else
                     ' No job yet, so the grid is hidden. Its rows would have no job to belong to.
-                    .TimesheetSummaryGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .TimesheetSummaryGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 ' Runs on both paths so a Hide set just above, or the Manage set after loading,
@@ -622,7 +622,7 @@ Namespace Job.Details
 
                     If JobPmServiceGrid_DATA.CacheItem.Success = True Then
 
-                        .JobPmServiceGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .JobPmServiceGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = JobPmServiceGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -679,28 +679,28 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .JobPmServiceGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.JobPmServiceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.JobPmServiceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.JobPmServiceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.JobPmServiceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .JobPmServiceGrid.IsDirty = True
 
                         Else
-                            Fields.JobPmServiceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.JobPmServiceGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .JobPmServiceGrid.IsDirty = False
                         End If
 
                         .JobPmServiceGrid.ErrorData = Nothing
                         .JobPmServiceGrid.RefreshGrid(gridData, Nothing)
-                        .JobPmServiceGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .JobPmServiceGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(JobPmServiceGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .JobPmServiceGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .JobPmServiceGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .JobPmServiceGrid.ControlPermissions.ApplyPermissionType()
@@ -722,7 +722,7 @@ Namespace Job.Details
 
                     If JobCheckList_ItemsCheckedGrid_DATA.CacheItem.Success = True Then
 
-                        .JobCheckList_ItemsCheckedGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .JobCheckList_ItemsCheckedGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = JobCheckList_ItemsCheckedGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -778,28 +778,28 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .JobCheckList_ItemsCheckedGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .JobCheckList_ItemsCheckedGrid.IsDirty = True
 
                         Else
-                            Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .JobCheckList_ItemsCheckedGrid.IsDirty = False
                         End If
 
                         .JobCheckList_ItemsCheckedGrid.ErrorData = Nothing
                         .JobCheckList_ItemsCheckedGrid.RefreshGrid(gridData, Nothing)
-                        .JobCheckList_ItemsCheckedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .JobCheckList_ItemsCheckedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(JobCheckList_ItemsCheckedGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .JobCheckList_ItemsCheckedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .JobCheckList_ItemsCheckedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .JobCheckList_ItemsCheckedGrid.ControlPermissions.ApplyPermissionType()
@@ -823,7 +823,7 @@ Namespace Job.Details
 
                     If MachineInstallation_LatheGrid_DATA.CacheItem.Success = True Then
 
-                        .MachineInstallation_LatheGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .MachineInstallation_LatheGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = MachineInstallation_LatheGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -879,28 +879,28 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .MachineInstallation_LatheGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .MachineInstallation_LatheGrid.IsDirty = True
 
                         Else
-                            Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .MachineInstallation_LatheGrid.IsDirty = False
                         End If
 
                         .MachineInstallation_LatheGrid.ErrorData = Nothing
                         .MachineInstallation_LatheGrid.RefreshGrid(gridData, Nothing)
-                        .MachineInstallation_LatheGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .MachineInstallation_LatheGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(MachineInstallation_LatheGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .MachineInstallation_LatheGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .MachineInstallation_LatheGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .MachineInstallation_LatheGrid.ControlPermissions.ApplyPermissionType()
@@ -921,7 +921,7 @@ Namespace Job.Details
 
                     If MachineInstallation_MachiningCentreGrid_DATA.CacheItem.Success = True Then
 
-                        .MachineInstallation_MachiningCentreGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .MachineInstallation_MachiningCentreGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = MachineInstallation_MachiningCentreGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -977,28 +977,28 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .MachineInstallation_MachiningCentreGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .MachineInstallation_MachiningCentreGrid.IsDirty = True
 
                         Else
-                            Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .MachineInstallation_MachiningCentreGrid.IsDirty = False
                         End If
 
                         .MachineInstallation_MachiningCentreGrid.ErrorData = Nothing
                         .MachineInstallation_MachiningCentreGrid.RefreshGrid(gridData, Nothing)
-                        .MachineInstallation_MachiningCentreGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .MachineInstallation_MachiningCentreGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(MachineInstallation_MachiningCentreGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .MachineInstallation_MachiningCentreGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .MachineInstallation_MachiningCentreGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .MachineInstallation_MachiningCentreGrid.ControlPermissions.ApplyPermissionType()
@@ -1019,7 +1019,7 @@ Namespace Job.Details
 
                     If AdditionalDemoItemGrid_DATA.CacheItem.Success = True Then
 
-                        .AdditionalDemoItemGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .AdditionalDemoItemGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = AdditionalDemoItemGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -1075,9 +1075,9 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .AdditionalDemoItemGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             ' While failed rows are merged in, no new rows can be added, so only
@@ -1086,7 +1086,7 @@ Namespace Job.Details
                             .AdditionalDemoItemGrid.IsDirty = True
 
                         Else
-                            Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             ' No pending failures, so the grid accepts new rows again.
                             .AdditionalDemoItemGrid.IsInsertable = True
                             .AdditionalDemoItemGrid.IsDirty = False
@@ -1094,14 +1094,14 @@ Namespace Job.Details
 
                         .AdditionalDemoItemGrid.ErrorData = Nothing
                         .AdditionalDemoItemGrid.RefreshGrid(gridData, Nothing)
-                        .AdditionalDemoItemGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .AdditionalDemoItemGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(AdditionalDemoItemGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .AdditionalDemoItemGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .AdditionalDemoItemGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .AdditionalDemoItemGrid.ControlPermissions.ApplyPermissionType()
@@ -1122,7 +1122,7 @@ Namespace Job.Details
 
                     If JobCheckList_ItemsDemonstratedGrid_DATA.CacheItem.Success = True Then
 
-                        .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = JobCheckList_ItemsDemonstratedGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -1178,28 +1178,28 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .JobCheckList_ItemsDemonstratedGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .JobCheckList_ItemsDemonstratedGrid.IsDirty = True
 
                         Else
-                            Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .JobCheckList_ItemsDemonstratedGrid.IsDirty = False
                         End If
 
                         .JobCheckList_ItemsDemonstratedGrid.ErrorData = Nothing
                         .JobCheckList_ItemsDemonstratedGrid.RefreshGrid(gridData, Nothing)
-                        .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(JobCheckList_ItemsDemonstratedGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.ApplyPermissionType()
@@ -1220,7 +1220,7 @@ Namespace Job.Details
 
                     If JobOperatorGrid_DATA.CacheItem.Success = True Then
 
-                        .JobOperatorGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .JobOperatorGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = JobOperatorGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -1277,30 +1277,30 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .JobOperatorGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.JobOperatorGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.JobOperatorGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.JobOperatorGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.JobOperatorGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .JobOperatorGrid.IsInsertable = False
                             .JobOperatorGrid.IsDirty = True
 
                         Else
-                            Fields.JobOperatorGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.JobOperatorGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .JobOperatorGrid.IsInsertable = True
                             .JobOperatorGrid.IsDirty = False
                         End If
 
                         .JobOperatorGrid.ErrorData = Nothing
                         .JobOperatorGrid.RefreshGrid(gridData, Nothing)
-                        .JobOperatorGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .JobOperatorGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(JobOperatorGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .JobOperatorGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .JobOperatorGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .JobOperatorGrid.ControlPermissions.ApplyPermissionType()
@@ -1321,7 +1321,7 @@ Namespace Job.Details
 
                     If MachineIssueGrid_DATA.CacheItem.Success = True Then
 
-                        .MachineIssueGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Manage
+                        .MachineIssueGrid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
                         Dim gridData As DataTable = MachineIssueGrid_DATA.CacheItem.Data
 
                         ' ADD ROW STATUS COLUMNS TO THE GRID DATA
@@ -1377,28 +1377,28 @@ Namespace Job.Details
                             ' SHOW THE ERROR BUTTON ONLY IF SOME ERROR ROWS ARE DISPLAYED ON THE GRID
 
                             If .MachineIssueGrid.ErrorData.Rows.Count > deleteErrorText.Count Then
-                                Fields.MachineIssueGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.View
+                                Fields.MachineIssueGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                             Else
-                                Fields.MachineIssueGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                                Fields.MachineIssueGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             End If
 
                             .MachineIssueGrid.IsDirty = True
 
                         Else
-                            Fields.MachineIssueGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                            Fields.MachineIssueGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                             .MachineIssueGrid.IsDirty = False
                         End If
 
                         .MachineIssueGrid.ErrorData = Nothing
                         .MachineIssueGrid.RefreshGrid(gridData, Nothing)
-                        .MachineIssueGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Manage
+                        .MachineIssueGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Enabled
 
                     Else
                         Throw New ScreenDataException(MachineIssueGrid_DATA.CacheItem, False, False)
                     End If
 
                 Else
-                    .MachineIssueGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Hide
+                    .MachineIssueGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
                 .MachineIssueGrid.ControlPermissions.ApplyPermissionType()
@@ -1474,7 +1474,7 @@ Namespace Job.Details
             Catch ex As Exception
                 ' Any other exception during filter setup is reported as an initialisation
                 ' failure, with the exception attached.
-                _cfg.SetAbortAndClose(UserMessageType.InitialisationFailure, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 ' Checked in Finally, so the critical-error path also runs if the screen was
                 ' flagged to abort before this method was called.
@@ -1505,7 +1505,7 @@ Namespace Job.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserMessageType.InitialisationFailure, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose = True Then
                     MainForm.ScreenCriticalError(_cfg)

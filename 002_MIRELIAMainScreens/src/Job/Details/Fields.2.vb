@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.CheckBoxes
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.CheckBoxes
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Controls.Grids
 Imports MIRELIA.Common.Models.Job
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace Job.Details
 
@@ -21,8 +21,8 @@ Namespace Job.Details
         ''' controls. Each reference stays Nothing until some other code assigns it, so reading a
         ''' control before the screen is built gives a null reference.
         ''' </summary>
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label
 
         ''' <summary>
@@ -66,12 +66,12 @@ Namespace Job.Details
         Public Property ServiceCancelButton As Button
 
         ''' <summary>
-        ''' These three are declared with the fully qualified RalnoRo button type, while the other
+        ''' These three are declared with the fully qualified CloudStreet button type, while the other
         ''' buttons use the imported short name.
         ''' </summary>
-        Public Property CloseJobButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property Main_ViewTimesheetButton As RalnoRo.WinForms.Controls.Buttons.Button
-        Public Property Main_AddJobEngineerButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Public Property CloseJobButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property Main_ViewTimesheetButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property Main_AddJobEngineerButton As CloudStreet.WinForms.Controls.Buttons.Button
 
         Public Property MachineIssue_AddIssueAction_AddButton As Button
         Public Property Service_JobCompleteButton As Button
@@ -95,112 +95,111 @@ Namespace Job.Details
         ''' All filter values are nullable, so a value that was never set stays Nothing instead of
         ''' defaulting to 0, False or a minimum date.
         ''' </summary>
-        Public Property ClientID As System.Nullable(Of Integer) Implements IFields.ClientID
+        Public Property ClientID As System.Nullable(Of Integer)
         ''' <summary>
         ''' String properties default to Nothing, not an empty string.
         ''' </summary>
-        Public Property GeneralComments As String Implements IFields.GeneralComments
+        Public Property GeneralComments As String
         ''' <summary>
         ''' IsJobClosed and IsNotClosed are separate values. Nothing in this class keeps them
         ''' opposite to each other, so both can be True, False or Nothing together.
         ''' </summary>
-        Public Property IsJobClosed As Boolean? Implements IFields.IsJobClosed
-        Public Property IsNewPMService As Boolean? Implements IFields.IsNewPMService
-        Public Property IsNotClosed As Boolean? Implements IFields.IsNotClosed
+        Public Property IsJobClosed As Boolean?
+        Public Property IsNewPMService As Boolean?
+        Public Property IsNotClosed As Boolean?
         ''' <summary>
         ''' The IsNotComplete variants are also independent flags. Setting one does not change
         ''' IsNotComplete or the others.
         ''' </summary>
-        Public Property IsNotCompleteAndPMService As Boolean? Implements IFields.IsNotCompleteAndPMService
-        Public Property IsNotCompleteAndService As Boolean? Implements IFields.IsNotCompleteAndService
-        Public Property JobClosedByUID As Integer? Implements IFields.JobClosedByUID
-        Public Property JobClosedDate As Date? Implements IFields.JobClosedDate
-        Public Property JobID As System.Nullable(Of Integer) Implements IFields.JobID
-        Public Property JobNumber As System.Nullable(Of Integer) Implements IFields.JobNumber
-        Public Property JobStatusID As System.Nullable(Of Integer) Implements IFields.JobStatusID
-        Public Property JobTypeID As System.Nullable(Of Integer) Implements IFields.JobTypeID
-        Public Property MachineCOANo As String Implements IFields.MachineCOANo
-        Public Property MachineID As System.Nullable(Of Integer) Implements IFields.MachineID
-        Public Property MachineLadder As String Implements IFields.MachineLadder
-        Public Property MachineMainASoftware As String Implements IFields.MachineMainASoftware
-        Public Property MachineMainBSoftware As String Implements IFields.MachineMainBSoftware
-        Public Property MachineNCControlUnit As String Implements IFields.MachineNCControlUnit
-        Public Property MachineNCModel As String Implements IFields.MachineNCModel
-        Public Property MachineNCSerialNo As String Implements IFields.MachineNCSerialNo
-        Public Property MachineOEMNo As String Implements IFields.MachineOEMNo
-        Public Property SubtitleText As String Implements IFields.SubtitleText
+        Public Property IsNotCompleteAndPMService As Boolean?
+        Public Property IsNotCompleteAndService As Boolean?
+        Public Property JobClosedByUID As Integer?
+        Public Property JobClosedDate As Date?
+        Public Property JobID As System.Nullable(Of Integer)
+        Public Property JobNumber As System.Nullable(Of Integer)
+        Public Property JobStatusID As System.Nullable(Of Integer)
+        Public Property JobTypeID As System.Nullable(Of Integer)
+        Public Property MachineCOANo As String
+        Public Property MachineID As System.Nullable(Of Integer)
+        Public Property MachineLadder As String
+        Public Property MachineMainASoftware As String
+        Public Property MachineMainBSoftware As String
+        Public Property MachineNCControlUnit As String
+        Public Property MachineNCModel As String
+        Public Property MachineNCSerialNo As String
+        Public Property MachineOEMNo As String
+        Public Property SubtitleText As String
 
-        Public Property TrafficLightID As System.Nullable(Of Integer) Implements IFields.TrafficLightID
+        Public Property TrafficLightID As System.Nullable(Of Integer)
         ''' <summary>
         ''' Nothing here checks that WarrantyStartDate comes on or before WarrantyEndDate. Either
         ''' one can also be set while the other is Nothing.
         ''' </summary>
-        Public Property WarrantyEndDate As Date? Implements IFields.WarrantyEndDate
-        Public Property WarrantyStartDate As Date? Implements IFields.WarrantyStartDate
+        Public Property WarrantyEndDate As Date?
+        Public Property WarrantyStartDate As Date?
 
 
         ''' <summary>
         ''' Lathe and machining-centre installation type ids are held separately, and either or both
         ''' can be Nothing.
         ''' </summary>
-        Public Property MachineInstallationTypeID_Lathe As Integer? Implements IFields.MachineInstallationTypeID_Lathe
-        Public Property MachineInstallationTypeID_MachiningCentre As Integer? Implements IFields.MachineInstallationTypeID_MachiningCentre
-        Public Property IsNotComplete As Boolean? Implements IFields.IsNotComplete
-        Public Property EngineerUID As Integer? Implements IFields.EngineerUID
-        Public Property JobEngineerID As System.Nullable(Of Integer) Implements IFields.JobEngineerID
+        Public Property MachineInstallationTypeID_Lathe As Integer?
+        Public Property MachineInstallationTypeID_MachiningCentre As Integer?
+        Public Property IsNotComplete As Boolean?
+        Public Property EngineerUID As Integer?
+        Public Property JobEngineerID As System.Nullable(Of Integer)
 
 #End Region
 
 #Region "Vew Fields"
 
         ''' <summary>
-        ''' Every view control has a matching "_Label" property, and both members of each pair are
-        ''' declared in IFields.
+        ''' Every view control has a matching "_Label" property.
         ''' </summary>
-        Public Property ClientNameTextBox_Label As Label Implements IFields.ClientNameTextBox_Label
-        Public Property ClientNameTextBox As NonMaskedTextBox Implements IFields.ClientNameTextBox
-        Public Property ClientOrderNumberTextBox_Label As Label Implements IFields.ClientOrderNumberTextBox_Label
-        Public Property ClientOrderNumberTextBox As NonMaskedTextBox Implements IFields.ClientOrderNumberTextBox
-        Public Property CreatedDateTimeTextBox_Label As Label Implements IFields.CreatedDateTimeTextBox_Label
+        Public Property ClientNameTextBox_Label As Label
+        Public Property ClientNameTextBox As NonMaskedTextBox
+        Public Property ClientOrderNumberTextBox_Label As Label
+        Public Property ClientOrderNumberTextBox As NonMaskedTextBox
+        Public Property CreatedDateTimeTextBox_Label As Label
         ''' <summary>
         ''' The value type is Date?, so this box can stand for the absence of a creation date rather
         ''' than forcing a default date.
         ''' </summary>
-        Public Property CreatedDateTimeTextBox As MaskedDateTimeTextBox(Of System.Nullable(Of Date)) Implements IFields.CreatedDateTimeTextBox
-        Public Property FullJobNumberTextBox_Label As Label Implements IFields.FullJobNumberTextBox_Label
-        Public Property FullJobNumberTextBox As NonMaskedTextBox Implements IFields.FullJobNumberTextBox
-        Public Property IsRepairCheckBox_Label As Label Implements IFields.IsRepairCheckBox_Label
-        Public Property IsRepairCheckBox As CheckBox Implements IFields.IsRepairCheckBox
-        Public Property IsSoftwareUpgradeCheckBox_Label As Label Implements IFields.IsSoftwareUpgradeCheckBox_Label
-        Public Property IsSoftwareUpgradeCheckBox As CheckBox Implements IFields.IsSoftwareUpgradeCheckBox
-        Public Property IsWarrantyCheckBox_Label As Label Implements IFields.IsWarrantyCheckBox_Label
-        Public Property IsWarrantyCheckBox As CheckBox Implements IFields.IsWarrantyCheckBox
-        Public Property JobCreatedByUserDisplayNameTextBox_Label As Label Implements IFields.JobCreatedByUserDisplayNameTextBox_Label
-        Public Property JobCreatedByUserDisplayNameTextBox As NonMaskedTextBox Implements IFields.JobCreatedByUserDisplayNameTextBox
-        Public Property JobDateDatePicker_Label As Label Implements IFields.JobDateDatePicker_Label
-        Public Property JobDateDatePicker As DatePicker Implements IFields.JobDateDatePicker
-        Public Property JobStatusNameTextBox_Label As Label Implements IFields.JobStatusNameTextBox_Label
-        Public Property JobStatusNameTextBox As NonMaskedTextBox Implements IFields.JobStatusNameTextBox
-        Public Property JobTypeNameTextBox_Label As Label Implements IFields.JobTypeNameTextBox_Label
-        Public Property JobTypeNameTextBox As NonMaskedTextBox Implements IFields.JobTypeNameTextBox
-        Public Property MachineControlSystemNameTextBox_Label As Label Implements IFields.MachineControlSystemNameTextBox_Label
-        Public Property MachineControlSystemNameTextBox As NonMaskedTextBox Implements IFields.MachineControlSystemNameTextBox
-        Public Property MachineFullNameTextBox_Label As Label Implements IFields.MachineFullNameTextBox_Label
-        Public Property MachineFullNameTextBox As NonMaskedTextBox Implements IFields.MachineFullNameTextBox
-        Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
-        Public Property NotesTextBox As NonMaskedTextBox Implements IFields.NotesTextBox
-        Public Property COANoTextBox_Label As Label Implements IFields.COANoTextBox_Label
-        Public Property COANoTextBox As NonMaskedTextBox Implements IFields.COANoTextBox
-        Public Property LadderTextBox_Label As Label Implements IFields.LadderTextBox_Label
-        Public Property LadderTextBox As NonMaskedTextBox Implements IFields.LadderTextBox
-        Public Property MainASoftwareTextBox_Label As Label Implements IFields.MainASoftwareTextBox_Label
-        Public Property MainASoftwareTextBox As NonMaskedTextBox Implements IFields.MainASoftwareTextBox
-        Public Property MainBSoftwareTextBox_Label As Label Implements IFields.MainBSoftwareTextBox_Label
-        Public Property MainBSoftwareTextBox As NonMaskedTextBox Implements IFields.MainBSoftwareTextBox
-        Public Property NCControlUnitTextBox_Label As Label Implements IFields.NCControlUnitTextBox_Label
-        Public Property NCControlUnitTextBox As NonMaskedTextBox Implements IFields.NCControlUnitTextBox
-        Public Property NCModelTextBox_Label As Label Implements IFields.NCModelTextBox_Label
-        Public Property NCModelTextBox As NonMaskedTextBox Implements IFields.NCModelTextBox
+        Public Property CreatedDateTimeTextBox As MaskedDateTimeTextBox(Of System.Nullable(Of Date))
+        Public Property FullJobNumberTextBox_Label As Label
+        Public Property FullJobNumberTextBox As NonMaskedTextBox
+        Public Property IsRepairCheckBox_Label As Label
+        Public Property IsRepairCheckBox As CheckBox
+        Public Property IsSoftwareUpgradeCheckBox_Label As Label
+        Public Property IsSoftwareUpgradeCheckBox As CheckBox
+        Public Property IsWarrantyCheckBox_Label As Label
+        Public Property IsWarrantyCheckBox As CheckBox
+        Public Property JobCreatedByUserDisplayNameTextBox_Label As Label
+        Public Property JobCreatedByUserDisplayNameTextBox As NonMaskedTextBox
+        Public Property JobDateDatePicker_Label As Label
+        Public Property JobDateDatePicker As DatePicker
+        Public Property JobStatusNameTextBox_Label As Label
+        Public Property JobStatusNameTextBox As NonMaskedTextBox
+        Public Property JobTypeNameTextBox_Label As Label
+        Public Property JobTypeNameTextBox As NonMaskedTextBox
+        Public Property MachineControlSystemNameTextBox_Label As Label
+        Public Property MachineControlSystemNameTextBox As NonMaskedTextBox
+        Public Property MachineFullNameTextBox_Label As Label
+        Public Property MachineFullNameTextBox As NonMaskedTextBox
+        Public Property NotesTextBox_Label As Label
+        Public Property NotesTextBox As NonMaskedTextBox
+        Public Property COANoTextBox_Label As Label
+        Public Property COANoTextBox As NonMaskedTextBox
+        Public Property LadderTextBox_Label As Label
+        Public Property LadderTextBox As NonMaskedTextBox
+        Public Property MainASoftwareTextBox_Label As Label
+        Public Property MainASoftwareTextBox As NonMaskedTextBox
+        Public Property MainBSoftwareTextBox_Label As Label
+        Public Property MainBSoftwareTextBox As NonMaskedTextBox
+        Public Property NCControlUnitTextBox_Label As Label
+        Public Property NCControlUnitTextBox As NonMaskedTextBox
+        Public Property NCModelTextBox_Label As Label
+        Public Property NCModelTextBox As NonMaskedTextBox
 #End Region
 
     End Class

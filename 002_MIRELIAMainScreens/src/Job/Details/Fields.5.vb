@@ -2,7 +2,7 @@ Imports CloudStreet.WinForms.Controls.Grids
 
 Namespace Job.Details
 Partial Public Class Fields
-    Inherits CloudStreet.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
 #Region "Grids"
 

@@ -1,7 +1,7 @@
 Namespace Job.Details
 
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements CloudStreet.WinForms.Interfaces.IFields
 
 
 #Region "MachineIssueGrid_Columns"
@@ -10,26 +10,26 @@ Namespace Job.Details
         ''' column references exists per process.
         ''' </summary>
         Friend Structure MachineIssueGrid_Columns
-            Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ActionID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property HasAction As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property HasNoAction As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property IssueID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property JobID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property MachineID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property TrafficLightID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property IssueNumber As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ShortIssueTitle As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property IssueStatusName As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ActionPriorityName As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ShortActionDetails As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property EditIssueButton As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property GridDropdownButton As RalnoRo.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ActionID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property HasAction As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property HasNoAction As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property IssueID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property JobID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property MachineID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property TrafficLightID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property IssueNumber As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ShortIssueTitle As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property IssueStatusName As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ActionPriorityName As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ShortActionDetails As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property EditIssueButton As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property GridDropdownButton As CloudStreet.WinForms.Controls.Grids.GridColumn
         End Structure
 #End Region
 
@@ -388,7 +388,7 @@ Namespace Job.Details
         Public Function IsValid(ByVal fields As Fields) As Boolean
             ' The combo box is reached through the BaseControl cast to read
             ' ControlPermissions.CurrentPermissionType.
-            If CType(fields.JobPmService_PMSectionIDFilterComboBox, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden Then
+            If CType(fields.JobPmService_PMSectionIDFilterComboBox, CloudStreet.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 ' While the combo box is hidden, an unset entry is treated as stale, unlike the
                 ' optional entries in the grid modules.
                 If PMSectionID_CACHEITEM Is Nothing Then Return False
@@ -418,7 +418,7 @@ Namespace Job.Details
         ''' combo box is Hidden, and in that state an unset entry fails.
         ''' </summary>
         Public Function IsValid(ByVal fields As Fields) As Boolean
-            If CType(fields.Service_JobEngineerIDFilterComboBox, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden Then
+            If CType(fields.Service_JobEngineerIDFilterComboBox, CloudStreet.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 If JobEngineerID_CACHEITEM Is Nothing Then Return False
                 If Common.Helpers.APSV.DataLayer.JobEngineer.CacheExists(JobEngineerID_CACHEITEM.CacheItemID) = False Or JobEngineerID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     JobEngineerID_CACHEITEM = Nothing

@@ -19,8 +19,8 @@ Namespace Job.Details
         ''' object only changes the reference held here; it does not move or replace anything on
         ''' screen.
         ''' </summary>
-        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
 
 #End Region

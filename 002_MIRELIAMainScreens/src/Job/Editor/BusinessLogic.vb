@@ -31,7 +31,7 @@ Public Class BusinessLogic
                     _cfg.Fields.MainSaveButton.Highlight()
                 ElseIf (e.Alt() And (e.KeyCode = System.Windows.Forms.Keys.S)) Then
                     ' standard Alt-S handler for Save button
-                    If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Modify Then
+                    If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                         ' Focus moves to the button before the save runs, as with a mouse click,
                         ' so the field being edited loses focus first.
                         .Fields.MainSaveButton.Select()
@@ -41,7 +41,7 @@ Public Class BusinessLogic
                     _cfg.Fields.MainCancelButton.Highlight()
                 ElseIf (e.Alt() And (e.KeyCode = System.Windows.Forms.Keys.C)) Then
                     ' Alt-C cancels only when the cancel button is enabled for modify.
-                    If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Modify Then
+                    If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                         .Fields.MainCancelButton.Select()
                         .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                     End If
@@ -94,7 +94,7 @@ Public Class BusinessLogic
                 .MachineIDComboBox.SelectedValue = Nothing
                 ' Combo Box
                 If .ClientID.HasValue Then
-                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Modify
+                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                     ' setup the comboboxcacheitems
                     SCREENDATA.MachineIDComboBox_CACHEITEM = APSV.DataLayer.Machine_SimpleList.Get(.ClientID, True, Nothing, Nothing)
                     ' A failed machine lookup aborts and closes the screen through the
@@ -111,7 +111,7 @@ Public Class BusinessLogic
                 ' Any client change, including clearing it, marks the screen dirty and rechecks
                 ' whether save can be enabled.
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
             End With
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
@@ -128,7 +128,7 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
             End With
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
@@ -145,7 +145,7 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
             End With
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
@@ -162,7 +162,7 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Undefined)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 ' Changing the machine updates the fields that depend on it, after the dirty flag
                 ' and permissions are refreshed.
                 _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateDependantFields(sender, e)
@@ -223,19 +223,19 @@ Public Class BusinessLogic
                 s_isdirty = isdirty
                 If isdirty Then
                     butSaveFullMod = CloudStreet.WinForms.Security.PermissionType.[ReadOnly]
-                    butCancelDeltaMod = CloudStreet.WinForms.Security.PermissionType.None
+                    butCancelDeltaMod = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    butSaveFullMod = CloudStreet.WinForms.Security.PermissionType.Modify
-                    butCancelDeltaMod = CloudStreet.WinForms.Security.PermissionType.Modify
+                    butSaveFullMod = CloudStreet.WinForms.Security.PermissionType.Enabled
+                    butCancelDeltaMod = CloudStreet.WinForms.Security.PermissionType.Enabled
                 End If
             End If
 
             ' Save is enabled only when something changed and all four required fields are filled
             ' in.
             If (isdirty AndAlso isbasevalid) Then
-                .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Modify
+                .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
-                .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+                .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
             If isdirty Then
                 ' The ampersand makes C the access key, matching the Alt-C shortcut.
@@ -244,7 +244,7 @@ Public Class BusinessLogic
                 .MainCancelButton.ResetCaption()
             End If
             ' Cancel stays usable whether or not anything changed.
-            .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Modify
+            .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         End With
     End Sub
 
@@ -295,7 +295,7 @@ Public Class BusinessLogic
 
         With _cfg.Fields
             ' If the screen data is not changed then don't let the user click the save button -> do nothing
-            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Modify Then Return
+            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then Return
             ' saving the data is successful then you return a true value from the following method. Set the DialogResult to DialogOK.
             If Not _cfg.DataBinder.Main_PreSave() Then Return
             isValid = _cfg.DataBinder.Main_Save()

@@ -97,7 +97,7 @@ Namespace Job.Editor
 		Catch ScreenDataException As ScreenDataException
 			Me.SetAbortAndClose(ScreenDataException.ErrorType, ScreenDataException.Message, Nothing, ScreenDataException.ParameterText, ScreenDataException.UserErrorMessage, Nothing)
 		Catch ex As Exception
-			Me.SetAbortAndClose(ErrorType.UnexpectedException, Nothing, ex, Nothing, Nothing, Nothing)
+			Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 		Finally
 			' This runs after either Catch, so both expected and unexpected failures reach the
 			' main window.
@@ -151,7 +151,7 @@ Namespace Job.Editor
 
 			Me.IsContentShowing = True
 
-			Me._businessLogic.Main_RefreshControlPermissions(UserInteractionType.NonRecordModification, Nothing)
+			Me._businessLogic.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing)
 			Me._businessLogic.RefreshState()
 			Me.SelectInitialControl()
 
@@ -160,7 +160,7 @@ Namespace Job.Editor
 		Catch ScreenDataException As ScreenDataException
 			Me.SetAbortAndClose(ScreenDataException.ErrorType, ScreenDataException.Message, Nothing, ScreenDataException.ParameterText, ScreenDataException.UserErrorMessage, Nothing)
 		Catch ex As Exception
-			Me.SetAbortAndClose(ErrorType.UnexpectedException, Nothing, ex, Nothing, Nothing, Nothing)
+			Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 		Finally
 			If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , )
 		End Try

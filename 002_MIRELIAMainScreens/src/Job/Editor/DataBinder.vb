@@ -162,7 +162,7 @@ Public Class DataBinder
 				If Not SCREENDATA.MachineIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.MachineIDComboBox_CACHEITEM)
 				.MachineIDComboBox.Initialize(SCREENDATA.MachineIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEID, Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEFULLNAME)
 			Else
-				.MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Disabled
+				.MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
 			End If
 			' The selection is set after Initialize so the value can match an entry in the loaded
 			' list.

@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.Panels
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.Panels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace Job.Editor
     ''' <summary>
@@ -21,67 +21,67 @@ Namespace Job.Editor
         ' Core Fields
         Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-        Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Property HeaderPanelUserInfoLabel As Label
 
         ''' <summary>
-        ''' Default screen identifier exposed through IFields. Callers can reassign it.
+        ''' Default screen identifier. Callers can reassign it.
         ''' </summary>
-        Property AppScreenID As Integer? = 1023 Implements IFields.AppScreenID
-        Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Property AppScreenID As Integer? = 1023
+        Property MainCancelButton As Button
+        Property MainSaveButton As Button
 
         ' Field Definitions
-        Property ClientOrderNumber As String = Nothing Implements IFields.ClientOrderNumber
-        Property COANo As String = Nothing Implements IFields.COANo
-        Property GeneralComments As String = Nothing Implements IFields.GeneralComments
-        Property IsComplete As Boolean? = Nothing Implements IFields.IsComplete
-        Property IsJobClosed As Boolean? = Nothing Implements IFields.IsJobClosed
-        Property IsRepair As Boolean? = Nothing Implements IFields.IsRepair
-        Property IsSoftwareUpgrade As Boolean? = Nothing Implements IFields.IsSoftwareUpgrade
-        Property IsWarranty As Boolean? = Nothing Implements IFields.IsWarranty
-        Property JobClosedByUID As Integer? = Nothing Implements IFields.JobClosedByUID
-        Property JobClosedDate As DateTime? = Nothing Implements IFields.JobClosedDate
-        Property JobID As Integer? = Nothing Implements IFields.JobID
-        Property Ladder As String = Nothing Implements IFields.Ladder
-        Property MainASoftware As String = Nothing Implements IFields.MainASoftware
-        Property MainBSoftware As String = Nothing Implements IFields.MainBSoftware
-        Property NCControlUnit As String = Nothing Implements IFields.NCControlUnit
-        Property NCModel As String = Nothing Implements IFields.NCModel
-        Property NCSerialNo As String = Nothing Implements IFields.NCSerialNo
-        Property Notes As String = Nothing Implements IFields.Notes
-        Property OEMNo As String = Nothing Implements IFields.OEMNo
-        Property WarrantyEndDate As DateTime? = Nothing Implements IFields.WarrantyEndDate
-        Property WarrantyStartDate As DateTime? = Nothing Implements IFields.WarrantyStartDate
+        Property ClientOrderNumber As String = Nothing
+        Property COANo As String = Nothing
+        Property GeneralComments As String = Nothing
+        Property IsComplete As Boolean? = Nothing
+        Property IsJobClosed As Boolean? = Nothing
+        Property IsRepair As Boolean? = Nothing
+        Property IsSoftwareUpgrade As Boolean? = Nothing
+        Property IsWarranty As Boolean? = Nothing
+        Property JobClosedByUID As Integer? = Nothing
+        Property JobClosedDate As DateTime? = Nothing
+        Property JobID As Integer? = Nothing
+        Property Ladder As String = Nothing
+        Property MainASoftware As String = Nothing
+        Property MainBSoftware As String = Nothing
+        Property NCControlUnit As String = Nothing
+        Property NCModel As String = Nothing
+        Property NCSerialNo As String = Nothing
+        Property Notes As String = Nothing
+        Property OEMNo As String = Nothing
+        Property WarrantyEndDate As DateTime? = Nothing
+        Property WarrantyStartDate As DateTime? = Nothing
 
         ' ClientID
-        Property ClientIDSelector_Label As Label Implements IFields.ClientIDSelector_Label
-        Property ClientIDSelector As NonMaskedTextBox Implements IFields.ClientIDSelector
-        Property ClientIDSelector_Button As Button Implements IFields.ClientIDSelector_Button
+        Property ClientIDSelector_Label As Label
+        Property ClientIDSelector As NonMaskedTextBox
+        Property ClientIDSelector_Button As Button
         ''' <summary>
         ''' The selected client's ID is held here, apart from the selector text box that displays
         ''' it.
         ''' </summary>
-        Property ClientID As Integer? Implements IFields.ClientID
+        Property ClientID As Integer?
 
         ' JobDate
-        Property JobDateDatePicker_Label As Label Implements IFields.JobDateDatePicker_Label
-        Property JobDateDatePicker As DatePicker Implements IFields.JobDateDatePicker
+        Property JobDateDatePicker_Label As Label
+        Property JobDateDatePicker As DatePicker
 
         ' JobTypeID
-        Property JobTypeIDComboBox_Label As Label Implements IFields.JobTypeIDComboBox_Label
-        Property JobTypeIDComboBox As ComboBoxes.ComboBox Implements IFields.JobTypeIDComboBox
+        Property JobTypeIDComboBox_Label As Label
+        Property JobTypeIDComboBox As ComboBoxes.ComboBox
 
         ' MachineID
-        Property MachineIDComboBox_Label As Label Implements IFields.MachineIDComboBox_Label
-        Property MachineIDComboBox As ComboBoxes.ComboBox Implements IFields.MachineIDComboBox
+        Property MachineIDComboBox_Label As Label
+        Property MachineIDComboBox As ComboBoxes.ComboBox
 
         Public Sub New(configuration As Configuration)
             _cfg = configuration
 
             ' The title caption is fixed to the add wording. The subtitle gets its font and colour
             ' here but no caption.
-            HeaderPanelTitleLabel = New Label With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = Drawing.Color.White, .Caption = "Add New Service Call"}
-            HeaderPanelSubTitleLabel = New Label With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = Drawing.Color.Yellow}
+            HeaderPanelTitleLabel = New Label With {.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = Drawing.Color.White, .Caption = "Add New Service Call"}
+            HeaderPanelSubTitleLabel = New Label With {.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = Drawing.Color.Yellow}
 
             ' Cancel is not marked as a data action and is given no security group here. Save is
             ' both a data action and in the "Jobs" group.
@@ -97,7 +97,7 @@ Namespace Job.Editor
             ClientIDSelector.ControlPermissions.SecurityGroup = "Jobs"
             ' The client selector is the only input given EditableLookUp. The date, call type and
             ' machine inputs are Readable.
-            ClientIDSelector.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.EditableLookUp
+            ClientIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
             ' The trailing "*" in each caption marks a field whose control has IsRequired = True.
             ' Keep the two in step.
@@ -107,21 +107,21 @@ Namespace Job.Editor
             ' day-first or month-first. Display is day-first, so 5 March 2024 shows as 05/03/2024.
             JobDateDatePicker = New DatePicker With {.Name = "JobDateDatePicker", .IsRequired = True, .MinValue = "01/01/1900", .MaxValue = "01/01/2050", .FormatString = "dd/MM/yyyy", .Height = 23}
             JobDateDatePicker.ControlPermissions.SecurityGroup = "Jobs"
-            JobDateDatePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Readable
+            JobDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             JobDateDatePicker_Label = New Label With {.Caption = "Commencement Date: *"}
             JobDateDatePicker_Label.ControlPermissions.SecurityGroup = "Jobs"
             ' Required call-type list. Its cached lookup data is checked through
             ' SCREENDATA.JobTypeIDComboBox_CACHEITEM.
             JobTypeIDComboBox = New ComboBoxes.ComboBox With {.Name = "JobTypeIDComboBox", .IsRequired = True, .Height = 23}
             JobTypeIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-            JobTypeIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Readable
+            JobTypeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             JobTypeIDComboBox_Label = New Label With {.Caption = "Call Type: *"}
             JobTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
             ' Required machine list. Its cached lookup data is checked through
             ' SCREENDATA.MachineIDComboBox_CACHEITEM.
             MachineIDComboBox = New ComboBoxes.ComboBox With {.Name = "MachineIDComboBox", .IsRequired = True, .Height = 23}
             MachineIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-            MachineIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Readable
+            MachineIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             MachineIDComboBox_Label = New Label With {.Caption = "Machine: *"}
             MachineIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 

@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace Job.Editor
     ''' <summary>
@@ -14,7 +14,7 @@ Namespace Job.Editor
         Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
         Private _ClientID As Integer? = Nothing
-        Property ClientID As Integer? Implements ISpawnParameters.ClientID
+        Property ClientID As Integer?
             Get
                 Return _ClientID
             End Get
@@ -27,7 +27,7 @@ Namespace Job.Editor
         End Property
 
         Private _JobTypeID As Integer? = Nothing
-        Property JobTypeID As Integer? Implements ISpawnParameters.JobTypeID
+        Property JobTypeID As Integer?
             Get
                 Return _JobTypeID
             End Get
@@ -38,7 +38,7 @@ Namespace Job.Editor
         End Property
 
         Private _MachineID As Integer? = Nothing
-        Property MachineID As Integer? Implements ISpawnParameters.MachineID
+        Property MachineID As Integer?
             Get
                 Return _MachineID
             End Get

@@ -96,7 +96,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			' Any other exception is passed on as the exception alone, with no user message or
 			' parameter text.
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			' The screen is reported once here, whether the abort flag was set by these catches or
 			' earlier.
@@ -132,7 +132,7 @@ Public Class BusinessLogic
 			' or Grid_ButtonClick matches no case and a double-click does nothing. A double-click
 			' opens the job only when the edit button itself could be used: it is Enabled, or it
 			' is EnabledOrModal and is neither a data action nor modal.
-			If Fields.Grid_Columns.EditJobButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled OrElse (Fields.Grid_Columns.EditJobButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.EnabledOrModal AndAlso Not Fields.Grid_Columns.EditJobButton.IsDataAction AndAlso Not Fields.Grid_Columns.EditJobButton.ControlPermissions.IsModal)  Then Grid_ButtonClick(sender, "GRID_EDITJOBBUTTON", row)
+			If Fields.Grid_Columns.EditJobButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled OrElse (Fields.Grid_Columns.EditJobButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly AndAlso Not Fields.Grid_Columns.EditJobButton.IsDataAction AndAlso Not Fields.Grid_Columns.EditJobButton.ControlPermissions.IsModal)  Then Grid_ButtonClick(sender, "GRID_EDITJOBBUTTON", row)
 		End With
 	End Sub
 
@@ -247,7 +247,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -279,7 +279,7 @@ Public Class BusinessLogic
 					.MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 				Else
 					.MachineIDFilterComboBox.Clear()
-					.MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					.MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 				End If
 
 				'Indicate that Grid data is dirty so it can be refreshed
@@ -294,7 +294,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -321,7 +321,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -348,7 +348,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -375,7 +375,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -402,7 +402,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -429,7 +429,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -456,7 +456,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -483,7 +483,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(, , ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try

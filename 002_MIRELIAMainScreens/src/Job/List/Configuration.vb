@@ -93,7 +93,7 @@ Public Class Configuration
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
     Catch ex As Exception
-      SetAbortAndClose(CRITICAL_ERROR, Message:=ex)
+      SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 
     Finally
       ' Runs after either catch, because SetAbortAndClose is what raises IsAbortAndClose.
@@ -203,7 +203,7 @@ Public Class Configuration
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
     Catch ex As Exception
-      SetAbortAndClose(CRITICAL_ERROR, Message:=ex)
+      SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 
     Finally
       If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)

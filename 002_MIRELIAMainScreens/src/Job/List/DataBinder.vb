@@ -41,7 +41,7 @@ Namespace Job.List
                 ' Fails before the grid or its permissions are touched, so a failed load leaves
                 ' the current grid as it was.
                 If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
-                .Grid.ControlPermissions.RuntimePermissionType = PermissionType.ENABLED
+                .Grid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
                 Dim dt As DataTable = Grid_DATA.CacheItem.Data
 
                 ' These columns must be added before the error rows are copied in: ItemArray is
@@ -89,15 +89,15 @@ Namespace Job.List
                     ' The error button stays available only when at least one error row was placed
                     ' on the grid. If every error row was lost, there is nothing to open.
                     If (.Grid.ErrorData.Rows.Count > error_rows_not_updated.Count) Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.READONLY
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
                     Else
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DISABLED
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                     End If
                     ' Error rows hold changes that were not saved, so the grid stays dirty until
                     ' they are dealt with.
                     .Grid.IsDirty = True
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DISABLED
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                     .Grid.IsDirty = False
                 End If
 
@@ -185,12 +185,12 @@ Namespace Job.List
                             .MachineIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.MachineID
                         End If
                     End If
-                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ENABLED
+                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
                 Else
 
                     .MachineIDFilterComboBox.SelectedValue = Nothing
-                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.READONLY
+                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 
                 End If
 
@@ -200,9 +200,9 @@ Namespace Job.List
 
                 '-- Set filter button state to indicate whether options are selected (expanded) i.e. not the default
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DISABLED
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
 
             End With

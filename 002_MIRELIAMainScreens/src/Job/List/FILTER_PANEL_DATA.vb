@@ -14,7 +14,7 @@ Friend Module FILTER_PANEL_DATA
 	''' cleared.
 	''' </summary>
 	Public Function IsValid(fields As Fields) As Boolean
-		If fields.JobTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Yes Then
+		If fields.JobTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If JobTypeID_CACHEITEM Is Nothing Then
 				Return False
 			End If
@@ -28,7 +28,7 @@ Friend Module FILTER_PANEL_DATA
 
 		' Each block repeats the same rule, pairing its cache item with a different data layer
 		' lookup.
-		If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Yes Then
+		If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If MachineID_CACHEITEM Is Nothing Then
 				Return False
 			End If
@@ -38,7 +38,7 @@ Friend Module FILTER_PANEL_DATA
 			End If
 		End If
 
-		If fields.JobStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Yes Then
+		If fields.JobStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If JobStatusID_CACHEITEM Is Nothing Then
 				Return False
 			End If
@@ -48,7 +48,7 @@ Friend Module FILTER_PANEL_DATA
 			End If
 		End If
 
-		If fields.MinEngineerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Yes Then
+		If fields.MinEngineerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If MinEngineerUID_CACHEITEM Is Nothing Then
 				Return False
 			End If
@@ -58,7 +58,7 @@ Friend Module FILTER_PANEL_DATA
 			End If
 		End If
 
-    If fields.MainRegionIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Yes Then
+    If fields.MainRegionIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
       If MainRegionID_CACHEITEM Is Nothing Then
         Return False
       End If

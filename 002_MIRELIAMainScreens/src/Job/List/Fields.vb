@@ -90,11 +90,11 @@ Public Class Fields
         Filter_ValidationLabel = New Label With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = Color.FromArgb(255, 247, 91)}
 
         ' Set design permissions on Permanent Controls
-        FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         ' The filter title labels and the validation label use PermOverride, as do all the filter
         ' controls below except the client filter.
-        FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
-        Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+        Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
 #End Region
 
@@ -127,9 +127,9 @@ Public Class Fields
         JobTypeIDFilterComboBox = New ComboBox With {.Name = "JobTypeIDFilterComboBox", .IsFilter = True, .Height = 23}
         ' Each filter control sets IsFilter and a Name equal to its own property name. Keep the
         ' Name string and the property name together when renaming.
-        JobTypeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        JobTypeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         JobTypeIDFilterComboBox_Label = New Label With {.ForeColor = Color.White, .Caption = "Service Call Type:"}
-        JobTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        JobTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' ClientID
@@ -138,18 +138,18 @@ Public Class Fields
         ' The client filter is the only one built from a text box with a ">>" button instead of a
         ' combo box. It is also the only filter whose control and label use PermHide rather than
         ' PermOverride.
-        ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.PermHide
+        ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         ClientIDFilterSelector_Label = New Label With {.ForeColor = Color.White, .Caption = "Client:"}
-        ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.PermHide
+        ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         ClientIDFilterSelector_Button = New Button With {.Caption = ">>"}
 
         ' ========================================================================
         ' MachineID
         ' ========================================================================
         MachineIDFilterComboBox = New ComboBox With {.Name = "MachineIDFilterComboBox", .IsFilter = True, .Height = 23}
-        MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         MachineIDFilterComboBox_Label = New Label With {.ForeColor = Color.White, .Caption = "Machine:"}
-        MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' JobNumber
@@ -159,33 +159,33 @@ Public Class Fields
         ' each way, leaving about 147 million of headroom. A value at either limit therefore fits
         ' the type. Format "d0" writes the integer with no zero padding, so 42 shows as "42".
         ' Negative numbers are accepted.
-        JobNumberFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        JobNumberFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         JobNumberFilterTextBox_Label = New Label With {.ForeColor = Color.White, .Caption = "Service Call No:"}
-        JobNumberFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        JobNumberFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' JobStatusID
         ' ========================================================================
         JobStatusIDFilterComboBox = New ComboBox With {.Name = "JobStatusIDFilterComboBox", .IsFilter = True, .Height = 23}
-        JobStatusIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        JobStatusIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         JobStatusIDFilterComboBox_Label = New Label With {.ForeColor = Color.White, .Caption = "Status:"}
-        JobStatusIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        JobStatusIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' MinEngineerUID
         ' ========================================================================
         MinEngineerUIDFilterComboBox = New ComboBox With {.Name = "MinEngineerUIDFilterComboBox", .IsFilter = True, .Height = 23}
-        MinEngineerUIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        MinEngineerUIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         MinEngineerUIDFilterComboBox_Label = New Label With {.ForeColor = Color.White, .Caption = "Engineer:"}
-        MinEngineerUIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        MinEngineerUIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' MainRegionID
         ' ========================================================================
         MainRegionIDFilterComboBox = New ComboBox With {.Name = "MainRegionIDFilterComboBox", .IsFilter = True, .Height = 23}
-        MainRegionIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        MainRegionIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         MainRegionIDFilterComboBox_Label = New Label With {.ForeColor = Color.White, .Caption = "Region:"}
-        MainRegionIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        MainRegionIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' FromDate
@@ -194,64 +194,64 @@ Public Class Fields
         ' Both bounds have day and month 01, so they read as 1 January whether taken day-first, as
         ' in the display format, or month-first. A bound whose day and month differ would not read
         ' the same both ways.
-        FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         FromDateFilterDatePicker_Label = New Label With {.ForeColor = Color.White, .Caption = "Service From Date:"}
-        FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ========================================================================
         ' ToDate
         ' ========================================================================
         ToDateFilterDatePicker = New DatePicker With {.Name = "ToDateFilterDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = "01/01/1900", .MaxValue = "01/01/2050", .IsFilter = True, .Height = 23}
         ' This picker uses the same format and bounds as the From picker; keep the two in step.
-        ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         ToDateFilterDatePicker_Label = New Label With {.ForeColor = Color.White, .Caption = "Service To Date:"}
-        ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.PermOverride
+        ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         ' ======================================================================================
         ' Grid Columns
         ' ======================================================================================
 
         ' REQUIRED FIELDS - do not remove
-        Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.ColText, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The bookkeeping columns take their names as literal strings rather than Job_List.Fields
         ' members. All of them are text, have no caption and use PermNone with no security group.
-        Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.ColText, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.ColText, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.ColText, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Unlike the other bookkeeping columns, this one is pinned left, so it stays in view while
         ' the grid scrolls horizontally. The edit button column is pinned right in the same way.
-        Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.ColText, Nothing, 21, Telerik.WinControls.UI.PinnedColumnPosition.Left, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.ColText, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, Telerik.WinControls.UI.PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' OTHER GRID COLUMNS
-        Grid_Columns.ClientID = New GridColumn(Job_List.Fields.ClientID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientID = New GridColumn(Job_List.Fields.ClientID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The ID columns are numeric, have no caption and use PermNone with no security group. The
         ' captioned text columns from FullJobNumber down differ: they use PermHide and the "Jobs"
         ' group.
-        Grid_Columns.JobID = New GridColumn(Job_List.Fields.JobID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.JobNumber = New GridColumn(Job_List.Fields.JobNumber, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.JobStatusID = New GridColumn(Job_List.Fields.JobStatusID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.JobTypeID = New GridColumn(Job_List.Fields.JobTypeID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MachineID = New GridColumn(Job_List.Fields.MachineID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MainRegionID = New GridColumn(Job_List.Fields.MainRegionID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MinEngineerUID = New GridColumn(Job_List.Fields.MinEngineerUID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.TrafficLightID = New GridColumn(Job_List.Fields.TrafficLightID, ColumnType.ColNumber, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermNone, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobID = New GridColumn(Job_List.Fields.JobID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobNumber = New GridColumn(Job_List.Fields.JobNumber, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobStatusID = New GridColumn(Job_List.Fields.JobStatusID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobTypeID = New GridColumn(Job_List.Fields.JobTypeID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MachineID = New GridColumn(Job_List.Fields.MachineID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MainRegionID = New GridColumn(Job_List.Fields.MainRegionID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MinEngineerUID = New GridColumn(Job_List.Fields.MinEngineerUID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.TrafficLightID = New GridColumn(Job_List.Fields.TrafficLightID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The grid shows the call number as text in FullJobNumber, while the call number filter
         ' takes an Integer.
-        Grid_Columns.FullJobNumber = New GridColumn(Job_List.Fields.FullJobNumber, ColumnType.ColText, "Service Call No.", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 20, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.JobStatusName = New GridColumn(Job_List.Fields.JobStatusName, ColumnType.ColText, "Status", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 30, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.ClientName = New GridColumn(Job_List.Fields.ClientName, ColumnType.ColText, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 100, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.JobTypeName = New GridColumn(Job_List.Fields.JobTypeName, ColumnType.ColText, "Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 30, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MachineModelName = New GridColumn(Job_List.Fields.MachineModelName, ColumnType.ColText, "Machine Model", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 202, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.SerialNo = New GridColumn(Job_List.Fields.SerialNo, ColumnType.ColText, "Serial No.", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 50, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.FullJobNumber = New GridColumn(Job_List.Fields.FullJobNumber, ColumnType.Text, "Service Call No.", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 20, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobStatusName = New GridColumn(Job_List.Fields.JobStatusName, ColumnType.Text, "Status", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientName = New GridColumn(Job_List.Fields.ClientName, ColumnType.Text, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobTypeName = New GridColumn(Job_List.Fields.JobTypeName, ColumnType.Text, "Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MachineModelName = New GridColumn(Job_List.Fields.MachineModelName, ColumnType.Text, "Machine Model", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 202, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.SerialNo = New GridColumn(Job_List.Fields.SerialNo, ColumnType.Text, "Serial No.", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' This is the only column given format strings and centred text. "dd MMM yyyy" spells the
         ' month as a name, unlike the numeric day-first format of the date filters.
-        Grid_Columns.JobDate = New GridColumn(Job_List.Fields.JobDate, ColumnType.ColText, "Start Date", 90, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
-        Grid_Columns.MinEngineerUserDisplayName = New GridColumn(Job_List.Fields.MinEngineerUserDisplayName, ColumnType.ColText, "Engineer", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 30, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MainRegionName = New GridColumn(Job_List.Fields.MainRegionName, ColumnType.ColText, "Region", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.PermHide, False, False, False, False, 50, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.JobDate = New GridColumn(Job_List.Fields.JobDate, ColumnType.Text, "Start Date", 90, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
+        Grid_Columns.MinEngineerUserDisplayName = New GridColumn(Job_List.Fields.MinEngineerUserDisplayName, ColumnType.Text, "Engineer", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MainRegionName = New GridColumn(Job_List.Fields.MainRegionName, ColumnType.Text, "Region", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' Buttons to open the dialog
-        Grid_Columns.EditJobButton = New GridColumn("GRID_EDITJOBBUTTON", ColumnType.ColCommand, ">>", 29, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.PermOverride, True, False, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.EditJobButton = New GridColumn("GRID_EDITJOBBUTTON", ColumnType.Button, ">>", 29, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The Grid is handed only the type of Grid_Columns, not the column objects, so the columns
         ' are all assigned above this call. JOBID here and JobID on the column name the same
@@ -260,7 +260,7 @@ Public Class Fields
         Grid = New Grid("Grid",
                         GetType(Grid_Columns),
                         Job_List.Fields.JOBID,
-                        PermissionType.PermOverride,
+                        PermissionType.Enabled,
                         False, False, True, False, False, False,
                         "Jobs",
                         False,
@@ -286,26 +286,24 @@ Public Class Fields
     ' Header
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
     ''' <summary>
     ''' This property is declared nullable, but this constructor always sets it, so a newly
     ''' constructed Fields never has it as Nothing.
     ''' </summary>
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
     ' TabStrip
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
     ''' <summary>
-    ''' GridTab, the add button, the filter controls, ClientID and Grid have no Implements clause.
-    ''' Code holding only an IFields reference cannot reach them; they are visible only through the
-    ''' Fields type.
+    ''' GridTab, the add button, the filter controls, ClientID and Grid.
     ''' </summary>
     Public Property GridTab As Tab
 

@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
 Imports MIRELIA.Common.Helpers
 
 Namespace JobEngineer.Editor
@@ -81,7 +81,7 @@ Namespace JobEngineer.Editor
         If .JobEngineerID Is Nothing Then If Not _cfg.IsInitialised Then .JobID = _cfg.SpawnParameters.JobID
         If .JobEngineerID IsNot Nothing Then .ReportIssueDate = SCREENDATA.CacheItem.GetSingleValue(Of DateTime?)(Common.DAL.Silos.JobEngineer.Fields.REPORTISSUEDATE, True)
 
-        .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.None
+        .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
 
         SCREENDATA.EngineerUIDComboBox_CACHEITEM = APSV.DataLayer.Engineer.Get()
         If Not SCREENDATA.EngineerUIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.EngineerUIDComboBox_CACHEITEM, False, False)

@@ -1,12 +1,12 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Security
 
 Namespace JobEngineer.Editor
   ''' <summary>
@@ -42,7 +42,7 @@ Namespace JobEngineer.Editor
       ' IsRequired matches the asterisk in the label caption.
       Me.EngineerUIDComboBox = New ComboBox With {.Name = "EngineerUIDComboBox", .IsRequired = True, .Height = 23}
       Me.EngineerUIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-      Me.EngineerUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.None
+      Me.EngineerUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
       Me.EngineerUIDComboBox_Label = New Label With {.Caption = "Engineer: *"}
       Me.EngineerUIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -54,13 +54,13 @@ Namespace JobEngineer.Editor
 
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As Label
 
-    Public Property AppScreenID As Integer? = 1024 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 1024
 
     ' Control that triggers saves.
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
 
 #End Region
 

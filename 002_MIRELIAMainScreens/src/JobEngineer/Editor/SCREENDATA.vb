@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.ComboBoxes
 Imports MIRELIA.Common.Helpers
 
 Namespace JobEngineer.Editor

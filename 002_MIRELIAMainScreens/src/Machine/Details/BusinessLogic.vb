@@ -124,7 +124,7 @@ Namespace Machine.Details
                         End If
                         Exit Sub
                     ElseIf e.Alt And e.KeyCode = Keys.S Then
-                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Full AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
                             .Fields.MainSaveButton.Select()
                             ' Sender and event args are passed as Nothing, because
                             ' MainSaveButton_Click does not read them.
@@ -137,7 +137,7 @@ Namespace Machine.Details
                         End If
                         Exit Sub
                     ElseIf e.Alt And e.KeyCode = Keys.C Then
-                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Full AndAlso .Fields.Tabs.SelectedTab = "Main" Then
+                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Main" Then
                             .Fields.MainCancelButton.Select()
                             ' CancelButton_Click does not read its arguments, so Nothing is enough
                             ' here.
@@ -151,7 +151,7 @@ Namespace Machine.Details
                 ' the critical error once an abort has been set.
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex2 As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex2)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex2)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -196,12 +196,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -215,12 +215,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -234,12 +234,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -253,31 +253,31 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
                 End If
             End Try
         End Sub
-        Sub PelvavelPOTextBox_TextChanged(sender As Object, e As EventArgs)
+        Sub MazakPOTextBox_TextChanged(sender As Object, e As EventArgs)
             Try
                 With _cfg.Fields
                     'Model
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -291,12 +291,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -314,12 +314,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -333,12 +333,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -352,12 +352,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -371,12 +371,12 @@ Namespace Machine.Details
                     _cfg.DataBinder.IsDirty = True
 
                     'UI
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Unknown)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.None)
                 End With
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -415,14 +415,14 @@ Namespace Machine.Details
                     mainIsModal = isModal
                     WinForms.Base.App.MainForm.IsModal = isModal
 
-                    Dim nonModalPermission As WinForms.Security.PermissionType = WinForms.Security.PermissionType.Full
-                    Dim modalPermission As WinForms.Security.PermissionType = WinForms.Security.PermissionType.Full
+                    Dim nonModalPermission As WinForms.Security.PermissionType = WinForms.Security.PermissionType.Enabled
+                    Dim modalPermission As WinForms.Security.PermissionType = WinForms.Security.PermissionType.Enabled
                     ' While editing, other windows and both menus become read-only, and this
                     ' screen's navigation buttons are removed entirely. This stops the user from
                     ' leaving with unsaved changes.
                     If isModal Then
-                        nonModalPermission = WinForms.Security.PermissionType.Readonly
-                        modalPermission = WinForms.Security.PermissionType.None
+                        nonModalPermission = WinForms.Security.PermissionType.ReadOnly
+                        modalPermission = WinForms.Security.PermissionType.Disabled
                     End If
                     'Apply the modal changes to current screen
                     WinForms.Base.App.MainForm.SetNonActiveWindows(nonModalPermission)
@@ -441,16 +441,16 @@ Namespace Machine.Details
 
                 'update State Confirm/Cancel
                 If isModal AndAlso mainIsValid Then
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Full
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Enabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.None
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Disabled
                 End If
                 ' Cancel stays available for a record that has no MachineID even when nothing was
                 ' edited, so a new unsaved screen can always be closed.
                 If isModal OrElse .MachineID Is Nothing Then
-                    .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Full
+                    .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Enabled
                 Else
-                    .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.None
+                    .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Disabled
                 End If
 
             End With
@@ -526,20 +526,20 @@ Namespace Machine.Details
 
 
                 'change state permission:
-                If _currentState.Add Then screenFields.ViewAncillaryEquipmentButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.Add Then screenFields.ViewSparePartButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.Add Then screenFields.ViewIssueButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.Add Then screenFields.ViewJobButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.OrderStatusID_Cancelled Then screenFields.ViewJobButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.Add Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
+                If _currentState.Add Then screenFields.ViewAncillaryEquipmentButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.Add Then screenFields.ViewSparePartButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.Add Then screenFields.ViewIssueButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.Add Then screenFields.ViewJobButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.OrderStatusID_Cancelled Then screenFields.ViewJobButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.Add Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
                 ' Edit Machine is blocked by four independent conditions: a new record, a
                 ' transfer, a missing serial number, or the cancelled-order flag.
-                If _currentState.HasBeenTransferred Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.HasNoSerialNo Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.OrderStatusID_Cancelled Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
+                If _currentState.HasBeenTransferred Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.HasNoSerialNo Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.OrderStatusID_Cancelled Then screenFields.EditMachineButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
 
-                If _currentState.Add Then screenFields.ExportReportButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
-                If _currentState.Add Then screenFields.Main_EditSupplierButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.None
+                If _currentState.Add Then screenFields.ExportReportButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
+                If _currentState.Add Then screenFields.Main_EditSupplierButton.ControlPermissions.StatePermissionType = WinForms.Security.PermissionType.Disabled
 
                 'Apply the current state
                 screenFields.ViewAncillaryEquipmentButton.ControlPermissions.ApplyPermissionType()
@@ -553,7 +553,7 @@ Namespace Machine.Details
             Catch exData As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(exData.ErrorType, exData.Message, Nothing, exData.ParameterText, exData.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataExceptionType.Custom, Nothing, ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -580,7 +580,7 @@ Namespace Machine.Details
             With _cfg.Fields
                 ' Nothing is saved unless the button currently has Full permission. This also
                 ' covers Alt+S, which calls this handler directly.
-                If (.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Full) Then
+                If (.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled) Then
                     ' Main_Save only runs when Main_PreSave succeeds. A failed pre-save leaves the
                     ' screen dirty and shows nothing from here.
                     If _cfg.DataBinder.Main_PreSave() Then
@@ -611,7 +611,7 @@ Namespace Machine.Details
                     'Data binder not dirty
                     _cfg.DataBinder.IsDirty = False
                     'recalculate the state
-                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Cancel)
+                    Main_RefreshControlPermissions(WinForms.Constants.UserInteractionType.Both)
                     'close the current screen
                     WinForms.Base.App.MainForm.CloseScreen(_cfg)
                 Else

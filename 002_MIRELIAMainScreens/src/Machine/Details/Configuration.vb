@@ -121,7 +121,7 @@ Namespace Machine.Details
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ex:=ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 
             Finally
 
@@ -286,7 +286,7 @@ Namespace Machine.Details
 
                     Case "Main"
 
-                        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh_DataItemDisplayed)
+                        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
 
                 End Select
 
@@ -310,7 +310,7 @@ Namespace Machine.Details
 
             Catch ex As Exception
 
-                SetAbortAndClose(ex:=ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 
             Finally
 
@@ -318,7 +318,7 @@ Namespace Machine.Details
                 ' tab permissions before the critical error is raised.
                 If IsAbortAndClose Then
                     DataBinder.IsDirty = False
-                    BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh_DataItemDisplayed)
+                    BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
                     MainForm.ScreenCriticalError(Me)
                 End If
 

@@ -16,8 +16,7 @@ Imports System.Drawing
 
 Namespace Machine.Details
     ''' <summary>
-    ''' This class defines the controls and state for the machine details screen and exposes them
-    ''' through IFields. The constructor creates every control and assigns its security group and
+    ''' This class defines the controls and state for the machine details screen. The constructor creates every control and assigns its security group and
     ''' permission; layout is not done here.
     ''' </summary>
     Public Class Fields
@@ -34,15 +33,15 @@ Namespace Machine.Details
 
 #Region " Header Controls "
 
-        Public Property HeaderPanelTitleLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel() As Label
+        Public Property HeaderPanelSubTitleLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
         Public Property HeaderPanelUserInfoLabel() As Label
 
-        Public Property AppScreenID As Integer? = 997 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 997
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 
         Public Property MainTab As Tab
 
@@ -69,106 +68,106 @@ Namespace Machine.Details
         ''' These hold record state alongside the controls. Nothing means no value has been set.
         ''' HasBeenTransferred is a nullable Boolean, so Nothing stays distinct from False.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-        Public Property DeliveryOptionID As Integer? = Nothing Implements IFields.DeliveryOptionID
-        Public Property HasBeenTransferred As Boolean? = Nothing Implements IFields.HasBeenTransferred
-        Public Property MachineCustomerPrice As Decimal? = Nothing Implements IFields.MachineCustomerPrice
-        Public Property MachineDiscountPercent As Decimal? = Nothing Implements IFields.MachineDiscountPercent
-        Public Property MachineFullName As String = Nothing Implements IFields.MachineFullName
-        Public Property MachineID As Integer? = Nothing Implements IFields.MachineID
-        Public Property MachineModelID As Integer? = Nothing Implements IFields.MachineModelID
-        Public Property MachineRangeID As Integer? = Nothing Implements IFields.MachineRangeID
-        Public Property MachineSupplierPrice As Decimal? = Nothing Implements IFields.MachineSupplierPrice
-        Public Property OrderStatusID As Integer? = Nothing Implements IFields.OrderStatusID
-        Public Property SalesOrderID As Integer? = Nothing Implements IFields.SalesOrderID
-        Public Property SaleTypeID As Integer? = Nothing Implements IFields.SaleTypeID
+        Public Property ClientID As Integer? = Nothing
+        Public Property DeliveryOptionID As Integer? = Nothing
+        Public Property HasBeenTransferred As Boolean? = Nothing
+        Public Property MachineCustomerPrice As Decimal? = Nothing
+        Public Property MachineDiscountPercent As Decimal? = Nothing
+        Public Property MachineFullName As String = Nothing
+        Public Property MachineID As Integer? = Nothing
+        Public Property MachineModelID As Integer? = Nothing
+        Public Property MachineRangeID As Integer? = Nothing
+        Public Property MachineSupplierPrice As Decimal? = Nothing
+        Public Property OrderStatusID As Integer? = Nothing
+        Public Property SalesOrderID As Integer? = Nothing
+        Public Property SaleTypeID As Integer? = Nothing
 
-        Public Property ClientNameTextBox_Label As Label Implements IFields.ClientNameTextBox_Label
-        Public Property ClientNameTextBox As NonMaskedTextBox Implements IFields.ClientNameTextBox
+        Public Property ClientNameTextBox_Label As Label
+        Public Property ClientNameTextBox As NonMaskedTextBox
 
-        Public Property COANoTextBox_Label As Label Implements IFields.COANoTextBox_Label
-        Public Property COANoTextBox As NonMaskedTextBox Implements IFields.COANoTextBox
+        Public Property COANoTextBox_Label As Label
+        Public Property COANoTextBox As NonMaskedTextBox
 
-        Public Property DefaultEngineerUIDComboBox_Label As Label Implements IFields.DefaultEngineerUIDComboBox_Label
-        Public Property DefaultEngineerUIDComboBox As ComboBox Implements IFields.DefaultEngineerUIDComboBox
+        Public Property DefaultEngineerUIDComboBox_Label As Label
+        Public Property DefaultEngineerUIDComboBox As ComboBox
 
-        Public Property InstallationDateTextBox_Label As Label Implements IFields.InstallationDateTextBox_Label
-        Public Property InstallationDateTextBox As MaskedDateTimeTextBox(Of Date?) Implements IFields.InstallationDateTextBox
+        Public Property InstallationDateTextBox_Label As Label
+        Public Property InstallationDateTextBox As MaskedDateTimeTextBox(Of Date?)
 
-        Public Property InstallationPackTextBox_Label As Label Implements IFields.InstallationPackTextBox_Label
-        Public Property InstallationPackTextBox As NonMaskedTextBox Implements IFields.InstallationPackTextBox
+        Public Property InstallationPackTextBox_Label As Label
+        Public Property InstallationPackTextBox As NonMaskedTextBox
 
-        Public Property InstallationPackSentDateDatePicker_Label As Label Implements IFields.InstallationPackSentDateDatePicker_Label
-        Public Property InstallationPackSentDateDatePicker As DatePicker Implements IFields.InstallationPackSentDateDatePicker
+        Public Property InstallationPackSentDateDatePicker_Label As Label
+        Public Property InstallationPackSentDateDatePicker As DatePicker
 
-        Public Property LadderTextBox_Label As Label Implements IFields.LadderTextBox_Label
-        Public Property LadderTextBox As NonMaskedTextBox Implements IFields.LadderTextBox
+        Public Property LadderTextBox_Label As Label
+        Public Property LadderTextBox As NonMaskedTextBox
 
-        Public Property MachineControlSystemIDComboBox_Label As Label Implements IFields.MachineControlSystemIDComboBox_Label
-        Public Property MachineControlSystemIDComboBox As ComboBox Implements IFields.MachineControlSystemIDComboBox
+        Public Property MachineControlSystemIDComboBox_Label As Label
+        Public Property MachineControlSystemIDComboBox As ComboBox
 
-        Public Property MachineModelNumberTextBox_Label As Label Implements IFields.MachineModelNumberTextBox_Label
-        Public Property MachineModelNumberTextBox As NonMaskedTextBox Implements IFields.MachineModelNumberTextBox
+        Public Property MachineModelNumberTextBox_Label As Label
+        Public Property MachineModelNumberTextBox As NonMaskedTextBox
 
-        Public Property MachineRangeNameTextBox_Label As Label Implements IFields.MachineRangeNameTextBox_Label
-        Public Property MachineRangeNameTextBox As NonMaskedTextBox Implements IFields.MachineRangeNameTextBox
+        Public Property MachineRangeNameTextBox_Label As Label
+        Public Property MachineRangeNameTextBox As NonMaskedTextBox
 
-        Public Property MainASoftwareTextBox_Label As Label Implements IFields.MainASoftwareTextBox_Label
-        Public Property MainASoftwareTextBox As NonMaskedTextBox Implements IFields.MainASoftwareTextBox
+        Public Property MainASoftwareTextBox_Label As Label
+        Public Property MainASoftwareTextBox As NonMaskedTextBox
 
-        Public Property MainBSoftwareTextBox_Label As Label Implements IFields.MainBSoftwareTextBox_Label
-        Public Property MainBSoftwareTextBox As NonMaskedTextBox Implements IFields.MainBSoftwareTextBox
+        Public Property MainBSoftwareTextBox_Label As Label
+        Public Property MainBSoftwareTextBox As NonMaskedTextBox
 
-        Public Property MazakPOTextBox_Label As Label Implements IFields.MazakPOTextBox_Label
-        Public Property MazakPOTextBox As NonMaskedTextBox Implements IFields.MazakPOTextBox
+        Public Property MazakPOTextBox_Label As Label
+        Public Property MazakPOTextBox As NonMaskedTextBox
 
-        Public Property NCControlUnitTextBox_Label As Label Implements IFields.NCControlUnitTextBox_Label
-        Public Property NCControlUnitTextBox As NonMaskedTextBox Implements IFields.NCControlUnitTextBox
+        Public Property NCControlUnitTextBox_Label As Label
+        Public Property NCControlUnitTextBox As NonMaskedTextBox
 
-        Public Property NCModelTextBox_Label As Label Implements IFields.NCModelTextBox_Label
-        Public Property NCModelTextBox As NonMaskedTextBox Implements IFields.NCModelTextBox
+        Public Property NCModelTextBox_Label As Label
+        Public Property NCModelTextBox As NonMaskedTextBox
 
-        Public Property NCSerialNoTextBox_Label As Label Implements IFields.NCSerialNoTextBox_Label
-        Public Property NCSerialNoTextBox As NonMaskedTextBox Implements IFields.NCSerialNoTextBox
+        Public Property NCSerialNoTextBox_Label As Label
+        Public Property NCSerialNoTextBox As NonMaskedTextBox
 
-        Public Property OEMNoTextBox_Label As Label Implements IFields.OEMNoTextBox_Label
-        Public Property OEMNoTextBox As NonMaskedTextBox Implements IFields.OEMNoTextBox
+        Public Property OEMNoTextBox_Label As Label
+        Public Property OEMNoTextBox As NonMaskedTextBox
 
-        Public Property OrderNoTextBox_Label As Label Implements IFields.OrderNoTextBox_Label
-        Public Property OrderNoTextBox As NonMaskedTextBox Implements IFields.OrderNoTextBox
+        Public Property OrderNoTextBox_Label As Label
+        Public Property OrderNoTextBox As NonMaskedTextBox
 
-        Public Property PreviousOwnerClientNameTextBox_Label As Label Implements IFields.PreviousOwnerClientNameTextBox_Label
-        Public Property PreviousOwnerClientNameTextBox As NonMaskedTextBox Implements IFields.PreviousOwnerClientNameTextBox
+        Public Property PreviousOwnerClientNameTextBox_Label As Label
+        Public Property PreviousOwnerClientNameTextBox As NonMaskedTextBox
 
-        Public Property SaleTypeNameTextBox_Label As Label Implements IFields.SaleTypeNameTextBox_Label
-        Public Property SaleTypeNameTextBox As NonMaskedTextBox Implements IFields.SaleTypeNameTextBox
+        Public Property SaleTypeNameTextBox_Label As Label
+        Public Property SaleTypeNameTextBox As NonMaskedTextBox
 
-        Public Property SerialNoTextBox_Label As Label Implements IFields.SerialNoTextBox_Label
-        Public Property SerialNoTextBox As NonMaskedTextBox Implements IFields.SerialNoTextBox
+        Public Property SerialNoTextBox_Label As Label
+        Public Property SerialNoTextBox As NonMaskedTextBox
 
-        Public Property SpecificationDetailsTextBox_Label As Label Implements IFields.SpecificationDetailsTextBox_Label
-        Public Property SpecificationDetailsTextBox As NonMaskedTextBox Implements IFields.SpecificationDetailsTextBox
+        Public Property SpecificationDetailsTextBox_Label As Label
+        Public Property SpecificationDetailsTextBox As NonMaskedTextBox
 
-        Public Property SupplierIDSelector_Label As Label Implements IFields.SupplierIDSelector_Label
-        Public Property SupplierIDSelector As NonMaskedTextBox Implements IFields.SupplierIDSelector
-        Public Property SupplierIDSelector_Button As Button Implements IFields.SupplierIDSelector_Button
+        Public Property SupplierIDSelector_Label As Label
+        Public Property SupplierIDSelector As NonMaskedTextBox
+        Public Property SupplierIDSelector_Button As Button
         ''' <summary>
         ''' This holds the supplier key that goes with the name shown in SupplierIDSelector. It has
         ''' no initializer, so it starts as Nothing like the other nullable IDs.
         ''' </summary>
-        Public Property SupplierID As Integer? Implements IFields.SupplierID
+        Public Property SupplierID As Integer?
 
-        Public Property TransferDateTextBox_Label As Label Implements IFields.TransferDateTextBox_Label
-        Public Property TransferDateTextBox As MaskedDateTimeTextBox(Of Date?) Implements IFields.TransferDateTextBox
+        Public Property TransferDateTextBox_Label As Label
+        Public Property TransferDateTextBox As MaskedDateTimeTextBox(Of Date?)
 
-        Public Property WarrantyEndDateDatePicker_Label As Label Implements IFields.WarrantyEndDateDatePicker_Label
-        Public Property WarrantyEndDateDatePicker As DatePicker Implements IFields.WarrantyEndDateDatePicker
+        Public Property WarrantyEndDateDatePicker_Label As Label
+        Public Property WarrantyEndDateDatePicker As DatePicker
 
-        Public Property WarrantyPeriodTextBox_Label As Label Implements IFields.WarrantyPeriodTextBox_Label
-        Public Property WarrantyPeriodTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.WarrantyPeriodTextBox
+        Public Property WarrantyPeriodTextBox_Label As Label
+        Public Property WarrantyPeriodTextBox As MaskedNumericTextBox(Of Integer)
 
-        Public Property WarrantyStartDateDatePicker_Label As Label Implements IFields.WarrantyStartDateDatePicker_Label
-        Public Property WarrantyStartDateDatePicker As DatePicker Implements IFields.WarrantyStartDateDatePicker
+        Public Property WarrantyStartDateDatePicker_Label As Label
+        Public Property WarrantyStartDateDatePicker As DatePicker
 
 #End Region
 
@@ -249,19 +248,19 @@ Namespace Machine.Details
             ' like its neighbours.
             ClientNameTextBox = New NonMaskedTextBox With {.Name = "ClientNameTextBox", .Height = 23}
             ClientNameTextBox.ControlPermissions.SecurityGroup = "Machines"
-            ClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            ClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientNameTextBox_Label = New Label With {.Caption = "Client:"}
             ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             COANoTextBox = New NonMaskedTextBox With {.Name = "COANoTextBox", .Height = 23}
             COANoTextBox.ControlPermissions.SecurityGroup = "Machines"
-            COANoTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            COANoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             COANoTextBox_Label = New Label With {.Caption = "COA Number:"}
             COANoTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             DefaultEngineerUIDComboBox = New ComboBox With {.Name = "DefaultEngineerUIDComboBox", .Height = 23}
             DefaultEngineerUIDComboBox.ControlPermissions.SecurityGroup = "Machines"
-            DefaultEngineerUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            DefaultEngineerUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             DefaultEngineerUIDComboBox_Label = New Label With {.Caption = "Default Engineer:"}
             DefaultEngineerUIDComboBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
@@ -270,7 +269,7 @@ Namespace Machine.Details
             ' instead.
             InstallationDateTextBox = New MaskedDateTimeTextBox(Of Date?) With {.Name = "InstallationDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
             InstallationDateTextBox.ControlPermissions.SecurityGroup = "Machines"
-            InstallationDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            InstallationDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             InstallationDateTextBox_Label = New Label With {.Caption = "Installation Date:"}
             InstallationDateTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
@@ -278,7 +277,7 @@ Namespace Machine.Details
             ' boxes have none, because they are not typed into here.
             InstallationPackTextBox = New NonMaskedTextBox With {.Name = "InstallationPackTextBox", .MaxLength = 200, .Height = 23}
             InstallationPackTextBox.ControlPermissions.SecurityGroup = "Machines"
-            InstallationPackTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            InstallationPackTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             InstallationPackTextBox_Label = New Label With {.Caption = "Installation Pack:"}
             InstallationPackTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
@@ -288,97 +287,97 @@ Namespace Machine.Details
             ' pickers.
             InstallationPackSentDateDatePicker = New DatePicker With {.Name = "InstallationPackSentDateDatePicker", .MinValue = "01/01/1900", .MaxValue = "01/01/2050", .FormatString = "dd/MM/yyyy", .Height = 23}
             InstallationPackSentDateDatePicker.ControlPermissions.SecurityGroup = "Machines"
-            InstallationPackSentDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            InstallationPackSentDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             InstallationPackSentDateDatePicker_Label = New Label With {.Caption = "Sent Date:"}
             InstallationPackSentDateDatePicker_Label.ControlPermissions.SecurityGroup = "Machines"
 
             LadderTextBox = New NonMaskedTextBox With {.Name = "LadderTextBox", .Height = 23}
             LadderTextBox.ControlPermissions.SecurityGroup = "Machines"
-            LadderTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            LadderTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             LadderTextBox_Label = New Label With {.Caption = "Ladder:"}
             LadderTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             MachineControlSystemIDComboBox = New ComboBox With {.Name = "MachineControlSystemIDComboBox", .Height = 23}
             MachineControlSystemIDComboBox.ControlPermissions.SecurityGroup = "Machines"
-            MachineControlSystemIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            MachineControlSystemIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             MachineControlSystemIDComboBox_Label = New Label With {.Caption = "Control System:"}
             MachineControlSystemIDComboBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             MachineModelNumberTextBox = New NonMaskedTextBox With {.Name = "MachineModelNumberTextBox", .Height = 23}
             MachineModelNumberTextBox.ControlPermissions.SecurityGroup = "Machines"
-            MachineModelNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            MachineModelNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             MachineModelNumberTextBox_Label = New Label With {.Caption = "Machine Model:"}
             MachineModelNumberTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             MachineRangeNameTextBox = New NonMaskedTextBox With {.Name = "MachineRangeNameTextBox", .Height = 23}
             MachineRangeNameTextBox.ControlPermissions.SecurityGroup = "Machines"
-            MachineRangeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            MachineRangeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             MachineRangeNameTextBox_Label = New Label With {.Caption = "Machine Range:"}
             MachineRangeNameTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             MainASoftwareTextBox = New NonMaskedTextBox With {.Name = "MainASoftwareTextBox", .Height = 23}
             MainASoftwareTextBox.ControlPermissions.SecurityGroup = "Machines"
-            MainASoftwareTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            MainASoftwareTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             MainASoftwareTextBox_Label = New Label With {.Caption = "Main A Software:"}
             MainASoftwareTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             MainBSoftwareTextBox = New NonMaskedTextBox With {.Name = "MainBSoftwareTextBox", .Height = 23}
             MainBSoftwareTextBox.ControlPermissions.SecurityGroup = "Machines"
-            MainBSoftwareTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            MainBSoftwareTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             MainBSoftwareTextBox_Label = New Label With {.Caption = "Main B Software:"}
             MainBSoftwareTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             MazakPOTextBox = New NonMaskedTextBox With {.Name = "MazakPOTextBox", .MaxLength = 50, .Height = 23}
             MazakPOTextBox.ControlPermissions.SecurityGroup = "Machines"
-            MazakPOTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            MazakPOTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             MazakPOTextBox_Label = New Label With {.Caption = "Mazak PO No:"}
             MazakPOTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             NCControlUnitTextBox = New NonMaskedTextBox With {.Name = "NCControlUnitTextBox", .Height = 23}
             NCControlUnitTextBox.ControlPermissions.SecurityGroup = "Machines"
-            NCControlUnitTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            NCControlUnitTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             NCControlUnitTextBox_Label = New Label With {.Caption = "NC Control Unit:"}
             NCControlUnitTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             NCModelTextBox = New NonMaskedTextBox With {.Name = "NCModelTextBox", .Height = 23}
             NCModelTextBox.ControlPermissions.SecurityGroup = "Machines"
-            NCModelTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            NCModelTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             NCModelTextBox_Label = New Label With {.Caption = "NC Model:"}
             NCModelTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             NCSerialNoTextBox = New NonMaskedTextBox With {.Name = "NCSerialNoTextBox", .Height = 23}
             NCSerialNoTextBox.ControlPermissions.SecurityGroup = "Machines"
-            NCSerialNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            NCSerialNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             NCSerialNoTextBox_Label = New Label With {.Caption = "NC Serial Number:"}
             NCSerialNoTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             OEMNoTextBox = New NonMaskedTextBox With {.Name = "OEMNoTextBox", .Height = 23}
             OEMNoTextBox.ControlPermissions.SecurityGroup = "Machines"
-            OEMNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            OEMNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             OEMNoTextBox_Label = New Label With {.Caption = "OEM Number:"}
             OEMNoTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             OrderNoTextBox = New NonMaskedTextBox With {.Name = "OrderNoTextBox", .Height = 23}
             OrderNoTextBox.ControlPermissions.SecurityGroup = "Machines"
-            OrderNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            OrderNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             OrderNoTextBox_Label = New Label With {.Caption = "Order No:"}
             OrderNoTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             PreviousOwnerClientNameTextBox = New NonMaskedTextBox With {.Name = "PreviousOwnerClientNameTextBox", .Height = 23}
             PreviousOwnerClientNameTextBox.ControlPermissions.SecurityGroup = "Machines"
-            PreviousOwnerClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            PreviousOwnerClientNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             PreviousOwnerClientNameTextBox_Label = New Label With {.Caption = "Previous Owner:"}
             PreviousOwnerClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             SaleTypeNameTextBox = New NonMaskedTextBox With {.Name = "SaleTypeNameTextBox", .Height = 23}
             SaleTypeNameTextBox.ControlPermissions.SecurityGroup = "Machines"
-            SaleTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            SaleTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             SaleTypeNameTextBox_Label = New Label With {.Caption = "Sale Type:"}
             SaleTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             SerialNoTextBox = New NonMaskedTextBox With {.Name = "SerialNoTextBox", .Height = 23}
             SerialNoTextBox.ControlPermissions.SecurityGroup = "Machines"
-            SerialNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            SerialNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             SerialNoTextBox_Label = New Label With {.Caption = "Serial No:"}
             SerialNoTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
@@ -386,7 +385,7 @@ Namespace Machine.Details
             ' Height of 23 matches the other fields.
             SpecificationDetailsTextBox = New NonMaskedTextBox With {.Name = "SpecificationDetailsTextBox", .MaxLength = 250000, .IsMultiLine = True, .Height = 23}
             SpecificationDetailsTextBox.ControlPermissions.SecurityGroup = "Machines"
-            SpecificationDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            SpecificationDetailsTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             SpecificationDetailsTextBox_Label = New Label With {.Caption = "Specification Details:"}
             SpecificationDetailsTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
@@ -400,19 +399,19 @@ Namespace Machine.Details
             ' key is held in SupplierID rather than in the text.
             SupplierIDSelector = New NonMaskedTextBox With {.IsRequired = True, .Name = "SupplierIDSelector"}
             SupplierIDSelector.ControlPermissions.SecurityGroup = "Machines"
-            SupplierIDSelector.ControlPermissions.DesignPermissionType = PermissionType.View
+            SupplierIDSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             SupplierIDSelector_Label = New Label With {.Caption = "Supplier: *"}
             SupplierIDSelector_Label.ControlPermissions.SecurityGroup = "Machines"
 
             TransferDateTextBox = New MaskedDateTimeTextBox(Of Date?) With {.Name = "TransferDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
             TransferDateTextBox.ControlPermissions.SecurityGroup = "Machines"
-            TransferDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
+            TransferDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             TransferDateTextBox_Label = New Label With {.Caption = "Transfer Date:"}
             TransferDateTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             WarrantyEndDateDatePicker = New DatePicker With {.Name = "WarrantyEndDateDatePicker", .MinValue = "01/01/1900", .MaxValue = "01/01/2050", .FormatString = "dd/MM/yyyy", .Height = 23}
             WarrantyEndDateDatePicker.ControlPermissions.SecurityGroup = "Machines"
-            WarrantyEndDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            WarrantyEndDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             WarrantyEndDateDatePicker_Label = New Label With {.Caption = "End Date:"}
             WarrantyEndDateDatePicker_Label.ControlPermissions.SecurityGroup = "Machines"
 
@@ -422,13 +421,13 @@ Namespace Machine.Details
             ' numbers with group separators.
             WarrantyPeriodTextBox = New MaskedNumericTextBox(Of Integer) With {.Name = "WarrantyPeriodTextBox", .MinValue = 0, .MaxValue = 2000000000, .MaxLength = 9, .FormatString = "n0", .Height = 23}
             WarrantyPeriodTextBox.ControlPermissions.SecurityGroup = "Machines"
-            WarrantyPeriodTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            WarrantyPeriodTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             WarrantyPeriodTextBox_Label = New Label With {.Caption = "Warranty Months:"}
             WarrantyPeriodTextBox_Label.ControlPermissions.SecurityGroup = "Machines"
 
             WarrantyStartDateDatePicker = New DatePicker With {.Name = "WarrantyStartDateDatePicker", .MinValue = "01/01/1900", .MaxValue = "01/01/2050", .FormatString = "dd/MM/yyyy", .Height = 23}
             WarrantyStartDateDatePicker.ControlPermissions.SecurityGroup = "Machines"
-            WarrantyStartDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Edit
+            WarrantyStartDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             WarrantyStartDateDatePicker_Label = New Label With {.Caption = "Start Date:"}
             WarrantyStartDateDatePicker_Label.ControlPermissions.SecurityGroup = "Machines"
 

@@ -55,7 +55,7 @@ Public Class BusinessLogic
 				' Alt+S runs the save handler only while the save button has Edit permission. The
 				' key is consumed either way.
 				If e.Alt And e.KeyCode = Keys.S Then
-					If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
+					If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
 						.Fields.MainSaveButton.Select()
 						.BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
 					End If
@@ -66,7 +66,7 @@ Public Class BusinessLogic
 				End If
 
 				If e.Alt And e.KeyCode = Keys.C Then
-					If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
+					If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
 						.Fields.MainCancelButton.Select()
 						.BusinessLogic.CancelButton_Click(Nothing, Nothing)
 					End If
@@ -78,7 +78,7 @@ Public Class BusinessLogic
 		Catch ex As Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Enums.ErrorType.UnknownError, ex:=ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 		Finally
 			If _cfg.IsAbortAndClose Then
 				MainForm.ScreenCriticalError(_cfg)
@@ -129,7 +129,7 @@ Public Class BusinessLogic
 		Catch ex As Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Enums.ErrorType.UnknownError, ex:=ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 		Finally
 			If _cfg.IsAbortAndClose Then
 				MainForm.ScreenCriticalError(_cfg)
@@ -154,11 +154,11 @@ Public Class BusinessLogic
 			If isDirty <> m_OldIsDirty Then
 				m_OldIsDirty = isDirty
 				If isDirty Then
-					DefaultCancelText = Security.PermissionType.View
-					DefaultClosePermissions = Security.PermissionType.WriteData
+					DefaultCancelText = Security.PermissionType.ReadOnly
+					DefaultClosePermissions = Security.PermissionType.Disabled
 				Else
-					DefaultCancelText = Security.PermissionType.Edit
-					DefaultClosePermissions = Security.PermissionType.Edit
+					DefaultCancelText = Security.PermissionType.Enabled
+					DefaultClosePermissions = Security.PermissionType.Enabled
 				End If
 			End If
 
@@ -166,9 +166,9 @@ Public Class BusinessLogic
 			If isDirty AndAlso isValid Then
 				' Save is enabled (Edit) only when there are unsaved changes and a target client
 				' is chosen. Otherwise it is held at WriteData.
-				.MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+				.MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
 			Else
-				.MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.WriteData
+				.MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
 			End If
 
 			If Not isDirty Then
@@ -178,7 +178,7 @@ Public Class BusinessLogic
 			Else
 				.MainCancelButton.Caption = "&Cancel"
 			End If
-			.MainCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+			.MainCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
 
 		End With
 	End Sub
@@ -225,7 +225,7 @@ Public Class BusinessLogic
 		Catch ex As Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Enums.ErrorType.UnknownError, ex:=ex)
+			_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 		Finally
 			If _cfg.IsAbortAndClose Then
 				MainForm.ScreenCriticalError(_cfg)
@@ -248,7 +248,7 @@ Public Class BusinessLogic
 		Dim ProcCompletedSuccessfully As Boolean = False
 
 		With _cfg.Fields
-			If .MainSaveButton.ControlPermissions.CurrentPermissionType <> Security.PermissionType.Edit Then Exit Sub
+			If .MainSaveButton.ControlPermissions.CurrentPermissionType <> Security.PermissionType.Enabled Then Exit Sub
 			If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
 			If Not _cfg.BusinessLogic.PreSave() Then Exit Sub
 

@@ -88,7 +88,7 @@ Public Class Configuration
 		Catch ex As Structures.ScreenDataException
 			SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(ex:=ex)
+			SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 		Finally
 			If IsAbortAndClose Then
 				MainForm.ScreenCriticalError(Me)
@@ -152,7 +152,7 @@ Public Class Configuration
 
 			IsContentShowing = True
 
-			_businessLogic.Main_RefreshControlPermissions(UserInteractionType.Unknown)
+			_businessLogic.Main_RefreshControlPermissions(UserInteractionType.None)
 
 			Me.Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
 
@@ -167,7 +167,7 @@ Public Class Configuration
 		Catch ex As Structures.ScreenDataException
 			SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(ex:=ex)
+			SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 		Finally
 			If IsAbortAndClose Then
 				MainForm.ScreenCriticalError(Me)

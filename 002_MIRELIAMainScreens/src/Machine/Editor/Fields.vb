@@ -17,23 +17,23 @@ Namespace Machine.Editor
 
         Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
         Public Property AppScreenID As Integer? = 1027
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
         Public Property MachineFullName As String = Nothing
         Public Property MachineID As Integer? = Nothing
         Public Property ToMachineID As Integer? = Nothing
 
-        Public Property ToClientIDSelector_Label As Label Implements IFields.ToClientIDSelector_Label
+        Public Property ToClientIDSelector_Label As Label
 
-        Public Property ToClientIDSelector As NonMaskedTextBox Implements IFields.ToClientIDSelector
+        Public Property ToClientIDSelector As NonMaskedTextBox
 
-        Public Property ToClientIDSelector_Button As Button Implements IFields.ToClientIDSelector_Button
+        Public Property ToClientIDSelector_Button As Button
 
-        Public Property ToClientID As Integer? Implements IFields.ToClientID
+        Public Property ToClientID As Integer?
 
         Public Sub New(configuration As Configuration)
             _cfg = configuration
@@ -68,7 +68,7 @@ Namespace Machine.Editor
             ' Only the text box gets a design permission type, Hidden. The label and lookup button
             ' beside it carry the security group alone.
             ToClientIDSelector.ControlPermissions.DesignPermissionType =
-                CloudStreet.WinForms.Security.PermissionType.Hidden
+                CloudStreet.WinForms.Security.PermissionType.ReadOnly
             ToClientIDSelector_Label = New Label() With {.Caption = "To Client: *"}
             ToClientIDSelector_Label.ControlPermissions.SecurityGroup = "Machines"
         End Sub

@@ -122,7 +122,7 @@ Namespace Machine.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(10, , ex)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Machine\Machine.List\BusinessLogic.vb", "KeyDown")
 			End Try
@@ -158,9 +158,9 @@ Namespace Machine.List
 		Friend Sub Grid_RowDoubleClick(sender As Object, row As GridRow)
 			With _cfg.Fields
 				' A double-click stands in for the edit button when the button is Enabled. It also
-				' does so when the button is Disabled, as long as the button is neither a data
+				' does so when the button is ReadOnly, as long as the button is neither a data
 				' action nor modal.
-				If Fields.Grid_Columns.EditMachineButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse (Fields.Grid_Columns.EditMachineButton.ControlPermissions.CurrentPermissionType = PermissionType.Disabled AndAlso Not Fields.Grid_Columns.EditMachineButton.IsDataAction AndAlso Not Fields.Grid_Columns.EditMachineButton.ControlPermissions.IsModal) Then Grid_ButtonClick(sender, "GRID_EDITMACHINEBUTTON", row)
+				If Fields.Grid_Columns.EditMachineButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse (Fields.Grid_Columns.EditMachineButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso Not Fields.Grid_Columns.EditMachineButton.IsDataAction AndAlso Not Fields.Grid_Columns.EditMachineButton.ControlPermissions.IsModal) Then Grid_ButtonClick(sender, "GRID_EDITMACHINEBUTTON", row)
 			End With
 		End Sub
 
@@ -246,7 +246,7 @@ Namespace Machine.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(10, , ex)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Machine\Machine.List\BusinessLogic.vb", "ClientIDFilterSelector_TextChanged")
 			End Try
@@ -275,7 +275,7 @@ Namespace Machine.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(10, , ex)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Machine\Machine.List\BusinessLogic.vb", "OrderNoFilterTextBox_TextChanged")
 			End Try
@@ -304,7 +304,7 @@ Namespace Machine.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(10, , ex)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Machine\Machine.List\BusinessLogic.vb", "DBSearchTextFilterTextBox_TextChanged")
 			End Try
@@ -345,7 +345,7 @@ Namespace Machine.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(10, , ex)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Machine\Machine.List\BusinessLogic.vb", "RefreshState")
 			End Try

@@ -91,7 +91,7 @@ Public Class Configuration
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
          SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
-         SetAbortAndClose(MIRELIA.Common.Enumerations.ErrorTypes.Default, Nothing, ex, Nothing, Nothing, Nothing)
+         SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
          ' Either catch sets the abort flag, so any failure during setup is reported here as a
          ' critical screen error.
@@ -232,7 +232,7 @@ Public Class Configuration
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
          SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
-         SetAbortAndClose(MIRELIA.Common.Enumerations.ErrorTypes.Default, Nothing, ex, Nothing, Nothing, Nothing)
+         SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
          If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
       End Try
@@ -291,7 +291,7 @@ Public Class Configuration
             If isVisible Then
                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
-               .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+               .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
          End If
       End With

@@ -91,14 +91,14 @@ Public Class DataBinder
          ' grid. For example, 3 error rows with 1 unmatched gives 3 > 1, so the column shows. If
          ' every error row was unmatched, it is hidden.
          If screenFields.Grid.ErrorData.Rows.Count > errorText.Count Then
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
          Else
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
          End If
 
          screenFields.Grid.IsDirty = True
       Else
-         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
          screenFields.Grid.IsDirty = False
       End If
 
@@ -162,7 +162,7 @@ Public Class DataBinder
       If _cfg.DataBinder.Filters_IsValid Then
          Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       Else
-         Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+         Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
       End If
    End Sub
 

@@ -39,7 +39,7 @@ Public Class BusinessLogic
                 End If
 
                 If e.Alt And e.KeyCode = Keys.S Then '  Select the correct element if Alt+S is pressed.
-                    If .Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Active AndAlso .Fields.Tabs.SelectedTab = "Grid" Then
+                    If .Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Grid" Then
                         _cfg.Fields.GridSaveButton.Select()
                         .BusinessLogic.GridSaveButton_Click(Nothing, Nothing)
                     End If
@@ -55,7 +55,7 @@ Public Class BusinessLogic
                 End If
 
                 If e.Alt And e.KeyCode = Keys.C Then '  Select the correct element if Alt+C is pressed.
-                    If .Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Active AndAlso
+                    If .Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso
                        .Fields.Tabs.SelectedTab = "Grid" Then
                         _cfg.Fields.GridCancelButton.Select()
                         .BusinessLogic.CancelButton_Click(Nothing, Nothing)
@@ -84,7 +84,7 @@ Public Class BusinessLogic
         If Not _cfg.IsInitialised OrElse _cfg.Fields.Grid.IsDirty OrElse Not Grid_DATA.IsValid() Then
             '  Code for GRID population or refresh.
             _cfg.DataBinder.Refresh_Grid()
-            _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = PermissionType.Active
+            _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
         End If
     End Sub
 
@@ -95,7 +95,7 @@ Public Class BusinessLogic
             row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
         End If
 
-        Grid_RefreshControlPermissions(UserInteractionType.OneToManyUpdate, _cfg.Fields.Grid.Name)
+        Grid_RefreshControlPermissions(UserInteractionType.Grid, _cfg.Fields.Grid.Name)
     End Sub
 
     Public Sub Grid_ButtonClick(sender As Object, buttonName As String, ByVal row As GridRow)
@@ -149,7 +149,7 @@ Public Class BusinessLogic
     Friend Sub Grid_RowDoubleClick(sender As Object, row As GridRow)
         With _cfg.Fields
             '  The code is set to automatically trigger the edit button provided you have read access.
-            If Fields.Grid_Columns.EditMachineControlSystem_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.Active OrElse
+            If Fields.Grid_Columns.EditMachineControlSystem_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
                Fields.Grid_Columns.EditMachineControlSystem_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
                Not Fields.Grid_Columns.EditMachineControlSystem_MergeButton.IsDataAction AndAlso
                Not Fields.Grid_Columns.EditMachineControlSystem_MergeButton.ControlPermissions.IsModal Then
@@ -189,7 +189,7 @@ Public Class BusinessLogic
                 isModal = True
                 App.MainForm.IsModal = True
                 Dim permissionType As PermissionType = PermissionType.ReadOnly
-                Dim gridPermissionType As PermissionType = PermissionType.Inactive
+                Dim gridPermissionType As PermissionType = PermissionType.Disabled
                 ' While edits are pending, other windows and both menus become read-only so the
                 ' user cannot leave the screen mid-edit.
                 App.MainForm.SetNonActiveWindows(PermissionType.ReadOnly)
@@ -201,9 +201,9 @@ Public Class BusinessLogic
                 'we just became clean
                 isModal = False
                 App.MainForm.IsModal = False
-                Dim permissionType As PermissionType = PermissionType.Active
-                Dim gridPermissionType As PermissionType = PermissionType.Active
-                App.MainForm.SetNonActiveWindows(PermissionType.Active)
+                Dim permissionType As PermissionType = PermissionType.Enabled
+                Dim gridPermissionType As PermissionType = PermissionType.Enabled
+                App.MainForm.SetNonActiveWindows(PermissionType.Enabled)
                 App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permissionType
                 App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permissionType
 
@@ -215,16 +215,16 @@ Public Class BusinessLogic
             'screen level
             'save
             If isDirty AndAlso canSave Then
-                .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Active
+                .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Inactive
+                .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             'cancel
             If isDirty Then
-                .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Active
+                .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Inactive
+                .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
             ' Update grid formatting - mindful of modal permissions
             .Grid.ApplyPermissionType()
@@ -234,7 +234,7 @@ Public Class BusinessLogic
     Public Function Grid_IsValid() As Boolean
         With _cfg.Fields
             ' An inactive grid or one with no data never blocks saving.
-            If .Grid.ControlPermissions.CurrentPermissionType = PermissionType.Inactive OrElse
+            If .Grid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse
                .Grid.Data Is Nothing Then
                 Return True
             End If
@@ -279,7 +279,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' This repeats the permission check so that a direct call cannot save while the button
             ' is inactive.
-            If .GridSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Active Then Exit Sub
+            If .GridSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then Exit Sub
 
             If gridIsValid Then
                 If gridSaved Then gridSaved = _cfg.DataBinder.Grid_Save()

@@ -120,7 +120,7 @@ Public Class Configuration
 
                     ' Permissions are recomputed on every refresh, so after a save or cancel
                     ' reload the main-form lock is released.
-                    _businessLogic.Grid_RefreshControlPermissions(UserInteractionType.Grid_RowCountChanged)
+                    _businessLogic.Grid_RefreshControlPermissions(UserInteractionType.Both)
             End Select
 
             SelectInitialControl()
@@ -136,7 +136,7 @@ Public Class Configuration
                 ' form be unlocked before the screen closes, unless the grid itself is still
                 ' dirty.
                 DataBinder.IsDirty = False
-                BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.Grid_RowCountChanged)
+                BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.Both)
                 MainForm.ScreenCriticalError(Me)
             End If
         End Try

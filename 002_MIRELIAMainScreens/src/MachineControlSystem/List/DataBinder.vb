@@ -21,7 +21,7 @@ Namespace MachineControlSystem.List
                 If Not Grid_DATA.CacheItem.Success Then Throw New Common.Structures.ScreenDataException(Grid_DATA.CacheItem)
 
                 ' This only takes effect at the ApplyPermissionType call at the end.
-                .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
                 'get the data from the data-load event
                 Dim data As DataTable = Grid_DATA.CacheItem.Data
@@ -73,17 +73,17 @@ Namespace MachineControlSystem.List
 
                     'display all the errors again
                     If .Grid.ErrorData.Rows.Count > missingRows.Count Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                     Else
                         'else we save again so reset the error button showing errors
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
                     ' While failed rows are shown again, inserting is off. IsDirty is set so the
                     ' next Grid_Save retries them even if nothing is edited.
                     .Grid.IsInsertable = False
                     .Grid.IsDirty = True
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     .Grid.IsInsertable = True
                     .Grid.IsDirty = False
                 End If

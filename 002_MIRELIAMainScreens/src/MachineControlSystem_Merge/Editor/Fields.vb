@@ -11,7 +11,7 @@ Public Class Fields
     ' *************************************************************************
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
     Public Property AppScreenID As Integer? = 1105
     Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button

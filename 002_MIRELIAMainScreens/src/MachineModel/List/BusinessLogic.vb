@@ -1,12 +1,12 @@
 Imports MIRELIA.Common.Helpers
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 Imports MIRELIA.Common.Interfaces
 Imports MIRELIA.Common.DAL.Framework
 Imports MIRELIA.Common.Structures
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Layout.Screens
 Imports MIRELIA.Main.Screens.MachineModel.List.Fields
 
 Namespace MachineModel.List
@@ -33,7 +33,7 @@ Namespace MachineModel.List
             End If
             Return
           ElseIf (e.Alt And e.KeyCode = Keys.S) Then
-            If (.Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Required AndAlso .Fields.Tabs.SelectedTab = "Grid") Then
+            If (.Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Grid") Then
               .Fields.GridSaveButton.Select()
               .BusinessLogic.GridSaveButton_Click(Nothing, Nothing)
             End If
@@ -44,7 +44,7 @@ Namespace MachineModel.List
             End If
             Return
           ElseIf (e.Alt And e.KeyCode = Keys.C) Then
-            If (.Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Required AndAlso .Fields.Tabs.SelectedTab = "Grid") Then
+            If (.Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Grid") Then
               .Fields.GridCancelButton.Select()
               .BusinessLogic.CancelButton_Click(Nothing, Nothing)
             End If
@@ -52,20 +52,20 @@ Namespace MachineModel.List
           ElseIf (e.KeyCode = Keys.F4) Then
             ' A filter panel column of zero width means the panel is collapsed, so F4 highlights
             ' Expand. Otherwise it highlights Collapse.
-            If (RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0) Then
+            If (CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0) Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
             End If
             Return
           ElseIf (e.Alt And e.KeyCode = Keys.F) Then
-            If (.Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Required) Then
+            If (.Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) Then
               .Fields.FilterPanelFilterButton.Select()
               .BusinessLogic.FilterButton_Click(Nothing, Nothing)
             End If
             Return
           ElseIf (e.Alt And e.KeyCode = Keys.L) Then
-            If (.Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Required) Then
+            If (.Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) Then
               .Fields.FilterPanelClearButton.Select()
               .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
             End If
@@ -76,7 +76,7 @@ Namespace MachineModel.List
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(MIRELIA.Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
         ' Any exception in the handler sets the abort flag, and the screen is then reported as a
@@ -97,12 +97,12 @@ Namespace MachineModel.List
       ' valid. A reload replaces unsaved grid edits.
       If Not _cfg.IsInitialised OrElse _cfg.Fields.Grid.IsDirty OrElse Not Grid_DATA.IsValid Then
         _cfg.DataBinder.Refresh_Grid()
-        _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = PermissionType.Required
+        _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
       End If
 
     End Sub
 
-    Public Sub Grid_GridChanged(ByVal sender As System.Object, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Public Sub Grid_GridChanged(ByVal sender As System.Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
       If (row IsNot Nothing) Then
         ' Caches the row's validity in a column, so Grid_IsValid can scan all rows without
@@ -110,11 +110,11 @@ Namespace MachineModel.List
         row.Value(Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
       End If
       ' Recomputed after every change so Save and Cancel follow the new dirty and valid state.
-      Grid_RefreshControlPermissions(UserInteractionType.Grid_Changed, _cfg.Fields.Grid.Name)
+      Grid_RefreshControlPermissions(UserInteractionType.Grid, _cfg.Fields.Grid.Name)
 
     End Sub
 
-    Public Sub Grid_CellEditorInitialised(ByVal sender As System.Object, ByVal column As RalnoRo.WinForms.Controls.Grids.GridColumn, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Public Sub Grid_CellEditorInitialised(ByVal sender As System.Object, ByVal column As CloudStreet.WinForms.Controls.Grids.GridColumn, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
       With _cfg.Fields
         Select Case column.ColumnName
@@ -133,7 +133,7 @@ Namespace MachineModel.List
 
     End Sub
 
-    Public Sub Grid_ButtonClick(ByVal sender As System.Object, ByVal buttonName As System.String, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Public Sub Grid_ButtonClick(ByVal sender As System.Object, ByVal buttonName As System.String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
       With _cfg.Fields
         Select Case buttonName
@@ -141,7 +141,7 @@ Namespace MachineModel.List
 
             ' A row without a MachineModelID has nothing to merge, so the button does nothing.
             If (row.Value(Grid_Columns.MachineModelID) Is Nothing) Then Exit Sub
-            Dim result = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(MachineModel_Merge.Editor.Configuration), New MachineModel_Merge.Editor.SpawnParameters With {.MachineModelID = row.Value(Grid_Columns.MachineModelID)})
+            Dim result = CloudStreet.WinForms.Base.App.MainForm.OpenDialog(GetType(MachineModel_Merge.Editor.Configuration), New MachineModel_Merge.Editor.SpawnParameters With {.MachineModelID = row.Value(Grid_Columns.MachineModelID)})
             ' Refreshes when the dialog was not cancelled. It also refreshes when it reports a
             ' row-version check, even after a cancel.
             If result.Result <> Windows.Forms.DialogResult.Cancel OrElse result.HasRowVersionValidation Then
@@ -152,7 +152,7 @@ Namespace MachineModel.List
             ' A row that is neither newly added nor carries a MachineModelID has no database
             ' record, so there is nothing to delete.
             If Not .Grid.CurrentRow(False).IsAdded AndAlso .Grid.CurrentRow(False).Value(Grid_Columns.MachineModelID) Is Nothing Then
-              RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK("This row cannot be deleted as it does not exist in the database", False)
+              CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("This row cannot be deleted as it does not exist in the database", False)
               Exit Sub
             End If
 
@@ -173,7 +173,7 @@ Namespace MachineModel.List
 
     End Sub
 
-    Friend Sub Grid_RowClick(ByVal sender As Object, ByVal column As RalnoRo.WinForms.Controls.Grids.GridColumn, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Friend Sub Grid_RowClick(ByVal sender As Object, ByVal column As CloudStreet.WinForms.Controls.Grids.GridColumn, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
       With _cfg.Fields
 
@@ -191,12 +191,12 @@ Namespace MachineModel.List
 
     End Sub
 
-    Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
       With _cfg.Fields
         ' Double-click opens the merge dialog when the merge button is Required. It also opens it
         ' when the button is Optional, not a data action and not modal.
-        If Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.Required OrElse
-        (Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.Optional AndAlso
+        If Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
+        (Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
          Not Grid_Columns.EditMachineModel_MergeButton.IsDataAction AndAlso
          Not Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.IsModal) Then
           Grid_ButtonClick(sender, "GRID_EDITMACHINEMODEL_MERGEBUTTON", row)
@@ -237,7 +237,7 @@ Namespace MachineModel.List
 
     Public Sub CollapseFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-      RalnoRo.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
+      CloudStreet.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
       ' After collapsing, focus moves to the first control of the content panel.
       _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
@@ -246,7 +246,7 @@ Namespace MachineModel.List
 
     Public Sub ExpandFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-      RalnoRo.WinForms.Base.App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
+      CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
       _cfg.SelectFirstFilter()
 
     End Sub
@@ -261,9 +261,9 @@ Namespace MachineModel.List
 
           ' The Filter button is enabled only while the filter values are valid.
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Required
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.NotAllowed
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
           End If
 
           ' Any filter change invalidates the cached data.
@@ -280,7 +280,7 @@ Namespace MachineModel.List
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(MIRELIA.Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\MachineModel\MachineModel.List\BusinessLogic.vb", "MachineRangeIDFilterComboBox_SelectedValueChanged")
@@ -295,9 +295,9 @@ Namespace MachineModel.List
         With _cfg.Fields
 
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Required
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.NotAllowed
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -311,7 +311,7 @@ Namespace MachineModel.List
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(MIRELIA.Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\MachineModel\MachineModel.List\BusinessLogic.vb", "DBSearchTextFilterTextBox_TextChanged")
@@ -326,9 +326,9 @@ Namespace MachineModel.List
         With _cfg.Fields
 
           If _cfg.DataBinder.Filters_IsValid Then
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Required
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.NotAllowed
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
           End If
 
           Grid_DATA.CacheItem = Nothing
@@ -342,7 +342,7 @@ Namespace MachineModel.List
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(MIRELIA.Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\MachineModel\MachineModel.List\BusinessLogic.vb", "IsActiveFilterCheckBox_ToggleStateChanged")
@@ -384,22 +384,22 @@ Namespace MachineModel.List
           Dim gridPermission As PermissionType
           Dim refineForm As PermissionType
 
-          RalnoRo.WinForms.Base.App.MainForm.IsModal = isModal
+          CloudStreet.WinForms.Base.App.MainForm.IsModal = isModal
           If isModal Then
             'PUT NON MODAL FORMS IN READ ONLY AND PREVENT THE MODAL FORM BEIN CLOSED
-            gridPermission = PermissionType.Optional
-            refineForm = PermissionType.NotAllowed
+            gridPermission = PermissionType.ReadOnly
+            refineForm = PermissionType.Disabled
           Else
             'RETURN FORMS TO ORIGINAL STATE
-            gridPermission = PermissionType.Required
-            refineForm = PermissionType.Required
+            gridPermission = PermissionType.Enabled
+            refineForm = PermissionType.Enabled
           End If
           ' While modal, other windows, both menus, the filter inputs and the merge button drop to
           ' Optional. This keeps the user on this screen until they save or cancel.
-          RalnoRo.WinForms.Base.App.MainForm.SetNonActiveWindows(gridPermission)
+          CloudStreet.WinForms.Base.App.MainForm.SetNonActiveWindows(gridPermission)
 
-          RalnoRo.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = gridPermission
-          RalnoRo.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = gridPermission
+          CloudStreet.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = gridPermission
+          CloudStreet.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = gridPermission
 
           .MachineRangeIDFilterComboBox.ControlPermissions.ModalPermissionType = gridPermission
           .DBSearchTextFilterTextBox.ControlPermissions.ModalPermissionType = gridPermission
@@ -418,15 +418,15 @@ Namespace MachineModel.List
         '5. Enable any specific actions e.g. commit, when specific conditions are met
         '===========================================================================================
         If isModal AndAlso isValid Then
-          .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Required
+          .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
         Else
-          .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.NotAllowed
+          .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
         End If
 
         If isModal Then
-          .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Required
+          .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
         Else
-          .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.NotAllowed
+          .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
         End If
 
         .Grid.ApplyPermissionType()
@@ -447,7 +447,7 @@ Namespace MachineModel.List
       With _cfg.Fields
 
         ' A grid that is not allowed, or has no data, never blocks saving.
-        If .Grid.ControlPermissions.CurrentPermissionType = PermissionType.NotAllowed OrElse .Grid.Data Is Nothing Then Return True
+        If .Grid.ControlPermissions.CurrentPermissionType = PermissionType.Disabled OrElse .Grid.Data Is Nothing Then Return True
 
         ' Scans the validity flag that Grid_GridChanged stores on each row. Any row stored as
         ' False makes the grid invalid.
@@ -462,7 +462,7 @@ Namespace MachineModel.List
 
     End Function
 
-    Public Function Grid_RowIsValid(ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
+    Public Function Grid_RowIsValid(ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow) As Boolean
       With _cfg.Fields
         If row Is Nothing Then Return False
         ' Deleted rows pass before any other row check, so rows marked for deletion never block a
@@ -486,7 +486,7 @@ Namespace MachineModel.List
 
         ' The button and Alt+S both reach this method, so the permission check here covers every
         ' path.
-        If Not .GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Required Then Exit Sub
+        If Not .GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then Exit Sub
 
         '1) GRID
         If isOK Then

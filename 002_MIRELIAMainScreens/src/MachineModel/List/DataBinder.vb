@@ -7,11 +7,11 @@ Imports MIRELIA.Common.Helpers
 Imports MIRELIA.Common.DAL
 Imports MIRELIA.Common.DAL.Framework
 Imports MIRELIA.Common.DAL.DataAccessComponents.DynamicProcResult
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Security
 
 Namespace MachineModel.List
 Public Class DataBinder
@@ -32,7 +32,7 @@ Public Class DataBinder
             Grid_DATA.CacheItem = APSV.DataLayer.MachineModel.Get(.DBSearchTextFilterTextBox.Value, .IsActiveFilterCheckBox.IsChecked, , .MachineRangeIDFilterComboBox.SelectedValue)
             If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem)
 
-            .Grid.ControlPermissions.RuntimePermissionType = PermissionType.EABP
+            .Grid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
 
             Dim refreshData = Grid_DATA.CacheItem.Data
 
@@ -92,8 +92,8 @@ Public Class DataBinder
                 ' grid. Rows whose key no longer exists are counted in rowsNoLongerExists, so they
                 ' are subtracted.
                 If .Grid.ErrorData.Rows.Count > rowsNoLongerExists.Count Then
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.EV
-                Else : Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DA
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+                Else : Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                 End If
 
                 ' While failed rows are shown, adding rows is blocked. The grid is marked dirty so
@@ -101,7 +101,7 @@ Public Class DataBinder
                 .Grid.IsInsertable = False
                 .Grid.IsDirty = True
             Else
-                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DA
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                 .Grid.IsInsertable = True
                 .Grid.IsDirty = False
             End If
@@ -156,9 +156,9 @@ Public Class DataBinder
             WFSV.IsSuppressEvents = False
 
             If _cfg.DataBinder.Filters_IsValid Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.EABP
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DA
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
         End With
     End Sub

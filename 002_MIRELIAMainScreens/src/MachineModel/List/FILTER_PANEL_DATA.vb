@@ -11,7 +11,7 @@ Friend Module FILTER_PANEL_DATA
     Public Function IsValid(fields As Fields) As Boolean
         ' Only with full access to the range filter is cached data required; otherwise the panel
         ' is valid.
-        If (CType(fields.MachineRangeIDFilterComboBox, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.FullAccess) Then
+        If (CType(fields.MachineRangeIDFilterComboBox, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.Enabled) Then
             ' Unlike the grid check, a missing range item fails here.
             If (MachineRangeID_CACHEITEM Is Nothing) Then Return False
             If (Not Helpers.APSV.DataLayer.MachineRange.CacheExists(MachineRangeID_CACHEITEM.CacheItemID) Or Date.Compare(MachineRangeID_CACHEITEM.ExpiryDateTime, Date.Now) <= 0) Then

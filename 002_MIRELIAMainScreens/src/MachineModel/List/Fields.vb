@@ -23,7 +23,7 @@ Namespace MachineModel.List
 
     ''' <summary>
     ''' This class builds every control of the Machine Models list screen once, in its constructor.
-    ''' It exposes the shared screen parts through IFields.
+    ''' The configuration reaches the controls through Fields.
     ''' </summary>
     Public Class Fields
         Implements IFields
@@ -34,8 +34,7 @@ Namespace MachineModel.List
         Private ReadOnly _cfg As Configuration
 
         Public Sub New(configuration As Configuration)
-            ' Assigned before anything else in the constructor. The value is exposed through
-            ' IFields.AppScreenID.
+            ' Assigned before anything else in the constructor.
             AppScreenID = 479
 
             _cfg = configuration
@@ -95,9 +94,9 @@ Namespace MachineModel.List
 
             ' The filter labels take the same hide permission type as the filter controls further
             ' down.
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.hide
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.hide
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.hide
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             'Tabs:
 
@@ -133,56 +132,56 @@ Namespace MachineModel.List
             MachineRangeIDFilterComboBox = New ComboBoxes.ComboBox With {.Name = "MachineRangeIDFilterComboBox", .IsFilter = True, .Height = 23}
             ' IsFilter marks the control as a filter input. Each filter and its label get the hide
             ' permission type separately.
-            MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.hide
+            MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             MachineRangeIDFilterComboBox_Label = New Labels.Label With {.ForeColor = Color.White, .Caption = "Machine Range:"}
-            MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.hide
+            MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             DBSearchTextFilterTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "DBSearchTextFilterTextBox", .IsFilter = True, .Height = 23}
-            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.hide
+            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             DBSearchTextFilterTextBox_Label = New Labels.Label With {.ForeColor = Color.White, .Caption = "Search:"}
-            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.hide
+            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             IsActiveFilterCheckBox = New CheckBoxes.CheckBox With {.Name = "IsActiveFilterCheckBox", .IsFilter = True, .Height = 23}
-            IsActiveFilterCheckBox.ControlPermissions.DesignPermissionType = PermissionType.hide
+            IsActiveFilterCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             IsActiveFilterCheckBox_Label = New Labels.Label With {.ForeColor = Color.White, .Caption = "Active Only?:"}
-            IsActiveFilterCheckBox_Label.ControlPermissions.DesignPermissionType = PermissionType.hide
+            IsActiveFilterCheckBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             'Grid:
 
-            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' This is the only status column with a width (21) and a pinned position, fixed at the
             ' left edge.
-            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             ' This column has the same field that the grid is given as its key field below. It has
             ' no caption and ignores permissions, like the status columns above.
-            Grid_Columns.MachineModelID = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINEMODELID, ColumnType.Number, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.ignore, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.MachineModelID = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINEMODELID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The combo column takes its choices from the MachineRange id and name fields. It does
             ' not use MachineModel fields.
-            Grid_Columns.MachineRangeID = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINERANGEID, ColumnType.ComboBox, "Machine Range", Nothing, PinnedColumnPosition.None, PermissionType.hide, False, False, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Global.MIRELIA.Common.DAL.Silos.MachineRange.Fields.MACHINERANGEID, Global.MIRELIA.Common.DAL.Silos.MachineRange.Fields.MACHINERANGENAME, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.MachineModelNumber = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINEMODELNUMBER, ColumnType.Text, "Model Number", Nothing, PinnedColumnPosition.None, PermissionType.hide, False, False, False, False, 100, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.MachineRangeID = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINERANGEID, ColumnType.ComboBox, "Machine Range", Nothing, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Global.MIRELIA.Common.DAL.Silos.MachineRange.Fields.MACHINERANGEID, Global.MIRELIA.Common.DAL.Silos.MachineRange.Fields.MACHINERANGENAME, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.MachineModelNumber = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINEMODELNUMBER, ColumnType.Text, "Model Number", Nothing, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, 100, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' This is the only column that is centred. The 60 is its width.
-            Grid_Columns.IsActive = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.ISACTIVE, ColumnType.CheckBox, "Active?", 60, PinnedColumnPosition.None, PermissionType.hide, False, False, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.IsActive = New GridColumn(Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.ISACTIVE, ColumnType.CheckBox, "Active?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             ' This button and the delete button are pinned to the right, so they stay visible when
             ' the grid scrolls sideways.
-            Grid_Columns.EditMachineModel_MergeButton = New GridColumn("GRID_EDITMACHINEMODEL_MERGEBUTTON", ColumnType.Button, "Merge >>", 68, PinnedColumnPosition.Right, PermissionType.hide, True, True, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.EditMachineModel_MergeButton = New GridColumn("GRID_EDITMACHINEMODEL_MERGEBUTTON", ColumnType.Button, "Merge >>", 68, PinnedColumnPosition.Right, PermissionType.Enabled, True, True, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             ' The delete button is 22 wide and pinned to the right, next to the merge button.
-            Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 22, PinnedColumnPosition.Right, PermissionType.hide, False, True, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 22, PinnedColumnPosition.Right, PermissionType.Enabled, False, True, False, False, Nothing, Nothing, Nothing, "Machine Models", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             ' The grid gets the Grid_Columns type rather than column objects. Every shared column
             ' property is assigned above this line, so each one is already set when the grid is
             ' created. A column added to the structure also needs an assignment before this line.
             Grid = New Grids.Grid("Grid", GetType(Fields.Grid_Columns), Global.MIRELIA.Common.DAL.Silos.MachineModel.Fields.MACHINEMODELID,
-                                  PermissionType.hide,
+                                  PermissionType.Enabled,
                                   False,
                                   False,
                                   False,
@@ -233,32 +232,31 @@ Namespace MachineModel.List
 
         Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As Labels.Label
 
         'Filters:
-        Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As Buttons.Button
 
-        Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As Buttons.Button
 
-        Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As Labels.Label
 
-        Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Labels.Label
 
-        Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As Buttons.Button
 
-        Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As Buttons.Button
 
-        Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Labels.Label
 
         'Form Links:
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer?
 
         'TabStrip:
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 
         ''' <summary>
-        ''' The members below are not part of IFields. They are reachable only through Fields
-        ''' itself.
+        ''' The members below are specific to this screen.
         ''' </summary>
         Public Property GridTab As Tab
 

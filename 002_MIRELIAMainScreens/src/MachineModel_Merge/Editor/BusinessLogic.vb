@@ -87,12 +87,12 @@ Namespace MachineModel_Merge.Editor
 
 			Catch edex As ScreenDataException
 				' A ScreenDataException keeps its own error type and user message; any other
-				' exception is reported as UnexpectedCatchError. Either way the Finally block
+				' exception is reported as ScreenUnhandledException. Either way the Finally block
 				' closes the screen.
 				_cfg.SetAbortAndClose(edex.ErrorType, edex.Message, Nothing, edex.ParameterText, edex.UserErrorMessage, Nothing)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ExitCode.UnexpectedCatchError, Nothing, ex, Nothing, Nothing, Nothing)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -122,7 +122,7 @@ Namespace MachineModel_Merge.Editor
 						WFSV.IsSuppressEvents = False
 
 					Else
-						.NewMachineModelIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled
+						.NewMachineModelIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 
 					End If
 				End With
@@ -131,7 +131,7 @@ Namespace MachineModel_Merge.Editor
 				_cfg.SetAbortAndClose(edex.ErrorType, edex.Message, Nothing, edex.ParameterText, edex.UserErrorMessage, Nothing)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ExitCode.UnexpectedCatchError, Nothing, ex, Nothing, Nothing, Nothing)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -145,7 +145,7 @@ Namespace MachineModel_Merge.Editor
 					'This is so the save button can be enabled
 					_cfg.DataBinder.IsDirty = True
 
-					Main_RefreshControlPermissions(UserInteractionType.ControlChange)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -153,7 +153,7 @@ Namespace MachineModel_Merge.Editor
 				_cfg.SetAbortAndClose(edex.ErrorType, edex.Message, Nothing, edex.ParameterText, edex.UserErrorMessage, Nothing)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ExitCode.UnexpectedCatchError, Nothing, ex, Nothing, Nothing, Nothing)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -181,8 +181,8 @@ Namespace MachineModel_Merge.Editor
 				If Not isDirty = previousIsDirty Then
 					previousIsDirty = isDirty
 					If isDirty Then
-						permission = PermissionType.Disabled
-						defaultPermission = PermissionType.Reset
+						permission = PermissionType.ReadOnly
+						defaultPermission = PermissionType.Disabled
 					Else
 						permission = PermissionType.Enabled
 						defaultPermission = PermissionType.Enabled
@@ -190,7 +190,7 @@ Namespace MachineModel_Merge.Editor
 				End If
 
 				If Not isDirty OrElse Not isValid Then
-					.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Reset
+					.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 				Else
 					.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 				End If
@@ -232,7 +232,7 @@ Namespace MachineModel_Merge.Editor
 				_cfg.SetAbortAndClose(edex.ErrorType, edex.Message, Nothing, edex.ParameterText, edex.UserErrorMessage, Nothing)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ExitCode.UnexpectedCatchError, Nothing, ex, Nothing, Nothing, Nothing)
+				_cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)

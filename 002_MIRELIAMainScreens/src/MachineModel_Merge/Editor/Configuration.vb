@@ -108,7 +108,7 @@ Namespace MachineModel_Merge.Editor
 
 
 			Catch ex As Exception
-				Me.SetAbortAndClose(ExitCode.UnexpectedCatchError, Nothing, ex, Nothing, Nothing, Nothing)
+				Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
 			Finally
 				If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
@@ -165,7 +165,7 @@ Namespace MachineModel_Merge.Editor
 				End If
 
 				Me.IsContentShowing = True
-				_businessLogic.Main_RefreshControlPermissions(UserInteractionType.MultipleControlsChange)
+				_businessLogic.Main_RefreshControlPermissions(UserInteractionType.Both)
 
 				Me.Fields.HeaderPanelSubTitleLabel.Caption = Me.DataBinder.GetScreenSubTitle()
 
@@ -178,7 +178,7 @@ Namespace MachineModel_Merge.Editor
 				Me.SetAbortAndClose(edex.ErrorType, edex.Message, Nothing, edex.ParameterText, edex.UserErrorMessage, Nothing)
 
 			Catch ex As Exception
-				Me.SetAbortAndClose(ExitCode.UnexpectedCatchError, Nothing, ex, Nothing, Nothing, Nothing)
+				Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
 			Finally
 				If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)

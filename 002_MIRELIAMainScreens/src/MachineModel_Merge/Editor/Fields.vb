@@ -86,7 +86,7 @@ Namespace MachineModel_Merge.Editor
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As Label
         Public Property AppScreenID As Integer? = 1104 'MachineModel_MergeEditor
 
         Public Property MainSaveButton As Button

@@ -54,20 +54,19 @@ Public Class Fields : Implements IFields
 
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As Label
 
-    Public Property AppScreenID As Integer? = 478 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 478
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
-    Public Property GridTab As Tab Implements IFields.GridTab
-    Public Property GridSaveButton As Button Implements IFields.GridSaveButton
+    Public Property GridTab As Tab
+    Public Property GridSaveButton As Button
     ''' <summary>
-    ''' This has no Implements clause, so callers that hold only IFields cannot reach the cancel
-    ''' button.
+    ''' The grid's cancel button.
     ''' </summary>
     Public Property GridCancelButton As Button
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
 #End Region
 
@@ -104,28 +103,28 @@ Public Class Fields : Implements IFields
 
         ' These six columns are named with literal strings rather than silo field names, and they
         ' have no caption.
-        Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Textbox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Textbox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Textbox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Textbox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' This is the only one of the six pinned to the left.
-        Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Textbox, Nothing, 21, Telerik.WinControls.UI.PinnedColumnPosition.Left, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Textbox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, Telerik.WinControls.UI.PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' Grid below also receives MACHINERANGEID, so this column and that argument must name the
         ' same field.
-        Grid_Columns.MachineRangeID = New GridColumn(MachineRangeSilo.Fields.MACHINERANGEID, ColumnType.Numeric, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ' Name and Active use PermissionType.Read, while the six columns above use ReadWrite.
-        Grid_Columns.MachineRangeName = New GridColumn(MachineRangeSilo.Fields.MACHINERANGENAME, ColumnType.Textbox, "Machine Range", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Read, False, False, False, True, 100, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsActive = New GridColumn(MachineRangeSilo.Fields.ISACTIVE, ColumnType.Combobox, "Active?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MachineRangeID = New GridColumn(MachineRangeSilo.Fields.MACHINERANGEID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ' Name and Active use PermissionType.Enabled, while the six columns above use ReadWrite.
+        Grid_Columns.MachineRangeName = New GridColumn(MachineRangeSilo.Fields.MACHINERANGENAME, ColumnType.Text, "Machine Range", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, True, 100, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsActive = New GridColumn(MachineRangeSilo.Fields.ISACTIVE, ColumnType.ComboBox, "Active?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The merge and delete columns are pinned right, so they stay at the grid's right edge
         ' while the user scrolls sideways.
-        Grid_Columns.EditMachineRange_MergeButton = New GridColumn("GRID_EDITMACHINERANGE_MERGEBUTTON", ColumnType.Button, "Merge >>", 68, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Read, True, True, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 22, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Read, False, True, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.EditMachineRange_MergeButton = New GridColumn("GRID_EDITMACHINERANGE_MERGEBUTTON", ColumnType.Button, "Merge >>", 68, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Enabled, True, True, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 22, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Enabled, False, True, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The grid gets the Grid_Columns type, not a list of columns, so it sees whatever the
         ' shared properties hold. All of them are assigned above this line.
-        Grid = New Grid("Grid", GetType(Grid_Columns), MachineRangeSilo.Fields.MACHINERANGEID, PermissionType.Read, False, False, False, False, True, False, "Machine Ranges", True, Nothing, Nothing, Nothing, False, False)
+        Grid = New Grid("Grid", GetType(Grid_Columns), MachineRangeSilo.Fields.MACHINERANGEID, PermissionType.Enabled, False, False, False, False, True, False, "Machine Ranges", True, Nothing, Nothing, Nothing, False, False)
 
         ' Finalize layout
         Tabs = New TabStrip(New List(Of Tab)({GridTab}), "Grid")

@@ -89,7 +89,7 @@ Public Class Configuration
             ' it.
             SetAbortAndClose(ex.ErrorType, ex.Message,, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(MessageBoxHelper.MessageBoxIcon.ScreenMaintenance,, ex)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException,, ex)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -137,7 +137,7 @@ Public Class Configuration
             ' reload is skipped.
             IsContentShowing = True
 
-            _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Editor, Nothing)
+            _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing)
             Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
             _businessLogic.RefreshState()
             SelectInitialControl()
@@ -151,7 +151,7 @@ Public Class Configuration
             ' loaded.
             SetAbortAndClose(ex.ErrorType, ex.Message,, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(MessageBoxHelper.MessageBoxIcon.ScreenMaintenance,, ex)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException,, ex)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

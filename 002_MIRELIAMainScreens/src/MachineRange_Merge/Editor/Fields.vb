@@ -36,19 +36,19 @@ Public Class Fields
         MachineRangeNameTextBox.ControlPermissions.SecurityGroup = "Machine Ranges"
         ' The range being removed is always read-only, whatever the user's permissions; only the
         ' replacement combo can be edited.
-        MachineRangeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.AlwaysReadOnly
+        MachineRangeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         MachineRangeNameTextBox_Label = New Label() With {.Caption = "Range to be Deleted:"}
         MachineRangeNameTextBox_Label.ControlPermissions.SecurityGroup = "Machine Ranges"
         NewMachineRangeIDComboBox = New ComboBox() With {.Name = "NewMachineRangeIDComboBox", .Height = 23}
         NewMachineRangeIDComboBox.ControlPermissions.SecurityGroup = "Machine Ranges"
-        NewMachineRangeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        NewMachineRangeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         NewMachineRangeIDComboBox_Label = New Label() With {.Caption = "Replace with Range:"}
         NewMachineRangeIDComboBox_Label.ControlPermissions.SecurityGroup = "Machine Ranges"
     End Sub
 
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As Label
     Public Property AppScreenID As Integer? = 1103
     Public Property MainSaveButton As Button
     ''' <summary>

@@ -65,7 +65,7 @@ Namespace Part.Editor
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -90,7 +90,7 @@ Namespace Part.Editor
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -107,12 +107,12 @@ Namespace Part.Editor
             Try
                 With Me._cfg.Fields
                     Me._cfg.DataBinder.IsDirty = True
-                    Me.Main_RefreshControlPermissions(UserInteractionType.Edit)
+                    Me.Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -125,12 +125,12 @@ Namespace Part.Editor
             Try
                 With Me._cfg.Fields
                     Me._cfg.DataBinder.IsDirty = True
-                    Me.Main_RefreshControlPermissions(UserInteractionType.Edit)
+                    Me.Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -143,12 +143,12 @@ Namespace Part.Editor
             Try
                 With Me._cfg.Fields
                     Me._cfg.DataBinder.IsDirty = True
-                    Me.Main_RefreshControlPermissions(UserInteractionType.Edit)
+                    Me.Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -161,12 +161,12 @@ Namespace Part.Editor
             Try
                 With Me._cfg.Fields
                     Me._cfg.DataBinder.IsDirty = True
-                    Me.Main_RefreshControlPermissions(UserInteractionType.Edit)
+                    Me.Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -179,12 +179,12 @@ Namespace Part.Editor
             Try
                 With Me._cfg.Fields
                     Me._cfg.DataBinder.IsDirty = True
-                    Me.Main_RefreshControlPermissions(UserInteractionType.Edit)
+                    Me.Main_RefreshControlPermissions(UserInteractionType.Entry)
                 End With
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -220,7 +220,7 @@ Namespace Part.Editor
                 If isDirty <> _isDirty Then
                     _isDirty = isDirty
                     If isDirty Then
-                        validMainSaveButtonPermission = PermissionType.Visible
+                        validMainSaveButtonPermission = PermissionType.ReadOnly
                         invalidMainSaveButtonPermission = PermissionType.Disabled
                     Else
                         validMainSaveButtonPermission = PermissionType.Enabled
@@ -304,13 +304,13 @@ Namespace Part.Editor
                     .MainSaveButton.ControlPermissions.ResetState()
                     .MainDeleteButton.ControlPermissions.ResetState()
 
-                    ' Reset comes first so a Visible permission set for an earlier state does not
+                    ' Reset comes first so a ReadOnly permission set for an earlier state does not
                     ' linger after the order type changes. Apply must follow the override.
                     .PartCodeTextBox.ControlPermissions.ResetState()
-                    ' The part code box is set to Visible only in this state. Otherwise it keeps
+                    ' The part code box is set to ReadOnly only in this state. Otherwise it keeps
                     ' its reset permission.
                     If _currentState.OrderTypeID_AncillaryEquipment Then
-                        .PartCodeTextBox.ControlPermissions.StatePermissionType = PermissionType.Visible
+                        .PartCodeTextBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                     End If
                     .PartCodeTextBox.ControlPermissions.ApplyPermissionType()
 
@@ -321,7 +321,7 @@ Namespace Part.Editor
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Settings
 Imports MIRELIA.Common
 Imports MIRELIA.Common.Helpers
 Imports MIRELIA.Common.Structures
@@ -6,7 +6,7 @@ Imports MIRELIA.Common.Structures
 Namespace Part.Editor
 
     Public Class Configuration
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
         'Members
         Private _view As View
         Private _dataBinder As DataBinder
@@ -52,7 +52,7 @@ Namespace Part.Editor
         End Property
 
         'Methods
-        Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+        Public Overrides Sub Initialise(spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
             ' IsInitialised is set to False so the next Refresh reloads every control. The abort
             ' flag is cleared so an earlier failure does not carry over.
             Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
@@ -75,7 +75,7 @@ Namespace Part.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ErrorType.UnknownException, exception:=ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
             Finally
                 ' Runs after either catch, so any abort raised during construction is reported as
                 ' a critical screen error.
@@ -135,20 +135,20 @@ Namespace Part.Editor
                     _dataBinder.RefreshControls()
                 End If
                 IsContentShowing = True
-                _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshScreen)
+                _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
                 _businessLogic.RefreshState()
                 SelectInitialControl()
                 If APSV.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ErrorType.UnknownException, exception:=ex)
+                SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
         End Sub
 
-        Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+        Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
             Return _view.CreateScreen()
         End Function
 
@@ -172,8 +172,8 @@ Namespace Part.Editor
         Friend Sub SelectFirstControl()
             ' Starting from the form itself with wrap enabled selects the first tab-stop control.
             Screen.SelectNextControl(Screen, True, True, True, True)
-            If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
-                CType(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+            If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
+                CType(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
             End If
         End Sub
 

@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports MIRELIA.Common.DAL.Framework
 Imports MIRELIA.Common.Helpers
 Imports MIRELIA.Common.Structures

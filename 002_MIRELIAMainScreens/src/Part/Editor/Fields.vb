@@ -18,13 +18,13 @@ Public Class Fields
     ''' Unlike the other two header labels, this one is not created in the constructor, so it stays
     ''' Nothing until something assigns it.
     ''' </summary>
-    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-    Public Property [AppScreenID] As Integer? = 1025 Implements IFields.AppScreenID
+    Public Property [AppScreenID] As Integer? = 1025
 
-    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Both IDs start as Nothing, and nothing in this class sets them.
@@ -90,9 +90,9 @@ Public Class Fields
             .Name = "IsActiveCheckBox",
             .Height = 23}
         IsActiveCheckBox.ControlPermissions.SecurityGroup = "Parts"
-        ' Inputs get Write as their design permission type. Labels get only the group, with no
+        ' Inputs get Enabled as their design permission type. Labels get only the group, with no
         ' permission type.
-        IsActiveCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+        IsActiveCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         IsActiveCheckBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
             .Caption = "Active?:"}
@@ -105,7 +105,7 @@ Public Class Fields
             .Height = 23,
             .MaxLength = 50}
         PartCodeTextBox.ControlPermissions.SecurityGroup = "Parts"
-        PartCodeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+        PartCodeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         PartCodeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
             .Caption = "Part Code:"}
@@ -117,7 +117,7 @@ Public Class Fields
             .MaxLength = 500,
             .IsMultiLine = True}
         PartDetailsTextBox.ControlPermissions.SecurityGroup = "Parts"
-        PartDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+        PartDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         PartDetailsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
             .Caption = "Part Details:"}
@@ -131,7 +131,7 @@ Public Class Fields
             .Height = 23,
             .MaxLength = 100}
         PartNameTextBox.ControlPermissions.SecurityGroup = "Parts"
-        PartNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+        PartNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         ' The control is named PartNameTextBox but its caption reads "Part Description".
         PartNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
@@ -144,7 +144,7 @@ Public Class Fields
             .MaxLength = 500,
             .IsMultiLine = True}
         PartRemarksTextBox.ControlPermissions.SecurityGroup = "Parts"
-        PartRemarksTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+        PartRemarksTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         PartRemarksTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
             .Caption = "Remarks:"}
@@ -154,9 +154,9 @@ Public Class Fields
             .Name = "OrderTypeNameTextBox",
             .Height = 23}
         OrderTypeNameTextBox.ControlPermissions.SecurityGroup = "Parts"
-        ' Part type uses KeySearch rather than Write, and it is the only input here with that
+        ' Part type uses ReadOnly rather than Enabled, and it is the only input here with that
         ' permission type.
-        OrderTypeNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.KeySearch
+        OrderTypeNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
         OrderTypeNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
             .Caption = "Part Type:"}

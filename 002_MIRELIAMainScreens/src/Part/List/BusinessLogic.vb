@@ -213,7 +213,7 @@ Namespace Part.List
                 ' ReadRow permission and is neither a data action nor modal. Any other permission
                 ' makes the double-click do nothing.
                 If Fields.Grid_Columns.EditPartButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled OrElse
-                  (Fields.Grid_Columns.EditPartButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadRow AndAlso
+                  (Fields.Grid_Columns.EditPartButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly AndAlso
                    Fields.Grid_Columns.EditPartButton.IsDataAction = False AndAlso
                    Fields.Grid_Columns.EditPartButton.ControlPermissions.IsModal = False) Then
                     ' Routing through the button handler means double-click and button click
@@ -354,7 +354,7 @@ Namespace Part.List
                     If _cfg.DataBinder.Filters_IsValid Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Locked
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
 
 #Region "Execute Pre Logic"
@@ -401,7 +401,7 @@ Namespace Part.List
                     If _cfg.DataBinder.Filters_IsValid Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Locked
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
 
 #Region "Execute Pre Logic"
@@ -444,7 +444,7 @@ Namespace Part.List
                     If _cfg.DataBinder.Filters_IsValid Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Locked
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
 
 #Region "Execute Pre Logic"
@@ -488,7 +488,7 @@ Namespace Part.List
                     If _cfg.DataBinder.Filters_IsValid Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Locked
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
 
 #Region "Execute Pre Logic"
@@ -531,7 +531,7 @@ Namespace Part.List
                     If _cfg.DataBinder.Filters_IsValid Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Locked
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
 
 #Region "Execute Pre Logic"

@@ -77,10 +77,10 @@ Namespace Part.List
 
       Catch ex As Common.Structures.ScreenDataException
         ' A ScreenDataException carries its own error type and user message. Any other exception
-        ' aborts with code 10.
+        ' aborts as ScreenUnhandledException.
         SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(10, , ex)
+        SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
       Finally
         If IsAbortAndClose() Then MainForm.ScreenCriticalError(Me)
       End Try
@@ -166,7 +166,7 @@ Namespace Part.List
       Catch ex As Common.Structures.ScreenDataException
         SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(10, , ex)
+        SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
       Finally
         If IsAbortAndClose() Then MainForm.ScreenCriticalError(Me)
       End Try
@@ -220,7 +220,7 @@ Namespace Part.List
           ' The collapse button is hidden whenever the content panel is hidden.
           .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
         Else
-          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hidden
+          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
         End If
       End With
     End Sub

@@ -103,17 +103,17 @@ Namespace Part.List
           If .Grid.ErrorData.Rows.Count > rowErrors.Count Then
             ' The button column stays visible when at least one error row was placed in the grid.
             ' For example, 3 error rows with 1 missing leaves 2 shown.
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
           Else
             'Otherwise, when a user saves a record, then reloads the grid (when the displayed datarow(s) are successfully saved to the server, no warning message box should be displayed as whilst the user will see no rows in error, the grid_errorData is still assigned data after initial server save attempts)
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
           End If
 
           ' The grid is marked dirty whenever error rows were merged, even if none of them could
           ' be placed.
           .Grid.IsDirty = True
         Else
-          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
           .Grid.IsDirty = False
         End If
 
@@ -177,7 +177,7 @@ Namespace Part.List
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
         Else
           ' The filter button is hidden while the filters are invalid.
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hidden
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
         End If
       End With
     End Sub

@@ -17,7 +17,7 @@ Namespace Part.List
 
             'get the permissions first
 
-            If fields.OrderTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly Then
+            If fields.OrderTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                 'below we now check if the cache is valid
                 'check to see if we have a cache item
                 If OrderTypeID_CACHEITEM Is Nothing Then Return False
@@ -34,7 +34,7 @@ Namespace Part.List
 
             ' This check is reached only if the order type check passed, so a failed order type
             ' check leaves the machine range item untouched.
-            If fields.MachineRangeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly Then
+            If fields.MachineRangeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                 'below we now check if the cache is valid
                 'check to see if we have a cache item
                 If MachineRangeID_CACHEITEM Is Nothing Then Return False

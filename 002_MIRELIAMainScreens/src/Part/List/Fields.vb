@@ -103,9 +103,9 @@ Namespace Part.List
                 .ForeColor = Color.FromArgb(255, 247, 91)
             }
 
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Update
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Update
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Update
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             '- Tabs
             GridTab = New Tab With {
@@ -135,13 +135,13 @@ Namespace Part.List
             }
             ' Filter inputs all set IsFilter and a height of 23, and the filter panel buttons use
             ' 29. Keep new filters to the same pair so they line up.
-            OrderTypeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            OrderTypeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             OrderTypeIDFilterComboBox_Label = New Label With {
                 .ForeColor = Color.White,
                 .Caption = "Part Type:"
             }
-            OrderTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Update
+            OrderTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             ClientIDFilterSelector = New NonMaskedTextBox With {
                 .Name = "ClientIDFilterSelector",
@@ -151,13 +151,13 @@ Namespace Part.List
             ' The client selector and its label are the only filter controls set to Read; every
             ' other filter and filter label uses Update. The selector button gets no permission
             ' setting at all.
-            ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.Read
+            ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
             ClientIDFilterSelector_Label = New Label With {
                 .ForeColor = Color.White,
                 .Caption = "Client:"
             }
-            ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.Read
+            ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
             ClientIDFilterSelector_Button = New Button With {
                 .Caption = ">>"
@@ -168,113 +168,113 @@ Namespace Part.List
                 .IsFilter = True,
                 .Height = 23
                 }
-            MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             MachineRangeIDFilterComboBox_Label = New Label With {
                 .ForeColor = Color.White,
                 .Caption = "Machine Range:"
             }
-            MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Update
+            MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             DBSearchTextFilterTextBox = New NonMaskedTextBox With {
                 .Name = "DBSearchTextFilterTextBox",
                 .IsFilter = True,
                 .Height = 23
                 }
-            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             DBSearchTextFilterTextBox_Label = New Label With {
                 .ForeColor = Color.White,
                 .Caption = "Search:"
             }
-            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Update
+            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             IsActiveFilterCheckBox = New CheckBox With {
                     .Name = "IsActiveFilterCheckBox",
                     .IsFilter = True,
                     .Height = 23
                 }
-            IsActiveFilterCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            IsActiveFilterCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             IsActiveFilterCheckBox_Label = New Label With {
                     .ForeColor = Color.White,
                     .Caption = "Active Only?:"
                 }
-            IsActiveFilterCheckBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Update
+            IsActiveFilterCheckBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             '- Standard Main Grid
             '-- Standard hidden staff columns for processing above the grid
-            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                          False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                          ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' These standard columns are all hidden text columns with no caption. Their names are
             ' plain literals rather than data fields, so no column from the parts data fills them.
-            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                             False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                             ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                            False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                            ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                            False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                            ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' This is the only standard hidden column given a width (21) and pinned left. Its
             ' place is therefore fixed with the left-pinned columns if it is ever shown.
-            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.TextBoxColumn, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden,
+            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden,
                                                              False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                              ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                            False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                            ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             '-- Machine columns
-            Grid_Columns.ClientID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.CLIENTID, ColumnType.SmallIntegerBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.ClientID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.CLIENTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                    False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                    ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The ID columns are hidden small integer boxes. They carry the row keys that the
             ' filters match on without showing them.
-            Grid_Columns.MachineRangeID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.MACHINERANGEID, ColumnType.SmallIntegerBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.MachineRangeID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.MACHINERANGEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                          False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                          ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderTypeID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.ORDERTYPEID, ColumnType.SmallIntegerBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.OrderTypeID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.ORDERTYPEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                       False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                       ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The grid constructor below also names PARTID, so this column and that argument must
             ' refer to the same field. Renaming one without the other splits the grid from its key
             ' column.
-            Grid_Columns.PartID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTID, ColumnType.SmallIntegerBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
+            Grid_Columns.PartID = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden,
                                                  False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                  ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.PartName = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTNAME, ColumnType.TextBoxColumn, "Part Description", Nothing, PinnedColumnPosition.Left, PermissionType.Read,
+            Grid_Columns.PartName = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTNAME, ColumnType.Text, "Part Description", Nothing, PinnedColumnPosition.Left, PermissionType.ReadOnly,
                                                    False, False, False, False, 100, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                    ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             ' Pinned left next to PartName, so the 5 wide separator stays beside the description
             ' while the other columns scroll.
-            Grid_Columns.PostSeparator29091 = New GridColumn("PostSeparator29091", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.Left, PermissionType.Read,
+            Grid_Columns.PostSeparator29091 = New GridColumn("PostSeparator29091", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.Left, PermissionType.ReadOnly,
                                                              False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing,
                                                              ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.PartCode = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTCODE, ColumnType.TextBoxColumn, "Part Code", Nothing, PinnedColumnPosition.None, PermissionType.Read,
+            Grid_Columns.PartCode = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTCODE, ColumnType.Text, "Part Code", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                    False, False, False, False, 50, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                    ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderTypeName = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.ORDERTYPENAME, ColumnType.TextBoxColumn, "Part Type", Nothing, PinnedColumnPosition.None, PermissionType.Read,
+            Grid_Columns.OrderTypeName = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.ORDERTYPENAME, ColumnType.Text, "Part Type", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                         False, False, False, False, 30, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.ShortPartDetails = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.SHORTPARTDETAILS, ColumnType.TextBoxColumn, "Part Details", Nothing, PinnedColumnPosition.None, PermissionType.Read,
+            Grid_Columns.ShortPartDetails = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.SHORTPARTDETAILS, ColumnType.Text, "Part Details", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                            False, False, False, False, 103, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                            ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.ShortPartRemarks = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.SHORTPARTREMARKS, ColumnType.TextBoxColumn, "Remarks", Nothing, PinnedColumnPosition.None, PermissionType.Read,
+            Grid_Columns.ShortPartRemarks = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.SHORTPARTREMARKS, ColumnType.Text, "Remarks", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                            False, False, False, False, 103, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                            ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' Centred with a fixed width of 60 so the check box sits in the middle of a narrow
             ' column. The other descriptive columns are left aligned.
-            Grid_Columns.IsActive = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.ISACTIVE, ColumnType.CheckBoxColumn, "Active?", 60, PinnedColumnPosition.None, PermissionType.Read,
+            Grid_Columns.IsActive = New GridColumn(MIRELIA.Common.DAL.Silos.Part_List.Fields.ISACTIVE, ColumnType.CheckBox, "Active?", 60, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                    False, False, False, False, Nothing, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                    ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The name is a literal, not a data field, so no stored value sits behind this column.
             ' It is pinned right, needs Update, and is 29 wide to match the height of the action
             ' buttons.
-            Grid_Columns.EditPartButton = New GridColumn("GRID_EDITPARTBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Update,
+            Grid_Columns.EditPartButton = New GridColumn("GRID_EDITPARTBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled,
                                                          True, False, False, False, Nothing, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                          ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
@@ -284,7 +284,7 @@ Namespace Part.List
             Grid = New CloudStreet.WinForms.Controls.Grids.Grid("Grid",
                              GetType(Grid_Columns),
                              MIRELIA.Common.DAL.Silos.Part_List.Fields.PARTID,
-                             PermissionType.Update,
+                             PermissionType.Enabled,
                              False, False, False,
                              False, True, False,
                              "Parts", False, Nothing,
@@ -304,23 +304,23 @@ Namespace Part.List
         '- Header
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As Label
 
         '- Filters Bar
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
 
         '- First the main stuff
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property AppScreenID As Integer?
+        Public Property Tabs As TabStrip
 
         '- Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
+        Public Property GridTab As Tab
 
         '- Grid actions
         Public Property AddPartButton As Button
@@ -328,8 +328,7 @@ Namespace Part.List
         '- Filters
         Public Property OrderTypeIDFilterComboBox As ComboBox
         ''' <summary>
-        ''' From the Add Part button down to the grid, members are not declared on IFields. Code
-        ''' that holds this screen only as IFields cannot reach them.
+        ''' From the Add Part button down to the grid, members are specific to this screen.
         ''' </summary>
         Public Property OrderTypeIDFilterComboBox_Label As Label
         Public Property ClientIDFilterSelector As NonMaskedTextBox

@@ -2,7 +2,7 @@ Namespace Part.List
     Public Class SpawnParameters
         Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
         Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-        Public Property HasVisibleFilterSpawnCallValue As Boolean
+        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
         ''' <summary>
         ''' Both flags start False and stay so unless a caller sets them.
         ''' </summary>

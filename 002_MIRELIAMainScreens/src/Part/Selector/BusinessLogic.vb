@@ -41,7 +41,7 @@ Public Class BusinessLogic
     Catch dex As ScreenDataException
       _cfg.SetAbortAndClose(dex.ErrorType, dex.Message, , dex.ParameterText, dex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypeEnum.GeneralError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -66,7 +66,7 @@ Public Class BusinessLogic
     Catch dex As ScreenDataException
       _cfg.SetAbortAndClose(dex.ErrorType, dex.Message, , dex.ParameterText, dex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypeEnum.GeneralError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -112,7 +112,7 @@ Public Class BusinessLogic
   ''' </summary>
   Friend Sub Grid_RowDoubleClick(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
     With _cfg.Fields
-      If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.Allowed OrElse
+      If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
          (Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
          Fields.Grid_Columns.SelectButton.IsDataAction = False AndAlso
          Fields.Grid_Columns.SelectButton.ControlPermissions.IsModal = False) Then

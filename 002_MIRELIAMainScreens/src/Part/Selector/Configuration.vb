@@ -51,7 +51,7 @@ Public Class Configuration
     Catch sdx As ScreenDataException
       SetAbortAndClose(sdx.ErrorType, sdx.Message, , sdx.ParameterText, sdx.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ErrorTypeEnum.GeneralError, , ex)
+      SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me)
@@ -177,7 +177,7 @@ Public Class Configuration
     Catch dex As ScreenDataException
       SetAbortAndClose(dex.ErrorType, dex.Message, , dex.ParameterText, dex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ErrorTypeEnum.GeneralError, , ex)
+      SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me)

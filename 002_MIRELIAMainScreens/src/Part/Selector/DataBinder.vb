@@ -34,7 +34,7 @@ Public Class DataBinder
         Not _cfg.IsDisplayOnLoad Then
         .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
       Else
-        .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Allowed
+        .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         If .PartID IsNot Nothing OrElse
            .SearchTextBox.Value IsNot Nothing OrElse
            Not _cfg.IsInitialised OrElse
@@ -108,7 +108,7 @@ Public Class DataBinder
     Catch dex As ScreenDataException
       _cfg.SetAbortAndClose(dex.ErrorType, dex.Message, , dex.ParameterText, dex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypeEnum.GeneralError, , ex)
+      _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)

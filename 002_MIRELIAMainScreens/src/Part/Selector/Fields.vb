@@ -53,22 +53,22 @@ Public Class Fields
         'Facility Tab Controls
         SearchTextBox_Label = New Label With {
             .Caption = "Search:"}
-        SearchTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyAccess
+        SearchTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         SearchTextBox = New NonMaskedTextBox With {
             .Name = "SearchTextBox"}
         ' This is the same group string used by the captioned grid columns, the select button and
         ' the grid itself. Keep all of them matching if the group is renamed.
         SearchTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
-        SearchTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyAccess
+        SearchTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         'Grid Columns
         Grid_Columns.IsActive = New GridColumn(
             Part_Search.Fields.ISACTIVE,
-            ColumnType.CheckBoxColumn,
+            ColumnType.CheckBox,
             Nothing,
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.WriteAccess,
+            PermissionType.Hidden,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             Nothing,
@@ -81,11 +81,11 @@ Public Class Fields
         ' The columns from PartCode on pass both.
         Grid_Columns.MachineModelID = New GridColumn(
             Part_Search.Fields.MACHINEMODELID,
-            ColumnType.LongListColumn,
+            ColumnType.Text,
             Nothing,
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.WriteAccess,
+            PermissionType.Hidden,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             Nothing,
@@ -96,11 +96,11 @@ Public Class Fields
 
         Grid_Columns.OrderTypeID = New GridColumn(
             Part_Search.Fields.ORDERTYPEID,
-            ColumnType.LongListColumn,
+            ColumnType.Text,
             Nothing,
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.WriteAccess,
+            PermissionType.Hidden,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             Nothing,
@@ -113,11 +113,11 @@ Public Class Fields
         ' below. Change both together.
         Grid_Columns.PartID = New GridColumn(
             Part_Search.Fields.PARTID,
-            ColumnType.LongListColumn,
+            ColumnType.Text,
             Nothing,
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.WriteAccess,
+            PermissionType.Hidden,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             Nothing,
@@ -128,11 +128,11 @@ Public Class Fields
 
         Grid_Columns.PartNameAndCode = New GridColumn(
             Part_Search.Fields.PARTNAMEANDCODE,
-            ColumnType.TextBoxColumn,
+            ColumnType.Text,
             Nothing,
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.WriteAccess,
+            PermissionType.Hidden,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             Nothing,
@@ -145,11 +145,11 @@ Public Class Fields
         ' pinned Right. Every other column is unpinned.
         Grid_Columns.PartCode = New GridColumn(
             Part_Search.Fields.PARTCODE,
-            ColumnType.TextBoxColumn,
+            ColumnType.Text,
             "Part Code",
             Nothing,
             PinnedColumnPosition.Left,
-            PermissionType.FullAccess,
+            PermissionType.ReadOnly,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             "Universal Full Access",
@@ -162,11 +162,11 @@ Public Class Fields
         ' SelectButton's.
         Grid_Columns.PostSeparator100787 = New GridColumn(
             "PostSeparator100787",
-            ColumnType.PostSeparator,
+            ColumnType.Separator,
             Nothing,
             5,
             PinnedColumnPosition.Left,
-            PermissionType.FullAccess,
+            PermissionType.ReadOnly,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             Nothing,
@@ -177,11 +177,11 @@ Public Class Fields
 
         Grid_Columns.PartName = New GridColumn(
             Part_Search.Fields.PARTNAME,
-            ColumnType.TextBoxColumn,
+            ColumnType.Text,
             "Part Description",
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.FullAccess,
+            PermissionType.ReadOnly,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             "Universal Full Access",
@@ -192,11 +192,11 @@ Public Class Fields
 
         Grid_Columns.ShortPartDetails = New GridColumn(
             Part_Search.Fields.SHORTPARTDETAILS,
-            ColumnType.TextBoxColumn,
+            ColumnType.Text,
             "Part Details",
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.FullAccess,
+            PermissionType.ReadOnly,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             "Universal Full Access",
@@ -207,11 +207,11 @@ Public Class Fields
 
         Grid_Columns.ShortPartRemarks = New GridColumn(
             Part_Search.Fields.SHORTPARTREMARKS,
-            ColumnType.TextBoxColumn,
+            ColumnType.Text,
             "Remarks",
             Nothing,
             PinnedColumnPosition.None,
-            PermissionType.FullAccess,
+            PermissionType.ReadOnly,
             False, False, False, False,
             Nothing, Nothing, Nothing,
             "Universal Full Access",
@@ -224,11 +224,11 @@ Public Class Fields
         ' also the only one with ReadOnlyAccess.
         Grid_Columns.SelectButton = New GridColumn(
             "GRID_SELECTBUTTON",
-            ColumnType.SelectButtonColumn,
+            ColumnType.Button,
             "Select",
             55,
             PinnedColumnPosition.Right,
-            PermissionType.ReadOnlyAccess,
+            PermissionType.Enabled,
             True, False, False, False,
             Nothing, Nothing, Nothing,
             "Universal Full Access",
@@ -242,7 +242,7 @@ Public Class Fields
             "Grid",
             GetType(Grid_Columns),
             Part_Search.Fields.PARTID, 'Primary Key(s)
-            PermissionType.ReadOnlyAccess,
+            PermissionType.Enabled,
             False, False, False, False, True, False,
             "Universal Full Access",
             False,
@@ -261,28 +261,28 @@ Public Class Fields
 
 #Region "General Footer Controls"
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
 
-    Public Property MainClearButton As Button Implements IFields.MainClearButton
+    Public Property MainClearButton As Button
 
-    Public Property HasFiltersChanged As Boolean Implements IFields.HasFiltersChanged
+    Public Property HasFiltersChanged As Boolean
 
 #End Region
 
 #Region "Facility Tab Controls"
 
-    Public Property SearchTextBox_Label As Label Implements IFields.SearchTextBox_Label
+    Public Property SearchTextBox_Label As Label
 
-    Public Property SearchTextBox As NonMaskedTextBox Implements IFields.SearchTextBox
+    Public Property SearchTextBox As NonMaskedTextBox
 
 #End Region
 
     ''' <summary>
     ''' Integer? keeps an unset value (Nothing) distinct from a PartID of 0.
     ''' </summary>
-    Public Property PartID As Integer? = Nothing Implements IFields.PartID
+    Public Property PartID As Integer? = Nothing
 
-    Public Property PartNameAndCode As String = Nothing Implements IFields.PartNameAndCode
+    Public Property PartNameAndCode As String = Nothing
 
 #Region "Filter"
 
@@ -298,7 +298,7 @@ Public Class Fields
 
 #End Region
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
     ''' <summary>
     ''' The members are Shared. Each new Fields instance therefore overwrites the same column
@@ -333,7 +333,7 @@ Public Class Fields
     ''' <summary>
     ''' The constructor never assigns this, so it stays Nothing until a caller sets it.
     ''' </summary>
-    Public Property Grid_Label As Label Implements IFields.Grid_Label
+    Public Property Grid_Label As Label
 
 End Class
 End Namespace

@@ -8,9 +8,9 @@ Public Class SpawnParameters
     ''' The setters below only ever set this to True and never reset it. Once any filter or key
     ''' receives a value, it stays True for the life of the object.
     ''' </summary>
-    Public Property HasSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 #End Region
 

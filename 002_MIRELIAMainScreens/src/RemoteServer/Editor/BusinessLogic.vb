@@ -63,12 +63,12 @@ Public Class BusinessLogic
         Catch f As ScreenDataException
 
             ' A ScreenDataException passes its own error type and user message. Any other
-            ' exception is reported as UrgentAttention.
+            ' exception is reported as ScreenUnhandledException.
             _cfg.SetAbortAndClose(CInt(f.ErrorType), f.Message, Nothing, f.ParameterText, f.UserErrorMessage)
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -100,7 +100,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -126,7 +126,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -152,7 +152,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -181,7 +181,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -207,7 +207,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -233,7 +233,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -259,7 +259,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -285,7 +285,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -315,7 +315,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -341,7 +341,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -367,7 +367,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 
@@ -401,8 +401,8 @@ Public Class BusinessLogic
                 dirty = currentDirty
 
                 If currentDirty Then
-                    declareClean = PermissionType.Disabled
-                    declareDirty = PermissionType.Hidden
+                    declareClean = PermissionType.ReadOnly
+                    declareDirty = PermissionType.Disabled
                 Else
                     declareClean = PermissionType.Enabled
                     declareDirty = PermissionType.Enabled
@@ -412,7 +412,7 @@ Public Class BusinessLogic
 
             ' Save is enabled only when there are unsaved changes and every required field has a
             ' value. Otherwise it is hidden, not just disabled.
-            If currentDirty AndAlso newValid Then .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
+            If currentDirty AndAlso newValid Then .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 
             'New requirement: Cancel to be always visible and enabled
 
@@ -477,8 +477,8 @@ Public Class BusinessLogic
 
                 ' Admin name and server type are fixed once the record exists. They can be set
                 ' only while creating it.
-                If _currentState.Edit Then .AdminNameTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
-                If _currentState.Edit Then .ServerTypeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+                If _currentState.Edit Then .AdminNameTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                If _currentState.Edit Then .ServerTypeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
                 .AdminNameTextBox.ControlPermissions.ApplyPermissionType()
                 .ServerTypeIDComboBox.ControlPermissions.ApplyPermissionType()
@@ -492,7 +492,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CloudStreet.Common.Classes.MessageBoxType.UrgentAttention, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
 
         Finally
 

@@ -159,7 +159,7 @@ Namespace SalesOrder.Details
 						If (.Fields.Tabs.SelectedTab = "Main") Then _cfg.Fields.MainSaveButton.Select()
 						If (.Fields.Tabs.SelectedTab = "Machine") Then _cfg.Fields.MachineSaveButton.Select()
 					ElseIf (e.Alt = True) And (e.KeyCode = Keys.S) Then     'Saves the record - just like you clicked Save
-						If (.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Allow) AndAlso (.Fields.Tabs.SelectedTab = "Main") Then
+						If (.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) AndAlso (.Fields.Tabs.SelectedTab = "Main") Then
 							' Selecting the button first moves focus off the field being edited
 							' before the save runs.
 							.Fields.MainSaveButton.Select()
@@ -168,7 +168,7 @@ Namespace SalesOrder.Details
 							' be the only one.
 							.BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
 						End If
-						If (.Fields.MachineSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Allow) AndAlso (.Fields.Tabs.SelectedTab = "Machine") Then
+						If (.Fields.MachineSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) AndAlso (.Fields.Tabs.SelectedTab = "Machine") Then
 							.Fields.MachineSaveButton.Select()
 							.BusinessLogic.MachineSaveButton_Click(Nothing, Nothing)
 						End If
@@ -176,13 +176,13 @@ Namespace SalesOrder.Details
 						If (.Fields.Tabs.SelectedTab = "Main") Then _cfg.Fields.MainCancelButton.Select()
 						If (.Fields.Tabs.SelectedTab = "Machine") Then _cfg.Fields.MachineCancelButton.Select()
 					ElseIf (e.Alt = True) And (e.KeyCode = Keys.C) Then     'Cancels the record - just like you clicked Cancel
-						If (.Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Allow) AndAlso (.Fields.Tabs.SelectedTab = "Main") Then
+						If (.Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) AndAlso (.Fields.Tabs.SelectedTab = "Main") Then
 							.Fields.MainCancelButton.Select()
 							' Both tabs use the same CancelButton_Click, which decides by
 							' SalesOrderID whether to close the screen or refresh it.
 							.BusinessLogic.CancelButton_Click(Nothing, Nothing)
 						End If
-						If (.Fields.MachineCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Allow) AndAlso (.Fields.Tabs.SelectedTab = "Machine") Then
+						If (.Fields.MachineCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) AndAlso (.Fields.Tabs.SelectedTab = "Machine") Then
 							.Fields.MachineCancelButton.Select()
 							.BusinessLogic.CancelButton_Click(Nothing, Nothing)
 						End If
@@ -219,7 +219,7 @@ Namespace SalesOrder.Details
 			' the cached grid data is invalid. Otherwise the cached rows are kept.
 			If (_cfg.IsInitialised = False) OrElse (_cfg.Fields.SalesOrderLineGrid.IsDirty = True) OrElse (SalesOrderLineGrid_DATA.IsValid() = False) Then
 				_cfg.DataBinder.Refresh_SalesOrderLineGrid()
-				_cfg.Fields.SalesOrderLineGrid.ControlPermissions.DependencyPermissionType = PermissionType.Allow
+				_cfg.Fields.SalesOrderLineGrid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 			End If
 
 		End Sub
@@ -238,8 +238,8 @@ Namespace SalesOrder.Details
 					Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.ResetState()
 
 					' Lines cannot be edited once the order is Confirmed or Installed.
-					If (screenState.OrderStatusID_Confirmed = True) Then Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.StatePermissionType = PermissionType.Hide
-					If (screenState.OrderStatusID_Installed = True) Then Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.StatePermissionType = PermissionType.Hide
+					If (screenState.OrderStatusID_Confirmed = True) Then Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
+					If (screenState.OrderStatusID_Installed = True) Then Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
 					Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.ApplyPermissionType()
 
 				End With
@@ -278,8 +278,8 @@ Namespace SalesOrder.Details
 			With _cfg.Fields
 				' A double-click opens a line only when the edit button is allowed, or when it is
 				' view-only, not a data action and not modal. A hidden button blocks it.
-				If (Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Allow) OrElse
-				   (Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.View AndAlso
+				If (Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled) OrElse
+				   (Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
 				    Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.IsDataAction = False AndAlso Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.IsModal() = False) Then
 					SalesOrderLineGrid_ButtonClick(sender, "SALESORDERLINEGRID_EDITSALESORDERLINEBUTTON", row)
 				End If
@@ -320,7 +320,7 @@ Namespace SalesOrder.Details
 
 					If .ClientID IsNot Nothing Then
 
-						.RequestedByContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
+						.RequestedByContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
 						' The second argument tells the lookup whether the order is unsaved. A
 						' failed lookup aborts and closes the screen.
@@ -336,7 +336,7 @@ Namespace SalesOrder.Details
 					Else
 						' Without a client there is no contact list, so the combo becomes
 						' read-only.
-						.RequestedByContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.View
+						.RequestedByContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 					End If
 
 				End With
@@ -359,7 +359,7 @@ Namespace SalesOrder.Details
 
 					If .SalesOrderID IsNot Nothing Then
 
-						.SaleTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
+						.SaleTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
 						' A failed lookup throws. The Catch below then aborts and closes the
 						' screen.
@@ -372,7 +372,7 @@ Namespace SalesOrder.Details
 					Else
 						' An order that has not been saved yet has no sale type list, so the combo
 						' becomes read-only.
-						.SaleTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.View
+						.SaleTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 					End If
 
 				End With
@@ -394,7 +394,7 @@ Namespace SalesOrder.Details
 					' Every Main field change marks the screen dirty and re-evaluates the Main
 					' Save and Cancel buttons and the modal lock.
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -412,7 +412,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -430,7 +430,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -448,7 +448,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -466,7 +466,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -489,7 +489,7 @@ Namespace SalesOrder.Details
 					If (Not _cfg.Fields.IsServiceExchangeCheckBox.IsChecked) Then _cfg.Fields.ScheduledExchangeReturnDateDatePicker.Value = Nothing
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 					' RefreshState then locks those two date pickers through the
 					' IsNotServiceExchange rule.
 					RefreshState()
@@ -510,7 +510,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -528,7 +528,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -546,7 +546,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -564,7 +564,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -582,7 +582,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -600,7 +600,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Main_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -620,7 +620,7 @@ Namespace SalesOrder.Details
 					_cfg.DataBinder.IsDirty = True
 					' Machine tab fields refresh the Machine permissions instead of the Main ones,
 					' so the Machine Save and Cancel buttons follow these edits.
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -638,7 +638,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -656,7 +656,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -674,7 +674,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -692,7 +692,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -710,7 +710,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -728,7 +728,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -750,7 +750,7 @@ Namespace SalesOrder.Details
 
 					If .MachineRangeIDComboBox.SelectedValue IsNot Nothing Then
 
-						.MachineModelIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
+						.MachineModelIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
 
 						' Models are filtered by the selected range. The second argument says
 						' whether the order is unsaved.
@@ -764,13 +764,13 @@ Namespace SalesOrder.Details
 					Else
 						' With no range there are no models to choose from, so the model combo
 						' becomes read-only.
-						.MachineModelIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.View
+						.MachineModelIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 					End If
 
 					' This also marks the screen dirty, because clearing the model is itself a
 					' change.
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -788,7 +788,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -806,7 +806,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -824,7 +824,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -842,7 +842,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -860,7 +860,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -878,7 +878,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -896,7 +896,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -914,7 +914,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -932,7 +932,7 @@ Namespace SalesOrder.Details
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -952,7 +952,7 @@ Namespace SalesOrder.Details
 					_cfg.DataBinder.IsDirty = True
 					' The sale type is part of the Machine details, so a change refreshes the
 					' Machine permissions.
-					Machine_RefreshControlPermissions(UserInteractionType.RecordChanged)
+					Machine_RefreshControlPermissions(UserInteractionType.Entry)
 
 				End With
 
@@ -1055,11 +1055,11 @@ Namespace SalesOrder.Details
 					Dim SetNonActiveWindowsAccessType As PermissionType
 					Dim SetScreenButtonsAccessType As PermissionType
 					If CurrentIsDirty = True Then
-						SetNonActiveWindowsAccessType = PermissionType.View
-						SetScreenButtonsAccessType = PermissionType.Hide
+						SetNonActiveWindowsAccessType = PermissionType.ReadOnly
+						SetScreenButtonsAccessType = PermissionType.Disabled
 					Else
-						SetNonActiveWindowsAccessType = PermissionType.Allow
-						SetScreenButtonsAccessType = PermissionType.Allow
+						SetNonActiveWindowsAccessType = PermissionType.Enabled
+						SetScreenButtonsAccessType = PermissionType.Enabled
 					End If
 
 					App.MainForm.SetNonActiveWindows(SetNonActiveWindowsAccessType)
@@ -1080,10 +1080,10 @@ Namespace SalesOrder.Details
 				End If
 
 				'Now consider the Save Button [Main]
-				If (CurrentIsDirty = True) AndAlso (CurrentIsValid = True) Then .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Allow Else .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Hide
+				If (CurrentIsDirty = True) AndAlso (CurrentIsValid = True) Then .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 
 				'Finally the Cancel Button [Main]
-				If (CurrentIsDirty = True) OrElse (.SalesOrderID Is Nothing) Then .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Allow Else .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Hide
+				If (CurrentIsDirty = True) OrElse (.SalesOrderID Is Nothing) Then .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 
 			End With
 
@@ -1116,11 +1116,11 @@ Namespace SalesOrder.Details
 					Dim SetNonActiveWindowsAccessType As PermissionType
 					Dim SetScreenButtonsAccessType As PermissionType
 					If CurrentIsDirty = True Then
-						SetNonActiveWindowsAccessType = PermissionType.View
-						SetScreenButtonsAccessType = PermissionType.Hide
+						SetNonActiveWindowsAccessType = PermissionType.ReadOnly
+						SetScreenButtonsAccessType = PermissionType.Disabled
 					Else
-						SetNonActiveWindowsAccessType = PermissionType.Allow
-						SetScreenButtonsAccessType = PermissionType.Allow
+						SetNonActiveWindowsAccessType = PermissionType.Enabled
+						SetScreenButtonsAccessType = PermissionType.Enabled
 					End If
 
 					App.MainForm.SetNonActiveWindows(SetNonActiveWindowsAccessType)
@@ -1142,10 +1142,10 @@ Namespace SalesOrder.Details
 				End If
 
 				'Now consider the Save Button [Machine]
-				If (CurrentIsDirty = True) AndAlso (CurrentIsValid = True) Then .MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Allow Else .MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Hide
+				If (CurrentIsDirty = True) AndAlso (CurrentIsValid = True) Then .MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .MachineSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 
 				'Finally the Cancel Button [Machine]
-				If (CurrentIsDirty = True) OrElse (.SalesOrderID Is Nothing) Then .MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Allow Else .MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Hide
+				If (CurrentIsDirty = True) OrElse (.SalesOrderID Is Nothing) Then .MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .MachineCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 
 			End With
 
@@ -1292,145 +1292,145 @@ Namespace SalesOrder.Details
 					' Each rule only sets View or Hide, and Allow comes from the reset above. The
 					' order of rules within one control therefore does not matter; any matching
 					' rule locks the control.
-					If _currentState.OrderStatusID_Cancelled Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
+					If _currentState.OrderStatusID_Cancelled Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 					' When the order is not a service exchange, both exchange return dates become
 					' read-only. The checkbox handler clears their values first.
-					If _currentState.IsNotServiceExchange Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .CustomerOrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .DeliveryTotalTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .DeliveryTotalTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .DeliveryTotalTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .InvoicingInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .InvoicingInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .InvoicingInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .IsServiceExchangeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .IsServiceExchangeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .IsServiceExchangeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .OrderDateTimeDateTimePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .OrderDateTimeDateTimePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .OrderDateTimeDateTimePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
+					If _currentState.IsNotServiceExchange Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .ActualExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .CustomerOrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .DeliveryTotalTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .DeliveryTotalTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .DeliveryTotalTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .InvoicingInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .InvoicingInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .InvoicingInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .IsServiceExchangeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .IsServiceExchangeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .IsServiceExchangeCheckBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .OrderDateTimeDateTimePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .OrderDateTimeDateTimePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .OrderDateTimeDateTimePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 					' The order number is locked for Open orders, for Cancelled and Installed
 					' ones, and always for machine-type orders.
-					If _currentState.Open Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderTypeID_Machine Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .RequestedByContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .RequestedByContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .RequestedByContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .ScheduledDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .ScheduledDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .ScheduledDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.IsNotServiceExchange Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Cancelled Then .SpecialInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .SpecialInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .SpecialInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .DefaultEngineerUIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .DefaultEngineerUIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .DeliveryOptionIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .DeliveryOptionIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .InstallationPackTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .InstallationPackTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .InstallationPackSentDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .InstallationPackSentDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MachineControlSystemIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MachineControlSystemIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MachineCustomerPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MachineCustomerPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MachineDiscountPercentTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MachineDiscountPercentTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MachineModelIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MachineModelIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MachineRangeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MachineRangeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MachineSupplierPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MachineSupplierPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .MazakPOTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .MazakPOTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .SaleTypeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .SaleTypeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .SerialNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .SerialNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .SpecificationDetailsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .SpecificationDetailsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
+					If _currentState.Open Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderTypeID_Machine Then .OrderNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .RequestedByContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .RequestedByContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .RequestedByContactIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .ScheduledDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .ScheduledDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .ScheduledDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.IsNotServiceExchange Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .ScheduledExchangeReturnDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Cancelled Then .SpecialInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .SpecialInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .SpecialInstructionsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .DefaultEngineerUIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .DefaultEngineerUIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .DeliveryOptionIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .DeliveryOptionIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .InstallationPackTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .InstallationPackTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .InstallationPackSentDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .InstallationPackSentDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MachineControlSystemIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MachineControlSystemIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MachineCustomerPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MachineCustomerPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MachineDiscountPercentTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MachineDiscountPercentTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MachineModelIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MachineModelIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MachineRangeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MachineRangeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MachineSupplierPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MachineSupplierPriceTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .MazakPOTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .MazakPOTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .SaleTypeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .SaleTypeIDComboBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .SerialNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .SerialNoTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .SpecificationDetailsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .SpecificationDetailsTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 					' The supplier selector and its button are locked only on Confirm, not on
 					' Install. The edit-supplier button, by contrast, is hidden for both statuses.
-					If _currentState.OrderStatusID_Confirmed Then .SupplierIDSelector.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .SupplierIDSelector_Button.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .WarrantyEndDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .WarrantyEndDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .WarrantyPeriodTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .WarrantyPeriodTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Confirmed Then .WarrantyStartDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.OrderStatusID_Installed Then .WarrantyStartDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.View
-					If _currentState.Add Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderStatusID_Confirmed Then .SupplierIDSelector.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .SupplierIDSelector_Button.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .WarrantyEndDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .WarrantyEndDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .WarrantyPeriodTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .WarrantyPeriodTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Confirmed Then .WarrantyStartDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.OrderStatusID_Installed Then .WarrantyStartDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+					If _currentState.Add Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					' If the selected tab has just been hidden, the screen moves to the default
 					' tab so it is not left showing a hidden tab.
 					If _currentState.Add AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.Add AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.Add Then .SalesOrderLineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.Add AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.Add Then .SalesOrderLineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					If _currentState.Add AndAlso .Tabs.SelectedTab = .SalesOrderLineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.OrderStatusID_Cancelled Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderStatusID_Cancelled Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					If _currentState.OrderStatusID_Cancelled AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.OrderStatusID_Cancelled AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Cancelled Then .SalesOrderLineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderStatusID_Cancelled AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Cancelled Then .SalesOrderLineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					If _currentState.OrderStatusID_Cancelled AndAlso .Tabs.SelectedTab = .SalesOrderLineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.OrderTypeID_AncillaryEquipment Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderTypeID_AncillaryEquipment Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					If _currentState.OrderTypeID_AncillaryEquipment AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.OrderTypeID_AncillaryEquipment AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderTypeID_AncillaryEquipment AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					' Machine orders hide the items tab, while spare part and ancillary orders
 					' hide the Machine tab. Each order type sees only the tab that holds its
 					' details.
-					If _currentState.OrderTypeID_Machine Then .SalesOrderLineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderTypeID_Machine Then .SalesOrderLineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					If _currentState.OrderTypeID_Machine AndAlso .Tabs.SelectedTab = .SalesOrderLineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.OrderTypeID_SparePart Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderTypeID_SparePart Then .MachineTab.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					If _currentState.OrderTypeID_SparePart AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .Tabs.SelectDefaultTab()
-					If _currentState.OrderTypeID_SparePart AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.Add Then .AddSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.Add Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Cancelled Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Confirmed Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderTypeID_SparePart AndAlso .Tabs.SelectedTab = .MachineTab.Name Then .MachineSaveButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.Add Then .AddSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.Add Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Cancelled Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Confirmed Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					' Confirm is also hidden for statuses 3 and 4 and for every status that
 					' OrderStatusIsOpenOrRequest covers. So for a saved order that passes the item
 					' and machine checks, the button stays visible only at status 5 (Confirmed).
 					' For example, status 1 gives OrderStatusIsOpenOrRequest True, and the button
 					' is hidden.
-					If _currentState.OrderStatusID_Installed Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.Add Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.NoLineItem Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.NoMachineID Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Cancelled Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Installed Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusIsOpenOrRequest Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.Add Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.NoLineItem Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.NoMachineID Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Cancelled Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Confirmed Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderStatusID_Installed Then .CancelSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.Add Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.NoLineItem Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.NoMachineID Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Cancelled Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Installed Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusIsOpenOrRequest Then .ConfirmSalesOrderButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.Add Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.NoLineItem Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.NoMachineID Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Cancelled Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Confirmed Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					' Requisition and Quotation are hidden for machine and ancillary orders. They
 					' remain only for spare part orders that are saved, not Cancelled or
 					' Confirmed, and have items.
-					If _currentState.OrderTypeID_AncillaryEquipment Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderTypeID_Machine Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.Add Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.NoLineItem Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.NoMachineID Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Cancelled Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Confirmed Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderTypeID_AncillaryEquipment Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderTypeID_Machine Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Confirmed Then .Machine_EditSupplierButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Installed Then .Machine_EditSupplierButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Confirmed Then .SalesOrderLine_AddSalesOrderLineButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
-					If _currentState.OrderStatusID_Installed Then .SalesOrderLine_AddSalesOrderLineButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
+					If _currentState.OrderTypeID_AncillaryEquipment Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderTypeID_Machine Then .IssueRequisitionButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.Add Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.NoLineItem Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.NoMachineID Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Cancelled Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Confirmed Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderTypeID_AncillaryEquipment Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderTypeID_Machine Then .IssueQuotationButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Confirmed Then .Machine_EditSupplierButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Installed Then .Machine_EditSupplierButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Confirmed Then .SalesOrderLine_AddSalesOrderLineButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+					If _currentState.OrderStatusID_Installed Then .SalesOrderLine_AddSalesOrderLineButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 					' Nothing takes effect on screen until ApplyPermissionType runs. A control
 					' added to the rules above needs a matching reset and apply line.
 					.ActualDeliveryDateDatePicker.ControlPermissions.ApplyPermissionType()
@@ -1503,7 +1503,7 @@ Namespace SalesOrder.Details
 
 				' The permission is checked again because the keyboard shortcut calls this handler
 				' directly.
-				If (.MainSaveButton.ControlPermissions.CurrentPermissionType() <> PermissionType.Allow) Then Return
+				If (.MainSaveButton.ControlPermissions.CurrentPermissionType() <> PermissionType.Enabled) Then Return
 
 				'Pre-save validation - if it's not valid do not continue
 				If (_cfg.DataBinder.Main_PreSave() = False) Then Return
@@ -1534,7 +1534,7 @@ Namespace SalesOrder.Details
 			With _cfg.Fields
 
 				' The permission is checked again because Alt+S calls this handler directly.
-				If (.MachineSaveButton.ControlPermissions.CurrentPermissionType() <> PermissionType.Allow) Then Return
+				If (.MachineSaveButton.ControlPermissions.CurrentPermissionType() <> PermissionType.Enabled) Then Return
 
 				'Pre-save validation - if it's not valid do not continue
 				If (_cfg.DataBinder.Machine_PreSave() = False) Then Return
@@ -1564,7 +1564,7 @@ Namespace SalesOrder.Details
 					' The dirty flag is cleared and the permissions are refreshed before closing,
 					' so the modal lock on the other windows and menus is released.
 					_cfg.DataBinder.IsDirty = False
-					Main_RefreshControlPermissions(UserInteractionType.Cancel)
+					Main_RefreshControlPermissions(UserInteractionType.Both)
 					App.MainForm.CloseScreen(_cfg)
 				Else
 

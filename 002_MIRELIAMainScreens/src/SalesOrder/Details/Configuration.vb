@@ -187,9 +187,9 @@ Public Class Configuration
 
         Catch ex As Exception
 
-            ' Any other exception is reported as OtherException, with the exception object passed
+            ' Any other exception is reported as ScreenUnhandledException, with the exception object passed
             ' on.
-            SetAbortAndClose(Constants.ErrorTypes.OtherException, , ex)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 
         Finally
 
@@ -432,8 +432,8 @@ Public Class Configuration
             ' Only the selected tab's permissions or grids are refreshed here. The tab names are
             ' matched as strings and must equal the tab ids used by Fields.Tabs.
             Select Case Fields.Tabs.SelectedTab
-                Case "Main" : _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Initial, Nothing)
-                Case "Machine" : _businessLogic.Machine_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Initial, Nothing)
+                Case "Main" : _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
+                Case "Machine" : _businessLogic.Machine_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
                 Case "SalesOrderLine" : If IsContentShowing Then _businessLogic.RefreshGrids_SalesOrderLineTab(Nothing, Nothing)
             End Select
 
@@ -465,9 +465,9 @@ Public Class Configuration
             ' A ScreenDataException keeps its own error type, parameter text and user message.
             SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            ' Any other exception is reported as OtherException, with the exception object passed
+            ' Any other exception is reported as ScreenUnhandledException, with the exception object passed
             ' on.
-            SetAbortAndClose(Constants.ErrorTypes.OtherException, , ex)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
 
             ' On abort, IsDirty is cleared first so that no later save attempt sees pending
@@ -482,7 +482,7 @@ Public Class Configuration
                 '===============================================================================
                 '=  Make sure controls are disabled to prevent further actions
                 '===============================================================================
-                BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Initial, Nothing)
+                BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
 
                 MainForm.ScreenCriticalError(Me)
 

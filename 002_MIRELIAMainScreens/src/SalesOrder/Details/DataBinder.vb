@@ -237,7 +237,7 @@ Public Class DataBinder
       ' The contact list depends on the client. Without a ClientID the list is not loaded and the
       ' combo is made read-only.
       If .ClientID IsNot Nothing Then
-        .RequestedByContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Runtime
+        .RequestedByContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         SCREENDATA.RequestedByContactIDComboBox_CACHEITEM = MIRELIA.Common.Helpers.APSV.DataLayer.Contact_SimpleList.Get(.ClientID, (.SalesOrderID Is Nothing), Nothing)
         If Not SCREENDATA.RequestedByContactIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.RequestedByContactIDComboBox_CACHEITEM)
         .RequestedByContactIDComboBox.Initialize(SCREENDATA.RequestedByContactIDComboBox_CACHEITEM.Data, DAL.Silos.Contact_SimpleList.Fields.CONTACTID, DAL.Silos.Contact_SimpleList.Fields.CONTACTSHORTNAME)
@@ -250,7 +250,7 @@ Public Class DataBinder
       ' The model list is filtered by the range selected above. The range must be selected first,
       ' or the models stay unloaded and the combo read-only.
       If .MachineRangeIDComboBox.SelectedValue IsNot Nothing Then
-        .MachineModelIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Runtime
+        .MachineModelIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         SCREENDATA.MachineModelIDComboBox_CACHEITEM = MIRELIA.Common.Helpers.APSV.DataLayer.MachineModel.Get(Nothing, (.SalesOrderID Is Nothing), Nothing, .MachineRangeIDComboBox.SelectedValue)
         If Not SCREENDATA.MachineModelIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.MachineModelIDComboBox_CACHEITEM)
         .MachineModelIDComboBox.Initialize(SCREENDATA.MachineModelIDComboBox_CACHEITEM.Data, DAL.Silos.MachineModel.Fields.MACHINEMODELID, DAL.Silos.MachineModel.Fields.MACHINEMODELNUMBER)
@@ -262,7 +262,7 @@ Public Class DataBinder
 
       ' Sale types are loaded per order, so a new order has no list and the combo is read-only.
       If .SalesOrderID IsNot Nothing Then
-        .SaleTypeIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Runtime
+        .SaleTypeIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         SCREENDATA.SaleTypeIDComboBox_CACHEITEM = MIRELIA.Common.Helpers.APSV.DataLayer.SaleType_BySalesOrder.Get(.SalesOrderID)
         If Not SCREENDATA.SaleTypeIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.SaleTypeIDComboBox_CACHEITEM)
         .SaleTypeIDComboBox.Initialize(SCREENDATA.SaleTypeIDComboBox_CACHEITEM.Data, DAL.Silos.SaleType_BySalesOrder.Fields.SALETYPEID, DAL.Silos.SaleType_BySalesOrder.Fields.SALETYPENAME)
@@ -321,7 +321,7 @@ Public Class DataBinder
 
         SalesOrderLineGrid_DATA.CacheItem = MIRELIA.Common.Helpers.APSV.DataLayer.SalesOrderLine_GridList.Get(.SalesOrderID)
         If Not SalesOrderLineGrid_DATA.CacheItem.Success Then Throw New Common.Structures.ScreenDataException(SalesOrderLineGrid_DATA.CacheItem)
-        .SalesOrderLineGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Runtime
+        .SalesOrderLineGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Dim gridData As Data.DataTable = SalesOrderLineGrid_DATA.CacheItem.Data
         With gridData
 
@@ -368,13 +368,13 @@ Public Class DataBinder
             If _cfg.Fields.SalesOrderLineGrid.ErrorData.Rows.Count > listNoDataRow.Count Then
               Fields.SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             Else
-              Fields.SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+              Fields.SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
             ' Restored rows are still unsaved, so the grid stays dirty. A plain reload leaves it
             ' clean.
             _cfg.Fields.SalesOrderLineGrid.IsDirty = True
           Else
-            Fields.SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+            Fields.SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             _cfg.Fields.SalesOrderLineGrid.IsDirty = False
           End If
           ' Error data is consumed once. The next refresh shows only server data.
@@ -385,10 +385,10 @@ Public Class DataBinder
           _cfg.Fields.SalesOrderLineGrid.RefreshGrid(gridData, Nothing)
         End With 'SalesOrderLineGrid_DATA.CacheItem.Data
 
-        .SalesOrderLineGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Runtime
+        .SalesOrderLineGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
       Else
-        .SalesOrderLineGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+        .SalesOrderLineGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
       End If
 
       ' Applies the permission types set above for both the new-order and existing-order paths.
@@ -492,7 +492,7 @@ Public Class DataBinder
       Else
         ' Only failures that are not validation failures are logged. The user sees the message in
         ' both cases.
-        If procResult.IsNotValidation Then Call LogScreenProcResultError(procResult)
+        If procResult.IsNotValidation Then Call MainForm.LogScreenProcResultError(procResult)
 
         CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(procResult.UserErrorMessage)
       End If
@@ -536,7 +536,7 @@ Public Class DataBinder
       If procResult.Success Then
         Me.IsDirty = False
       Else
-        If procResult.IsNotValidation Then Call LogScreenProcResultError(procResult)
+        If procResult.IsNotValidation Then Call MainForm.LogScreenProcResultError(procResult)
 
         CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(procResult.UserErrorMessage)
       End If

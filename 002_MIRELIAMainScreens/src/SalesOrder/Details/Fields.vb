@@ -22,9 +22,9 @@ Namespace SalesOrder.Details
     ''' The title is fixed as "Order Details". The subtitle below it has no caption here, so its
     ''' text must be set elsewhere.
     ''' </summary>
-    Property HeaderPanelTitleLabel As New Labels.Label With {.Font = Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = Color.White, .Caption = "Order Details"}
+    Property HeaderPanelTitleLabel As New Labels.Label With {.Font = Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = Color.White, .Caption = "Order Details"} Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
-    Property HeaderPanelSubTitleLabel As New Labels.Label With {.Font = Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = Color.Yellow}
+    Property HeaderPanelSubTitleLabel As New Labels.Label With {.Font = Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = Color.Yellow} Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
     ''' <summary>
     ''' The caption is built once, when Fields is constructed, from the user current at that moment.
@@ -559,161 +559,161 @@ Namespace SalesOrder.Details
       SalesOrderLine_AddSalesOrderLineButton.ControlPermissions.SecurityGroup = "Sales"
 
       ActualDeliveryDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      ActualDeliveryDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      ActualDeliveryDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       ActualDeliveryDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       ActualExchangeReturnDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      ActualExchangeReturnDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      ActualExchangeReturnDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       ActualExchangeReturnDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       ClientNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       ' Two design permissions are in use. Disabled goes to the client name, order status and
       ' order type names, the goods, discount, profit, supplier price and order totals, the
       ' installation date and the supplier selector. ReadOnly goes to the remaining inputs. Keep a
       ' new field consistent with the fields of its kind.
-      ClientNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      ClientNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       CustomerOrderNoTextBox.ControlPermissions.SecurityGroup = "Sales"
-      CustomerOrderNoTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      CustomerOrderNoTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       CustomerOrderNoTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       DeliveryTotalTextBox.ControlPermissions.SecurityGroup = "Sales"
-      DeliveryTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      DeliveryTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       DeliveryTotalTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       DiscountPercentTextBox.ControlPermissions.SecurityGroup = "Sales"
-      DiscountPercentTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      DiscountPercentTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       DiscountPercentTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       GoodsTotalTextBox.ControlPermissions.SecurityGroup = "Sales"
-      GoodsTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      GoodsTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       GoodsTotalTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       InvoicingInstructionsTextBox.ControlPermissions.SecurityGroup = "Sales"
-      InvoicingInstructionsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      InvoicingInstructionsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       InvoicingInstructionsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       IsServiceExchangeCheckBox.ControlPermissions.SecurityGroup = "Sales"
-      IsServiceExchangeCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      IsServiceExchangeCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       IsServiceExchangeCheckBox_Label.ControlPermissions.SecurityGroup = "Sales"
       OrderDateTimeDateTimePicker.ControlPermissions.SecurityGroup = "Sales"
-      OrderDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      OrderDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       OrderDateTimeDateTimePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       OrderNoTextBox.ControlPermissions.SecurityGroup = "Sales"
-      OrderNoTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      OrderNoTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       OrderNoTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       OrderStatusNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      OrderStatusNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      OrderStatusNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       OrderStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       OrderTotalTextBox.ControlPermissions.SecurityGroup = "Sales"
-      OrderTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      OrderTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       OrderTotalTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       OrderTypeNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      OrderTypeNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      OrderTypeNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       OrderTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       ProfitTotalTextBox.ControlPermissions.SecurityGroup = "Sales"
-      ProfitTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      ProfitTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       ProfitTotalTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       ScheduledDeliveryDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      ScheduledDeliveryDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      ScheduledDeliveryDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       ScheduledDeliveryDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       ScheduledExchangeReturnDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      ScheduledExchangeReturnDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      ScheduledExchangeReturnDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       ScheduledExchangeReturnDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       SpecialInstructionsTextBox.ControlPermissions.SecurityGroup = "Sales"
-      SpecialInstructionsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      SpecialInstructionsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       SpecialInstructionsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       SupplierPriceTotalTextBox.ControlPermissions.SecurityGroup = "Sales"
-      SupplierPriceTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      SupplierPriceTotalTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       SupplierPriceTotalTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       RequestedByContactIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      RequestedByContactIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      RequestedByContactIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       RequestedByContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       DefaultEngineerUIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      DefaultEngineerUIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      DefaultEngineerUIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       DefaultEngineerUIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       DeliveryOptionIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      DeliveryOptionIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      DeliveryOptionIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       DeliveryOptionIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       InstallationDateTextBox.ControlPermissions.SecurityGroup = "Sales"
-      InstallationDateTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      InstallationDateTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       InstallationDateTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       InstallationPackTextBox.ControlPermissions.SecurityGroup = "Sales"
-      InstallationPackTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      InstallationPackTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       InstallationPackTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       InstallationPackSentDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      InstallationPackSentDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      InstallationPackSentDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       InstallationPackSentDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       MachineControlSystemIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      MachineControlSystemIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MachineControlSystemIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MachineControlSystemIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       MachineCustomerPriceTextBox.ControlPermissions.SecurityGroup = "Sales"
-      MachineCustomerPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MachineCustomerPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MachineCustomerPriceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       MachineDiscountPercentTextBox.ControlPermissions.SecurityGroup = "Sales"
-      MachineDiscountPercentTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MachineDiscountPercentTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MachineDiscountPercentTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       MachineRangeIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      MachineRangeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MachineRangeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MachineRangeIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       MachineSupplierPriceTextBox.ControlPermissions.SecurityGroup = "Sales"
-      MachineSupplierPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MachineSupplierPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MachineSupplierPriceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       MazakPOTextBox.ControlPermissions.SecurityGroup = "Sales"
-      MazakPOTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MazakPOTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MazakPOTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       SerialNoTextBox.ControlPermissions.SecurityGroup = "Sales"
-      SerialNoTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      SerialNoTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       SerialNoTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       SpecificationDetailsTextBox.ControlPermissions.SecurityGroup = "Sales"
-      SpecificationDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      SpecificationDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       SpecificationDetailsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       SupplierIDSelector_Button.ControlPermissions.SecurityGroup = "Sales"
       SupplierIDSelector.ControlPermissions.SecurityGroup = "Sales"
-      SupplierIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+      SupplierIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       SupplierIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
       WarrantyEndDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      WarrantyEndDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      WarrantyEndDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       WarrantyEndDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       WarrantyPeriodTextBox.ControlPermissions.SecurityGroup = "Sales"
-      WarrantyPeriodTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      WarrantyPeriodTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       WarrantyPeriodTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       WarrantyStartDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
-      WarrantyStartDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      WarrantyStartDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       WarrantyStartDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       MachineModelIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      MachineModelIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      MachineModelIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       MachineModelIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       SaleTypeIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-      SaleTypeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+      SaleTypeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       SaleTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
       ' The six COLUMN_* bookkeeping columns are always Invisible String columns with no caption
       ' or security group. They sit in the structure next to the data columns and go through the
       ' same type, so keep their names unchanged.
       SalesOrderLineGrid_Columns.COLUMN_ISVALID = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        "COLUMN_ISVALID", CloudStreet.WinForms.Controls.Grids.ColumnType.String, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        "COLUMN_ISVALID", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.COLUMN_HASCHANGED = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        "COLUMN_HASCHANGED", CloudStreet.WinForms.Controls.Grids.ColumnType.String, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        "COLUMN_HASCHANGED", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.COLUMN_ISDELETED = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        "COLUMN_ISDELETED", CloudStreet.WinForms.Controls.Grids.ColumnType.String, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        "COLUMN_ISDELETED", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.COLUMN_ERRORFLAG = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        "COLUMN_ERRORFLAG", CloudStreet.WinForms.Controls.Grids.ColumnType.String, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        "COLUMN_ERRORFLAG", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ' The error button column is the only bookkeeping column with a width (21) and a pin (left).
       ' It is still Invisible.
       SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        "COLUMN_ERRORBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.String, Nothing, 21,
-        Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        "COLUMN_ERRORBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, 21,
+        Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.COLUMN_ERRORTEXT = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        "COLUMN_ERRORTEXT", CloudStreet.WinForms.Controls.Grids.ColumnType.String, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        "COLUMN_ERRORTEXT", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
@@ -722,30 +722,30 @@ Namespace SalesOrder.Details
       ' Decimal and Invisible.
       SalesOrderLineGrid_Columns.SalesOrderID = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SalesOrderID, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.SalesOrderLineID = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SalesOrderLineID, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, Nothing, Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Invisible, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ' The visible data columns are Disabled and carry the "Sales" group. Here 254 is the value
       ' given in that argument position, and the same position holds 153 and 100 for the next
       ' columns.
       SalesOrderLineGrid_Columns.MachineFullName = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.MachineFullName, CloudStreet.WinForms.Controls.Grids.ColumnType.String, "Machine", Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.MachineFullName, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Machine", Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         254, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.PartNameAndCode = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.PartNameAndCode, CloudStreet.WinForms.Controls.Grids.ColumnType.String, "Part", Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.PartNameAndCode, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Part", Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         153, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       SalesOrderLineGrid_Columns.SupplierName = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SupplierName, CloudStreet.WinForms.Controls.Grids.ColumnType.String, "Supplier", Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SupplierName, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Supplier", Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         100, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ' Quantity, CustomerLinePrice and SupplierLinePrice carry a Sum summary. The unit price
@@ -754,35 +754,35 @@ Namespace SalesOrder.Details
       ' to only 15.00.
       SalesOrderLineGrid_Columns.Quantity = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.Quantity, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, "Qty", 60,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         Nothing, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.Sum, "n0", False, Nothing,
         ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
       ' The vbCrLf in the caption gives a two-line column header, so the 90-wide column holds a
       ' longer title.
       SalesOrderLineGrid_Columns.CustomerUnitPrice = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.CustomerUnitPrice, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, "Customer" + vbCrLf + "Unit Price", 90,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         Nothing, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
       SalesOrderLineGrid_Columns.CustomerLinePrice = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.CustomerLinePrice, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, "Customer" + vbCrLf + "Line Price", 90,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         Nothing, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.Sum, "c2", False, Nothing,
         ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
       SalesOrderLineGrid_Columns.SupplierUnitPrice = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SupplierUnitPrice, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, "Supplier" + vbCrLf + "Unit Price", 90,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         Nothing, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
       SalesOrderLineGrid_Columns.SupplierLinePrice = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SupplierLinePrice, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, "Supplier" + vbCrLf + "Line Price", 90,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         Nothing, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.Sum, "c2", False, Nothing,
         ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
 
       SalesOrderLineGrid_Columns.DeliveryOptionName = New CloudStreet.WinForms.Controls.Grids.GridColumn(
-        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.DeliveryOptionName, CloudStreet.WinForms.Controls.Grids.ColumnType.String, "Delivery Option", Nothing,
-        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Disabled, False, False, False, False,
+        MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.DeliveryOptionName, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Delivery Option", Nothing,
+        Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False,
         100, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
@@ -791,7 +791,7 @@ Namespace SalesOrder.Details
       ' Unlike the data columns, it is ReadOnly rather than Disabled.
       SalesOrderLineGrid_Columns.EditSalesOrderLineButton = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         "SALESORDERLINEGRID_EDITSALESORDERLINEBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.Button, ">>", 29,
-        Telerik.WinControls.UI.PinnedColumnPosition.Right, CloudStreet.WinForms.Security.PermissionType.ReadOnly, True, False, False, False,
+        Telerik.WinControls.UI.PinnedColumnPosition.Right, CloudStreet.WinForms.Security.PermissionType.Enabled, True, False, False, False,
         Nothing, Nothing, Nothing, "Sales", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
@@ -799,7 +799,7 @@ Namespace SalesOrder.Details
       ' SalesOrderLineGrid_Columns assignments above therefore come first. Rows are keyed by
       ' SalesOrderLineID, which matches the hidden SalesOrderLineID column.
       SalesOrderLineGrid = New CloudStreet.WinForms.Controls.Grids.Grid("SalesOrderLineGrid", GetType(SalesOrderLineGrid_Columns), Common.DAL.Silos.SalesOrderLine_GridList.Fields.SalesOrderLineID,
-        CloudStreet.WinForms.Security.PermissionType.ReadOnly,
+        CloudStreet.WinForms.Security.PermissionType.Enabled,
         False,
         False,
         False,

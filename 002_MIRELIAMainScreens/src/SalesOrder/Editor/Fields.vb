@@ -1,13 +1,13 @@
-Imports RalnoRo
-Imports RalnoRo.WinForms.Controls
+Imports CloudStreet
+Imports CloudStreet.WinForms.Controls
 
 Namespace SalesOrder.Editor
 ''' <summary>
-''' Holds the sales order editor's controls and the nullable entity values exposed through IFields.
+''' Holds the sales order editor's controls and the nullable entity values.
 ''' The constructor builds every header, button and field control except the user info label.
 ''' </summary>
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
 #Region "Constructor"
 
@@ -58,12 +58,12 @@ Public Class Fields
         ' them together.
         ClientIDSelector = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.IsRequired = True, .Name = "ClientIDSelector"}
         ClientIDSelector.ControlPermissions.SecurityGroup = "Sales"
-        ClientIDSelector.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Hidden
+        ClientIDSelector.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.ReadOnly
         ClientIDSelector_Label = New WinForms.Controls.Labels.Label With {.Caption = "Client: *"}
         ClientIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
         OrderTypeIDComboBox = New WinForms.Controls.ComboBoxes.ComboBox With {.Name = "OrderTypeIDComboBox", .IsRequired = True, .Height = 23}
         OrderTypeIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-        OrderTypeIDComboBox.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.ReadOnly
+        OrderTypeIDComboBox.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Enabled
         OrderTypeIDComboBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Order Type: *"}
         OrderTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
     End Sub
@@ -74,15 +74,15 @@ Public Class Fields
 
     Public Property HeaderPanelTitleLabel As Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 1019 Implements WinForms.Interfaces.IFields.AppScreenID
+    Public Property HeaderPanelUserInfoLabel As Labels.Label
+    Public Property AppScreenID As Integer? = 1019
 
 #End Region
 
 #Region " Save & Cancel Button "
 
-    Public Property MainSaveButton As Buttons.Button Implements WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As Buttons.Button Implements WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainSaveButton As Buttons.Button
+    Public Property MainCancelButton As Buttons.Button
 
 #End Region
 
@@ -92,46 +92,46 @@ Public Class Fields
     ''' Nullable types keep "not set" apart from a real zero, False or empty value. Every entity
     ''' value starts unset.
     ''' </summary>
-    Public Property ActualDeliveryDate As Date? = Nothing Implements WinForms.Interfaces.IFields.ActualDeliveryDate
-    Public Property ActualExchangeReturnDate As Date? = Nothing Implements WinForms.Interfaces.IFields.ActualExchangeReturnDate
-    Public Property CancelledByUID As Integer? = Nothing Implements WinForms.Interfaces.IFields.CancelledByUID
-    Public Property CancelledDateTime As Date? = Nothing Implements WinForms.Interfaces.IFields.CancelledDateTime
-    Public Property ConfirmedByUID As Integer? = Nothing Implements WinForms.Interfaces.IFields.ConfirmedByUID
-    Public Property ConfirmedDateTime As Date? = Nothing Implements WinForms.Interfaces.IFields.ConfirmedDateTime
-    Public Property CustomerOrderNo As String = Nothing Implements WinForms.Interfaces.IFields.CustomerOrderNo
-    Public Property DeliveryTotal As Decimal? = Nothing Implements WinForms.Interfaces.IFields.DeliveryTotal
-    Public Property DiscountPercent As Decimal? = Nothing Implements WinForms.Interfaces.IFields.DiscountPercent
-    Public Property GoodsTotal As Decimal? = Nothing Implements WinForms.Interfaces.IFields.GoodsTotal
-    Public Property InvoicingInstructions As String = Nothing Implements WinForms.Interfaces.IFields.InvoicingInstructions
-    Public Property IsServiceExchange As Boolean? = Nothing Implements WinForms.Interfaces.IFields.IsServiceExchange
-    Public Property LegacyOrderNumber As String = Nothing Implements WinForms.Interfaces.IFields.LegacyOrderNumber
-    Public Property OrderDateTime As Date? = Nothing Implements WinForms.Interfaces.IFields.OrderDateTime
-    Public Property OrderNo As String = Nothing Implements WinForms.Interfaces.IFields.OrderNo
-    Public Property OrderTotal As Decimal? = Nothing Implements WinForms.Interfaces.IFields.OrderTotal
-    Public Property ProfitTotal As Decimal? = Nothing Implements WinForms.Interfaces.IFields.ProfitTotal
-    Public Property QuotedByUID As Integer? = Nothing Implements WinForms.Interfaces.IFields.QuotedByUID
-    Public Property QuotedDate As Date? = Nothing Implements WinForms.Interfaces.IFields.QuotedDate
-    Public Property RequestedByContactID As Integer? = Nothing Implements WinForms.Interfaces.IFields.RequestedByContactID
-    Public Property RequisitionByUID As Integer? = Nothing Implements WinForms.Interfaces.IFields.RequisitionByUID
-    Public Property RequisitionDate As Date? = Nothing Implements WinForms.Interfaces.IFields.RequisitionDate
-    Public Property SalesOrderID As Integer? = Nothing Implements WinForms.Interfaces.IFields.SalesOrderID
-    Public Property ScheduledDeliveryDate As Date? = Nothing Implements WinForms.Interfaces.IFields.ScheduledDeliveryDate
-    Public Property ScheduledExchangeReturnDate As Date? = Nothing Implements WinForms.Interfaces.IFields.ScheduledExchangeReturnDate
-    Public Property SpecialInstructions As String = Nothing Implements WinForms.Interfaces.IFields.SpecialInstructions
-    Public Property SupplierPriceTotal As Decimal? = Nothing Implements WinForms.Interfaces.IFields.SupplierPriceTotal
+    Public Property ActualDeliveryDate As Date? = Nothing
+    Public Property ActualExchangeReturnDate As Date? = Nothing
+    Public Property CancelledByUID As Integer? = Nothing
+    Public Property CancelledDateTime As Date? = Nothing
+    Public Property ConfirmedByUID As Integer? = Nothing
+    Public Property ConfirmedDateTime As Date? = Nothing
+    Public Property CustomerOrderNo As String = Nothing
+    Public Property DeliveryTotal As Decimal? = Nothing
+    Public Property DiscountPercent As Decimal? = Nothing
+    Public Property GoodsTotal As Decimal? = Nothing
+    Public Property InvoicingInstructions As String = Nothing
+    Public Property IsServiceExchange As Boolean? = Nothing
+    Public Property LegacyOrderNumber As String = Nothing
+    Public Property OrderDateTime As Date? = Nothing
+    Public Property OrderNo As String = Nothing
+    Public Property OrderTotal As Decimal? = Nothing
+    Public Property ProfitTotal As Decimal? = Nothing
+    Public Property QuotedByUID As Integer? = Nothing
+    Public Property QuotedDate As Date? = Nothing
+    Public Property RequestedByContactID As Integer? = Nothing
+    Public Property RequisitionByUID As Integer? = Nothing
+    Public Property RequisitionDate As Date? = Nothing
+    Public Property SalesOrderID As Integer? = Nothing
+    Public Property ScheduledDeliveryDate As Date? = Nothing
+    Public Property ScheduledExchangeReturnDate As Date? = Nothing
+    Public Property SpecialInstructions As String = Nothing
+    Public Property SupplierPriceTotal As Decimal? = Nothing
 
 #End Region
 
 #Region " Field Properties "
 
     ''' <summary>
-    ''' Only ClientID in this group belongs to IFields. It holds the chosen client apart from the
+    ''' ClientID holds the chosen client apart from the
     ''' selector's text.
     ''' </summary>
     Public Property ClientIDSelector_Label As Labels.Label
     Public Property ClientIDSelector As TextBoxes.NonMaskedTextBox
     Public Property ClientIDSelector_Button As Buttons.Button
-    Public Property ClientID As Integer? Implements WinForms.Interfaces.IFields.ClientID
+    Public Property ClientID As Integer?
     Public Property OrderTypeIDComboBox_Label As Labels.Label
     Public Property OrderTypeIDComboBox As ComboBoxes.ComboBox
 

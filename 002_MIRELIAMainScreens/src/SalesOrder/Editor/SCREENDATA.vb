@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Objects
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Objects
 Imports MIRELIA.Common.DAL.Framework
 Imports MIRELIA.Common.DAL.Framework.Attributes
 Imports MIRELIA.Common.DAL.Framework.BaseClasses

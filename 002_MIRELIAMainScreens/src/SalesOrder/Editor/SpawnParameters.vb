@@ -1,13 +1,13 @@
 Namespace SalesOrder.Editor
 Public Class SpawnParameters
-    Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+    Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
     ''' <summary>
     ''' The ClientID and OrderTypeID setters set this to True when given a value. Assigning Nothing
     ''' afterwards never resets it.
     ''' </summary>
-    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+    Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _ClientID As Integer? = Nothing
     Public Property ClientID As Integer?

@@ -348,7 +348,7 @@ Namespace SalesOrder.List
                         .MachineIDFilterComboBox.Clear()
                         ' With no client there is no machine list to choose from, so the machine
                         ' filter is cleared and disabled.
-                        .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+                        .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                     End If
 
                     ' Force a re-load of the FILTER_PANEL_DATA if any button is pressed

@@ -323,9 +323,9 @@ Namespace SalesOrder.List
                 ' The collapse button is usable only while results are visible. When they are
                 ' hidden, the button is hidden too.
                 If isVisible Then
-                    .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.ReadWrite
+                    .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
-                    .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hidden
+                    .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
 
             End With

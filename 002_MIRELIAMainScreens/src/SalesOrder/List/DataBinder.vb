@@ -55,7 +55,7 @@ Public Class DataBinder
             If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem)
 
             'Set the runtime permission
-            .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+            .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             Dim dtGridData As DataTable = Grid_DATA.CacheItem.Data
 
@@ -117,14 +117,14 @@ Public Class DataBinder
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Denied
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If
 
                 ' Merged error rows hold unsaved changes, so the grid must stay dirty.
                 .Grid.IsDirty = True
 
             Else
-                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Denied
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
                 'Flag the ToolStrip as clean
                 .Grid.IsDirty = False
@@ -208,7 +208,7 @@ Public Class DataBinder
                 .MachineIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineID_CACHEITEM.Data, MIRELIA.Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEID, MIRELIA.Common.DAL.Silos.Machine_SimpleList.Fields.MACHINEFULLNAME)
 
                 'Enable the Machine ComboBox
-                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             Else
                 'Clear the Machine ComboBox data
@@ -231,10 +231,10 @@ Public Class DataBinder
             If _cfg.DataBinder.Filters_IsValid() Then
                 ' Checked after events are un-suppressed, so this decision sees the final control
                 ' values.
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             Else
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Denied
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
 
         End With

@@ -13,7 +13,7 @@ Module FILTER_PANEL_DATA
 	''' first stale list, so later filters are neither checked nor cleared.
 	''' </summary>
 	Function IsValid(ByVal fields As Fields) As Boolean
-		If fields.OrderTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly Then
+		If fields.OrderTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If OrderTypeID_CACHEITEM Is Nothing Then Return False
 			' Or does not short-circuit, so CacheExists runs even when the expiry alone fails; the
 			' Nothing check above must come first.
@@ -22,14 +22,14 @@ Module FILTER_PANEL_DATA
 				Return False
 			End If
 		End If
-		If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly Then
+		If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If MachineID_CACHEITEM Is Nothing Then Return False
 			If Not APSV.DataLayer.[Machine_SimpleList].CacheExists(MachineID_CACHEITEM.CacheItemID) Or MachineID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 				MachineID_CACHEITEM = Nothing
 				Return False
 			End If
 		End If
-		If fields.OrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly Then
+		If fields.OrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 			If OrderStatusID_CACHEITEM Is Nothing Then Return False
 			If Not APSV.DataLayer.[OrderStatus].CacheExists(OrderStatusID_CACHEITEM.CacheItemID) Or OrderStatusID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 				OrderStatusID_CACHEITEM = Nothing

@@ -1,27 +1,27 @@
 Imports MIRELIA.Common
 Imports MIRELIA.Common.DAL.Silos
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.Menus
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.Menus
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
 
 Namespace SalesOrder.List
 
     ''' <summary>
     ''' Builds every label, button, filter control, grid column and tab for the sales-order list
-    ''' screen in its constructor. The IFields members make up the header and filter panel; the rest
-    ''' are specific to this screen.
+    ''' screen in its constructor. The header and filter panel come first; the rest are specific
+    ''' to this screen.
     ''' </summary>
     Public Class Fields
         Implements IFields
@@ -30,24 +30,23 @@ Namespace SalesOrder.List
 
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
         ''' <summary>
-        ''' Nullable in IFields, but this screen always sets it in the constructor.
+        ''' Nullable, but this screen always sets it in the constructor.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer?
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
+        Public Property Tabs As TabStrip
+        Public Property GridTab As Tab
         ''' <summary>
-        ''' The properties from here on are not part of IFields, so code holding only the interface
-        ''' cannot reach them.
+        ''' The properties from here on are specific to this screen.
         ''' </summary>
         Public Property AddSalesOrderButton As Button
         Public Property OrderTypeIDFilterComboBox As ComboBox
@@ -125,9 +124,9 @@ Namespace SalesOrder.List
             FilterPanelClearButton = New Button With {.Caption = "C&lear", .Height = 29}
             Filter_ValidationLabel = New Label With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = Drawing.Color.FromArgb(255, 247, 91)}
 
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             GridTab = New Tab With {.Name = "Grid", .Caption = "Orders"}
             ' The tab and the Add Order button share the "Sales" security group.
@@ -136,90 +135,90 @@ Namespace SalesOrder.List
             AddSalesOrderButton = New Button With {.Caption = "&Add Order", .Name = "AddSalesOrder", .Height = 29, .IsDataAction = True}
             AddSalesOrderButton.ControlPermissions.SecurityGroup = "Sales"
             OrderTypeIDFilterComboBox = New ComboBox With {.Name = "OrderTypeIDFilterComboBox", .IsFilter = True, .Height = 23}
-            OrderTypeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            OrderTypeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             OrderTypeIDFilterComboBox_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Order Type:"}
-            OrderTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            OrderTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ClientIDFilterSelector = New NonMaskedTextBox With {.Name = "ClientIDFilterSelector", .IsFilter = True, .Height = 23}
             ' The client and supplier selectors use VIEW_ACCESS, where the other filters use
             ' FULL_ACCESS. The selected IDs are held apart from the text in ClientID and
             ' SupplierID, which this constructor leaves as Nothing.
-            ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.VIEW_ACCESS
+            ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientIDFilterSelector_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Client:"}
-            ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.VIEW_ACCESS
+            ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientIDFilterSelector_Button = New Button With {.Caption = ">>"}
             SupplierIDFilterSelector = New NonMaskedTextBox With {.Name = "SupplierIDFilterSelector", .IsFilter = True, .Height = 23}
-            SupplierIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.VIEW_ACCESS
+            SupplierIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             SupplierIDFilterSelector_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Supplier:"}
-            SupplierIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.VIEW_ACCESS
+            SupplierIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             SupplierIDFilterSelector_Button = New Button With {.Caption = ">>"}
             MachineIDFilterComboBox = New ComboBox With {.Name = "MachineIDFilterComboBox", .IsFilter = True, .Height = 23}
-            MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             MachineIDFilterComboBox_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Machine:"}
-            MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             OrderStatusIDFilterComboBox = New ComboBox With {.Name = "OrderStatusIDFilterComboBox", .IsFilter = True, .Height = 23}
-            OrderStatusIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            OrderStatusIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             OrderStatusIDFilterComboBox_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Status:"}
-            OrderStatusIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            OrderStatusIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' Day and month are both 01 in these bounds, so the text names the same date whether
             ' it is read day-first or month-first. A bound such as 31/12 would lose that. The
             ' display format is fixed at dd/MM/yyyy whatever the user's culture.
             FromDateFilterDatePicker = New DateTimePickers.DatePicker With {.Name = "FromDateFilterDatePicker", .IsFilter = True, .Height = 23, .FormatString = "dd/MM/yyyy", .MinValue = "01/01/1900", .MaxValue = "01/01/2050"}
-            FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             FromDateFilterDatePicker_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Order From Date:"}
-            FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' Same bounds and format as the from-date picker; keep the two in step so both ends of
             ' the range cover the same dates.
             ToDateFilterDatePicker = New DateTimePickers.DatePicker With {.Name = "ToDateFilterDatePicker", .IsFilter = True, .Height = 23, .FormatString = "dd/MM/yyyy", .MinValue = "01/01/1900", .MaxValue = "01/01/2050"}
-            ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ToDateFilterDatePicker_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Order To Date:"}
-            ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.FULL_ACCESS
+            ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
 
             ' The six COLUMN_ housekeeping columns use literal names rather than
             ' SalesOrder_List.Fields constants. All are NO_ACCESS with no caption; only the error
             ' button gets a width (21) and is pinned left.
-            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.String, Nothing, 21, PinnedColumnPosition.Left, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' These ID and flag columns are NO_ACCESS with no caption. They carry per-row values
             ' such as the IDs and the three flags the View Related menu reads.
-            Grid_Columns.ClientID = New GridColumn(SalesOrder_List.Fields.CLIENTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.IsAncillary = New GridColumn(SalesOrder_List.Fields.ISANCILLARY, ColumnType.Boolean, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.IsMachine = New GridColumn(SalesOrder_List.Fields.ISMACHINE, ColumnType.Boolean, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.IsSparePart = New GridColumn(SalesOrder_List.Fields.ISSPAREPART, ColumnType.Boolean, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.MachineID = New GridColumn(SalesOrder_List.Fields.MACHINEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderStatusID = New GridColumn(SalesOrder_List.Fields.ORDERSTATUSID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderTypeID = New GridColumn(SalesOrder_List.Fields.ORDERTYPEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.SalesOrderID = New GridColumn(SalesOrder_List.Fields.SALESORDERID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.SerialNo = New GridColumn(SalesOrder_List.Fields.SERIALNO, ColumnType.String, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.SupplierID = New GridColumn(SalesOrder_List.Fields.SUPPLIERID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.TrafficLightID = New GridColumn(SalesOrder_List.Fields.TRAFFICLIGHTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.NO_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.ClientID = New GridColumn(SalesOrder_List.Fields.CLIENTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.IsAncillary = New GridColumn(SalesOrder_List.Fields.ISANCILLARY, ColumnType.CheckBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.IsMachine = New GridColumn(SalesOrder_List.Fields.ISMACHINE, ColumnType.CheckBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.IsSparePart = New GridColumn(SalesOrder_List.Fields.ISSPAREPART, ColumnType.CheckBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.MachineID = New GridColumn(SalesOrder_List.Fields.MACHINEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderStatusID = New GridColumn(SalesOrder_List.Fields.ORDERSTATUSID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderTypeID = New GridColumn(SalesOrder_List.Fields.ORDERTYPEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.SalesOrderID = New GridColumn(SalesOrder_List.Fields.SALESORDERID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.SerialNo = New GridColumn(SalesOrder_List.Fields.SERIALNO, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.SupplierID = New GridColumn(SalesOrder_List.Fields.SUPPLIERID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.TrafficLightID = New GridColumn(SalesOrder_List.Fields.TRAFFICLIGHTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
-            Grid_Columns.OrderTypeName = New GridColumn(SalesOrder_List.Fields.ORDERTYPENAME, ColumnType.String, "Order Type", Nothing, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.ClientName = New GridColumn(SalesOrder_List.Fields.CLIENTNAME, ColumnType.String, "Client", Nothing, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderNo = New GridColumn(SalesOrder_List.Fields.ORDERNO, ColumnType.String, "Order No", Nothing, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.CustomerOrderNo = New GridColumn(SalesOrder_List.Fields.CUSTOMERORDERNO, ColumnType.String, "Customer Order No", Nothing, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderTypeName = New GridColumn(SalesOrder_List.Fields.ORDERTYPENAME, ColumnType.Text, "Order Type", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.ClientName = New GridColumn(SalesOrder_List.Fields.CLIENTNAME, ColumnType.Text, "Client", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderNo = New GridColumn(SalesOrder_List.Fields.ORDERNO, ColumnType.Text, "Order No", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.CustomerOrderNo = New GridColumn(SalesOrder_List.Fields.CUSTOMERORDERNO, ColumnType.Text, "Customer Order No", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' vbNewLine splits the header over two lines to keep the column narrow.
-            Grid_Columns.IsServiceExchangeText = New GridColumn(SalesOrder_List.Fields.ISSERVICEEXCHANGETEXT, ColumnType.String, "Service" & vbNewLine & "Exchange?", Nothing, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, 3, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderStatusName = New GridColumn(SalesOrder_List.Fields.ORDERSTATUSNAME, ColumnType.String, "Status", Nothing, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, 25, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderDateTime = New GridColumn(SalesOrder_List.Fields.ORDERDATETIME, ColumnType.String, "Order Date", 140, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "ddd dd MMM yyyy", "ddd dd MMM yyyy", Nothing)
+            Grid_Columns.IsServiceExchangeText = New GridColumn(SalesOrder_List.Fields.ISSERVICEEXCHANGETEXT, ColumnType.Text, "Service" & vbNewLine & "Exchange?", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 3, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderStatusName = New GridColumn(SalesOrder_List.Fields.ORDERSTATUSNAME, ColumnType.Text, "Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 25, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderDateTime = New GridColumn(SalesOrder_List.Fields.ORDERDATETIME, ColumnType.Text, "Order Date", 140, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "ddd dd MMM yyyy", "ddd dd MMM yyyy", Nothing)
             ' "c2" is the .NET currency format with two decimals. The symbol and separators follow
             ' the current culture; for example, 1234.5 shows as £1,234.50 under en-GB.
-            Grid_Columns.OrderTotal = New GridColumn(SalesOrder_List.Fields.ORDERTOTAL, ColumnType.Integer, "Order Total", 90, PinnedColumnPosition.None, PermissionType.VIEW_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
+            Grid_Columns.OrderTotal = New GridColumn(SalesOrder_List.Fields.ORDERTOTAL, ColumnType.Integer, "Order Total", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
 
             ' Both action columns are pinned right, so they stay in view when the grid scrolls
             ' sideways.
-            Grid_Columns.EditSalesOrderButton = New GridColumn("GRID_EDITSALESORDERBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.FULL_ACCESS, True, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.EditSalesOrderButton = New GridColumn("GRID_EDITSALESORDERBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' Each menu item's last argument is the Boolean column as it stands at this moment.
             ' IsSparePart, IsMachine and IsAncillary must therefore be assigned above; moving
             ' their assignments below this line would give the items Nothing. The items' parent
             ' name "GridDropdownButton" repeats this column's name and must stay in step with it.
             ' The Machine item uses the "Machines" security group while its siblings use "Sales",
             ' and the column itself uses "Universal Full Access".
-            Grid_Columns.GridDropdownButton = New GridColumn("GridDropdownButton", ColumnType.DropDownButton, "View Related >>", 100, PinnedColumnPosition.Right, PermissionType.FULL_ACCESS, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing,
+            Grid_Columns.GridDropdownButton = New GridColumn("GridDropdownButton", ColumnType.DropDownButton, "View Related >>", 100, PinnedColumnPosition.Right, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing,
             New List(Of DropDownButtonMenuItem) From {
             New DropDownButtonMenuItem("GRID_VIEWSPAREPARTBUTTON", "Spare Part >>", Nothing, "GridDropdownButton", "Sales", False, False, DropDownButtonMenuItemType.Standard, Nothing, Grid_Columns.IsSparePart),
             New DropDownButtonMenuItem("GRID_VIEWMACHINEBUTTON", "Machine >>", Nothing, "GridDropdownButton", "Machines", False, False, DropDownButtonMenuItemType.Standard, Nothing, Grid_Columns.IsMachine),
@@ -230,7 +229,7 @@ Namespace SalesOrder.List
             ' properties assigned above are what it has to work from, so every column must be
             ' built before this call. The row key is the SALESORDERID field, which is also
             ' declared as a NO_ACCESS column.
-            Grid = New Grid("Grid", GetType(Grid_Columns), SalesOrder_List.Fields.SALESORDERID, PermissionType.FULL_ACCESS, False, False, True, False, False, False, "Sales", False, Nothing, Nothing, Nothing, False, False)
+            Grid = New Grid("Grid", GetType(Grid_Columns), SalesOrder_List.Fields.SALESORDERID, PermissionType.Enabled, False, False, True, False, False, False, "Sales", False, Nothing, Nothing, Nothing, False, False)
             ' The "Grid" passed here matches GridTab.Name, so renaming the tab means changing
             ' both.
             Tabs = New TabStrip(New List(Of Tab) From {GridTab}, "Grid")

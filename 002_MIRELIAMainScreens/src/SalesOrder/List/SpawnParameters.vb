@@ -12,7 +12,7 @@ Public Class SpawnParameters
 
 	Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
-	Public Property HasVisibleFilterSpawnCallValue As Boolean
+	Public Property HasVisibleFilterSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 End Class
 End Namespace

@@ -47,14 +47,14 @@ Public Class BusinessLogic
                 ' The edited part is taken only when both a machine model and an order type are
                 ' set. Otherwise the part button is made read-only and PartID is left unchanged.
                 If .MachineModelID.HasValue And .OrderTypeID.HasValue Then
-                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ATPW
+                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                     .PartID = partSelectorFields.PartID
                     _cfg.DataBinder.PartIDSelector_SetDisplayValue()
                     _cfg.BusinessLogic.PartIDSelector_TextChanged(sender, e)
                     _cfg.DataBinder.IsDirty = True
                     _cfg.BusinessLogic.Main_RefreshControlPermissions(Nothing)
                 Else
-                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ATPR
+                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
             End If
 
@@ -90,7 +90,7 @@ Public Class BusinessLogic
                 ' so pending edits in the focused field are validated.
                 If e.Alt And e.KeyCode = Keys.S Then
                     With _cfg
-                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.ATPW Then
+                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.MainSaveButton.Select()
                             .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
                         End If
@@ -106,7 +106,7 @@ Public Class BusinessLogic
                 ' Alt+C cancels only when the Cancel button is writable.
                 If e.Alt And e.KeyCode = Keys.C Then
                     With _cfg
-                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.ATPW Then
+                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.MainCancelButton.Select()
                             .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
@@ -118,7 +118,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             ' Any handler that set the abort flag, including both catches above, ends up in the
             ' critical error path here.
@@ -231,7 +231,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -248,7 +248,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -262,7 +262,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -276,7 +276,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -290,7 +290,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -304,7 +304,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -317,7 +317,7 @@ Public Class BusinessLogic
                 ' but becomes read-only.
                 .MachineIDComboBox.SelectedValue = Nothing
                 If .ClientID IsNot Nothing Then
-                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ATPW
+                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                     SCREENDATA.MachineIDComboBox_CACHEITEM = APSV.DataLayer.Machine_SimpleList.Get(.ClientID, True, Nothing, Nothing)
                     ' A failed machine list load throws. The catch below then closes the screen.
                     If Not SCREENDATA.MachineIDComboBox_CACHEITEM.Success Then
@@ -330,13 +330,13 @@ Public Class BusinessLogic
                         WFSV.IsSuppressEvents = False
                     End If
                 Else
-                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ATPR
+                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
             End With
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -352,15 +352,15 @@ Public Class BusinessLogic
                     _cfg.Fields.PartIDSelector.Value = Nothing
                 End If
                 If .MachineModelID.HasValue And .OrderTypeID.HasValue Then
-                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ATPW
+                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 Else
-                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ATPR
+                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
             End With
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -391,7 +391,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -406,15 +406,15 @@ Public Class BusinessLogic
                     _cfg.Fields.PartIDSelector.Value = Nothing
                 End If
                 If .MachineModelID.HasValue And .OrderTypeID.HasValue Then
-                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ATPW
+                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 Else
-                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ATPR
+                    .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
             End With
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -433,7 +433,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -461,7 +461,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -481,7 +481,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -501,7 +501,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -532,9 +532,9 @@ Public Class BusinessLogic
 
             'Dirty and valid, therefore can Save
             If isDirty AndAlso isValid Then
-                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.ATPW
+                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
             'Cancel/Close Button
@@ -545,13 +545,13 @@ Public Class BusinessLogic
             Else
                 .MainCancelButton.Caption = "&Cancel" 'Dirty, therefore Cancel
             End If
-            .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.ATPW
+            .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 
             'Delete Button
             If .SalesOrderLineID IsNot Nothing Then
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.ATPW
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
 
         End With
@@ -608,51 +608,51 @@ Public Class BusinessLogic
                 .Main_EditPartButton.ControlPermissions.ResetState()
 
                 If _currentState.IsConfirmedOrder Then
-                    .CustomerUnitPriceTextBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .CustomerUnitPriceTextBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .DeliveryOptionIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .DeliveryOptionIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 ' The machine is locked when editing a saved line, when the order already has a
                 ' line, or when the order is confirmed. Any one of these is enough.
                 If _currentState.Edit Then
-                    .MachineIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .MachineIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.HasSalesOrderLine Then
-                    .MachineIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .MachineIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .MachineIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .MachineIDComboBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .PartIDSelector.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .PartIDSelector.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .PartIDSelector_Button.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .PartIDSelector_Button.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .QuantityTextBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .QuantityTextBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .SupplierIDSelector.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .SupplierIDSelector.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .SupplierIDSelector_Button.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .SupplierIDSelector_Button.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .SupplierUnitPriceTextBox.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .SupplierUnitPriceTextBox.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .MainSaveButton.ControlPermissions.StatePermissionType = PermissionType.ATPR
-                    .MainDeleteButton.ControlPermissions.StatePermissionType = PermissionType.ATPR
+                    .MainSaveButton.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
+                    .MainDeleteButton.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
                 End If
                 ' Editing the part is denied while no machine is selected, and also on confirmed
                 ' orders.
                 If _currentState.HasNoMachineID Then
-                    .Main_EditPartButton.ControlPermissions.StatePermissionType = PermissionType.Denied
+                    .Main_EditPartButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
                 End If
                 If _currentState.IsConfirmedOrder Then
-                    .Main_EditPartButton.ControlPermissions.StatePermissionType = PermissionType.Denied
+                    .Main_EditPartButton.ControlPermissions.StatePermissionType = PermissionType.Disabled
                 End If
 
                 'Apply permissions
@@ -672,7 +672,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypeEnum.UnableToOpenScreenDueToException, Nothing, ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -690,7 +690,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' Alt+S and direct calls arrive here too, so the permission is checked again before
             ' saving.
-            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.ATPW Then Exit Sub
+            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then Exit Sub
             ' If PreSave returns False, nothing is saved and the screen stays as it is.
             If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
 

@@ -97,7 +97,7 @@ Public Class Configuration
             SetAbortAndClose(sdex.ErrorType, sdex.Message, , sdex.ParameterText, sdex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(ERRORTYPE.CoreException, , ex)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 
         Finally
             ' Both catch branches set the abort flag, so any setup failure ends here and the
@@ -193,7 +193,7 @@ Public Class Configuration
             End If
 
             ' Permissions are recomputed on every refresh before RefreshState runs.
-            _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.INITIAL_CONFIGURATION)
+            _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
             _businessLogic.RefreshState()
 
             SelectInitialControl()
@@ -204,7 +204,7 @@ Public Class Configuration
             SetAbortAndClose(sdex.ErrorType, sdex.Message, , sdex.ParameterText, sdex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(ERRORTYPE.CoreException, , ex)
+            SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
 
         Finally
             If IsAbortAndClose Then

@@ -235,12 +235,12 @@ Public Class DataBinder
 
       'START Machine.MachineID
       If .ClientID IsNot Nothing Then
-        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Normal
+        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
         SCREENDATA.MachineIDComboBox_CACHEITEM = APSV.DataLayer.Machine_SimpleList.[Get](.ClientID, True, Nothing, Nothing)
         If Not SCREENDATA.MachineIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.MachineIDComboBox_CACHEITEM, False, False)
         .MachineIDComboBox.Initialize(SCREENDATA.MachineIDComboBox_CACHEITEM.Data, Machine_SimpleList.Fields.MACHINEID, Machine_SimpleList.Fields.MACHINEFULLNAME)
       Else
-        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Hidden
+        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
       End If
 
       If .SalesOrderLineID IsNot Nothing Then
@@ -265,9 +265,9 @@ Public Class DataBinder
 
       'START Part.PartID
       If .MachineModelID IsNot Nothing And .OrderTypeID IsNot Nothing Then
-        .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = Security.PermissionType.Normal
+        .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
       Else
-        .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = Security.PermissionType.Hidden
+        .PartIDSelector_Button.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
       End If
 
       If .SalesOrderLineID IsNot Nothing Then

@@ -29,25 +29,25 @@ Public Class Fields
 
     CustomerLinePriceTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CustomerLinePriceTextBox", .FormatString = "c2", .Height = 23}
     CustomerLinePriceTextBox.ControlPermissions.SecurityGroup = "Sales"
-    CustomerLinePriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ViewOnly
+    CustomerLinePriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
     CustomerLinePriceTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Customer Line Price:"}
     CustomerLinePriceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
     CustomerUnitPriceTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CustomerUnitPriceTextBox", .MinValue = 0, .MaxValue = 1000000000000D, .MaxLength = 13, .FormatString = "c2", .Height = 23}
     CustomerUnitPriceTextBox.ControlPermissions.SecurityGroup = "Sales"
-    CustomerUnitPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+    CustomerUnitPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
     CustomerUnitPriceTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Customer Unit Price:"}
     CustomerUnitPriceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
     DeliveryOptionIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "DeliveryOptionIDComboBox", .Height = 23}
     DeliveryOptionIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-    DeliveryOptionIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+    DeliveryOptionIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
     DeliveryOptionIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Option:"}
     DeliveryOptionIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
     QuantityTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "QuantityTextBox", .MinValue = 0, .MaxValue = 2000000000, .MaxLength = 9, .FormatString = "n0", .Height = 23}
     QuantityTextBox.ControlPermissions.SecurityGroup = "Sales"
-    QuantityTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+    QuantityTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
     QuantityTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Quantity:"}
     QuantityTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
@@ -55,25 +55,25 @@ Public Class Fields
     SupplierIDSelector_Button.ControlPermissions.SecurityGroup = "Sales"
     SupplierIDSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.IsRequired = True, .Name = "SupplierIDSelector"}
     SupplierIDSelector.ControlPermissions.SecurityGroup = "Sales"
-    SupplierIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ViewOnly
+    SupplierIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
     SupplierIDSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Supplier: *"}
     SupplierIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
 
     SupplierLinePriceTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "SupplierLinePriceTextBox", .FormatString = "c2", .Height = 23}
     SupplierLinePriceTextBox.ControlPermissions.SecurityGroup = "Sales"
-    SupplierLinePriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ViewOnly
+    SupplierLinePriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
     SupplierLinePriceTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Supplier Line Price:"}
     SupplierLinePriceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
     SupplierUnitPriceTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "SupplierUnitPriceTextBox", .MinValue = 0, .MaxValue = 1000000000000D, .MaxLength = 13, .FormatString = "c2", .Height = 23}
     SupplierUnitPriceTextBox.ControlPermissions.SecurityGroup = "Sales"
-    SupplierUnitPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+    SupplierUnitPriceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
     SupplierUnitPriceTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Supplier Unit Price:"}
     SupplierUnitPriceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
     MachineIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "MachineIDComboBox", .IsRequired = True, .Height = 23}
     MachineIDComboBox.ControlPermissions.SecurityGroup = "Sales"
-    MachineIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+    MachineIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
     MachineIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Machine: *"}
     MachineIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
@@ -81,7 +81,7 @@ Public Class Fields
     PartIDSelector_Button.ControlPermissions.SecurityGroup = "Sales"
     PartIDSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.IsRequired = True, .Name = "PartIDSelector"}
     PartIDSelector.ControlPermissions.SecurityGroup = "Sales"
-    PartIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ViewOnly
+    PartIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
     PartIDSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Part: *"}
     PartIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
   End Sub
@@ -90,8 +90,8 @@ Public Class Fields
 
 #Region " HeaderPanel "
 
-  Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-  Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
   Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
 #End Region
 

@@ -125,7 +125,7 @@ Namespace SparePart.List
                 ' recorded as unexpected.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 ' The critical-error close runs only when a catch above has set the abort flag.
                 If _cfg.IsAbortAndClose Then
@@ -351,7 +351,7 @@ Namespace SparePart.List
             Catch scex As ScreenDataException
                 _cfg.SetAbortAndClose(scex.ErrorType, scex.Message,, scex.ParameterText, scex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -405,7 +405,7 @@ Namespace SparePart.List
             Catch scex As ScreenDataException
                 _cfg.SetAbortAndClose(scex.ErrorType, scex.Message,, scex.ParameterText, scex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -440,7 +440,7 @@ Namespace SparePart.List
             Catch scex As ScreenDataException
                 _cfg.SetAbortAndClose(scex.ErrorType, scex.Message,, scex.ParameterText, scex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -473,7 +473,7 @@ Namespace SparePart.List
             Catch scex As ScreenDataException
                 _cfg.SetAbortAndClose(scex.ErrorType, scex.Message,, scex.ParameterText, scex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -506,7 +506,7 @@ Namespace SparePart.List
             Catch scex As ScreenDataException
                 _cfg.SetAbortAndClose(scex.ErrorType, scex.Message,, scex.ParameterText, scex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -538,7 +538,7 @@ Namespace SparePart.List
             Catch scex As ScreenDataException
                 _cfg.SetAbortAndClose(scex.ErrorType, scex.Message,, scex.ParameterText, scex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorType.UnExpectedError, , ex)
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

@@ -133,9 +133,9 @@ Namespace SparePart.List
           '/******************************************************************************************
           'Set the state of the clear error button depending on the number of errors remaining.
           If .Grid.ErrorData.Rows.Count > invalidRowsList.Count Then
-            Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+            Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
           Else
-            Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Invisible
+            Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
           End If
 
           ' The grid now holds restored values that were never saved, so it is marked dirty.
@@ -144,7 +144,7 @@ Namespace SparePart.List
         Else
           '/******************************************************************************************
           'Hide the Clear Error button if there are no errors
-          Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Invisible
+          Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
           .Grid.IsDirty = False
 
         End If
@@ -249,7 +249,7 @@ Namespace SparePart.List
           .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Else
           .MachineIDFilterComboBox.SelectedValue = Nothing
-          .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+          .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
         End If
 
         '/**********************************************************************
@@ -264,7 +264,7 @@ Namespace SparePart.List
         If _cfg.DataBinder.Filters_IsValid() Then
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Else
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Invisible
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         End If
 
       End With

@@ -17,7 +17,7 @@ Friend Module FILTER_PANEL_DATA
     Public Function IsValid(fields As Fields) As Boolean
 
         '// check MachineRangeIDFilterComboBox
-        If (fields.MachineRangeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly) Then
+        If (fields.MachineRangeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled) Then
             If MachineRangeID_CACHEITEM Is Nothing _
                 OrElse MIRELIA.Common.Helpers.APSV.DataLayer.MachineRange.CacheExists(MachineRangeID_CACHEITEM.CacheItemID) = False _
                 OrElse (DateTime.Compare(MachineRangeID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0) Then
@@ -30,7 +30,7 @@ Friend Module FILTER_PANEL_DATA
         End If
 
         '// check MachineIDFilterComboBox 
-        If (fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly) Then
+        If (fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled) Then
             If MachineID_CACHEITEM Is Nothing _
                 OrElse MIRELIA.Common.Helpers.APSV.DataLayer.Machine_SimpleList.CacheExists(MachineID_CACHEITEM.CacheItemID) = False _
                 OrElse (DateTime.Compare(MachineID_CACHEITEM.ExpiryDateTime, DateTime.Now) <= 0) Then

@@ -31,8 +31,8 @@ Namespace SparePart.List
 
         Private ReadOnly _cfg As Configuration
 
-        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
 
         Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
@@ -157,9 +157,9 @@ Namespace SparePart.List
                 .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(8.0F, True, False),
                 .ForeColor = Color.FromArgb(255, 247, 91)
             }
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Disable
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Disable
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             GridTab = New Tab() With {.Name = "Grid", .Caption = "Spare Parts"}
             ' The tab, the add order button, the visible columns and the grid all use the "Sales"
@@ -174,19 +174,19 @@ Namespace SparePart.List
             }
             AddSalesOrderButton.ControlPermissions.SecurityGroup = "Sales"
 
-            ' Only the client selector and its label get PermissionType.Enable for design. The
+            ' Only the client selector and its label get PermissionType.ReadOnly for design. The
             ' other filter controls use Disable.
             ClientIDFilterSelector = New NonMaskedTextBox() With {
                 .Name = "ClientIDFilterSelector",
                 .IsFilter = True,
                 .Height = 23
             }
-            ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.Enable
+            ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientIDFilterSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = Color.White,
                 .Caption = "Client:"
             }
-            ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.Enable
+            ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientIDFilterSelector_Button = New CloudStreet.WinForms.Controls.Buttons.Button() With {.Caption = ">>"}
 
             MachineRangeIDFilterComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox() With {
@@ -194,24 +194,24 @@ Namespace SparePart.List
                 .IsFilter = True,
                 .Height = 23
             }
-            MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             MachineRangeIDFilterComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = Color.White,
                 .Caption = "Machine Range:"
             }
-            MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            MachineRangeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             MachineIDFilterComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox() With {
                 .Name = "MachineIDFilterComboBox",
                 .IsFilter = True,
                 .Height = 23
             }
-            MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             MachineIDFilterComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = Color.White,
                 .Caption = "Machine:"
             }
-            MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             ' The bounds go through CDate, which parses using the current culture. 01/01/1900 and
             ' 01/01/2050 read the same whether day or month comes first, so the range does not
@@ -224,12 +224,12 @@ Namespace SparePart.List
                 .IsFilter = True,
                 .Height = 23
             }
-            FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             FromDateFilterDatePicker_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = Color.White,
                 .Caption = "Order From Date:"
             }
-            FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             ' Uses the same format and bounds as the from date picker. Nothing here checks that
             ' the from date is not later than the to date.
@@ -241,69 +241,69 @@ Namespace SparePart.List
                 .IsFilter = True,
                 .Height = 23
             }
-            ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ToDateFilterDatePicker_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = Color.White,
                 .Caption = "Order To Date:"
             }
-            ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             DBSearchTextFilterTextBox = New NonMaskedTextBox() With {
                 .Name = "DBSearchTextFilterTextBox",
                 .IsFilter = True,
                 .Height = 23
             }
-            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             DBSearchTextFilterTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = Color.White,
                 .Caption = "Search:"
             }
-            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Disable
+            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             ' These row state columns use literal names rather than DAL field constants. They are
             ' DisplayOnly and pass no caption.
-            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", Grids.ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", Grids.ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", Grids.ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", Grids.ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' This is the only row state column with a set width, 21, and it is pinned to the
             ' left.
-            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", Grids.ColumnType.TextBoxColumn, Nothing, 21, PinnedColumnPosition.Left, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", Grids.ColumnType.TextBoxColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", Grids.ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The ID columns take their names from the SalesOrderLine_SparePartList field
             ' constants, so they follow any rename in that list. They are DisplayOnly and have no
             ' caption.
-            Grid_Columns.ClientID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CLIENTID, Grids.ColumnType.NumericColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.MachineID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINEID, Grids.ColumnType.NumericColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.MachineRangeID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINERANGEID, Grids.ColumnType.NumericColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.SalesOrderLineID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SALESORDERLINEID, Grids.ColumnType.NumericColumn, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.DisplayOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.ClientID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CLIENTID, Grids.ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.MachineID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINEID, Grids.ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.MachineRangeID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINERANGEID, Grids.ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.SalesOrderLineID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SALESORDERLINEID, Grids.ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The third argument is the header caption and the fourth is a fixed width. Visible
             ' columns give either a fourth argument width or an eleventh argument number, never
             ' both.
-            Grid_Columns.PartCode = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.PARTCODE, Grids.ColumnType.TextBoxColumn, "Part Code", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 50, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.PartName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.PARTNAME, Grids.ColumnType.TextBoxColumn, "Part Description", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.ClientName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CLIENTNAME, Grids.ColumnType.TextBoxColumn, "Client", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.OrderNo = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.ORDERNO, Grids.ColumnType.TextBoxColumn, "Order No", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.PartCode = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.PARTCODE, Grids.ColumnType.Text, "Part Code", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.PartName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.PARTNAME, Grids.ColumnType.Text, "Part Description", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.ClientName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CLIENTNAME, Grids.ColumnType.Text, "Client", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.OrderNo = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.ORDERNO, Grids.ColumnType.Text, "Order No", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The values are typed as dates but shown in a text box column. The format gives the
             ' day name, day, short month name and year, with no time.
-            Grid_Columns.OrderDateTime = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.ORDERDATETIME, Grids.ColumnType.TextBoxColumn, "Order Date", 140, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "ddd dd MMM yyyy", "ddd dd MMM yyyy", Nothing)
+            Grid_Columns.OrderDateTime = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.ORDERDATETIME, Grids.ColumnType.Text, "Order Date", 140, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "ddd dd MMM yyyy", "ddd dd MMM yyyy", Nothing)
             ' vbCrLf splits the header over two lines. "c2" is the currency format with two
             ' decimals in the current culture, so 12.5 shows as 12.50 with that culture's currency
             ' symbol.
-            Grid_Columns.SupplierUnitPrice = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SUPPLIERUNITPRICE, Grids.ColumnType.NumericColumn, "Supplier" & vbCrLf & "Unit Price", 90, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
-            Grid_Columns.CustomerUnitPrice = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CUSTOMERUNITPRICE, Grids.ColumnType.NumericColumn, "Customer" & vbCrLf & "Unit Price", 90, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
-            Grid_Columns.MachineModelName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINEMODELNAME, Grids.ColumnType.TextBoxColumn, "Machine Model", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 202, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.SerialNumber = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SERIALNUMBER, Grids.ColumnType.TextBoxColumn, "Serial Number", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 50, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.DeliveryOptionName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.DELIVERYOPTIONNAME, Grids.ColumnType.TextBoxColumn, "Delivery Option", Nothing, PinnedColumnPosition.None, PermissionType.Enable, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.SupplierUnitPrice = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SUPPLIERUNITPRICE, Grids.ColumnType.Decimal, "Supplier" & vbCrLf & "Unit Price", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
+            Grid_Columns.CustomerUnitPrice = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CUSTOMERUNITPRICE, Grids.ColumnType.Decimal, "Customer" & vbCrLf & "Unit Price", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
+            Grid_Columns.MachineModelName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINEMODELNAME, Grids.ColumnType.Text, "Machine Model", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 202, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.SerialNumber = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SERIALNUMBER, Grids.ColumnType.Text, "Serial Number", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.DeliveryOptionName = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.DELIVERYOPTIONNAME, Grids.ColumnType.Text, "Delivery Option", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' This is the only column built as ButtonColumn, and its name is a literal rather than
             ' a DAL field. It is pinned right, with width 29, the same as the screen's button
             ' heights.
-            Grid_Columns.EditSalesOrderLineButton = New GridColumn("GRID_EDITSALESORDERLINEBUTTON", Grids.ColumnType.ButtonColumn, ">>", 29, PinnedColumnPosition.Right, PermissionType.Disable, True, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.EditSalesOrderLineButton = New GridColumn("GRID_EDITSALESORDERLINEBUTTON", Grids.ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
             ' The Grid gets only the Grid_Columns type, so it sees the columns through the shared
             ' properties assigned above. The third argument is SALESORDERLINEID, the same field as
             ' Grid_Columns.SalesOrderLineID, so keep the two in step.
-            Grid = New CloudStreet.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SALESORDERLINEID, PermissionType.Disable, False, False, False, False, False, False, "Sales", False, Nothing, Nothing, Nothing, False, False)
+            Grid = New CloudStreet.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.SALESORDERLINEID, PermissionType.Enabled, False, False, False, False, False, False, "Sales", False, Nothing, Nothing, Nothing, False, False)
             ' The second argument "Grid" matches GridTab.Name, so renaming the tab means changing
             ' both strings together.
             Tabs = New CloudStreet.WinForms.Layout.Tabs.TabStrip(New List(Of CloudStreet.WinForms.Layout.Tabs.Tab)({GridTab}), "Grid")

@@ -4,15 +4,15 @@ Namespace SparePart.List
 ''' True, so they record that a value was once given.
 ''' </summary>
 Public Class SpawnParameters
-    Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+    Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
-    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
     ''' <summary>
     ''' Every filter property here sets both flags together, so the two always hold the same value
     ''' in this class.
     ''' </summary>
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _ClientID As Nullable(Of Integer) = Nothing
     Public Property ClientID() As Nullable(Of Integer)

@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Constants.Screen.Datas
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Constants.Screen.Datas
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Settings
 Imports MIRELIA.Common
 Imports MIRELIA.Common.Helpers
 Imports MIRELIA.Common.Structures
@@ -15,7 +15,7 @@ Namespace Supplier.Details
   ''' controller and view, and runs initialise, show and refresh.
   ''' </summary>
   Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region " Fields "
     Private _view As View
@@ -41,7 +41,7 @@ Namespace Supplier.Details
     ''' </summary>
     Friend ReadOnly Property Screen
       Get
-        Return (ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing))
+        Return (ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing))
       End Get
     End Property
     Friend ReadOnly Property BusinessLogic As BusinessLogic
@@ -77,7 +77,7 @@ Namespace Supplier.Details
 
 #Region " Overrides "
 
-    Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters) ' Sets the screen parameters and initialises all objects
+    Public Overrides Sub Initialise(spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters) ' Sets the screen parameters and initialises all objects
       Me.SpawnParameters = spawnParameters
       IsInitialised = False
       ContactLogTab_IsInitialised = False
@@ -196,10 +196,10 @@ Namespace Supplier.Details
         ' Cases must match the tab names exactly. An unmatched tab gets no tab-specific refresh.
         Select Case Fields.Tabs.SelectedTab
           Case "Main"
-              _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh, Nothing)
+              _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
           Case "Contact"
               If IsContentShowing Then _businessLogic.RefreshGrids_ContactTab(Nothing, Nothing)
-              _businessLogic.Contact_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh, Nothing)
+              _businessLogic.Contact_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
           Case "ContactLog"
             ' This next bit disables the Tab change/refresh from running the 'FilterTextbox change code' because the
             ' screen cache data needs to be set up before the 'RefreshData' code runs
@@ -227,7 +227,7 @@ Namespace Supplier.Details
         ' refreshed before the main form handles the critical error.
         If IsAbortAndClose Then
           DataBinder.IsDirty = False                                   ' Reset dirty bits.
-          BusinessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh, Nothing)
+          BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both, Nothing)
           MainForm.ScreenCriticalError(Me, Nothing)
         End If
       End Try

@@ -246,7 +246,7 @@ Namespace Supplier.Details
 
           ' Runtime Write is set before the data is bound. Design Write is set after, and
           ' ApplyPermissionType runs on both branches.
-          .ContactGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+          .ContactGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
           ' These five columns keep the screen's row state (valid, deleted, changed, error flag
           ' and text). They start as True, False, False, False and "".
@@ -309,7 +309,7 @@ Namespace Supplier.Details
             If .ContactGrid.ErrorData.Rows.Count > unlinkedErrorRows.Count Then
               Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             Else
-              Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+              Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
 
             ' Re-shown failed rows still carry HasChanged from the failed save, and the grid stays
@@ -318,7 +318,7 @@ Namespace Supplier.Details
 
           Else
 
-            Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+            Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
             .ContactGrid.IsDirty = False
 
@@ -331,10 +331,10 @@ Namespace Supplier.Details
           ' rows.
           .ContactGrid.RefreshGrid(gridData, Nothing)
 
-          .ContactGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+          .ContactGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         Else
-          .ContactGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+          .ContactGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         End If
 
         .ContactGrid.ControlPermissions.ApplyPermissionType()
@@ -359,7 +359,7 @@ Namespace Supplier.Details
             Throw New Structures.ScreenDataException(ContactLogGrid_DATA.CacheItem, False)
           End If
 
-          .ContactLogGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+          .ContactLogGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
           Dim gridData As DataTable = ContactLogGrid_DATA.CacheItem.Data
 
@@ -407,14 +407,14 @@ Namespace Supplier.Details
             If .ContactLogGrid.ErrorData.Rows.Count > unlinkedErrorRows.Count Then
               Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             Else
-              Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+              Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
 
             .ContactLogGrid.IsDirty = True
 
           Else
 
-            Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+            Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
             .ContactLogGrid.IsDirty = False
 
@@ -425,10 +425,10 @@ Namespace Supplier.Details
 
           .ContactLogGrid.RefreshGrid(gridData, Nothing)
 
-          .ContactLogGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+          .ContactLogGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         Else
-          .ContactLogGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+          .ContactLogGrid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         End If
 
         .ContactLogGrid.ControlPermissions.ApplyPermissionType()
@@ -439,7 +439,7 @@ Namespace Supplier.Details
 
     ''' <summary>
     ''' Any failure sets the screen to abort and close. Data-layer failures keep their own error
-    ''' type and message, and anything else is reported as a RefreshFilters error.
+    ''' type and message, and anything else is reported as a ScreenUnhandledException.
     ''' </summary>
     Public Sub RefreshTabFilters_ContactLogTab()
       Try
@@ -459,7 +459,7 @@ Namespace Supplier.Details
       Catch sEx As Structures.ScreenDataException
         _cfg.SetAbortAndClose(sEx.ErrorType, sEx.Message, ParameterText:=sEx.ParameterText, UserErrorMessage:=sEx.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(Structures.ScreenException.ErrorTypes.RefreshFilters, Exception:=ex)
+        _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
       Finally
         ' Runs on success too, but reports a critical error only if an abort was set.
         If _cfg.IsAbortAndClose Then

@@ -40,15 +40,15 @@ Public Class Fields
 
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As Labels.Label
 
     ''' <summary>
-    ''' This is the default screen id exposed through IFields. The property is settable, so a caller
+    ''' This is the default screen id. The property is settable, so a caller
     ''' can replace it.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 971 Implements Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 971
 
-    Public Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+    Public Property Tabs As TabStrip
 
     Public Property MainTab As Tab
     Public Property ContactTab As Tab
@@ -192,22 +192,22 @@ Public Class Fields
         ' The filter box and its label carry no security group and use a design permission of
         ' None.
         ContactLog_ContactIDFilterComboBox = New ComboBox With {.Name = "ContactLog_ContactIDFilterComboBox", .IsFilter = True, .Height = 23}
-        ContactLog_ContactIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        ContactLog_ContactIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         ContactLog_ContactIDFilterComboBox_Label = New Labels.Label With {.Caption = "Contact:"}
-        ContactLog_ContactIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.None
+        ContactLog_ContactIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
         'Text Boxes
         InvoiceRegionNameTextBox = New NonMaskedTextBox With {.Name = "InvoiceRegionNameTextBox", .Height = 23}
         InvoiceRegionNameTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        ' The region box and every address box use PermissionType.Read and have no MaxLength. The
+        ' The region box and every address box use PermissionType.ReadOnly and have no MaxLength. The
         ' supplier's own fields use None and each has a MaxLength.
-        InvoiceRegionNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoiceRegionNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         InvoiceRegionNameTextBox_Label = New Labels.Label With {.Caption = "Region:"}
         InvoiceRegionNameTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         MainRegionNameTextBox = New NonMaskedTextBox With {.Name = "MainRegionNameTextBox", .Height = 23}
         MainRegionNameTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainRegionNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainRegionNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         MainRegionNameTextBox_Label = New Labels.Label With {.Caption = "Region:"}
         MainRegionNameTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
@@ -215,7 +215,7 @@ Public Class Fields
         ' name is limited to 100 characters.
         SupplierNameTextBox = New NonMaskedTextBox With {.Name = "SupplierNameTextBox", .IsRequired = True, .MaxLength = 100, .Height = 23}
         SupplierNameTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        SupplierNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        SupplierNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         SupplierNameTextBox_Label = New Labels.Label With {.Caption = "Supplier Name: *"}
         SupplierNameTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
@@ -223,159 +223,159 @@ Public Class Fields
         ' same as the single-line boxes.
         SupplierNotesTextBox = New NonMaskedTextBox With {.Name = "SupplierNotesTextBox", .MaxLength = 2000, .IsMultiLine = True, .Height = 23}
         SupplierNotesTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        SupplierNotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        SupplierNotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         SupplierNotesTextBox_Label = New Labels.Label With {.Caption = "Notes:"}
         SupplierNotesTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         ' The reference is limited to 8 characters, against 50 for the phone and VAT numbers.
         SupplierReferenceNumberTextBox = New NonMaskedTextBox With {.Name = "SupplierReferenceNumberTextBox", .MaxLength = 8, .Height = 23}
         SupplierReferenceNumberTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        SupplierReferenceNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        SupplierReferenceNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         SupplierReferenceNumberTextBox_Label = New Labels.Label With {.Caption = "Supplier Reference:"}
         SupplierReferenceNumberTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         TelephoneNumberTextBox = New NonMaskedTextBox With {.Name = "TelephoneNumberTextBox", .MaxLength = 50, .Height = 23}
         TelephoneNumberTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        TelephoneNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        TelephoneNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         TelephoneNumberTextBox_Label = New Labels.Label With {.Caption = "Telephone No:"}
         TelephoneNumberTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         VATNumberTextBox = New NonMaskedTextBox With {.Name = "VATNumberTextBox", .MaxLength = 50, .Height = 23}
         VATNumberTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        VATNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.None
+        VATNumberTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         VATNumberTextBox_Label = New Labels.Label With {.Caption = "VAT No:"}
         VATNumberTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         InvoiceAddress1TextBox = New NonMaskedTextBox With {.Name = "InvoiceAddress1TextBox", .Height = 23}
         InvoiceAddress1TextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        InvoiceAddress1TextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoiceAddress1TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         InvoiceAddress1TextBox_Label = New Labels.Label With {.Caption = "Invoice Address:"}
         InvoiceAddress1TextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         InvoiceAddress2TextBox = New NonMaskedTextBox With {.Name = "InvoiceAddress2TextBox", .Height = 23}
         InvoiceAddress2TextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        InvoiceAddress2TextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoiceAddress2TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
         InvoiceAddress3TextBox = New NonMaskedTextBox With {.Name = "InvoiceAddress3TextBox", .Height = 23}
         InvoiceAddress3TextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        InvoiceAddress3TextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoiceAddress3TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
         InvoiceCountyTextBox = New NonMaskedTextBox With {.Name = "InvoiceCountyTextBox", .Height = 23}
         InvoiceCountyTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        InvoiceCountyTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoiceCountyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         InvoiceCountyTextBox_Label = New Labels.Label With {.Caption = "County:"}
         InvoiceCountyTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         InvoicePostcodeTextBox = New NonMaskedTextBox With {.Name = "InvoicePostcodeTextBox", .Height = 23}
         InvoicePostcodeTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        InvoicePostcodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoicePostcodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         InvoicePostcodeTextBox_Label = New Labels.Label With {.Caption = "Postcode:"}
         InvoicePostcodeTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         InvoiceTownTextBox = New NonMaskedTextBox With {.Name = "InvoiceTownTextBox", .Height = 23}
         InvoiceTownTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        InvoiceTownTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        InvoiceTownTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         InvoiceTownTextBox_Label = New Labels.Label With {.Caption = "Town:"}
         InvoiceTownTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         MainAddress1TextBox = New NonMaskedTextBox With {.Name = "MainAddress1TextBox", .Height = 23}
         MainAddress1TextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainAddress1TextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainAddress1TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         MainAddress1TextBox_Label = New Labels.Label With {.Caption = "Main Address:"}
         MainAddress1TextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         MainAddress2TextBox = New NonMaskedTextBox With {.Name = "MainAddress2TextBox", .Height = 23}
         MainAddress2TextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainAddress2TextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainAddress2TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
         MainAddress3TextBox = New NonMaskedTextBox With {.Name = "MainAddress3TextBox", .Height = 23}
         MainAddress3TextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainAddress3TextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainAddress3TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
         MainCountyTextBox = New NonMaskedTextBox With {.Name = "MainCountyTextBox", .Height = 23}
         MainCountyTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainCountyTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainCountyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         MainCountyTextBox_Label = New Labels.Label With {.Caption = "County:"}
         MainCountyTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         MainPostcodeTextBox = New NonMaskedTextBox With {.Name = "MainPostcodeTextBox", .Height = 23}
         MainPostcodeTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainPostcodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainPostcodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         MainPostcodeTextBox_Label = New Labels.Label With {.Caption = "Postcode:"}
         MainPostcodeTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         MainTownTextBox = New NonMaskedTextBox With {.Name = "MainTownTextBox", .Height = 23}
         MainTownTextBox.ControlPermissions.SecurityGroup = "Suppliers"
-        MainTownTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        MainTownTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         MainTownTextBox_Label = New Labels.Label With {.Caption = "Town:"}
         MainTownTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
 
         'Grids
-        ContactGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.CommonString, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' These id and detail columns are present in the grid but hidden. Their field names come
         ' from Contact.Fields rather than literal strings.
         ContactGrid_Columns.ClientID = New GridColumn(Contact.Fields.CLIENTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ContactGrid_Columns.ContactID = New GridColumn(Contact.Fields.CONTACTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.FaxNo = New GridColumn(Contact.Fields.FAXNO, ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.FirstName = New GridColumn(Contact.Fields.FIRSTNAME, ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.HomePhone = New GridColumn(Contact.Fields.HOMEPHONE, ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.IsActive = New GridColumn(Contact.Fields.ISACTIVE, ColumnType.CommonBoolean, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.LastName = New GridColumn(Contact.Fields.LASTNAME, ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.MobilePhone = New GridColumn(Contact.Fields.MOBILEPHONE, ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.Notes = New GridColumn(Contact.Fields.NOTES, ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.FaxNo = New GridColumn(Contact.Fields.FAXNO, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.FirstName = New GridColumn(Contact.Fields.FIRSTNAME, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.HomePhone = New GridColumn(Contact.Fields.HOMEPHONE, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.IsActive = New GridColumn(Contact.Fields.ISACTIVE, ColumnType.CheckBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.LastName = New GridColumn(Contact.Fields.LASTNAME, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.MobilePhone = New GridColumn(Contact.Fields.MOBILEPHONE, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.Notes = New GridColumn(Contact.Fields.NOTES, ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ContactGrid_Columns.SupplierID = New GridColumn(Contact.Fields.SUPPLIERID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ContactGrid_Columns.TitleID = New GridColumn(Contact.Fields.TITLEID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' ContactShortName and the separator after it are both pinned left, so the pair stays in
         ' view while unpinned columns scroll sideways.
-        ContactGrid_Columns.ContactShortName = New GridColumn(Contact.Fields.CONTACTSHORTNAME, ColumnType.CommonString, "Contact", Nothing, PinnedColumnPosition.Left, PermissionType.Read, False, False, False, False, 101, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.ContactShortName = New GridColumn(Contact.Fields.CONTACTSHORTNAME, ColumnType.Text, "Contact", Nothing, PinnedColumnPosition.Left, PermissionType.ReadOnly, False, False, False, False, 101, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' This 5-wide separator shares the left pin with the name column beside it. Unpinning only
         ' one of the two would split them.
-        ContactGrid_Columns.PostSeparator27212 = New GridColumn("PostSeparator27212", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.Left, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.Position = New GridColumn(Contact.Fields.POSITION, ColumnType.CommonString, "Position", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.Department = New GridColumn(Contact.Fields.DEPARTMENT, ColumnType.CommonString, "Department", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.OfficePhone = New GridColumn(Contact.Fields.OFFICEPHONE, ColumnType.CommonString, "Phone", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.EmailAddress = New GridColumn(Contact.Fields.EMAILADDRESS, ColumnType.CommonString, "Email Address", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 100, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.PostSeparator27212 = New GridColumn("PostSeparator27212", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.Left, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.Position = New GridColumn(Contact.Fields.POSITION, ColumnType.Text, "Position", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.Department = New GridColumn(Contact.Fields.DEPARTMENT, ColumnType.Text, "Department", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.OfficePhone = New GridColumn(Contact.Fields.OFFICEPHONE, ColumnType.Text, "Phone", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.EmailAddress = New GridColumn(Contact.Fields.EMAILADDRESS, ColumnType.Text, "Email Address", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' Unlike the other two separators, this one is not pinned, so it scrolls with the flag
         ' columns that follow it.
-        ContactGrid_Columns.PreSeparator27227 = New GridColumn("PreSeparator27227", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ' The flag columns use PermissionType.None where the text columns use Read. They are
+        ContactGrid_Columns.PreSeparator27227 = New GridColumn("PreSeparator27227", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ' The flag columns use PermissionType.Enabled where the text columns use Read. They are
         ' centred, and vbCrLf splits each header over two lines to fit a width of 60.
-        ContactGrid_Columns.IsInstallationContact = New GridColumn(Contact.Fields.ISINSTALLATIONCONTACT, ColumnType.CommonBoolean, "Installation" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.None, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.IsInvoiceContact = New GridColumn(Contact.Fields.ISINVOICECONTACT, ColumnType.CommonBoolean, "Invoice" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.None, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.IsSalesContact = New GridColumn(Contact.Fields.ISSALESCONTACT, ColumnType.CommonBoolean, "Sales" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.None, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactGrid_Columns.IsTechnicalContact = New GridColumn(Contact.Fields.ISTECHNICALCONTACT, ColumnType.CommonBoolean, "Technical" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.None, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.IsInstallationContact = New GridColumn(Contact.Fields.ISINSTALLATIONCONTACT, ColumnType.CheckBox, "Installation" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.IsInvoiceContact = New GridColumn(Contact.Fields.ISINVOICECONTACT, ColumnType.CheckBox, "Invoice" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.IsSalesContact = New GridColumn(Contact.Fields.ISSALESCONTACT, ColumnType.CheckBox, "Sales" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.IsTechnicalContact = New GridColumn(Contact.Fields.ISTECHNICALCONTACT, ColumnType.CheckBox, "Technical" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' This separator shares the right pin with IsKeyContact, so the gap stays beside that
         ' column. The edit link column is pinned right as well.
-        ContactGrid_Columns.PreSeparator27229 = New GridColumn("PreSeparator27229", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.Right, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.PreSeparator27229 = New GridColumn("PreSeparator27229", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.Right, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' IsKeyContact is the only flag column pinned right; the other four scroll.
-        ContactGrid_Columns.IsKeyContact = New GridColumn(Contact.Fields.ISKEYCONTACT, ColumnType.CommonBoolean, "Key" & vbCrLf & "Contact?", 60, PinnedColumnPosition.Right, PermissionType.None, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.IsKeyContact = New GridColumn(Contact.Fields.ISKEYCONTACT, ColumnType.CheckBox, "Key" & vbCrLf & "Contact?", 60, PinnedColumnPosition.Right, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The ">>" link column is 29 wide and governed by "Contacts", not by the grid's
         ' "Suppliers" group.
-        ContactGrid_Columns.EditContactButton = New GridColumn("CONTACTGRID_EDITCONTACTBUTTON", ColumnType.CommonHyperLink, ">>", 29, PinnedColumnPosition.Right, PermissionType.None, True, False, False, False, Nothing, Nothing, Nothing, "Contacts", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactGrid_Columns.EditContactButton = New GridColumn("CONTACTGRID_EDITCONTACTBUTTON", ColumnType.HyperLink, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Contacts", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The grid gets only the structure's type, not the column objects, so it can reach the
         ' columns only through the shared properties of ContactGrid_Columns. Every one of them
         ' must be assigned above before this line runs, or it is still Nothing when the grid is
         ' built.
-        ContactGrid = New Grid("ContactGrid", GetType(ContactGrid_Columns), Contact.Fields.CONTACTID, PermissionType.None, False, False, False, False, True, False, "Suppliers", False, Nothing, Nothing, Nothing, False, False)
+        ContactGrid = New Grid("ContactGrid", GetType(ContactGrid_Columns), Contact.Fields.CONTACTID, PermissionType.Enabled, False, False, False, False, True, False, "Suppliers", False, Nothing, Nothing, Nothing, False, False)
 
-        ContactLogGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.CommonString, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.CommonString, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' These id columns are kept in the log grid but hidden, with names taken from
         ' ContactLog.Fields.
@@ -386,28 +386,28 @@ Public Class Fields
         ' The column type is CommonString, but both format arguments are "dd MMM yyyy HH:mm". HH
         ' is the 24-hour clock and MMM the current culture's abbreviated month name, so the text
         ' shown depends on the culture. The width of 140 allows for the time part.
-        ContactLogGrid_Columns.AddedDateTime = New GridColumn(ContactLog.Fields.ADDEDDATETIME, ColumnType.CommonString, "Logged Date", 140, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy HH:mm", "dd MMM yyyy HH:mm", Nothing)
-        ContactLogGrid_Columns.AddedByUserInitials = New GridColumn(ContactLog.Fields.ADDEDBYUSERINITIALS, ColumnType.CommonString, "Logged" & vbCrLf & "By", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 4, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.Subject = New GridColumn(ContactLog.Fields.SUBJECT, ColumnType.CommonString, "Subject", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.ContactName = New GridColumn(ContactLog.Fields.CONTACTNAME, ColumnType.CommonString, "Contact", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 101, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.AddedDateTime = New GridColumn(ContactLog.Fields.ADDEDDATETIME, ColumnType.Text, "Logged Date", 140, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy HH:mm", "dd MMM yyyy HH:mm", Nothing)
+        ContactLogGrid_Columns.AddedByUserInitials = New GridColumn(ContactLog.Fields.ADDEDBYUSERINITIALS, ColumnType.Text, "Logged" & vbCrLf & "By", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 4, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.Subject = New GridColumn(ContactLog.Fields.SUBJECT, ColumnType.Text, "Subject", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 50, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.ContactName = New GridColumn(ContactLog.Fields.CONTACTNAME, ColumnType.Text, "Contact", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 101, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' This column has a date-only format and a width of 90, narrower than the 140 of the two
         ' date-and-time columns.
-        ContactLogGrid_Columns.ActionDate = New GridColumn(ContactLog.Fields.ACTIONDATE, ColumnType.CommonString, "Action Due", 90, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
-        ContactLogGrid_Columns.ActionByUserInitials = New GridColumn(ContactLog.Fields.ACTIONBYUSERINITIALS, ColumnType.CommonString, "Action" & vbCrLf & "By", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 4, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ContactLogGrid_Columns.ActionPriorityName = New GridColumn(ContactLog.Fields.ACTIONPRIORITYNAME, ColumnType.CommonString, "Priority", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 15, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.ActionDate = New GridColumn(ContactLog.Fields.ACTIONDATE, ColumnType.Text, "Action Due", 90, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy", "dd MMM yyyy", Nothing)
+        ContactLogGrid_Columns.ActionByUserInitials = New GridColumn(ContactLog.Fields.ACTIONBYUSERINITIALS, ColumnType.Text, "Action" & vbCrLf & "By", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 4, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.ActionPriorityName = New GridColumn(ContactLog.Fields.ACTIONPRIORITYNAME, ColumnType.Text, "Priority", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 15, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' This column uses the same format and width as AddedDateTime; keep the two alike if
         ' either changes.
-        ContactLogGrid_Columns.CompletedDateTime = New GridColumn(ContactLog.Fields.COMPLETEDDATETIME, ColumnType.CommonString, "Completed Date", 140, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy HH:mm", "dd MMM yyyy HH:mm", Nothing)
-        ContactLogGrid_Columns.ContactLogStatusName = New GridColumn(ContactLog.Fields.CONTACTLOGSTATUSNAME, ColumnType.CommonString, "Status", Nothing, PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 9, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.CompletedDateTime = New GridColumn(ContactLog.Fields.COMPLETEDDATETIME, ColumnType.Text, "Completed Date", 140, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, "dd MMM yyyy HH:mm", "dd MMM yyyy HH:mm", Nothing)
+        ContactLogGrid_Columns.ContactLogStatusName = New GridColumn(ContactLog.Fields.CONTACTLOGSTATUSNAME, ColumnType.Text, "Status", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 9, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The log's edit link column is governed by "Contact Log", the same group as the add
         ' button, not by the grid's "Suppliers" group.
-        ContactLogGrid_Columns.EditContactLog_SupplierButton = New GridColumn("CONTACTLOGGRID_EDITCONTACTLOG_SUPPLIERBUTTON", ColumnType.CommonHyperLink, ">>", 29, PinnedColumnPosition.Right, PermissionType.None, True, False, False, False, Nothing, Nothing, Nothing, "Contact Log", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        ContactLogGrid_Columns.EditContactLog_SupplierButton = New GridColumn("CONTACTLOGGRID_EDITCONTACTLOG_SUPPLIERBUTTON", ColumnType.HyperLink, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Contact Log", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The same ordering rule holds for ContactLogGrid_Columns: assign every column above
         ' before this line. The key field passed here, ContactLog.Fields.CONTACTLOGID, is also
         ' declared as the hidden ContactLogID column, so keep the two in step.
-        ContactLogGrid = New Grid("ContactLogGrid", GetType(ContactLogGrid_Columns), ContactLog.Fields.CONTACTLOGID, PermissionType.None, False, False, True, False, False, False, "Suppliers", False, Nothing, Nothing, Nothing, False, False)
+        ContactLogGrid = New Grid("ContactLogGrid", GetType(ContactLogGrid_Columns), ContactLog.Fields.CONTACTLOGID, PermissionType.Enabled, False, False, True, False, False, False, "Suppliers", False, Nothing, Nothing, Nothing, False, False)
 
         ' The second argument is MainTab's Name, "Main", not its caption "Main Details". Renaming
         ' the tab means changing this string too. The list sets the order in which the three tabs

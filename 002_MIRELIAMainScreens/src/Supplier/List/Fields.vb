@@ -34,20 +34,20 @@ Namespace Supplier.List
         End Structure
         Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' The initializer runs before the constructor body, so the screen ID is set before any
         ''' control is created.
         ''' </summary>
-        Public Property [AppScreenID] As Integer? = 470 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-        Public Property [Tabs] As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+        Public Property [AppScreenID] As Integer? = 470
+        Public Property [Tabs] As CloudStreet.WinForms.Layout.Tabs.TabStrip
         Public Property [GridTab] As CloudStreet.WinForms.Layout.Tabs.Tab
         Public Property [AddSupplierButton] As CloudStreet.WinForms.Controls.Buttons.Button
         Public Property [MainRegionIDFilterComboBox] As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
@@ -127,9 +127,9 @@ Namespace Supplier.List
             ' The filter labels and inputs get a design permission type but no security group.
             ' Only the tab, the add button, the grid and two of its columns are tied to
             ' "Suppliers".
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             ' The name "Grid" is repeated as the tab strip's second argument below, so renaming
             ' one means renaming the other.
             GridTab = New CloudStreet.WinForms.Layout.Tabs.Tab() With {
@@ -154,57 +154,57 @@ Namespace Supplier.List
                 .IsFilter = True,
                 .Height = 23
             }
-            MainRegionIDFilterComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+            MainRegionIDFilterComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             MainRegionIDFilterComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = System.Drawing.Color.White,
                 .Caption = "Region:"
             }
-            MainRegionIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+            MainRegionIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             DBSearchTextFilterTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox() With {
                 .Name = "DBSearchTextFilterTextBox",
                 .IsFilter = True,
                 .Height = 23
             }
-            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             DBSearchTextFilterTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .ForeColor = System.Drawing.Color.White,
                 .Caption = "Search:"
             }
-            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+            DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             ' These six status and error columns are all created as Hidden.
             Grid_Columns.COLUMN_ISVALID =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "COLUMN_ISVALID",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text
                 )
 
             Grid_Columns.COLUMN_HASCHANGED =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "COLUMN_HASCHANGED",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text
                 )
 
             Grid_Columns.COLUMN_ISDELETED =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "COLUMN_ISDELETED",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text
                 )
 
             Grid_Columns.COLUMN_ERRORFLAG =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "COLUMN_ERRORFLAG",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text
                 )
 
             ' The error button column keeps a width of 21 and a left pin even though it is Hidden.
             Grid_Columns.COLUMN_ERRORBUTTON =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "COLUMN_ERRORBUTTON",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden,
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text,
                     Nothing,
                     21,
                     Telerik.WinControls.UI.PinnedColumnPosition.Left
@@ -213,7 +213,7 @@ Namespace Supplier.List
             Grid_Columns.COLUMN_ERRORTEXT =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "COLUMN_ERRORTEXT",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text
                 )
 
             ' Data column names come from the Supplier_List field constants, so they follow that
@@ -233,11 +233,11 @@ Namespace Supplier.List
             Grid_Columns.SupplierName =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     MIRELIA.Common.DAL.Silos.Supplier_List.Fields.SUPPLIERNAME,
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.Hidden,
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Text,
                     "Supplier",
                     Nothing,
                     Telerik.WinControls.UI.PinnedColumnPosition.None,
-                    CloudStreet.WinForms.Security.PermissionType.Read,
+                    CloudStreet.WinForms.Security.PermissionType.Hidden,
                     False,
                     False,
                     False,
@@ -253,11 +253,11 @@ Namespace Supplier.List
             Grid_Columns.EditSupplierButton =
                 New CloudStreet.WinForms.Controls.Grids.GridColumn(
                     "GRID_EDITSUPPLIERBUTTON",
-                    CloudStreet.WinForms.Controls.Grids.ColumnType.DataActionButton,
+                    CloudStreet.WinForms.Controls.Grids.ColumnType.Button,
                     ">>",
                     29,
                     Telerik.WinControls.UI.PinnedColumnPosition.Right,
-                    CloudStreet.WinForms.Security.PermissionType.ReadWrite,
+                    CloudStreet.WinForms.Security.PermissionType.Enabled,
                     True,
                     False,
                     False,
@@ -274,7 +274,7 @@ Namespace Supplier.List
                     "Grid",
                     GetType(Grid_Columns),
                     MIRELIA.Common.DAL.Silos.Supplier_List.Fields.SUPPLIERID,
-                    CloudStreet.WinForms.Security.PermissionType.ReadWrite,
+                    CloudStreet.WinForms.Security.PermissionType.Enabled,
                     False,
                     False,
                     False,

@@ -42,7 +42,7 @@ Public Class BusinessLogic
                 If e.Alt And e.KeyCode = Windows.Forms.Keys.S Then
                     ' Alt+S saves only when Save is currently editable. Exit Sub runs either way,
                     ' so the later checks never see the key.
-                    If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Edit Then
+                    If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled Then
                         ' Selecting the button first moves focus off the control being edited, so
                         ' its validation handlers run before the save.
                         .Fields.MainSaveButton.Select()
@@ -55,7 +55,7 @@ Public Class BusinessLogic
                     Exit Sub
                 End If
                 If e.Alt And e.KeyCode = Windows.Forms.Keys.C Then
-                    If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Edit Then
+                    If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled Then
                         .Fields.MainCancelButton.Select()
                         .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                     End If
@@ -65,7 +65,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             ' This runs whichever catch fired. It reports only when a handler requested
             ' abort-and-close.
@@ -113,7 +113,7 @@ Public Class BusinessLogic
                 ' this point the machine selection is the one from before the client change,
                 ' because it is cleared further down.
                 If .ClientID.HasValue And .MachineIDComboBox.SelectedValue.HasValue Then
-                    .JobIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Edit
+                    .JobIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Enabled
                     SCREENDATA.JobIDComboBox_CACHEITEM = APSV.DataLayer.Job_SimpleList.Get(.ClientID, False, .MachineIDComboBox.SelectedValue)
                     ' A failed load throws, and the catch turns it into abort-and-close. The steps
                     ' after this line, including marking the record dirty, do not run.
@@ -128,7 +128,7 @@ Public Class BusinessLogic
                 End If
                 .MachineIDComboBox.SelectedValue = Nothing
                 If .ClientID.HasValue Then
-                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Edit
+                    .MachineIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Enabled
                     SCREENDATA.MachineIDComboBox_CACHEITEM = APSV.DataLayer.Machine_SimpleList.Get(.ClientID, False, Nothing, Nothing)
                     If Not SCREENDATA.MachineIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.MachineIDComboBox_CACHEITEM, False, False)
                     WinForms.Settings.WFSV.IsSuppressEvents = True
@@ -145,7 +145,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "ClientIDSelector_TextChanged")
         End Try
@@ -162,7 +162,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TimeInTimeTimePicker_ValueChanged")
         End Try
@@ -176,7 +176,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TimeOutTimeTimePicker_ValueChanged")
         End Try
@@ -190,7 +190,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TimesheetDateDatePicker_ValueChanged")
         End Try
@@ -204,7 +204,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TravelHoursTimeTimePicker_ValueChanged")
         End Try
@@ -218,7 +218,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "WorkHoursTimeTimePicker_ValueChanged")
         End Try
@@ -230,7 +230,7 @@ Public Class BusinessLogic
                 ' job list is reloaded.
                 .JobIDComboBox.SelectedValue = Nothing
                 If .ClientID.HasValue And .MachineIDComboBox.SelectedValue.HasValue Then
-                    .JobIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Edit
+                    .JobIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Enabled
                     SCREENDATA.JobIDComboBox_CACHEITEM = APSV.DataLayer.Job_SimpleList.Get(.ClientID, False, .MachineIDComboBox.SelectedValue)
                     If Not SCREENDATA.JobIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.JobIDComboBox_CACHEITEM, False, False)
                     WinForms.Settings.WFSV.IsSuppressEvents = True
@@ -245,7 +245,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "MachineIDComboBox_SelectedValueChanged")
         End Try
@@ -257,7 +257,7 @@ Public Class BusinessLogic
                 ' alone.
                 .EngineerUIDComboBox.SelectedValue = Nothing
                 If .JobIDComboBox.SelectedValue.HasValue Then
-                    .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Edit
+                    .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Enabled
                     SCREENDATA.EngineerUIDComboBox_CACHEITEM = APSV.DataLayer.JobEngineer.Get(Nothing, .JobIDComboBox.SelectedValue)
                     If Not SCREENDATA.EngineerUIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.EngineerUIDComboBox_CACHEITEM, False, False)
                     WinForms.Settings.WFSV.IsSuppressEvents = True
@@ -272,7 +272,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "JobIDComboBox_SelectedValueChanged")
         End Try
@@ -286,7 +286,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "EngineerUIDComboBox_SelectedValueChanged")
         End Try
@@ -309,7 +309,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TimeInTimeTimePicker_Validated")
         End Try
@@ -329,7 +329,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TimeOutTimeTimePicker_Validated")
         End Try
@@ -349,7 +349,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "TravelHoursTimeTimePicker_Validated")
         End Try
@@ -369,7 +369,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "WorkHoursTimeTimePicker_Validated")
         End Try
@@ -397,13 +397,13 @@ Public Class BusinessLogic
                     newSavePermission = WinForms.Security.PermissionType.ReadOnly
                     newCancelPermission = WinForms.Security.PermissionType.Disabled
                 Else
-                    newSavePermission = WinForms.Security.PermissionType.Edit
-                    newCancelPermission = WinForms.Security.PermissionType.Edit
+                    newSavePermission = WinForms.Security.PermissionType.Enabled
+                    newCancelPermission = WinForms.Security.PermissionType.Enabled
                 End If
             End If
             ' If the data is dirty and valid, set the Save button as edit, otherwise disabled
             If isDirty AndAlso dataIsValid Then
-                .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Edit
+                .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Enabled
             Else
                 .MainSaveButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Disabled
             End If
@@ -415,10 +415,10 @@ Public Class BusinessLogic
                 ' KeyDown.
                 .MainCancelButton.Caption = "&Cancel"
             End If
-            .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Edit
+            .MainCancelButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Enabled
             ' If the record is a new record, set the Delete button as disabled, otherwise set it as edit
             If .TimesheetID.HasValue Then
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Edit
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Enabled
             Else
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Disabled
             End If
@@ -492,7 +492,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Other, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.Editor\BusinessLogic.vb", "RefreshState")
         End Try
@@ -505,7 +505,7 @@ Public Class BusinessLogic
         Dim exportSuccess As Boolean = False
         With _cfg.Fields
             ' Check that the button is enabled, otherwise quit
-            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> WinForms.Security.PermissionType.Edit Then Exit Sub
+            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> WinForms.Security.PermissionType.Enabled Then Exit Sub
             ' Pre-Save Check
             If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
             ' Execute the Save.

@@ -132,7 +132,7 @@ Namespace Timesheet.Editor
             Catch ex As MIRELIA.Common.Structures.ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ERRORTYPES.ScreenInitialisationError, Nothing, ex)
+                Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
@@ -209,7 +209,7 @@ Namespace Timesheet.Editor
                 Me.IsContentShowing = True
 
                 'Update control permissions based on the current screen state and screen data. 
-                _businessLogic.Main_RefreshControlPermissions(UserInteractionType.UserInitiated, Nothing)
+                _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing)
 
                 'Set the screen state indicators based on the current screen data.
                 _businessLogic.RefreshState()
@@ -224,7 +224,7 @@ Namespace Timesheet.Editor
             Catch ex As MIRELIA.Common.Structures.ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ERRORTYPES.ScreenInitialisationError, Nothing, ex)
+                Me.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
             Finally
                 If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports MIRELIA.Common.Bases.EditorScreen
 Imports MIRELIA.Common.DAL
 Imports MIRELIA.Common.DAL.Framework
@@ -149,14 +149,14 @@ Namespace Timesheet.Editor
                 ' machine, and the engineer list needs a job. When its parent is missing, a combo
                 ' is hidden and gets no list.
                 If .ClientID IsNot Nothing Then
-                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
+                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
 
                         SCREENDATA.MachineIDComboBox_CACHEItem = APSV.DataLayer.Machine_SimpleList.Get(.ClientID, False, Nothing, Nothing)
                         If Not SCREENDATA.MachineIDComboBox_CACHEItem.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.MachineIDComboBox_CACHEItem)
                         .MachineIDComboBox.Initialize(SCREENDATA.MachineIDComboBox_CACHEItem.Data, Silos.Machine_SimpleList.Fields.MACHINEID, Silos.Machine_SimpleList.Fields.MACHINEFULLNAME)
                      
                 Else
-                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Hidden
+                        .MachineIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
                 End If
 
                 ' The value is set after the list is initialised, so the combo can match it
@@ -170,14 +170,14 @@ Namespace Timesheet.Editor
                 ' Uses the machine value just selected above, so this test depends on that step
                 ' running first.
                 If .ClientID IsNot Nothing And .MachineIDComboBox.SelectedValue IsNot Nothing Then
-                        .JobIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
+                        .JobIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
 
                         SCREENDATA.JobIDComboBox_CACHEItem = APSV.DataLayer.Job_SimpleList.Get(.ClientID, False, .MachineIDComboBox.SelectedValue)
                         If Not SCREENDATA.JobIDComboBox_CACHEItem.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.JobIDComboBox_CACHEItem)
                         .JobIDComboBox.Initialize(SCREENDATA.JobIDComboBox_CACHEItem.Data, Silos.Job_SimpleList.Fields.JOBID, Silos.Job_SimpleList.Fields.FULLJOBNUMBER)
                      
                 Else
-                        .JobIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Hidden
+                        .JobIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
                 End If
 
                 If .TimesheetID IsNot Nothing Then
@@ -187,14 +187,14 @@ Namespace Timesheet.Editor
                 End If
 
                 If .JobIDComboBox.SelectedValue IsNot Nothing Then
-                        .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
+                        .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
 
                         SCREENDATA.EngineerUIDComboBox_CACHEItem = APSV.DataLayer.JobEngineer.Get(Nothing, .JobIDComboBox.SelectedValue)
                         If Not SCREENDATA.EngineerUIDComboBox_CACHEItem.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.EngineerUIDComboBox_CACHEItem)
                         .EngineerUIDComboBox.Initialize(SCREENDATA.EngineerUIDComboBox_CACHEItem.Data, Silos.JobEngineer.Fields.ENGINEERUID, Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME)
                      
                 Else
-                        .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Hidden
+                        .EngineerUIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
                 End If
 
                 If .TimesheetID IsNot Nothing Then

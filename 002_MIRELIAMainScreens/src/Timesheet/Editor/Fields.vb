@@ -27,13 +27,13 @@ Namespace Timesheet.Editor
         ''' The constructor never creates this label, so it stays Nothing until something else
         ''' assigns it.
         ''' </summary>
-        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 1041 Implements IFields.AppScreenID
+        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property AppScreenID As Integer? = 1041
         Public Property [MainSaveButton] As Button Implements IFields.[MainSaveButton]
         Public Property [MainCancelButton] As Button Implements IFields.[MainCancelButton]
         Public Property [MainDeleteButton] As Button Implements IFields.[MainDeleteButton]
         ''' <summary>
-        ''' These value properties are not part of IFields and start as Nothing; the constructor
+        ''' These value properties start as Nothing; the constructor
         ''' leaves them untouched.
         ''' </summary>
         Public Property [TimeIn] As Date? = Nothing
@@ -118,7 +118,7 @@ Namespace Timesheet.Editor
             Me.ClientIDSelector.ControlPermissions.SecurityGroup = "Timesheets"
             ' The client selector is the only input given the Required permission type; every
             ' other input uses Update.
-            Me.ClientIDSelector.ControlPermissions.DesignPermissionType = PermissionType.Required
+            Me.ClientIDSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ' A trailing asterisk in a caption goes with IsRequired set on the matching input, so
             ' change the two together.
             Me.ClientIDSelector_Label = New Label() With {.Caption = "Client: *"}
@@ -129,13 +129,13 @@ Namespace Timesheet.Editor
             ' format and height.
             Me.TimeInTimeTimePicker = New TimePicker() With {.Name = "TimeInTimeTimePicker", .IsRequired = True, .FormatString = "HH:mm", .Height = 23}
             Me.TimeInTimeTimePicker.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.TimeInTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.TimeInTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.TimeInTimeTimePicker_Label = New Label() With {.Caption = "Time In: *"}
             Me.TimeInTimeTimePicker_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
             Me.TimeOutTimeTimePicker = New TimePicker() With {.Name = "TimeOutTimeTimePicker", .IsRequired = True, .FormatString = "HH:mm", .Height = 23}
             Me.TimeOutTimeTimePicker.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.TimeOutTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.TimeOutTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.TimeOutTimeTimePicker_Label = New Label() With {.Caption = "Time Out: *"}
             Me.TimeOutTimeTimePicker_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
@@ -152,37 +152,37 @@ Namespace Timesheet.Editor
             }
 
             Me.TimesheetDateDatePicker.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.TimesheetDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.TimesheetDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.TimesheetDateDatePicker_Label = New Label() With {.Caption = "Date: *"}
             Me.TimesheetDateDatePicker_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
             Me.TravelHoursTimeTimePicker = New TimePicker() With {.Name = "TravelHoursTimeTimePicker", .IsRequired = True, .FormatString = "HH:mm", .Height = 23}
             Me.TravelHoursTimeTimePicker.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.TravelHoursTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.TravelHoursTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.TravelHoursTimeTimePicker_Label = New Label() With {.Caption = "Travel Time: *"}
             Me.TravelHoursTimeTimePicker_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
             Me.WorkHoursTimeTimePicker = New TimePicker() With {.Name = "WorkHoursTimeTimePicker", .IsRequired = True, .FormatString = "HH:mm", .Height = 23}
             Me.WorkHoursTimeTimePicker.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.WorkHoursTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.WorkHoursTimeTimePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.WorkHoursTimeTimePicker_Label = New Label() With {.Caption = "Work Time: *"}
             Me.WorkHoursTimeTimePicker_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
             Me.MachineIDComboBox = New ComboBox() With {.Name = "MachineIDComboBox", .IsRequired = True, .Height = 23}
             Me.MachineIDComboBox.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.MachineIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.MachineIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.MachineIDComboBox_Label = New Label() With {.Caption = "Machine: *"}
             Me.MachineIDComboBox_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
             Me.JobIDComboBox = New ComboBox() With {.Name = "JobIDComboBox", .IsRequired = True, .Height = 23}
             Me.JobIDComboBox.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.JobIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.JobIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.JobIDComboBox_Label = New Label() With {.Caption = "Service Call No.: *"}
             Me.JobIDComboBox_Label.ControlPermissions.SecurityGroup = "Timesheets"
 
             Me.EngineerUIDComboBox = New ComboBox() With {.Name = "EngineerUIDComboBox", .IsRequired = True, .Height = 23}
             Me.EngineerUIDComboBox.ControlPermissions.SecurityGroup = "Timesheets"
-            Me.EngineerUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Update
+            Me.EngineerUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             Me.EngineerUIDComboBox_Label = New Label() With {.Caption = "Engineer: *"}
             Me.EngineerUIDComboBox_Label.ControlPermissions.SecurityGroup = "Timesheets"
 

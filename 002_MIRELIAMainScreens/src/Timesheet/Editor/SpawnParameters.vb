@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Interfaces
 Namespace Timesheet.Editor
 ''' <summary>
 ''' Values the editor is opened with. Each one is Nothing unless the caller supplies it.

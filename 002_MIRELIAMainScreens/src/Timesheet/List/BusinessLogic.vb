@@ -77,7 +77,7 @@ Public Class BusinessLogic
                         With .Fields
                             ' The shortcut only acts when the button itself has full access, so
                             ' Alt+F cannot get round a disabled Filter button.
-                            If .FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.FullAccess Then
+                            If .FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                                 .FilterPanelFilterButton.Select()
                                 ' sender and e are passed as Nothing here, so FilterButton_Click
                                 ' must not rely on them.
@@ -88,7 +88,7 @@ Public Class BusinessLogic
                     ElseIf e.Alt And e.KeyCode = Keys.L Then
 
                         With .Fields
-                            If .FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.FullAccess Then
+                            If .FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                                 .FilterPanelClearButton.Select()
                                 _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
                             End If
@@ -101,7 +101,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             ' This runs after either catch, and also whenever an abort was already flagged on
             ' _cfg, so any aborted screen goes through the critical-error path.
@@ -125,7 +125,7 @@ Public Class BusinessLogic
             _cfg.DataBinder.Refresh_Grid()
 
             ' The grid gets full access only after its data has been bound.
-            .Grid.ControlPermissions.DependencyPermissionType = Security.PermissionType.FullAccess
+            .Grid.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
 
         End With
     End Sub
@@ -159,7 +159,7 @@ Public Class BusinessLogic
             ' A double-click opens the editor only when the edit button itself would be usable:
             ' full access, or Modal access where the button is not a data action and is not
             ' currently modal.
-            If ((.Grid_Columns.EditTimesheetButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.FullAccess) OrElse ((.Grid_Columns.EditTimesheetButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal) AndAlso (Not .Grid_Columns.EditTimesheetButton.IsDataAction) AndAlso (Not .Grid_Columns.EditTimesheetButton.ControlPermissions.IsModal))) Then
+            If ((.Grid_Columns.EditTimesheetButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled) OrElse ((.Grid_Columns.EditTimesheetButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.ReadOnly) AndAlso (Not .Grid_Columns.EditTimesheetButton.IsDataAction) AndAlso (Not .Grid_Columns.EditTimesheetButton.ControlPermissions.IsModal))) Then
                 Grid_ButtonClick(sender, "GRID_EDITTIMESHEETBUTTON", row)
             End If
 
@@ -268,7 +268,7 @@ Public Class BusinessLogic
                 If _cfg.DataBinder.Filters_IsValid Then
                     ' Every filter change re-checks Filters_IsValid, so the Filter button is
                     ' enabled only while the whole set of filters is valid.
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.FullAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
@@ -288,13 +288,13 @@ Public Class BusinessLogic
                     .MachineIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineID_CACHEITEM.Data, Machine_SimpleList.Fields.MACHINEID, Machine_SimpleList.Fields.MACHINEFULLNAME)
                     Settings.WFSV.IsSuppressEvents = False
 
-                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.FullAccess
+                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
                 Else
                     'Reset data so when it loads it will bring the correct data
                     .MachineIDFilterComboBox.Clear()
 
                     ' With no client, the machine combo falls back to Modal access.
-                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Modal
+                    .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
                 End If
 
                 'Reset Grid
@@ -313,7 +313,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -326,7 +326,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 'Ensure we can filter
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.FullAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
@@ -344,7 +344,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -357,7 +357,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 'Ensure we can filter
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.FullAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
@@ -375,7 +375,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -388,7 +388,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 'Ensure we can filter
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.FullAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
@@ -406,7 +406,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -419,7 +419,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 'Ensure we can filter
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.FullAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
@@ -437,7 +437,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -450,7 +450,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 'Ensure we can filter
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.FullAccess
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
                 End If
@@ -468,7 +468,7 @@ Public Class BusinessLogic
         Catch se As ScreenDataException
             _cfg.SetAbortAndClose(se.ErrorType, se.Message, , se.ParameterText, se.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unknown, , ex)
+            _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

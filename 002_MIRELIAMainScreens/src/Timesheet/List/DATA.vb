@@ -42,7 +42,7 @@ Namespace Timesheet.List
 
 			' A filter list is only checked while its combo box is visible. A hidden filter never
 			' makes the cache invalid, even when its item is Nothing.
-			If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible Then
+			If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 				If MachineID_CACHEITEM Is Nothing Then Return False
 				If Not DataLayer.Machine_SimpleList.CacheExists(MachineID_CACHEITEM.CacheItemID) Or MachineID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 					MachineID_CACHEITEM = Nothing
@@ -50,7 +50,7 @@ Namespace Timesheet.List
 				End If
 			End If
 
-			If fields.EngineerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible Then
+			If fields.EngineerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 				If EngineerUID_CACHEITEM Is Nothing Then Return False
 				If Not DataLayer.DBUser_SimpleList.CacheExists(EngineerUID_CACHEITEM.CacheItemID) Or EngineerUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 					EngineerUID_CACHEITEM = Nothing

@@ -36,7 +36,7 @@ Public Class DataBinder
                 Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
             End If
 
-            .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+            .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             With Grid_DATA.CacheItem.Data
                 ' These status columns are appended after the fetched columns. Error rows are
@@ -89,15 +89,15 @@ Public Class DataBinder
                     ' The error button is shown only if at least one error row landed on the grid.
                     ' For example, 3 error rows with 3 orphaned leaves it invisible.
                     If _cfg.Fields.Grid.ErrorData.Rows.Count > orphanedRowsInErrorData.Count Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
                     Else
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Invisible
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     End If
                     ' The grid now holds rows that failed to save, so it is marked dirty even
                     ' though it was just reloaded.
                     _cfg.Fields.Grid.IsDirty = True
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Invisible
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                     _cfg.Fields.Grid.IsDirty = False
                 End If
 
@@ -158,10 +158,10 @@ Public Class DataBinder
                 If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then
                     .MachineIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.MachineID
                 End If
-                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
                 .MachineIDFilterComboBox.SelectedValue = Nothing
-                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+                .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             End If
 
             ClientIDFilterSelector_SetDisplayValue()
@@ -169,9 +169,9 @@ Public Class DataBinder
 
             ' The filter button's state is set from validity after events are turned back on.
             If _cfg.DataBinder.Filters_IsValid() Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Invisible
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
             End If
         End With
     End Sub

@@ -45,21 +45,21 @@ Namespace Timesheet.List
 
         Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property HeaderPanelUserInfoLabel As Labels.Label
+        Public Property FilterPanelClearButton As Buttons.Button
+        Public Property FilterPanelFilterButton As Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As Labels.Label
+        Public Property FilterPanelCollapseButton As Buttons.Button
+        Public Property FilterPanelExpandButton As Buttons.Button
+        Public Property Filter_ValidationLabel As Labels.Label
         ''' <summary>
         ''' Set by its initializer rather than the constructor, so the value is already present when
         ''' the constructor runs.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 466 Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
+        Public Property AppScreenID As Integer? = 466
+        Public Property Tabs As TabStrip
+        Public Property GridTab As Tab
         Public Property AddTimesheetButton As Buttons.Button
 
 
@@ -165,9 +165,9 @@ Namespace Timesheet.List
             ' Starts empty and stays invisible until the filter check writes a message into it.
             Filter_ValidationLabel = New Labels.Label With {.Caption = "", .Font = StyleHelper.GetFont(8, True, False), .ForeColor = Color.FromArgb(255, 247, 91)}
 
-            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
-            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
-            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
+            Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
 #End Region
 
@@ -187,32 +187,32 @@ Namespace Timesheet.List
             ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientIDFilterSelector_Button = New Buttons.Button() With {.Caption = ">>"}
             MachineIDFilterComboBox = New ComboBoxes.ComboBox() With {.Name = "MachineIDFilterComboBox", .IsFilter = True, .Height = 23}
-            MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            MachineIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             MachineIDFilterComboBox_Label = New Labels.Label() With {.ForeColor = Color.White, .Caption = "Machine:"}
-            MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            MachineIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' The ±2,000,000,000 limits sit inside the Integer range of ±2,147,483,647, so a value
             ' accepted by the box cannot overflow the Of Integer type. "d0" shows whole numbers
             ' with no decimals.
             JobNumberFilterTextBox = New MaskedNumericTextBox(Of Integer)() With {.Name = "JobNumberFilterTextBox", .FormatString = "d0", .MinValue = -2000000000, .MaxValue = 2000000000, .IsFilter = True, .Height = 23}
-            JobNumberFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            JobNumberFilterTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             JobNumberFilterTextBox_Label = New Labels.Label() With {.ForeColor = Color.White, .Caption = "Service Call No:"}
-            JobNumberFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            JobNumberFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             EngineerUIDFilterComboBox = New ComboBoxes.ComboBox() With {.Name = "EngineerUIDFilterComboBox", .IsFilter = True, .Height = 23}
-            EngineerUIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            EngineerUIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             EngineerUIDFilterComboBox_Label = New Labels.Label() With {.ForeColor = Color.White, .Caption = "Engineer:"}
-            EngineerUIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            EngineerUIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' CDate parses with the current culture. "01/01/1900" and "01/01/2050" read the same
             ' whether day or month comes first, so these limits do not shift between locales.
             FromDateFilterDatePicker = New DatePicker() With {.Name = "FromDateFilterDatePicker", .FormatString = "dd/MM/yyyy", .IsRequired = True, .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .IsFilter = True, .Height = 23}
-            FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            FromDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' The asterisk mirrors IsRequired on the From date picker. The To date has neither, so
             ' keep the caption and the flag in step.
             FromDateFilterDatePicker_Label = New Labels.Label() With {.ForeColor = Color.White, .Caption = "From Date: *"}
-            FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            FromDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ToDateFilterDatePicker = New DatePicker() With {.Name = "ToDateFilterDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .IsFilter = True, .Height = 23}
-            ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            ToDateFilterDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ToDateFilterDatePicker_Label = New Labels.Label() With {.ForeColor = Color.White, .Caption = "To Date:"}
-            ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.FullAccess
+            ToDateFilterDatePicker_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ' These six bookkeeping columns are all hidden and use literal names rather than
             ' TimesheetList.Fields constants.
             Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -224,11 +224,11 @@ Namespace Timesheet.List
             Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The ID columns are hidden but still carried in each row. TIMESHEETID is also the key
             ' column passed to the Grid constructor.
-            Grid_Columns.[ClientID] = New Controls.Grids.GridColumn(TimesheetList.Fields.CLIENTID, ColumnType.Hidden, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.[EngineerUID] = New Controls.Grids.GridColumn(TimesheetList.Fields.ENGINEERUID, ColumnType.Hidden, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.[JobNumber] = New Controls.Grids.GridColumn(TimesheetList.Fields.JOBNUMBER, ColumnType.Hidden, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.[MachineID] = New Controls.Grids.GridColumn(TimesheetList.Fields.MACHINEID, ColumnType.Hidden, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            Grid_Columns.[TimesheetID] = New Controls.Grids.GridColumn(TimesheetList.Fields.TIMESHEETID, ColumnType.Hidden, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.[ClientID] = New Controls.Grids.GridColumn(TimesheetList.Fields.CLIENTID, ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.[EngineerUID] = New Controls.Grids.GridColumn(TimesheetList.Fields.ENGINEERUID, ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.[JobNumber] = New Controls.Grids.GridColumn(TimesheetList.Fields.JOBNUMBER, ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.[MachineID] = New Controls.Grids.GridColumn(TimesheetList.Fields.MACHINEID, ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.[TimesheetID] = New Controls.Grids.GridColumn(TimesheetList.Fields.TIMESHEETID, ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.[FullJobNumber] = New Controls.Grids.GridColumn(TimesheetList.Fields.FULLJOBNUMBER, ColumnType.Text, "Service Call No.", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 20, Nothing, Nothing, "Timesheets", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.[JobTypeName] = New Controls.Grids.GridColumn(TimesheetList.Fields.JOBTYPENAME, ColumnType.Text, "Service Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 30, Nothing, Nothing, "Timesheets", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.[ClientName] = New Controls.Grids.GridColumn(TimesheetList.Fields.CLIENTNAME, ColumnType.Text, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, "Timesheets", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -245,10 +245,10 @@ Namespace Timesheet.List
             Grid_Columns.[TravelHoursText] = New Controls.Grids.GridColumn(TimesheetList.Fields.TRAVELHOURSTEXT, ColumnType.Text, "Travel Hours", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 5, Nothing, Nothing, "Timesheets", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' Pinned right, so the edit button stays in view when the grid is scrolled sideways.
             ' Its name is a literal, not a TimesheetList.Fields constant.
-            Grid_Columns.[EditTimesheetButton] = New Controls.Grids.GridColumn("GRID_EDITTIMESHEETBUTTON", ColumnType.Button, ">>", 29, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.FullAccess, True, False, False, False, Nothing, Nothing, Nothing, "Timesheets", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Grid_Columns.[EditTimesheetButton] = New Controls.Grids.GridColumn("GRID_EDITTIMESHEETBUTTON", ColumnType.Button, ">>", 29, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Timesheets", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The grid gets only the Grid_Columns type, so it sees whatever the shared column
             ' properties hold at this point. All column assignments must stay above this line.
-            Grid = New Grids.Grid("Grid", GetType(Grid_Columns), TimesheetList.Fields.TIMESHEETID, PermissionType.FullAccess, False, False, False, False, False, False, "Timesheets", False, Nothing, Nothing, Nothing, False, False)
+            Grid = New Grids.Grid("Grid", GetType(Grid_Columns), TimesheetList.Fields.TIMESHEETID, PermissionType.Enabled, False, False, False, False, False, False, "Timesheets", False, Nothing, Nothing, Nothing, False, False)
             ' "Grid" selects GridTab through its Name set above. Renaming the tab without changing
             ' this string breaks the selection.
             Tabs = New TabStrip(New System.Collections.Generic.List(Of Tab)({GridTab}), "Grid")

@@ -75,7 +75,7 @@ Public Class Configuration
                                 scrnDataException.ParameterText,
                                 scrnDataException.UserErrorMessage)
         Catch ex As Exception
-            MyBase.SetAbortAndClose(CommonErrorType.UnspecifiedError, , ex)
+            MyBase.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If (MyBase.IsAbortAndClose) Then
                 My.Forms.MainForm.ScreenCriticalError(Me, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.List\Configuration.vb", "Initialise")
@@ -181,7 +181,7 @@ Public Class Configuration
                                 scrnDataException.ParameterText,
                                 scrnDataException.UserErrorMessage)
         Catch ex As Exception
-            MyBase.SetAbortAndClose(CommonErrorType.UnspecifiedError, , ex)
+            MyBase.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
             If (MyBase.IsAbortAndClose) Then
                 My.Forms.MainForm.ScreenCriticalError(Me, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.List\Configuration.vb", "Refresh")
@@ -252,10 +252,10 @@ Public Class Configuration
             '   used as that causes it to be invisible ALSO.
             '
             If (isVisible) Then
-                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Update
+                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
             Else ' Always hide the Filter Panel Collapse Button, it is only visible if sidebar is expanded.
-                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
             End If
         End With

@@ -611,7 +611,7 @@ Public Module CustomJobHelper
       Else
         ' With a null type id the comparison yields Nothing, which If treats as False, so the cell
         ' is left empty.
-        If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CHECKADJUSTACTIONTYPEID) <> CheckAdjustActionType.ok Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CHECKACTIONVALUE)
+        If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CHECKADJUSTACTIONTYPEID) <> DAL.Constants.Enums.PMActionType.None Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CHECKACTIONVALUE)
       End If
 
       ' A start cell in column 2 selects the left-block columns D, F and H; any other start column
@@ -622,7 +622,7 @@ Public Module CustomJobHelper
           rng.Value = "X"
         End If
       Else
-        If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CLEANACTIONTYPEID) <> CleanActionType.ok Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CLEANACTIONVALUE)
+        If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CLEANACTIONTYPEID) <> DAL.Constants.Enums.PMActionType.None Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CLEANACTIONVALUE)
       End If
 
       rng = wks.Cells((If(startCol = 2, "F", "M")) & CStr(row))
@@ -631,11 +631,11 @@ Public Module CustomJobHelper
           rng.Value = "X"
         End If
       Else
-        If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.REPLACEACTIONTYPEID) <> ReplaceActionType.ok Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.REPLACEACTIONVALUE)
+        If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.REPLACEACTIONTYPEID) <> DAL.Constants.Enums.PMActionType.None Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.REPLACEACTIONVALUE)
       End If
 
       rng = wks.Cells((If(startCol = 2, "H", "Q")) & CStr(row))
-      If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.FURTHERACTIONTYPEID) <> AdvisoryImmediateActionType.ok Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.FURTHERACTIONVALUE)
+      If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.FURTHERACTIONTYPEID) <> DAL.Constants.Enums.PMActionType.None Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.FURTHERACTIONVALUE)
 
       dr = Nothing
 

@@ -71,7 +71,7 @@ Public Class JobHelper
 		Try
 			Dim dacServices = GetDacServices()
 			AddInfo($"Backing up {azureDbSnapshotName} to file: {bacpacFileName} ... @{APSV.LocalDateTime}")
-			dacServices.ExportBacpac(bacpacFileName, $"{azureDbSnapshotName}", Nothing)
+			dacServices.ExportBacpac(bacpacFileName, $"{azureDbSnapshotName}")
 		Catch ex As Microsoft.SqlServer.Dac.DacServicesException
 			Return New Structures.JobHelperResult($"{"An error occurred while"} performing the BACPAC Export: @{APSV.LocalDateTime}{vbCrLf}{vbCrLf}{ex.Message & If(ex.InnerException Is Nothing, "", vbCrLf & vbCrLf & ex.InnerException.Message)}")
 		End Try
@@ -334,7 +334,7 @@ Public Class JobHelper
 	''' </summary>
 	Friend Shared Function CompressFile(ByVal fi As FileInfo) As MIRELIA.Common.Structures.JobHelperResult
 		Try
-			Dim newPath = fi.FullName.Replace(" ", "_")
+			Dim newPath = IO.Path.Combine(fi.DirectoryName, fi.Name.Replace(" ", "_"))
 			Using sourceFile As FileStream = fi.OpenRead()
 				If Not ((File.GetAttributes(fi.FullName) And FileAttributes.Hidden) = FileAttributes.Hidden) And fi.Extension <> ".gz" Then
 					Using targetFile As FileStream = File.Create(newPath + ".gz")

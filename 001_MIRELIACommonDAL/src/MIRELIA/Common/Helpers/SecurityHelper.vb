@@ -250,7 +250,7 @@ Namespace Global.MIRELIA.Common.Helpers
     Private Shared Function ProcessAllRoles(ByRef appDbService As AppDBService) As JobHelperResult
 
       ' Drop any old roles that have been marked invalid
-      Dim cacheItem = appDbService.SQLRole_Invalid.Get()
+      Dim cacheItem As CacheItem = appDbService.SQLRole_Invalid.Get()
       If Not cacheItem.Success Then
         Return New JobHelperResult(cacheItem.ExtendedErrorMessage, Nothing, False, Nothing)
       End If

@@ -24,7 +24,7 @@ Public Class ManageBlobBackups
       Dim retentionDays = _jobExecution.DBScheduleJobDataRow.Field(Of Integer)(Fields.BACKUPRETENTIONDAYS)
       Dim deletedAtLeastOneBlob As Boolean = False
 
-      Dim fs As New BlobStorageHelper(1, containerName)
+      Dim fs As New BlobStorageHelper(Enums.RemoteServer.BackupBlobStorage, containerName)
 
       AddInfo("Getting list of blobs ...")
 

@@ -101,7 +101,7 @@ Namespace Global.MIRELIA.Common.Jobs
                 sb.AppendLine(dr.Field(Of String)(ErrorLog_SQLTimeoutList.Fields.EVENTNAMECOUNT))
             Next
 
-            Dim emailer = New EmailHelper(EmailGatewayTypes.AmazonSMTP)
+            Dim emailer = New EmailHelper(DAL.Constants.Enums.RemoteServer.MainEmail)
             With emailer
                 .Subject = $"SQL Timeout Alert for {APSV.AppNamespace}"
                 .Body = sb.ToString

@@ -103,7 +103,7 @@ Public Class MenuManager
             For Each securityGroup As String In securityGroups
                 ' The first granted group ends the search, so the order of names in a list never
                 ' changes the result.
-                If CloudStreet.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType(securityGroup, False) <> CloudStreet.WinForms.Security.PermissionType.Undefined Then
+                If CloudStreet.WinForms.Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType(securityGroup, False) <> CloudStreet.WinForms.Security.PermissionType.Hidden Then
                     Return True
                 End If
             Next

@@ -72,7 +72,7 @@ Public Class Report
     Private ReadOnly _relationshipContactUID As Integer?
     Private ReadOnly _mainRegionID As Integer?
     Private ReadOnly _dBSearchText As String
-    Private ReadOnly _client_ListCacheItem As CacheItem
+    Private ReadOnly _client_ListCacheItem As Client_List.CacheItem
     ''' <summary>
     ''' The file name is fixed and does not reflect the filters used.
     ''' </summary>

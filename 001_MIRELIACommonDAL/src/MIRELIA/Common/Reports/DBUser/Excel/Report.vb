@@ -67,7 +67,7 @@ Public Class Report
     Private ReadOnly _isCompositeActive As Boolean
     Private ReadOnly _dBSearchText As String
     Private ReadOnly _isNotSystem As Boolean
-    Private ReadOnly _dBUser_ListCacheItem As CacheItem
+    Private ReadOnly _dBUser_ListCacheItem As DBUser_List.CacheItem
     Public ReadOnly Property DocumentFileName As String = "Users Report" Implements IReport.DocumentFileName
 
 #End Region

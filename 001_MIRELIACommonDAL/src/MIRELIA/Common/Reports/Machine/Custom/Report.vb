@@ -67,7 +67,7 @@ Public Class Report : Implements CloudStreet.Reporting.Interfaces.IReport
 
             ' The current row is the data source, so each AddItem field name must be a column of
             ' the Machine_List result.
-            Dim lsData As New CloudStreet.Reporting.Sections.ListSection(_report.PageType, Nothing, d, ColumnSpacing:=20, FontSizeHead:=8)
+            Dim lsData As New CloudStreet.Reporting.Sections.ListSection(_report.PageType, Nothing, d, recordHeight:=20, fontSizeH:=8)
             With lsData.NewColumn(120, 190, 0, 30, Nothing, Nothing, Nothing)
                 .AddItem("Client:", DAL.Silos.Machine_List.Fields.CLIENTNAME, MergeColumns:=1)
                 .AddItem("Machine Model:", DAL.Silos.Machine_List.Fields.MACHINEMODELNAME, MergeColumns:=1)
@@ -91,7 +91,7 @@ Public Class Report : Implements CloudStreet.Reporting.Interfaces.IReport
 
             ' Specification details go in a separate section so they sit below both columns rather
             ' than beside them.
-            Dim lsData2 As New CloudStreet.Reporting.Sections.ListSection(_report.PageType, Nothing, d, ColumnSpacing:=20, FontSizeHead:=8)
+            Dim lsData2 As New CloudStreet.Reporting.Sections.ListSection(_report.PageType, Nothing, d, recordHeight:=20, fontSizeH:=8)
             With lsData2.NewColumn(120, Nothing, 0, 30, Nothing, Nothing, Nothing)
                 .AddItem("Specification Details:", DAL.Silos.Machine_List.Fields.SPECIFICATIONDETAILS, MergeColumns:=1)
             End With

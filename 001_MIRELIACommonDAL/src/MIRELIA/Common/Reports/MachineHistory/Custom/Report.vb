@@ -119,7 +119,7 @@ Namespace Global.MIRELIA.Common.Reports.MachineHistory.Custom
                              fontType:=Nothing, spacerType:=SpacerType.Medium)
 
       ' Both columns read their values from the one machine row loaded in the constructor.
-      Dim machineSectionList = New ListSection(_report.PageType, _machineCacheItem.Data, MaxColumns:=20, LineSpacing:=8)
+      Dim machineSectionList = New ListSection(_report.PageType, _machineCacheItem.Data, recordHeight:=20, fontSizeH:=8)
 
       Dim col1 = machineSectionList.NewColumn(140, Nothing, 0, 30)
       Dim col2 = machineSectionList.NewColumn(140, Nothing, 0, 30)
@@ -167,7 +167,7 @@ Namespace Global.MIRELIA.Common.Reports.MachineHistory.Custom
 
       Dim prtSect = New GridSection(_report.PageType, _salesOrderLine_ListCacheItem.Data,
                                     SubType:=ListSubTypes.GridLines_Horizontal,
-                                    LineSpacing:=8, GrandTotalAtTop:=False,
+                                    fontsizePoint:=8, GrandTotalAtTop:=False,
                                     SummaryCaption:="Total")
 
       prtSect.AddColumn(DAL.Silos.SalesOrderLine_List.Fields.ORDERNO, Caption:="Order No")
@@ -184,7 +184,7 @@ Namespace Global.MIRELIA.Common.Reports.MachineHistory.Custom
 
       Dim serviceGridSect = New GridSection(_report.PageType, _issue_ListCacheItem.Data,
                                             SubType:=ListSubTypes.GridLines_Horizontal,
-                                            LineSpacing:=8, GrandTotalAtTop:=False,
+                                            fontsizePoint:=8, GrandTotalAtTop:=False,
                                             SummaryCaption:="Total")
 
       ' Every column except "Issue:" has a fixed width.

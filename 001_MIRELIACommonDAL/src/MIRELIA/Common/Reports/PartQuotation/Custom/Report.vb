@@ -64,7 +64,7 @@ Namespace Global.MIRELIA.Common.Reports.PartQuotation.Custom
 
         Public Overloads Function GenerateReport() As Rendering.CloudStreetReport Implements Interfaces.IReport.GenerateReport
             ' A new report is built on each call, so calling this twice does not stack sections.
-            _report = New Rendering.CloudStreetReport(Constants.PageTypes.A4_Portrait)
+            _report = New Rendering.CloudStreetReport(CloudStreet.Reporting.Constants.PageTypes.A4_Portrait)
 
             ' Sections appear on the page in call order. The responsibility text is omitted for
             ' service exchange orders, and the quote terms below switch text on the same flag.
@@ -93,35 +93,35 @@ Namespace Global.MIRELIA.Common.Reports.PartQuotation.Custom
         Private Sub TitleTextSection()
             _report.AddTextSection(
                 "FACSIMILE / E-MAIL TRANSMITTAL SHEET",
-                alignment:=Constants.AlignmentH.Center, fontColour:=Drawing.Color.DarkBlue)
+                AlignmentH:=CloudStreet.Reporting.Constants.AlignmentH.Center, Foreground:=Drawing.Color.DarkBlue)
         End Sub
 
         Private Sub SalesOrder_ClientSection()
             ' This section is bound to the single sales order row, so it renders one record.
-            Dim section As New ListSection(_report.PageType, _salesOrderCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=Constants.BorderType.Solid, borderBottom:=Constants.BorderType.Solid)
+            Dim section As New ListSection(_report.PageType, _salesOrderCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=CloudStreet.Reporting.Constants.BorderType.Solid, borderBottom:=CloudStreet.Reporting.Constants.BorderType.Solid)
 
             'Columns
-            Dim firstColumn As ListSectionColumn = section.NewColumn(120, 200, offsetY:=30)
-            Dim secondColumn As ListSectionColumn = section.NewColumn(120, offsetY:=30)
+            Dim firstColumn As ListSectionColumn = section.NewColumn(120, 200, paddingL:=30)
+            Dim secondColumn As ListSectionColumn = section.NewColumn(120, paddingL:=30)
             firstColumn.AddItem("TO:", DAL.Silos.SalesOrder.Fields.CLIENTCONTACTNAME)
             firstColumn.AddItem("COMPANY:", DAL.Silos.SalesOrder.Fields.CLIENTNAME)
             secondColumn.AddItem("FROM:", DAL.Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME)
-            secondColumn.AddItem("DATE:", DAL.Silos.SalesOrder.Fields.ORDERDATETIME, format:="{0:dd MMM yyyy}")
+            secondColumn.AddItem("DATE:", DAL.Silos.SalesOrder.Fields.ORDERDATETIME, ItemFormat:="{0:dd MMM yyyy}")
 
-            _report.AddSection(section, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(section, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
         Private Sub SalesOrder_ContactSection()
-            Dim section As New ListSection(_report.PageType, _salesOrderCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=Constants.BorderType.Solid, borderBottom:=Constants.BorderType.Solid)
+            Dim section As New ListSection(_report.PageType, _salesOrderCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=CloudStreet.Reporting.Constants.BorderType.Solid, borderBottom:=CloudStreet.Reporting.Constants.BorderType.Solid)
 
             'Columns
-            Dim firstColumn As ListSectionColumn = section.NewColumn(120, 200, offsetY:=30)
-            Dim secondColumn As ListSectionColumn = section.NewColumn(250, offsetY:=30)
+            Dim firstColumn As ListSectionColumn = section.NewColumn(120, 200, paddingL:=30)
+            Dim secondColumn As ListSectionColumn = section.NewColumn(250, paddingL:=30)
             firstColumn.AddItem("FAX NUMBER:", DAL.Silos.SalesOrder.Fields.FAXNO)
             ' This is a fixed text and is not counted from the rendered pages.
             secondColumn.AddItem("TOTAL NO. OF PAGES INCLUDING COVER:", staticText:="1")
 
-            _report.AddSection(section, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(section, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
         Private Sub SalesOrderLine_QuotationSection()
@@ -139,69 +139,69 @@ Namespace Global.MIRELIA.Common.Reports.PartQuotation.Custom
         End Sub
 
         Private Sub SalesOrderLineGrid()
-            Dim grid As New GridSection(_report.PageType, _salesOrderLine_ListCacheItem.Data, Constants.BorderType.Solid, True, 8, False)
+            Dim grid As New GridSection(_report.PageType, _salesOrderLine_ListCacheItem.Data, CloudStreet.Reporting.Constants.BorderType.Solid, True, 8, False)
             grid.AddColumn(
                 DAL.Silos.SalesOrderLine_List.Fields.PARTFULLNAME,
-                Constants.ColumnType.Text, , , "", "", , 285)
+                CloudStreet.Reporting.Constants.ColumnType.Text, , , "", "", , 285)
             grid.AddColumn(
                 DAL.Silos.SalesOrderLine_List.Fields.PARTCODE,
-                Constants.ColumnType.Text, , , "", "", , 100)
+                CloudStreet.Reporting.Constants.ColumnType.Text, , , "", "", , 100)
             grid.AddColumn(
                 DAL.Silos.SalesOrderLine_List.Fields.CUSTOMERUNITPRICE,
-                Constants.ColumnType.Text, , , "", "", , 80, format:="{0:###,0.00}")
+                CloudStreet.Reporting.Constants.ColumnType.Text, , , "", "", , 80, ItemFormat:="{0:###,0.00}")
             grid.AddStaticTextColumn(40, "each")
             grid.AddColumn(
                 DAL.Silos.SalesOrderLine_List.Fields.DELIVERYOPTIONNAME,
-                Constants.ColumnType.Text, , , "", "", , 115)
+                CloudStreet.Reporting.Constants.ColumnType.Text, , , "", "", , 115)
 
-            _report.AddSection(grid, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(grid, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
         Private Sub SalesOrder_DeliveryTotalSection()
-            Dim section As New ListSection(_report.PageType, _salesOrderCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=Constants.BorderType.Solid, borderBottom:=Constants.BorderType.Solid)
+            Dim section As New ListSection(_report.PageType, _salesOrderCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=CloudStreet.Reporting.Constants.BorderType.Solid, borderBottom:=CloudStreet.Reporting.Constants.BorderType.Solid)
 
             'Columns
-            Dim column As ListSectionColumn = section.NewColumn(If(_isServiceExchange, 140, 100), offsetY:=30)
+            Dim column As ListSectionColumn = section.NewColumn(If(_isServiceExchange, 140, 100), paddingL:=30)
             ' With showIfZero False, this row disappears when the delivery total is zero. "c2"
             ' uses the current culture's currency format.
-            column.AddItem(If(_isServiceExchange, "Delivery/Collection cost:", "Carriage cost:"), DAL.Silos.SalesOrder.Fields.DELIVERYTOTAL, format:="{0:c2}", bold:=True, showIfZero:=False)
+            column.AddItem(If(_isServiceExchange, "Delivery/Collection cost:", "Carriage cost:"), DAL.Silos.SalesOrder.Fields.DELIVERYTOTAL, ItemFormat:="{0:c2}", bold:=True, showIfZero:=False)
 
-            _report.AddSection(section, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(section, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
         Private Sub QuoteResponsibiltyText()
             ' The config data is a single row, so the text prints once.
-            Dim section As New ListSection(_report.PageType, _configCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=Constants.BorderType.Solid, borderBottom:=Constants.BorderType.Solid)
+            Dim section As New ListSection(_report.PageType, _configCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=CloudStreet.Reporting.Constants.BorderType.Solid, borderBottom:=CloudStreet.Reporting.Constants.BorderType.Solid)
 
             'Columns
-            Dim column As ListSectionColumn = section.NewColumn(offsetY:=30)
+            Dim column As ListSectionColumn = section.NewColumn(paddingL:=30)
             column.AddItem(
                 "", DAL.Silos.Config.Fields.QUOTERESPONSIBILITYTEXT, Nothing, Nothing, Nothing, Nothing, 1,
-                Constants.AlignmentH.Left, Constants.AlignmentH.Left,
+                CloudStreet.Reporting.Constants.AlignmentH.Left, CloudStreet.Reporting.Constants.AlignmentH.Left,
                 False, False, False, True)
 
-            _report.AddSection(section, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(section, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
         Private Sub Config_QuoteSection()
-            Dim section As New ListSection(_report.PageType, _configCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=Constants.BorderType.Solid, borderBottom:=Constants.BorderType.Solid)
+            Dim section As New ListSection(_report.PageType, _configCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=CloudStreet.Reporting.Constants.BorderType.Solid, borderBottom:=CloudStreet.Reporting.Constants.BorderType.Solid)
 
             'Columns
-            Dim column As ListSectionColumn = section.NewColumn(offsetY:=30)
+            Dim column As ListSectionColumn = section.NewColumn(paddingL:=30)
             If _isServiceExchange Then
                 column.AddItem(
                     "", DAL.Silos.Config.Fields.QUOTESERVICEEXCHANGETEXT, Nothing, Nothing, Nothing, Nothing, 1,
-                    Constants.AlignmentH.Left, Constants.AlignmentH.Left,
+                    CloudStreet.Reporting.Constants.AlignmentH.Left, CloudStreet.Reporting.Constants.AlignmentH.Left,
                     False, False, False, False,
                     Nothing, Nothing, Nothing, Nothing,
                     True)
             Else
                 column.AddItem(
                     "", DAL.Silos.Config.Fields.QUOTEPRICEDETAILSTEXT,
-                    lineBreak:=Constants.AlignmentH.Left)
+                    lineBreak:=CloudStreet.Reporting.Constants.AlignmentH.Left)
             End If
 
-            _report.AddSection(section, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(section, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
         Private Sub SignatureTextSection()
@@ -211,15 +211,15 @@ Namespace Global.MIRELIA.Common.Reports.PartQuotation.Custom
         End Sub
 
         Private Sub CompanyFooterTextSection()
-            Dim section As New ListSection(_report.PageType, _configCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=Constants.BorderType.Solid, borderBottom:=Constants.BorderType.Solid)
+            Dim section As New ListSection(_report.PageType, _configCacheItem.Data, Nothing, recordHeight:=20, showBorder:=False, showDataHeadings:=False, fontSizeH:=8.0, borderTop:=CloudStreet.Reporting.Constants.BorderType.Solid, borderBottom:=CloudStreet.Reporting.Constants.BorderType.Solid)
 
             'Columns
-            Dim column As ListSectionColumn = section.NewColumn(offsetY:=30)
+            Dim column As ListSectionColumn = section.NewColumn(paddingL:=30)
             column.AddItem(
                 "", DAL.Silos.Config.Fields.COMPANYFOOTERTEXT,
-                lineBreak:=Constants.AlignmentH.Center)
+                lineBreak:=CloudStreet.Reporting.Constants.AlignmentH.Center)
 
-            _report.AddSection(section, spacerType:=Constants.SpacerType.MediumStrength)
+            _report.AddSection(section, spacerType:=CloudStreet.Reporting.Constants.SpacerType.Medium)
         End Sub
 
     End Class

@@ -186,7 +186,7 @@ Public Class Report
             Dim col1 = .NewColumn(width:=labelWidth, width_value:=model_widthvalue, marginR:=marginR, paddingL:=padding)
             col1.AddItem(label:="CUSTOMER", fieldName:=SalesOrder.Fields.CLIENTNAME, fixedWidthColumn:=True)
             Dim col2 = .NewColumn(width:=labelWidth, marginR:=marginR, paddingL:=padding)
-            col2.AddItem(label:="DATE", fieldName:=SalesOrder.Fields.ORDERDATETIME, formatstring:="{0:dd MMM yyyy}", fixedWidthColumn:=True)
+            col2.AddItem(label:="DATE", fieldName:=SalesOrder.Fields.ORDERDATETIME, ItemFormat:="{0:dd MMM yyyy}", fixedWidthColumn:=True)
         End With
 
         'Add to doc
@@ -213,7 +213,7 @@ Public Class Report
             Const marginR As Integer = 0
             Const padding As Integer = 30
             Dim col1 = .NewColumn(width:=labelWidth, marginR:=marginR, paddingL:=padding)
-            col1.AddItem(label:="DELIVERY ADDRESS", fieldName:=Client.Fields.MAINFULLADDRESS, fixedWidthColumn:=True)
+            col1.AddItem(label:="DELIVERY ADDRESS", fieldName:=DAL.Silos.Client.Fields.MAINFULLADDRESS, fixedWidthColumn:=True)
         End With
 
         'Add to doc
@@ -320,7 +320,7 @@ Public Class Report
             col1.AddItem(label:="ON LOAN (S.O.R.)", fixedWidthColumn:=True)
             Dim col2 = .NewColumn(width:=labelWidth, marginR:=marginR, paddingL:=padding)
             col2.AddItem("For office use only", SalesOrder.Fields.SALEBYUSERDISPLAYNAME, Nothing, Nothing, Nothing, Nothing, 1, AlignmentH.Left, AlignmentH.Left, False, False, True)
-            col2.AddItem(label:="Customer Code", fieldName:=SalesOrder.Fields.ORDERDATETIME, formatstring:="{0:dd MMM yyyy}", fixedWidthColumn:=True)
+            col2.AddItem(label:="Customer Code", fieldName:=SalesOrder.Fields.ORDERDATETIME, ItemFormat:="{0:dd MMM yyyy}", fixedWidthColumn:=True)
             col2.AddItem(label:="", fixedWidthColumn:=True)
             col2.AddItem(label:="Due Date" & GeneralHelpers.Space(12) & "P.O.", fixedWidthColumn:=True)
             col2.AddItem(label:="Supplier", fixedWidthColumn:=True)
@@ -345,17 +345,17 @@ Public Class Report
                 dt:=_salesOrderLine_ListCacheItem.Data,
                 borderType:=AbstractBorderType.TopLeftRightBorders,
                 fontsizePoint:=8,
-                totalLabel:="Total" '' (displays next to the total amount)
+                SummaryCaption:="Total" '' (displays next to the total amount)
             )
 
         With gridOrderLine_SparePart
             '         col Part Description
-            .AddColumn(SalesOrderLine_List.Fields.PARTNAME, ColumnType.Text, headerText:="DESCRIPTION", border:="")
+            .AddColumn(SalesOrderLine_List.Fields.PARTNAME, ColumnType.Text, Caption:="DESCRIPTION", border:="")
             '        col Part Code
-            .AddColumn(SalesOrderLine_List.Fields.PARTCODE, ColumnType.Text, headerText:="PART CODE", border:="")
+            .AddColumn(SalesOrderLine_List.Fields.PARTCODE, ColumnType.Text, Caption:="PART CODE", border:="")
 
             '           col Part quantity
-            .AddColumn(SalesOrderLine_List.Fields.QUANTITY, ColumnType.Text, alignmentCell:=AlignmentH.Center, headerText:="QUANTITY", border:="",
+            .AddColumn(SalesOrderLine_List.Fields.QUANTITY, ColumnType.Text, alignmentCell:=AlignmentH.Center, Caption:="QUANTITY", border:="",
                       alignmentHeader:=AlignmentH.Center)
             'add 2 column blank
             .AddBlankColumn(80, "PRICE")

@@ -1,0 +1,192 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports MIRELIA.Common.DAL.Constants
+Imports MIRELIA.Common.DAL.Framework
+Imports MIRELIA.Common.DAL.Helpers
+Imports MIRELIA.Common.Helpers
+
+Namespace Silos.DBScheduleJob
+
+    ''' <summary>
+    ''' Data access for the scheduled jobs: a cached read through usp_System_GetDBScheduleJob.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "DBScheduleJob"
+
+        Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Returns a cached item for the same parameters when there is one, otherwise queries the
+        ''' database. A failed query returns an item with Success False, and that item is never
+        ''' cached.
+        ''' </summary>
+        Public Function [Get](Optional IsActive As Boolean = False, Optional JobDefID As Integer? = Nothing, Optional JobID As Integer? = Nothing, Optional OperationSubTypeID As Integer? = Nothing) As CacheItem
+
+            Dim cacheitem = New CacheItem(IsActive, JobDefID, JobID, OperationSubTypeID)
+            cacheitem.ProcName = "usp_System_GetDBScheduleJob"
+            cacheitem.RootName = "DBScheduleJob"
+            cacheitem.RootDisplayName = "DBScheduleJob"
+
+            Dim errorMessages As String = Nothing
+            APSV.LastActivityDateTime = Date.Now
+
+            Try
+
+                ' Get rid of the stale records from the blocking collection
+                For Each item In (From n In CacheItemList
+                                  Where n.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(item)
+                Next
+
+                For Each item In CacheItemList.OrderByDescending(Function(n) n.ExpiryDateTime)
+                    ' Cache item matches if all parameters match
+                    If GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso GeneralHelpers.ExactMatch(item.JobDefID, JobDefID) AndAlso GeneralHelpers.ExactMatch(item.JobID, JobID) AndAlso GeneralHelpers.ExactMatch(item.OperationSubTypeID, OperationSubTypeID) Then
+                        cacheitem = item
+                        Exit For
+                    End If
+                Next
+
+                ' Do we need to create this cache item?
+                If cacheitem.MasterData Is Nothing Then
+
+                    cacheitem.CacheItemID = Date.Now.Ticks
+                    cacheitem.QueryTimeout = APSV.DataLayer.GetQueryTimeout(3547)
+                    cacheitem.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(3547)
+                    cacheitem.MaxRows = APSV.DataLayer.GetMaxRows(3547)
+
+                    Dim conn = New Connection
+                    Dim objCmd As SqlCommand
+                    Dim da = New SqlDataAdapter
+                    Dim dt = New DataTable
+                    Dim start As Long = Date.Now.Ticks
+                    cacheitem.Parameters = cacheitem.SQLParameters
+
+                    Try
+
+                        APSV.ShowDALHourGlass?.Invoke()
+                        If conn.OpenConn(_appDbCredentials.Server,
+                                         _appDbCredentials.Database,
+                                         _appDbCredentials.UserName,
+                                         _appDbCredentials.Password) = False Then
+                            Throw New Exception(conn.ConnectionError)
+                        End If
+
+                        objCmd = New SqlCommand With {
+                            .Connection = conn.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = cacheitem.QueryTimeout,
+                            .CommandText = cacheitem.ProcName
+                        }
+                        objCmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
+                        da.SelectCommand = objCmd
+
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+
+                        ' Was the query truncated?
+                        If dt.Rows.Count > cacheitem.MaxRows Then
+                            cacheitem.IsMaxRows = True
+                            dt = (From n In dt
+                                  Take cacheitem.MaxRows).CopyToDataTable
+                        End If
+
+                        ' Add the cache item successfully
+                        cacheitem.MasterData = dt
+                        CacheItemList.Add(cacheitem)
+                        cacheitem.Finalise(errorMessages, start)
+
+                    Catch ex As SqlException
+                        cacheitem.Finalise(errorMessages, start, , , ex)
+                    Catch ex As Exception
+                        cacheitem.Finalise(errorMessages, start, , ex)
+                    Finally
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+
+                    If cacheitem.Success = False Then Return cacheitem
+
+                End If
+
+                If cacheitem.IsMaxRows Then APSV.HandleDALIsMaxRows?.Invoke(cacheitem)
+
+                Return cacheitem
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        ''' <summary>
+        ''' Cache entry for usp_System_GetDBScheduleJob; keyed by IsActive, JobDefID, JobID and
+        ''' OperationSubTypeID. It is nested in API because the job classes import this namespace
+        ''' and use Framework.CacheItem unqualified.
+        ''' </summary>
+        Public Class CacheItem
+            Inherits Framework.CacheItem
+
+            Public Property IsActive As Boolean
+            Public Property JobDefID As Integer?
+            Public Property JobID As Integer?
+            Public Property OperationSubTypeID As Integer?
+
+            ' Create the SQL parameters when required
+            Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+                Get
+                    Dim params As New List(Of SqlParameter)
+                    params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                    params.Add(ParameterHelper.CreateParameter("JobDefID", SqlDbType.Int, ParameterDirection.Input, JobDefID))
+                    params.Add(ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID))
+                    params.Add(ParameterHelper.CreateParameter("OperationSubTypeID", SqlDbType.Int, ParameterDirection.Input, OperationSubTypeID))
+                    Return params
+                End Get
+            End Property
+
+            ' Create the Linq parameters when required
+            Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+                Get
+                    Dim params As New List(Of SqlParameter)
+                    params.AddRange(SQLParameters)
+                    Return params
+                End Get
+            End Property
+
+            Public Sub New()
+                ' Do not set defaults here as these are reserved for the "default" cache
+            End Sub
+
+            Public Sub New(IsActive As Boolean, JobDefID As Integer?, JobID As Integer?, OperationSubTypeID As Integer?)
+                Me.New()
+                Me.IsActive = IsActive
+                Me.JobDefID = JobDefID
+                Me.JobID = JobID
+                Me.OperationSubTypeID = OperationSubTypeID
+            End Sub
+
+        End Class
+
+    End Class
+
+    ''' <summary>
+    ''' Declares no members: reading DBScheduleJob changes nothing that other caches hold.
+    ''' </summary>
+    Public Class CacheExpiry
+
+    End Class
+
+End Namespace

@@ -1,0 +1,22 @@
+Imports System.Collections.Concurrent
+Imports MIRELIA.Common.DAL.Framework
+
+Namespace Silos.DBUserRoleSecurity
+
+    ''' <summary>
+    ''' Holds the DBUserRoleSecurity cache list, which AppDBService and the cache expiry of other
+    ''' silos clear.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+
+    End Class
+
+End Namespace

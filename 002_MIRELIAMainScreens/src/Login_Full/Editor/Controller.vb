@@ -1,0 +1,15 @@
+Namespace Login_Full.Editor
+
+    Public Class Controller
+
+        'Constructor
+        Public Sub New(config As Configuration)
+            With config
+                AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+                AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+            End With
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,594 @@
+' Stand-in for the outside UI framework (CloudStreet.WinForms.Controls.Grids): a grid on a
+' DataGridView bound to a DataTable, with columns described by GridColumn, button and drop-down
+' button columns, editable cells, row events and column sums. Written from the callers in this
+' repository; it is not the original framework.
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports Telerik.WinControls.UI
+
+Namespace CloudStreet.WinForms.Controls.Grids
+
+    Public Enum ColumnType
+        Text
+        [Integer]
+        [Decimal]
+        CheckBox
+        ComboBox
+        Button
+        DropDownButton
+        HyperLink
+        Separator
+    End Enum
+
+    Public Enum ColumnSummaryType
+        None
+        Sum
+    End Enum
+
+    Public Enum DropDownButtonMenuItemType
+        Standard
+        [Default]
+    End Enum
+
+    ''' <summary>One entry of a drop-down button column's menu; its click reaches ButtonClick with its Name.</summary>
+    Public Class DropDownButtonMenuItem
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Caption As String
+        Public ReadOnly Property IsDataAction As Boolean
+        Public ReadOnly Property ItemType As DropDownButtonMenuItemType
+        ''' <summary>When set, the item is offered only on rows where this column holds True.</summary>
+        Public ReadOnly Property VisibleColumn As GridColumn
+        Public ReadOnly Property ControlPermissions As New ControlPermissions(Nothing)
+
+        Public Sub New(name As String, caption As String, image As Image, columnName As String, securityGroup As String,
+                       isBeginGroup As Boolean, isDataAction As Boolean, itemType As DropDownButtonMenuItemType,
+                       toolTipText As String, visibleColumn As GridColumn)
+            Me.Name = name
+            Me.Caption = caption
+            Me.IsDataAction = isDataAction
+            Me.ItemType = itemType
+            Me.VisibleColumn = visibleColumn
+            ControlPermissions.SecurityGroup = securityGroup
+        End Sub
+    End Class
+
+    ''' <summary>A column of a Grid: the DataTable column it shows (ColumnName), how, and its permissions.</summary>
+    Public Class GridColumn
+        Friend GridViewColumn As DataGridViewColumn
+
+        Public ReadOnly Property ColumnName As String
+        Public ReadOnly Property ColumnType As ColumnType
+        Public ReadOnly Property Caption As String
+        Public ReadOnly Property Width As Integer?
+        Public ReadOnly Property PinnedColumnPosition As PinnedColumnPosition
+        Public ReadOnly Property IsDataAction As Boolean
+        Public ReadOnly Property IsDeletedLogic As Boolean
+        Public ReadOnly Property IsEditable As Boolean
+        Public ReadOnly Property MaxLength As Integer?
+        Public ReadOnly Property SummaryType As ColumnSummaryType
+        Public ReadOnly Property SummaryFormatString As String
+        Public ReadOnly Property TextAlignment As ContentAlignment
+        Public ReadOnly Property ComboValueMember As String
+        Public ReadOnly Property ComboDisplayMember As String
+        Public ReadOnly Property FormatString As String
+        Public ReadOnly Property EditFormatString As String
+        Public ReadOnly Property ControlPermissions As ControlPermissions
+        Friend ReadOnly Property MenuItems As List(Of DropDownButtonMenuItem)
+
+        Public Sub New(columnName As String, Optional columnType As ColumnType = ColumnType.Text, Optional caption As String = Nothing,
+                       Optional width As Integer? = Nothing, Optional pinnedColumnPosition As PinnedColumnPosition = PinnedColumnPosition.None,
+                       Optional permissionType As PermissionType = PermissionType.None, Optional isDataAction As Boolean = False,
+                       Optional isDeletedLogic As Boolean = False, Optional isSortDisabled As Boolean = False, Optional isEditable As Boolean = False,
+                       Optional maxLength As Integer? = Nothing, Optional toolTipText As String = Nothing, Optional image As Image = Nothing,
+                       Optional securityGroup As String = Nothing, Optional summaryType As ColumnSummaryType = ColumnSummaryType.None,
+                       Optional summaryFormatString As String = Nothing, Optional isWordWrap As Boolean = False, Optional isCheckEditable As Boolean = False,
+                       Optional textAlignment As ContentAlignment = ContentAlignment.MiddleLeft, Optional comboValueMember As String = Nothing,
+                       Optional comboDisplayMember As String = Nothing, Optional dropDownButtonMenuItems As List(Of DropDownButtonMenuItem) = Nothing,
+                       Optional formatString As String = Nothing, Optional editFormatString As String = Nothing, Optional nullText As String = Nothing)
+            Me.ColumnName = columnName
+            Me.ColumnType = columnType
+            Me.Caption = caption
+            Me.Width = width
+            Me.PinnedColumnPosition = pinnedColumnPosition
+            Me.IsDataAction = isDataAction
+            Me.IsDeletedLogic = isDeletedLogic
+            Me.IsEditable = isEditable OrElse isCheckEditable
+            Me.MaxLength = maxLength
+            Me.SummaryType = summaryType
+            Me.SummaryFormatString = summaryFormatString
+            Me.TextAlignment = textAlignment
+            Me.ComboValueMember = comboValueMember
+            Me.ComboDisplayMember = comboDisplayMember
+            Me.FormatString = formatString
+            Me.EditFormatString = editFormatString
+            MenuItems = If(dropDownButtonMenuItems, New List(Of DropDownButtonMenuItem))
+            ControlPermissions = New ControlPermissions(AddressOf ApplyPermission) With {.DesignPermissionType = permissionType, .SecurityGroup = securityGroup}
+            _isSortDisabled = isSortDisabled
+            _isWordWrap = isWordWrap
+            _nullText = nullText
+        End Sub
+        Private ReadOnly _isSortDisabled, _isWordWrap As Boolean
+        Private ReadOnly _nullText As String
+
+        Public ReadOnly Property Name As String
+            Get
+                Return ColumnName
+            End Get
+        End Property
+
+        Public ReadOnly Property DropDownButtonMenuItems(index As Integer) As DropDownButtonMenuItem
+            Get
+                Return MenuItems(index)
+            End Get
+        End Property
+
+        ''' <summary>A column with neither caption nor width only carries data and is never shown (nor is a Hidden or Disabled one).</summary>
+        Friend ReadOnly Property IsDataOnly As Boolean
+            Get
+                Return Caption Is Nothing AndAlso Width Is Nothing AndAlso ColumnType <> ColumnType.Button AndAlso ColumnType <> ColumnType.DropDownButton
+            End Get
+        End Property
+
+        Friend ReadOnly Property IsButton As Boolean
+            Get
+                Return ColumnType = ColumnType.Button OrElse ColumnType = ColumnType.DropDownButton
+            End Get
+        End Property
+
+        Friend Function CreateGridViewColumn() As DataGridViewColumn
+            Dim column As DataGridViewColumn
+            Select Case ColumnType
+                Case ColumnType.CheckBox : column = New DataGridViewCheckBoxColumn
+                Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
+                                                                                     .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
+                Case ColumnType.Button, ColumnType.DropDownButton : column = New DataGridViewButtonColumn With {.Text = If(Caption, ""), .UseColumnTextForButtonValue = True}
+                Case ColumnType.HyperLink : column = New DataGridViewLinkColumn
+                Case Else
+                    column = New DataGridViewTextBoxColumn
+                    If MaxLength.HasValue Then DirectCast(column, DataGridViewTextBoxColumn).MaxInputLength = MaxLength.Value
+            End Select
+            column.Name = ColumnName
+            If Not IsButton Then column.DataPropertyName = ColumnName
+            column.HeaderText = If(IsButton, "", Caption)
+            column.DefaultCellStyle.Alignment = CType(TextAlignment, DataGridViewContentAlignment)
+            column.DefaultCellStyle.Format = FormatString
+            column.DefaultCellStyle.NullValue = If(ColumnType = ColumnType.CheckBox, CObj(False), _nullText)
+            If _isWordWrap Then column.DefaultCellStyle.WrapMode = DataGridViewTriState.True
+            If _isSortDisabled Then column.SortMode = DataGridViewColumnSortMode.NotSortable
+            If Width.HasValue Then
+                column.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                column.Width = Math.Max(Width.Value, 2)
+            Else
+                column.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+                column.FillWeight = If(MaxLength, 100)
+            End If
+            column.Frozen = PinnedColumnPosition = PinnedColumnPosition.Left
+            column.Tag = Me
+            GridViewColumn = column
+            ApplyPermission(ControlPermissions.CurrentPermissionType)
+            Return column
+        End Function
+
+        Private Sub ApplyPermission(permission As PermissionType)
+            If GridViewColumn Is Nothing Then Return
+            GridViewColumn.Visible = permission >= PermissionType.ReadOnly AndAlso Not IsDataOnly
+            GridViewColumn.ReadOnly = IsButton OrElse Not IsEditable OrElse permission <> PermissionType.Enabled
+        End Sub
+    End Class
+
+    ''' <summary>One row of a Grid; Value(column) reads and writes the bound DataTable row.</summary>
+    Public Class GridRow
+        Private ReadOnly _grid As Grid
+        Friend ReadOnly GridViewRow As DataGridViewRow
+
+        Friend Sub New(grid As Grid, row As DataGridViewRow)
+            _grid = grid
+            GridViewRow = row
+        End Sub
+
+        Friend ReadOnly Property DataRow As DataRow
+            Get
+                Return TryCast(GridViewRow.DataBoundItem, DataRowView)?.Row
+            End Get
+        End Property
+
+        ''' <summary>The value in column; Nothing for an empty (DBNull) value.</summary>
+        Default Public Property Value(column As GridColumn) As Object
+            Get
+                Dim row = DataRow
+                If row Is Nothing OrElse Not row.Table.Columns.Contains(column.ColumnName) Then Return Nothing
+                Dim result = If(row.RowState = DataRowState.Deleted, row(column.ColumnName, DataRowVersion.Original), row(column.ColumnName))
+                Return If(IsDBNull(result), Nothing, result)
+            End Get
+            Set(value As Object)
+                Dim row = DataRow
+                If row Is Nothing Then
+                    If GridViewRow.IsNewRow Then Return
+                    GridViewRow.Cells(column.ColumnName).Value = value
+                    Return
+                End If
+                If Not row.Table.Columns.Contains(column.ColumnName) Then row.Table.Columns.Add(column.ColumnName, GetType(Object))
+                row(column.ColumnName) = If(value, DBNull.Value)
+            End Set
+        End Property
+
+        ''' <summary>The value the user has typed into the cell and not yet committed, else Value.</summary>
+        Public ReadOnly Property ValidationValue(column As GridColumn) As Object
+            Get
+                Dim view = GridViewRow.DataGridView
+                If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode AndAlso view.CurrentCell.OwningRow Is GridViewRow AndAlso
+                   view.CurrentCell.OwningColumn.Tag Is column Then Return view.CurrentCell.EditedFormattedValue
+                Return Value(column)
+            End Get
+        End Property
+
+        ''' <summary>The empty row at the bottom where a new row is typed.</summary>
+        Public ReadOnly Property IsNewRow As Boolean
+            Get
+                Return GridViewRow.IsNewRow OrElse (DataRow IsNot Nothing AndAlso DataRow.RowState = DataRowState.Detached)
+            End Get
+        End Property
+
+        ''' <summary>The row's key value (the grid's keyFieldName), used to find it again.</summary>
+        Friend ReadOnly Property KeyValue As Object
+            Get
+                Dim row = DataRow
+                If row Is Nothing OrElse row.RowState = DataRowState.Deleted Then Return Nothing
+                Dim key = _grid.KeyFieldName
+                If key Is Nothing OrElse Not row.Table.Columns.Contains(key) Then Return Nothing
+                Return If(IsDBNull(row(key)), Nothing, row(key))
+            End Get
+        End Property
+
+        ''' <summary>A row added since the data was loaded.</summary>
+        Public ReadOnly Property IsAdded As Boolean
+            Get
+                Return DataRow IsNot Nothing AndAlso DataRow.RowState = DataRowState.Added
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' A grid on a DataGridView. Its columns are the Shared GridColumn properties of columnsType, its
+    ''' rows a DataTable (RefreshGrid); keyFieldName identifies a row across refreshes.
+    ''' </summary>
+    Public Class Grid
+        Inherits Base.BaseControl
+
+        Private ReadOnly _view As New DataGridView With {.AutoGenerateColumns = False, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
+                                                         .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .RowHeadersVisible = False,
+                                                         .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill, .BackgroundColor = SystemColors.Window,
+                                                         .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize,
+                                                         .EditMode = DataGridViewEditMode.EditOnEnter}
+        Private ReadOnly _summary As New System.Windows.Forms.Label With {.Dock = DockStyle.Bottom, .Height = 22, .Visible = False,
+                                                                          .TextAlign = ContentAlignment.MiddleRight}
+        Private ReadOnly _columnsType As Type
+        Private ReadOnly _keyFieldName As String
+        Private ReadOnly _columns As New List(Of GridColumn)
+        Private _isInsertable As Boolean
+
+        Public Event ButtonClick(sender As Object, buttonName As String, row As GridRow)
+        Public Event RowDoubleClick(sender As Object, row As GridRow)
+        Public Event RowClick(sender As Object, column As GridColumn, row As GridRow)
+        Public Event GridChanged(sender As Object, row As GridRow)
+        Public Event CellValueChanged(sender As Object, column As GridColumn, row As GridRow)
+        Public Event CellEditorInitialised(sender As Object, column As GridColumn, row As GridRow)
+
+        Public Sub New(name As String, columnsType As Type, keyFieldName As String, Optional permissionType As PermissionType = PermissionType.None,
+                       Optional isMultiSelect As Boolean = False, Optional isColumnHeaderHidden As Boolean = False, Optional isWordWrap As Boolean = False,
+                       Optional isRowHeaderVisible As Boolean = False, Optional isEditable As Boolean = False, Optional isDeletable As Boolean = False,
+                       Optional securityGroup As String = Nothing, Optional isInsertable As Boolean = False, Optional toolTipText As String = Nothing,
+                       Optional image As Image = Nothing, Optional backColor As Color? = Nothing, Optional isSortDisabled As Boolean = False,
+                       Optional isFilterRowVisible As Boolean = False)
+            Me.Name = name
+            _columnsType = columnsType
+            _keyFieldName = keyFieldName
+            ControlPermissions.DesignPermissionType = permissionType
+            ControlPermissions.SecurityGroup = securityGroup
+            _view.MultiSelect = isMultiSelect
+            _view.ColumnHeadersVisible = Not isColumnHeaderHidden
+            _view.RowHeadersVisible = isRowHeaderVisible
+            If isWordWrap Then
+                _view.DefaultCellStyle.WrapMode = DataGridViewTriState.True
+                _view.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
+            End If
+            _view.ReadOnly = Not isEditable
+            _view.AllowUserToDeleteRows = isDeletable
+            If backColor.HasValue Then _view.BackgroundColor = backColor.Value
+            _isInsertable = isInsertable
+            _isSortDisabled = isSortDisabled
+            _isEditable = isEditable
+            Host(_view)
+            Controls.Add(_summary)
+            AddHandlers()
+        End Sub
+        Private ReadOnly _isSortDisabled, _isEditable As Boolean
+
+        Friend ReadOnly Property KeyFieldName As String
+            Get
+                Return _keyFieldName
+            End Get
+        End Property
+
+        Public Property ErrorData As DataTable
+        Public Property IsDirty As Boolean
+        Public Property SaveErrorMessage As String
+        Public Property ErrorCount As Integer
+        Public Property SuccessCount As Integer
+        Public ReadOnly Property IsInitialised As Boolean
+
+        ''' <summary>The DataTable the grid shows.</summary>
+        Public ReadOnly Property Data As DataTable
+            Get
+                Return TryCast(_view.DataSource, DataTable)
+            End Get
+        End Property
+
+        Public ReadOnly Property HasError As Boolean
+            Get
+                Return ErrorCount > 0
+            End Get
+        End Property
+
+        Public ReadOnly Property IsSuccess As Boolean
+            Get
+                Return ErrorCount = 0
+            End Get
+        End Property
+
+        Public ReadOnly Property IsPartialSuccess As Boolean
+            Get
+                Return ErrorCount > 0 AndAlso SuccessCount > 0
+            End Get
+        End Property
+
+        Public Sub ResetCounts()
+            ErrorCount = 0
+            SuccessCount = 0
+            SaveErrorMessage = Nothing
+        End Sub
+
+        ''' <summary>Whether the user may type a new row at the bottom (only while the grid is Enabled).</summary>
+        Public Property IsInsertable As Boolean
+            Get
+                Return _isInsertable
+            End Get
+            Set(value As Boolean)
+                _isInsertable = value
+                ApplyPermission(ControlPermissions.CurrentPermissionType)
+            End Set
+        End Property
+
+        ''' <summary>Builds the columns from the Shared GridColumn members of the columns type, in declared order.</summary>
+        Public Sub Initialise()
+            _view.Columns.Clear()
+            _columns.Clear()
+            Const flags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static
+            Dim members = _columnsType.GetMembers(flags).Where(Function(m) TypeOf m Is PropertyInfo OrElse TypeOf m Is FieldInfo).OrderBy(Function(m) m.MetadataToken)
+            For Each member In members
+                Dim column As GridColumn = Nothing
+                If TypeOf member Is PropertyInfo AndAlso DirectCast(member, PropertyInfo).PropertyType Is GetType(GridColumn) Then
+                    column = DirectCast(DirectCast(member, PropertyInfo).GetValue(Nothing), GridColumn)
+                ElseIf TypeOf member Is FieldInfo AndAlso DirectCast(member, FieldInfo).FieldType Is GetType(GridColumn) Then
+                    column = DirectCast(DirectCast(member, FieldInfo).GetValue(Nothing), GridColumn)
+                End If
+                If column Is Nothing Then Continue For
+                _columns.Add(column)
+                Dim viewColumn = column.CreateGridViewColumn()
+                If _isSortDisabled Then viewColumn.SortMode = DataGridViewColumnSortMode.NotSortable
+                _view.Columns.Add(viewColumn)
+            Next
+            ' Columns pinned right go to the right-hand end.
+            For Each column In _columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)
+                column.GridViewColumn.DisplayIndex = _view.Columns.Count - 1
+            Next
+            _IsInitialised = True
+        End Sub
+
+        ''' <summary>Shows data (adding any column the grid has and the data lacks); the row with key selectKeyValue, or else the current row, stays selected.</summary>
+        Public Sub RefreshGrid(data As DataTable, Optional selectKeyValue As Object = Nothing)
+            If Not IsInitialised Then Initialise()
+            Dim key = If(selectKeyValue, CurrentRow(False)?.KeyValue)
+            If data IsNot Nothing Then
+                For Each column In _columns.Where(Function(c) Not c.IsButton AndAlso Not data.Columns.Contains(c.ColumnName))
+                    data.Columns.Add(column.ColumnName, If(column.ColumnType = ColumnType.CheckBox, GetType(Boolean), GetType(Object)))
+                Next
+            End If
+            Dim suppress = WFSV.IsSuppressEvents
+            WFSV.IsSuppressEvents = True
+            Try
+                _view.DataSource = data
+            Finally
+                WFSV.IsSuppressEvents = suppress
+            End Try
+            If key IsNot Nothing Then SelectRow(key)
+            UpdateSummary()
+        End Sub
+
+        ''' <summary>Sets the rows a combo box column offers.</summary>
+        Public Sub SetComboData(column As GridColumn, data As DataTable)
+            If Not IsInitialised Then Initialise()
+            Dim combo = TryCast(column.GridViewColumn, DataGridViewComboBoxColumn)
+            If combo IsNot Nothing Then combo.DataSource = data
+        End Sub
+
+        ''' <summary>Gives data to every combo box column whose value column it holds.</summary>
+        Public Sub RebindCombo(data As DataTable)
+            If data Is Nothing Then Return
+            For Each column In _columns.Where(Function(c) c.ColumnType = ColumnType.ComboBox AndAlso data.Columns.Contains(c.ComboValueMember))
+                SetComboData(column, data)
+            Next
+        End Sub
+
+        Public Sub Clear()
+            _view.DataSource = Nothing
+            IsDirty = False
+            UpdateSummary()
+        End Sub
+
+        ''' <summary>The selected row; isIncludeNewRow False gives Nothing on the empty new-row line.</summary>
+        Public ReadOnly Property CurrentRow(Optional isIncludeNewRow As Boolean = True) As GridRow
+            Get
+                Dim row = _view.CurrentRow
+                If row Is Nothing OrElse (row.IsNewRow AndAlso Not isIncludeNewRow) Then Return Nothing
+                Return New GridRow(Me, row)
+            End Get
+        End Property
+
+        ''' <summary>Selects the row whose key field holds keyValue.</summary>
+        Public Sub SelectRow(keyValue As Object)
+            If keyValue Is Nothing OrElse Data Is Nothing OrElse Not Data.Columns.Contains(_keyFieldName) Then Return
+            Dim wanted = Convert.ToString(keyValue, Globalization.CultureInfo.InvariantCulture)
+            For Each row As DataGridViewRow In _view.Rows
+                Dim item = TryCast(row.DataBoundItem, DataRowView)
+                If item IsNot Nothing AndAlso item.Row.RowState <> DataRowState.Deleted AndAlso
+                   Convert.ToString(item(_keyFieldName), Globalization.CultureInfo.InvariantCulture) = wanted Then
+                    Dim cell = row.Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible)
+                    If cell IsNot Nothing Then _view.CurrentCell = cell
+                    Return
+                End If
+            Next
+        End Sub
+
+        ''' <summary>Deletes the selected row from the data (a row not yet saved disappears, a saved one is marked deleted).</summary>
+        Public Sub DeleteCurrentRow()
+            Dim row = CurrentRow(False)
+            If row Is Nothing Then Return
+            Dim dataRow = row.DataRow
+            If dataRow Is Nothing Then Return
+            dataRow.Delete()
+            IsDirty = True
+            UpdateSummary()
+            RaiseEvent_(Sub() RaiseEvent GridChanged(Me, Nothing))
+        End Sub
+
+        Public Sub RepaintCurrentRow()
+            If _view.CurrentRow IsNot Nothing Then _view.InvalidateRow(_view.CurrentRow.Index)
+        End Sub
+
+        ''' <summary>Applies the grid's and every column's permissions.</summary>
+        Public Sub ApplyPermissionType()
+            ControlPermissions.ApplyPermissionType()
+            For Each column In _columns
+                column.ControlPermissions.ApplyPermissionType()
+            Next
+        End Sub
+
+        Protected Overrides Sub ApplyPermission(permission As PermissionType)
+            Visible = permission <> PermissionType.Hidden
+            Enabled = permission <> PermissionType.Disabled
+            _view.ReadOnly = Not _isEditable OrElse permission <> PermissionType.Enabled
+            _view.AllowUserToAddRows = _isInsertable AndAlso permission = PermissionType.Enabled AndAlso Data IsNot Nothing
+            If Not _view.ReadOnly Then
+                ' DataGridView.ReadOnly False clears the columns' own ReadOnly; put it back.
+                For Each column In _columns
+                    column.ControlPermissions.ApplyPermissionType()
+                Next
+            End If
+        End Sub
+
+        Private Function ColumnOf(index As Integer) As GridColumn
+            If index < 0 Then Return Nothing
+            Return TryCast(_view.Columns(index).Tag, GridColumn)
+        End Function
+
+        Private Function RowOf(index As Integer) As GridRow
+            If index < 0 OrElse index >= _view.Rows.Count Then Return Nothing
+            Return New GridRow(Me, _view.Rows(index))
+        End Function
+
+        Private Sub AddHandlers()
+            AddHandler _view.CellContentClick, Sub(s, e)
+                                                   Dim column = ColumnOf(e.ColumnIndex)
+                                                   If column Is Nothing OrElse Not column.IsButton OrElse e.RowIndex < 0 Then Return
+                                                   If column.ColumnType = ColumnType.DropDownButton Then
+                                                       ShowMenu(column, e.RowIndex)
+                                                   Else
+                                                       Dim row = RowOf(e.RowIndex)
+                                                       RaiseEvent_(Sub() RaiseEvent ButtonClick(Me, column.ColumnName, row))
+                                                   End If
+                                               End Sub
+            AddHandler _view.CellClick, Sub(s, e)
+                                            If e.RowIndex < 0 Then Return
+                                            Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
+                                            RaiseEvent_(Sub() RaiseEvent RowClick(Me, column, row))
+                                        End Sub
+            AddHandler _view.CellDoubleClick, Sub(s, e)
+                                                  If e.RowIndex < 0 Then Return
+                                                  Dim row = RowOf(e.RowIndex)
+                                                  RaiseEvent_(Sub() RaiseEvent RowDoubleClick(Me, row))
+                                              End Sub
+            AddHandler _view.CellValueChanged, Sub(s, e)
+                                                   If e.RowIndex < 0 OrElse WFSV.IsSuppressEvents Then Return
+                                                   IsDirty = True
+                                                   UpdateSummary()
+                                                   Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
+                                                   RaiseEvent CellValueChanged(Me, column, row)
+                                                   RaiseEvent GridChanged(Me, row)
+                                               End Sub
+            AddHandler _view.CurrentCellDirtyStateChanged, Sub(s, e)
+                                                               ' A tick in a check box column counts at once, not on leaving the cell.
+                                                               If TypeOf _view.CurrentCell Is DataGridViewCheckBoxCell AndAlso _view.IsCurrentCellDirty Then _view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                                                           End Sub
+            AddHandler _view.EditingControlShowing, Sub(s, e)
+                                                        Dim column = ColumnOf(_view.CurrentCell.ColumnIndex), row = RowOf(_view.CurrentCell.RowIndex)
+                                                        RaiseEvent_(Sub() RaiseEvent CellEditorInitialised(Me, column, row))
+                                                    End Sub
+            AddHandler _view.UserDeletedRow, Sub(s, e)
+                                                 IsDirty = True
+                                                 UpdateSummary()
+                                                 RaiseEvent_(Sub() RaiseEvent GridChanged(Me, Nothing))
+                                             End Sub
+            AddHandler _view.UserAddedRow, Sub(s, e)
+                                               IsDirty = True
+                                               Dim row = RowOf(e.Row.Index - 1)
+                                               RaiseEvent_(Sub() RaiseEvent GridChanged(Me, row))
+                                           End Sub
+            AddHandler _view.DataError, Sub(s, e)
+                                            ' A value the cell cannot take (e.g. text in a number column) is refused, not thrown.
+                                            e.ThrowException = False
+                                        End Sub
+        End Sub
+
+        Private Sub ShowMenu(column As GridColumn, rowIndex As Integer)
+            Dim row = RowOf(rowIndex)
+            Dim menu As New ContextMenuStrip
+            For Each item In column.MenuItems
+                Dim permission = item.ControlPermissions.CurrentPermissionType
+                If permission = PermissionType.Hidden Then Continue For
+                If item.VisibleColumn IsNot Nothing AndAlso Not Convert.ToBoolean(If(row.Value(item.VisibleColumn), False)) Then Continue For
+                Dim menuItem As New ToolStripMenuItem(item.Caption) With {
+                    .Enabled = permission = PermissionType.Enabled OrElse (permission = PermissionType.ReadOnly AndAlso Not item.IsDataAction),
+                    .Font = If(item.ItemType = DropDownButtonMenuItemType.Default, New Font(_view.Font, FontStyle.Bold), _view.Font)}
+                Dim itemName = item.Name
+                AddHandler menuItem.Click, Sub(s, e) RaiseEvent_(Sub() RaiseEvent ButtonClick(Me, itemName, row))
+                menu.Items.Add(menuItem)
+            Next
+            If menu.Items.Count = 0 Then Return
+            Dim cell = _view.GetCellDisplayRectangle(column.GridViewColumn.Index, rowIndex, False)
+            menu.Show(_view, New Point(cell.Left, cell.Bottom))
+        End Sub
+
+        ''' <summary>Shows the sums of the Sum columns under the grid.</summary>
+        Private Sub UpdateSummary()
+            Dim sums = _columns.Where(Function(c) c.SummaryType = ColumnSummaryType.Sum).ToList()
+            _summary.Visible = sums.Count > 0 AndAlso Data IsNot Nothing
+            If Not _summary.Visible Then Return
+            Dim parts As New List(Of String)
+            For Each column In sums
+                Dim total As Decimal = 0
+                If Data.Columns.Contains(column.ColumnName) Then
+                    For Each row As DataRow In Data.Rows
+                        If row.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(row(column.ColumnName)) Then total += Convert.ToDecimal(row(column.ColumnName))
+                    Next
+                End If
+                parts.Add($"{If(column.Caption, column.ColumnName).Replace(vbCrLf, " ")}: {total.ToString(If(column.SummaryFormatString, column.FormatString))}")
+            Next
+            _summary.Text = String.Join("    ", parts)
+        End Sub
+    End Class
+
+
+End Namespace

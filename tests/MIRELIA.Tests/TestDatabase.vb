@@ -1,0 +1,28 @@
+Imports MIRELIA.Common.DAL
+Imports MIRELIA.Common.DAL.Framework
+Imports MIRELIA.Common.Helpers
+
+''' <summary>
+''' The database that tests/run.sh loads and serves through the SQL Server stand-in on this machine,
+''' opened as the seeded administrator the way the program's start opens it.
+''' </summary>
+Public Module TestDatabase
+
+    Public Const ADMIN_USERNAME As String = "Admin"
+    Public Const ADMIN_PASSWORD As String = "Mirelia1!"
+
+    Public Function Credentials(Optional password As String = ADMIN_PASSWORD) As AppDBCredentials
+        Return New AppDBCredentials With {.APPNAMESPACE = "MIRELIA", .Server = "127.0.0.1,1433", .Database = "MIRELIA",
+                                          .UserName = "MIRELIA_" & ADMIN_USERNAME, .Password = password}
+    End Function
+
+    Public Sub Open()
+        If APSV.DataLayer IsNot Nothing Then Return
+        Dim credentials = TestDatabase.Credentials()
+        Dim dataLayer As New AppDBService(credentials)
+        Assert.True(dataLayer.OpenConn(credentials.Server, credentials.Database, credentials.UserName, credentials.Password),
+                    dataLayer.DBConnection.ConnectionError)
+        APSV.DataLayer = dataLayer
+    End Sub
+
+End Module
