@@ -106,7 +106,6 @@ Namespace CloudStreet.WinForms.Base
         Public ReadOnly Property AbortException As Exception
         Public ReadOnly Property AbortParameterText As String
         Public ReadOnly Property AbortUserErrorMessage As String
-        Public ReadOnly Property AbortData As Object
 
         ''' <summary>Marks the screen to be closed because of an error, keeping what is known of it.</summary>
         Public Sub SetAbortAndClose(errorType As Integer, Optional message As String = Nothing, Optional ex As Exception = Nothing,
@@ -118,7 +117,6 @@ Namespace CloudStreet.WinForms.Base
             _AbortException = ex
             _AbortParameterText = parameterText
             _AbortUserErrorMessage = userErrorMessage
-            _AbortData = data
         End Sub
 
         Public Sub SetAbortAndClose(ex As Exception)
@@ -132,7 +130,6 @@ Namespace CloudStreet.WinForms.Base
             _AbortException = Nothing
             _AbortParameterText = Nothing
             _AbortUserErrorMessage = Nothing
-            _AbortData = Nothing
         End Sub
 #End Region
 
@@ -245,8 +242,11 @@ Namespace CloudStreet.WinForms.Base
         Public Sub OpenScreen(configurationType As Type, spawnParameters As ISpawnParameters, Optional isSingleInstance As Boolean = True)
             If isSingleInstance Then
                 For Each page As TabPage In _screens.TabPages
-                    Dim open = DirectCast(page.Controls(0), ScreenWindow).Configuration
+                    Dim openWindow = DirectCast(page.Controls(0), ScreenWindow)
+                    Dim open = openWindow.Configuration
                     If open.GetType() Is configurationType Then
+                        RememberFocus()
+                        _activeWindow = openWindow
                         _screens.SelectedTab = page
                         open.Initialise(spawnParameters)
                         If Not open.IsAbortAndClose Then open.ShowScreen()
@@ -261,9 +261,10 @@ Namespace CloudStreet.WinForms.Base
             Dim newPage As New TabPage(cfg.ScreenTitle)
             newPage.Controls.Add(window)
             RememberFocus()
+            ' Set first, so selecting the new tab does not Refresh a screen that is not shown yet.
+            _activeWindow = window
             _screens.TabPages.Add(newPage)
             _screens.SelectedTab = newPage
-            _activeWindow = window
             cfg.ApplyInitialPermissions()
             cfg.ShowScreen()
             If Not cfg.IsAbortAndClose Then newPage.Text = cfg.ScreenTitle
@@ -309,6 +310,10 @@ Namespace CloudStreet.WinForms.Base
             Dim page = TryCast(window?.Parent, TabPage)
             If page Is Nothing OrElse Not _screens.TabPages.Contains(page) Then Return
             If window Is _activeWindow Then _nonActiveWindows = PermissionType.Enabled
+            ' Focus leaves the page and the last page is deselected first, so removing it does not move focus into a
+            ' vanishing tab.
+            If ActiveControl Is _screens OrElse _screens.Contains(ActiveControl) Then ActiveControl = Nothing
+            If _screens.TabCount = 1 Then _screens.SelectedIndex = -1
             _screens.TabPages.Remove(page)
             page.Dispose()
             If _screens.TabCount = 0 Then _activeWindow = Nothing

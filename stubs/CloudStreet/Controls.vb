@@ -292,16 +292,36 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
         End Sub
 
         Public Property FormatString As String
+
         Public Property MinValue As T
+            Get
+                Return _minValue
+            End Get
+            Set(value As T)
+                _minValue = value
+                _hasMin = True
+            End Set
+        End Property
+        Private _minValue As T, _hasMin As Boolean
+
         Public Property MaxValue As T
+            Get
+                Return _maxValue
+            End Get
+            Set(value As T)
+                _maxValue = value
+                _hasMax = True
+            End Set
+        End Property
+        Private _maxValue As T, _hasMax As Boolean
 
         ''' <summary>The number; Nothing when empty or not a number. A value out of range is held to the nearest bound.</summary>
         Public Property Value As T?
             Get
                 Dim number As Decimal
                 If Not Decimal.TryParse(_box.Text, NumberStyles.Any, CultureInfo.CurrentCulture, number) Then Return Nothing
-                Dim min = Convert.ToDecimal(MinValue), max = Convert.ToDecimal(MaxValue)
-                If min <> 0 OrElse max <> 0 Then number = Math.Min(Math.Max(number, min), If(max = 0 AndAlso min > 0, Decimal.MaxValue, max))
+                If _hasMin Then number = Math.Max(number, Convert.ToDecimal(_minValue))
+                If _hasMax Then number = Math.Min(number, Convert.ToDecimal(_maxValue))
                 If GetType(T) = GetType(Integer) Then number = Math.Round(number)
                 Return CType(Convert.ChangeType(number, GetType(T)), T)
             End Get

@@ -34,12 +34,12 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>One entry of a drop-down button column's menu; its click reaches ButtonClick with its Name.</summary>
     Public Class DropDownButtonMenuItem
-        Public ReadOnly Property Name As String
-        Public ReadOnly Property Caption As String
-        Public ReadOnly Property IsDataAction As Boolean
-        Public ReadOnly Property ItemType As DropDownButtonMenuItemType
+        Friend ReadOnly Property Name As String
+        Friend ReadOnly Property Caption As String
+        Friend ReadOnly Property IsDataAction As Boolean
+        Friend ReadOnly Property ItemType As DropDownButtonMenuItemType
         ''' <summary>When set, the item is offered only on rows where this column holds True.</summary>
-        Public ReadOnly Property VisibleColumn As GridColumn
+        Friend ReadOnly Property VisibleColumn As GridColumn
         Public ReadOnly Property ControlPermissions As New ControlPermissions(Nothing)
 
         Public Sub New(name As String, caption As String, image As Image, columnName As String, securityGroup As String,
@@ -59,21 +59,21 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Friend GridViewColumn As DataGridViewColumn
 
         Public ReadOnly Property ColumnName As String
-        Public ReadOnly Property ColumnType As ColumnType
-        Public ReadOnly Property Caption As String
-        Public ReadOnly Property Width As Integer?
-        Public ReadOnly Property PinnedColumnPosition As PinnedColumnPosition
+        Friend ReadOnly Property ColumnType As ColumnType
+        Friend ReadOnly Property Caption As String
+        Friend ReadOnly Property Width As Integer?
+        Friend ReadOnly Property PinnedColumnPosition As PinnedColumnPosition
         Public ReadOnly Property IsDataAction As Boolean
-        Public ReadOnly Property IsDeletedLogic As Boolean
-        Public ReadOnly Property IsEditable As Boolean
-        Public ReadOnly Property MaxLength As Integer?
-        Public ReadOnly Property SummaryType As ColumnSummaryType
-        Public ReadOnly Property SummaryFormatString As String
-        Public ReadOnly Property TextAlignment As ContentAlignment
-        Public ReadOnly Property ComboValueMember As String
-        Public ReadOnly Property ComboDisplayMember As String
-        Public ReadOnly Property FormatString As String
-        Public ReadOnly Property EditFormatString As String
+        Friend ReadOnly Property IsDeletedLogic As Boolean
+        Friend ReadOnly Property IsEditable As Boolean
+        Friend ReadOnly Property MaxLength As Integer?
+        Friend ReadOnly Property SummaryType As ColumnSummaryType
+        Friend ReadOnly Property SummaryFormatString As String
+        Friend ReadOnly Property TextAlignment As ContentAlignment
+        Friend ReadOnly Property ComboValueMember As String
+        Friend ReadOnly Property ComboDisplayMember As String
+        Friend ReadOnly Property FormatString As String
+        Friend ReadOnly Property EditFormatString As String
         Public ReadOnly Property ControlPermissions As ControlPermissions
         Friend ReadOnly Property MenuItems As List(Of DropDownButtonMenuItem)
 

@@ -73,7 +73,7 @@ Namespace CloudStreet.WinForms.Menu
         End Sub
 
         Public ReadOnly Property ControlPermissions As ControlPermissions
-        Public ReadOnly Property Strip As New MenuStrip With {.Dock = DockStyle.Top}
+        Friend ReadOnly Property Strip As New MenuStrip With {.Dock = DockStyle.Top}
 
         ''' <summary>The options the menu shows, in menu order.</summary>
         Public ReadOnly Property MenuOptions As IEnumerable(Of MenuOption)
@@ -139,7 +139,7 @@ Namespace CloudStreet.WinForms.Menu
         End Sub
 
         Public ReadOnly Property ControlPermissions As ControlPermissions
-        Public ReadOnly Property Tree As New TreeView With {.Dock = DockStyle.Left, .Width = 200, .HideSelection = False}
+        Friend ReadOnly Property Tree As New TreeView With {.Dock = DockStyle.Left, .Width = 200, .HideSelection = False}
 
         Public Sub Create(sections As MenuList(Of MenuSection))
             Tree.Nodes.Clear()

@@ -1,6 +1,7 @@
 ' Stand-in for the outside UI framework (CloudStreet.WinForms): permission types, the permissions
 ' every control carries, the user's security context and the framework settings. Written from the
 ' callers in this repository; it is not the original framework.
+Imports System.Diagnostics
 Imports System.Windows.Forms
 
 Namespace CloudStreet.WinForms.Security
@@ -49,7 +50,7 @@ Namespace CloudStreet.WinForms.Security
         Public Property RuntimePermissionType As PermissionType
 
         ''' <summary>The user's permission for SecurityGroup; Enabled when there is no group or no user.</summary>
-        Public ReadOnly Property SecurityPermissionType As PermissionType
+        Private ReadOnly Property SecurityPermissionType As PermissionType
             Get
                 If String.IsNullOrEmpty(SecurityGroup) OrElse Settings.WFSV.CurrentUser Is Nothing Then Return PermissionType.Enabled
                 Return Settings.WFSV.CurrentUser.SecurityContext.GetPermissionType(SecurityGroup, False)
@@ -185,6 +186,16 @@ Namespace CloudStreet.WinForms.Helpers
         Public Shared Function ShowYesNo(message As String, Optional isDefaultYes As Boolean = True) As DialogResult
             Return MessageBox.Show(message, Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question, If(isDefaultYes, MessageBoxDefaultButton.Button1, MessageBoxDefaultButton.Button2))
         End Function
+    End Class
+
+    Public NotInheritable Class MainFormHelpers
+        Private Sub New()
+        End Sub
+
+        ''' <summary>Opens a file (e.g. a report just written) with the program the system uses for it.</summary>
+        Public Shared Sub ViewItem(filePath As String)
+            Process.Start(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
+        End Sub
     End Class
 
     Public NotInheritable Class StyleHelper

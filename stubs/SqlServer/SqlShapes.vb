@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server (see README): the plain SQL texts the program sends, recognised by shape
 ' and carried out on MariaDB's own terms. A SQL login is a MariaDB account ('name'@'%'), a database
 ' user is its login's rights on the database, a database role is a MariaDB role. Any other text
-' goes to MariaDB as it stands.
+' goes to MariaDB as it stands. A login's CHECK_POLICY is its password expiry (OFF: never expires).
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
@@ -32,8 +32,8 @@ Friend Module SqlShapes
         (New Regex("SERVERPROPERTY\s*\(\s*'edition'\s*\).*\bAS\s+\[?(\w+)\]?$", Opts),
             Function(m) Sql($"SELECT CONCAT('MariaDB ', VERSION(), ' (SQL Server stand-in)') AS `{m.Groups(1).Value}`")),
         (New Regex("^SELECT\s+(\*|name\s+AS\s+(\w+))\s+FROM\s+sys\.sql_logins\s+WHERE\s+(.*?)\bname\s+COLLATE\s+DATABASE_DEFAULT\s*(=|LIKE)\s*\(?\s*" & Literal & "\s*\)?$", Opts),
-            Function(m) Sql($"SELECT User AS `{If(m.Groups(2).Success, m.Groups(2).Value, "name")}` FROM mysql.user WHERE Host = '%' AND is_role = 'N' AND LOWER(User) {m.Groups(4).Value} LOWER(@p0)" &
-                            If(m.Groups(3).Value.ToLower().Contains("is_policy_checked"), " AND NOT password_lifetime <=> 0", ""), Unquote(m.Groups(5)))),
+            Function(m) Sql($"SELECT User AS `{If(m.Groups(2).Success, m.Groups(2).Value, "name")}` FROM mysql.global_priv WHERE Host = '%' AND LOWER(User) {m.Groups(4).Value} LOWER(@p0)" &
+                            If(m.Groups(3).Value.ToLower().Contains("is_policy_checked"), " AND IFNULL(JSON_VALUE(Priv, '$.password_lifetime'), -1) <> 0", ""), Unquote(m.Groups(5)))),
         (New Regex("^SELECT\s+\*\s+FROM\s+sys\.database_principals\s+WHERE\s+name\s*=\s*" & Literal & "$", Opts),
             Function(m) Sql($"SELECT @p0 AS name FROM DUAL WHERE EXISTS ({UserLogins}) OR EXISTS (SELECT 1 FROM mysql.user WHERE is_role = 'Y' AND User = @p0)", Unquote(m.Groups(1)))),
         (New Regex("^CREATE\s+LOGIN\s+" & Ident & "\s+WITH\s+PASSWORD\s*=\s*" & Literal & "(\s*,\s*CHECK_POLICY\s*=\s*OFF)?$", Opts),

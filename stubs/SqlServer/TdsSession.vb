@@ -19,6 +19,9 @@ Friend Class TdsSession
     Private ReadOnly _requests As New BlockingCollection(Of Message)
     Private _db As MySqlConnection
     Private _cmd As MySqlCommand
+    ' Set by the reader when an attention arrives; the handler answers it in place of the cut response.
+    Private _attention As Integer
+    Private _attentionsAnswered As Integer
 
     Private Class Message
         Public Type As Byte
@@ -58,7 +61,10 @@ Friend Class TdsSession
                     Select Case m.Type
                         Case &H1 : RunBatch(Encoding.Unicode.GetString(m.Data, HeadersLength(m.Data), m.Data.Length - HeadersLength(m.Data)))
                         Case &H3 : RunRpc(m.Data)
-                        Case &H6 : Done(&HFD, &H20, 0, 0)
+                        Case &H6
+                            If _attentionsAnswered > 0 Then _attentionsAnswered -= 1 : Continue Do
+                            Interlocked.Exchange(_attention, 0)
+                            Done(&HFD, &H20, 0, 0)
                         Case Else
                             ErrorToken(40514, 16, $"'TDS request type {m.Type}' is not supported by this SQL Server stand-in.")
                             Done(&HFD, 2, 0, 0)
@@ -68,6 +74,11 @@ Friend Class TdsSession
                     ErrorToken(50000, 16, ex.Message)
                     Done(If(m.Type = &H3, &HFE, &HFD), 2, 0, 0)
                 End Try
+                If m.Type <> &H6 AndAlso Interlocked.Exchange(_attention, 0) = 1 Then
+                    _out.SetLength(0)
+                    Done(&HFD, &H20, 0, 0)
+                    _attentionsAnswered += 1
+                End If
                 Send()
                 ' A lost MariaDB connection closes this one too, as a lost server would.
                 If _db.State <> ConnectionState.Open Then Exit Do
@@ -87,6 +98,7 @@ Friend Class TdsSession
                 Dim m = ReadMessage()
                 If m Is Nothing Then Exit Do
                 If m.Type = &H6 Then
+                    Interlocked.Exchange(_attention, 1)
                     Try
                         _cmd?.Cancel()
                     Catch ex As Exception
@@ -95,6 +107,11 @@ Friend Class TdsSession
                 _requests.Add(m)
             Loop
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is ObjectDisposedException
+        End Try
+        ' A client gone away leaves nothing to wait for.
+        Try
+            _cmd?.Cancel()
+        Catch ex As Exception
         End Try
         _requests.Add(Nothing)
     End Sub
@@ -168,7 +185,7 @@ Friend Class TdsSession
         Dim csb As New MySqlConnectionStringBuilder With {
             .Server = MariaDbHost, .Port = CUInt(MariaDbPort), .UserID = user, .Password = password,
             .AllowUserVariables = True, .GuidFormat = MySqlGuidFormat.None, .SslMode = MySqlSslMode.None,
-            .DefaultCommandTimeout = 0, .ConvertZeroDateTime = True}
+            .DefaultCommandTimeout = 0, .ConvertZeroDateTime = True, .Pooling = False}
         If database <> "" AndAlso Not database.Equals("master", StringComparison.OrdinalIgnoreCase) Then csb.Database = database
         Try
             _db = New MySqlConnection(csb.ConnectionString)

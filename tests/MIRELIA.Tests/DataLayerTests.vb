@@ -73,6 +73,32 @@ Public Class DataLayerTests
     End Sub
 
     <Fact>
+    Public Sub Get_Failures_AreClassifiedByCause()
+        ' The database has no usp_GetClient yet: SQL Server's error 2812.
+        With APSV.DataLayer.Client.Get(ClientID:=1)
+            Assert.False(.Success)
+            Assert.True(.IsProcedureNotFound)
+            Assert.Equal(Enums.ErrorType.SQLException, .ErrorType)
+        End With
+        ' No server on the port: the connection's failure is a DAL error, and is not cached.
+        Dim unreachable = TestDatabase.Credentials()
+        unreachable.Server = "127.0.0.1,1"
+        Dim partSilo As New Part.API(unreachable)
+        With partSilo.Get(1)
+            Assert.False(.Success)
+            Assert.Equal(Enums.ErrorType.DALError, .ErrorType)
+        End With
+        Assert.False(partSilo.CacheExists(1))
+    End Sub
+
+    <Fact>
+    Public Sub DBUserPassword_Save_KeepsThePasswordOutOfTheLogText()
+        Dim result = APSV.DataLayer.DBUserPassword.Save(1, "Mirelia1!", Nothing)
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+        Assert.DoesNotContain("Mirelia1!", result.ParameterText)
+    End Sub
+
+    <Fact>
     Public Sub OpenConn_WrongPassword_Fails()
         Dim credentials = TestDatabase.Credentials("not the password")
         Dim dataLayer As New AppDBService(credentials)

@@ -19,10 +19,9 @@ Public Module TestDatabase
     Public Sub Open()
         If APSV.DataLayer IsNot Nothing Then Return
         Dim credentials = TestDatabase.Credentials()
-        Dim dataLayer As New AppDBService(credentials)
-        Assert.True(dataLayer.OpenConn(credentials.Server, credentials.Database, credentials.UserName, credentials.Password),
-                    dataLayer.DBConnection.ConnectionError)
-        APSV.DataLayer = dataLayer
+        APSV.DataLayer = New AppDBService(credentials)
+        Assert.True(APSV.DataLayer.OpenConn(credentials.Server, credentials.Database, credentials.UserName, credentials.Password),
+                    APSV.DataLayer.DBConnection.ConnectionError)
     End Sub
 
 End Module

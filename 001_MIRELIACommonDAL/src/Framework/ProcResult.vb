@@ -157,7 +157,7 @@ Namespace Framework
         Public ReadOnly Property EventName As String
             Get
                 If ErrorType = Enums.ErrorType.DALError OrElse ErrorType = Enums.ErrorType.DALValidation Then
-                    Return $"{RootName}.{ProcType}"
+                    Return $"{RootName}.{StrConv(ProcType.ToString(), VbStrConv.ProperCase)}"
                 ElseIf CommandText Is Nothing Then
                     Return ProcName
                 Else

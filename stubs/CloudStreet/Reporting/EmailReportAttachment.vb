@@ -32,12 +32,4 @@ Namespace CloudStreet.Reporting
         End Sub
     End Class
 
-    ''' <summary>
-    ''' A file for an e-mail: its name (or path) and, once read, its bytes.
-    ''' </summary>
-    Public Class EmailAttachment
-        Public Property FileName As String
-        Public Property Content As Byte()
-    End Class
-
 End Namespace

@@ -27,7 +27,7 @@ Public Class Report
 
         ' The argument order here (search text, region, contact) differs from the constructor's
         ' order. Keep it when editing either signature.
-        _client_ListCacheItem = DataLayer.Client_List.Get(_dBSearchText, _mainRegionID, _relationshipContactUID)
+        _client_ListCacheItem = APSV.DataLayer.Client_List.Get(_dBSearchText, _mainRegionID, _relationshipContactUID)
         If Not _client_ListCacheItem.Success Then
             Throw New CacheItemException(_client_ListCacheItem)
         End If

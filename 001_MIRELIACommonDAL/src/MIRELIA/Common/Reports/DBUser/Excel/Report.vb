@@ -28,7 +28,7 @@ Public Class Report
 
         ' The argument order here (search text, isNotSystem, role, composite active) differs from
         ' the constructor's order. Keep it when editing either signature.
-        _dBUser_ListCacheItem = DataLayer.DBUser_List.Get(_dBSearchText, _isNotSystem, _userRoleID, _isCompositeActive)
+        _dBUser_ListCacheItem = APSV.DataLayer.DBUser_List.Get(_dBSearchText, _isNotSystem, _userRoleID, _isCompositeActive)
         If Not _dBUser_ListCacheItem.Success Then
             Throw New CacheItemException(_dBUser_ListCacheItem)
         End If

@@ -1,0 +1,32 @@
+Imports CloudStreet.Reporting
+Imports OfficeOpenXml
+
+''' <summary>The users report, rendered from the database's users to PDF and XLSX.</summary>
+Public Class ReportTests
+
+    Public Sub New()
+        TestDatabase.Open()
+    End Sub
+
+    <Fact>
+    Public Sub DBUserReport_RendersUsersToPdfAndExcel()
+        Dim report As New MIRELIA.Common.Reports.DBUser.Excel.Report(Nothing, False, Nothing, False)
+
+        Dim pdf As New EmailReportAttachment(report, EmailReportAttachment.FileTypeOption.PDF)
+        Dim pdfPath = IO.Path.Combine(IO.Path.GetTempPath(), pdf.FileName)
+        IO.File.WriteAllBytes(pdfPath, pdf.ByteData)
+        Dim pdftotext = Process.Start(New ProcessStartInfo("pdftotext", $"-layout ""{pdfPath}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim text = pdftotext.StandardOutput.ReadToEnd()
+        pdftotext.WaitForExit()
+        Assert.Equal(0, pdftotext.ExitCode)
+        Assert.Contains("Admin", text)
+        Assert.Contains("Administrator", text)
+
+        Dim xlsx As New EmailReportAttachment(report, EmailReportAttachment.FileTypeOption.XLSX)
+        Using package As New ExcelPackage(xlsx.MemoryStream)
+            Dim cells = package.Workbook.Worksheets("Report").Cells
+            Assert.Contains(cells.Select(Function(cell) cell.Text), Function(value) value = "Administrator")
+        End Using
+    End Sub
+
+End Class
