@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Creates the MIRELIA database from nothing on the local MariaDB: drops and recreates the
 # database, loads the area files in order and creates the administrator's MariaDB account
-# {APPNAMESPACE}_{UserName} with EXECUTE on the database. Run as a MariaDB administrator
+# {APPNAMESPACE}_{UserName} with EXECUTE on the database
+# and the rights SecurityHelper needs to manage the app users' logins. Run as a MariaDB administrator
 # (root through the local socket). Settings (environment variables, with their defaults):
 #   MIRELIA_DATABASE        MIRELIA    the database
 #   MIRELIA_APPNAMESPACE    MIRELIA    the application namespace of the program's settings
@@ -31,6 +32,11 @@ UPDATE Config SET AppNamespace = '$(q "$ns")';
 UPDATE DBUser SET UserName = '$(q "$user")' WHERE DBUserID = 1;
 CREATE USER IF NOT EXISTS '$account'@'%';
 ALTER USER '$account'@'%' IDENTIFIED BY '$(q "$password")';
-GRANT EXECUTE ON \`$db\`.* TO '$account'@'%';
+GRANT EXECUTE ON \`$db\`.* TO '$account'@'%' WITH GRANT OPTION;
+-- SecurityHelper creates and drops the app users' logins and reads them back, as a SQL Server
+-- security administrator would.
+GRANT CREATE USER ON *.* TO '$account'@'%';
+GRANT SELECT ON mysql.global_priv TO '$account'@'%';
+GRANT SELECT ON mysql.db TO '$account'@'%';
 SQL
 echo "Database $db loaded; administrator login: ${ns}_${user} (user name $user)"

@@ -71,7 +71,7 @@ Friend Class TdsSession
                     End Select
                 Catch ex As Exception When TypeOf ex IsNot IOException
                     _out.SetLength(0)
-                    ErrorToken(50000, 16, ex.Message)
+                    ErrorToken(If(TypeOf ex Is MySqlException, Number(DirectCast(ex, MySqlException)), If(TypeOf ex Is NotSupportedException, 40514, 50000)), 16, ex.Message)
                     Done(If(m.Type = &H3, &HFE, &HFD), 2, 0, 0)
                 End Try
                 If m.Type <> &H6 AndAlso Interlocked.Exchange(_attention, 0) = 1 Then
@@ -345,12 +345,16 @@ Friend Class TdsSession
             End Using
             Return True
         Catch ex As MySqlException
-            Dim number = If(ex.SqlState = "45000", 50000, If(ex.Number = 1305, 2812, ex.Number))
-            ErrorToken(number, If(_db.State = ConnectionState.Open, 16, 20), ex.Message)
+            ErrorToken(Number(ex), If(_db.State = ConnectionState.Open, 16, 20), ex.Message)
             Return False
         Finally
             _cmd = Nothing
         End Try
+    End Function
+
+    ' SIGNAL SQLSTATE '45000' is a raised error (50000), an unknown procedure 2812; others keep MariaDB's number.
+    Private Shared Function Number(ex As MySqlException) As Integer
+        Return If(ex.SqlState = "45000", 50000, If(ex.Number = 1305, 2812, ex.Number))
     End Function
 
     Private Sub WriteResult(r As MySqlDataReader, inProc As Boolean)

@@ -31,7 +31,7 @@ Namespace DeliveryOption.List
 		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label
-		Public Property AppScreenID As Integer? = 475 Implements ISpawnable.AppScreenID
+		Public Property AppScreenID As Integer? = 475
 
 #End Region
 

@@ -115,7 +115,7 @@ Public Class BusinessLogic
                 ' Every edit marks the binder dirty and then refreshes permissions. That is what
                 ' shows Save and changes the Cancel caption.
                 _cfg.DataBinder.IsDirty = True
-                Call Main_RefreshControlPermissions(Constants.UserInteractionType.None, Nothing)
+                Call Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None, Nothing)
             End With
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
@@ -130,7 +130,7 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Call Main_RefreshControlPermissions(Constants.UserInteractionType.None, Nothing)
+                Call Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None, Nothing)
             End With
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
@@ -221,7 +221,7 @@ Public Class BusinessLogic
                 '--------------------------------------------------
 
                 _cfg.DataBinder.IsDirty = True
-                Call Main_RefreshControlPermissions(Constants.UserInteractionType.None, Nothing)
+                Call Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None, Nothing)
 
             End With
         Catch dlEx As ScreenDataException
@@ -237,7 +237,7 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
-                Call Main_RefreshControlPermissions(Constants.UserInteractionType.None, Nothing)
+                Call Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None, Nothing)
             End With
         Catch dlEx As ScreenDataException
             _cfg.SetAbortAndClose(dlEx.ErrorType, dlEx.Message, Nothing, dlEx.ParameterText, dlEx.UserErrorMessage, Nothing)
@@ -252,7 +252,7 @@ Public Class BusinessLogic
     ''' Sets the modal permissions of the Save, Cancel and Delete buttons from the dirty flag and
     ''' from whether an ActionID exists.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
         With _cfg.Fields
 
             Dim newDirtyPermissionType As PermissionType

@@ -67,7 +67,7 @@ Public Class Configuration
 
 #Region "Initialise section"
 
-	Public Overrides Sub Initialise(newSpawnParameters As Interfaces.ISpawnParameters)
+	Public Overrides Sub Initialise(newSpawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
 
 		SpawnParameters = newSpawnParameters
 		IsInitialised = False

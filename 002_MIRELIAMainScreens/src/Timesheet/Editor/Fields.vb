@@ -29,9 +29,9 @@ Namespace Timesheet.Editor
         ''' </summary>
         Public Property HeaderPanelUserInfoLabel As Label
         Public Property AppScreenID As Integer? = 1041
-        Public Property [MainSaveButton] As Button Implements IFields.[MainSaveButton]
-        Public Property [MainCancelButton] As Button Implements IFields.[MainCancelButton]
-        Public Property [MainDeleteButton] As Button Implements IFields.[MainDeleteButton]
+        Public Property [MainSaveButton] As Button
+        Public Property [MainCancelButton] As Button
+        Public Property [MainDeleteButton] As Button
         ''' <summary>
         ''' These value properties start as Nothing; the constructor
         ''' leaves them untouched.
