@@ -374,7 +374,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 ElseIf TypeOf member Is FieldInfo AndAlso DirectCast(member, FieldInfo).FieldType Is GetType(GridColumn) Then
                     column = DirectCast(DirectCast(member, FieldInfo).GetValue(Nothing), GridColumn)
                 End If
-                If column Is Nothing Then Continue For
+                ' An auto-property's hidden backing field holds the same column as the property.
+                If column Is Nothing OrElse _columns.Contains(column) Then Continue For
                 _columns.Add(column)
                 Dim viewColumn = column.CreateGridViewColumn()
                 If _isSortDisabled Then viewColumn.SortMode = DataGridViewColumnSortMode.NotSortable

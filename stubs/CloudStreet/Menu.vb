@@ -69,7 +69,7 @@ Namespace CloudStreet.WinForms.Menu
         Public Event OptionClick(sender As Object, optionName As String)
 
         Public Sub New()
-            ControlPermissions = New ControlPermissions(Sub(permission) ControlPermissions.ApplyToControl(Strip, permission)) With {.IsApplyOnModalChange = True}
+            ControlPermissions = New ControlPermissions(Sub(permission) ControlPermissions.ApplyToControl(Strip, permission))
         End Sub
 
         Public ReadOnly Property ControlPermissions As ControlPermissions
@@ -131,7 +131,7 @@ Namespace CloudStreet.WinForms.Menu
         Public Event OptionClick(sender As Object, optionName As String)
 
         Public Sub New()
-            ControlPermissions = New ControlPermissions(Sub(permission) ControlPermissions.ApplyToControl(Tree, permission)) With {.IsApplyOnModalChange = True}
+            ControlPermissions = New ControlPermissions(Sub(permission) ControlPermissions.ApplyToControl(Tree, permission))
             AddHandler Tree.NodeMouseClick, Sub(s, e) Choose(e.Node)
             AddHandler Tree.KeyDown, Sub(s, e)
                                          If e.KeyCode = Keys.Enter Then Choose(Tree.SelectedNode)

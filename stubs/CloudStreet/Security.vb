@@ -31,23 +31,53 @@ Namespace CloudStreet.WinForms.Security
         End Sub
 
         Public Property SecurityGroup As String
+        ' A permission layer takes effect as soon as it is set.
         Public Property DesignPermissionType As PermissionType
-        ''' <summary>For elements the screens never apply themselves (the menus): a new modal type takes effect at once.</summary>
-        Friend Property IsApplyOnModalChange As Boolean
-
-        Public Property ModalPermissionType As PermissionType
             Get
-                Return _modalPermissionType
+                Return _layers(0)
             End Get
             Set(value As PermissionType)
-                _modalPermissionType = value
-                If IsApplyOnModalChange Then ApplyPermissionType()
+                SetLayer(0, value)
             End Set
         End Property
-        Private _modalPermissionType As PermissionType
+        Public Property ModalPermissionType As PermissionType
+            Get
+                Return _layers(1)
+            End Get
+            Set(value As PermissionType)
+                SetLayer(1, value)
+            End Set
+        End Property
         Public Property StatePermissionType As PermissionType
+            Get
+                Return _layers(2)
+            End Get
+            Set(value As PermissionType)
+                SetLayer(2, value)
+            End Set
+        End Property
         Public Property DependencyPermissionType As PermissionType
+            Get
+                Return _layers(3)
+            End Get
+            Set(value As PermissionType)
+                SetLayer(3, value)
+            End Set
+        End Property
         Public Property RuntimePermissionType As PermissionType
+            Get
+                Return _layers(4)
+            End Get
+            Set(value As PermissionType)
+                SetLayer(4, value)
+            End Set
+        End Property
+        Private ReadOnly _layers(4) As PermissionType
+
+        Private Sub SetLayer(index As Integer, value As PermissionType)
+            _layers(index) = value
+            ApplyPermissionType()
+        End Sub
 
         ''' <summary>The user's permission for SecurityGroup; Enabled when there is no group or no user.</summary>
         Private ReadOnly Property SecurityPermissionType As PermissionType
@@ -60,7 +90,7 @@ Namespace CloudStreet.WinForms.Security
         Public ReadOnly Property CurrentPermissionType As PermissionType
             Get
                 Dim result = PermissionType.Enabled
-                For Each layer In {DesignPermissionType, ModalPermissionType, StatePermissionType, DependencyPermissionType, RuntimePermissionType}
+                For Each layer In _layers
                     If layer <> PermissionType.None AndAlso layer < result Then result = layer
                 Next
                 Dim security = SecurityPermissionType

@@ -35,6 +35,8 @@ Namespace Login_Full.Editor
         Public Overrides Sub Initialise(spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
             ClearAbortAndClose()
 
+            ' The main window is not shown yet, so the dialog centres on the screen.
+            DialogForm.StartPosition = FormStartPosition.CenterScreen
             DialogWidth = 420
             DialogHeight = 250
             ScreenTitle = MIRELIA.Common.Helpers.APSV.AppDisplayName
@@ -76,7 +78,9 @@ Namespace Login_Full.Editor
         End Sub
 
         Public Overrides Sub SelectInitialControl()
-            If Fields.UserNameTextBox.Value Is Nothing Then Fields.UserNameTextBox.Select() Else Fields.PasswordTextBox.Select()
+            ' The focus goes to the first empty box: the tab stop after its label.
+            Dim label As Control = If(Fields.UserNameTextBox.Value Is Nothing, Fields.UserNameTextBox_Label, Fields.PasswordTextBox_Label)
+            Screen.SelectNextControl(label, True, True, True, True)
         End Sub
 
     End Class

@@ -19,6 +19,8 @@ Partial Public Class MainForm
     ''' </summary>
     Protected Overrides Sub OnLoad(e As EventArgs)
         Text = APSV.AppDisplayName
+        ' The bounds serve where no window manager maximises the window (e.g. under Xvfb).
+        Bounds = Screen.PrimaryScreen.WorkingArea
         WindowState = FormWindowState.Maximized
         Global.MIRELIA.Main.Menu.MenuManager.CreateMenus(LeftMenu, TopMenu)
         AddHandler TopMenu.OptionClick, AddressOf MenuOption_Click

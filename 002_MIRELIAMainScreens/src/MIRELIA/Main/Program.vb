@@ -10,16 +10,17 @@ Imports MIRELIA.Common.Helpers
 Namespace Global.MIRELIA.Main
 ''' <summary>
 ''' The program's start: the settings (App.config), the data layer's host hooks, the login dialog
-''' and the main window.
+''' and the main window. A class, not a Module, so that its Main does not stand for the name Main
+''' in the namespaces below MIRELIA.Main.
 ''' </summary>
-Public Module Program
+Public NotInheritable Class Program
 
     ''' <summary>
     ''' The login dialog opens from the main window before it is shown; it calls LogIn until the
     ''' user is in or cancels. The main window is the default instance the screens reach as MainForm.
     ''' </summary>
     <STAThread>
-    Public Sub Main()
+    Public Shared Sub Main()
         Application.EnableVisualStyles()
         APSV.AppNamespace = ConfigurationManager.AppSettings("AppNamespace")
         APSV.AppDisplayName = ConfigurationManager.AppSettings("AppDisplayName")
@@ -42,7 +43,7 @@ Public Module Program
     ''' current user with the role's permissions. Returns Nothing when the user is in, otherwise
     ''' the server's reason.
     ''' </summary>
-    Public Function LogIn(userName As String, password As String) As String
+    Public Shared Function LogIn(userName As String, password As String) As String
         Dim credentials As New AppDBCredentials With {
             .Server = ConfigurationManager.AppSettings("Server"),
             .Database = ConfigurationManager.AppSettings("Database"),
@@ -56,6 +57,7 @@ Public Module Program
         If Not loginResult.Success Then Return loginResult.UserErrorMessage()
 
         Dim user As CacheItem = APSV.DataLayer.DBUser.Get(loginResult.ReturnValue)
+        If Not user.Success Then Return user.UserErrorMessage()
         If Not user.IsSingleRow Then Return user.SingleRowUserDataErrorMessage()
         Dim userRoleID As Integer = user.Data.Rows(0).Field(Of Integer)(DBUser.Fields.USERROLEID)
 
@@ -67,8 +69,7 @@ Public Module Program
             .UserID = loginResult.ReturnValue.Value,
             .DisplayName = user.Data.Rows(0).Field(Of String)(DBUser.Fields.DISPLAYNAME),
             .UserRoleID = userRoleID,
-            .UserRole = rolePermissions.Data.Rows(0).Field(Of String)(Permissions.Fields.USERROLENAME),
-            .DatabaseID = credentials.DatabaseID.GetValueOrDefault}
+            .UserRole = rolePermissions.Data.Rows(0).Field(Of String)(Permissions.Fields.USERROLENAME)}
         For Each row As DataRow In rolePermissions.Data.Rows
             ' Access Denied (and any other type) hides what the group guards.
             Dim permission As PermissionType = PermissionType.Hidden
@@ -82,5 +83,5 @@ Public Module Program
         Return Nothing
     End Function
 
-End Module
+End Class
 End Namespace

@@ -140,11 +140,11 @@ Namespace Part.List
           Case "Grid"
             ' Grid data is fetched only when the Grid tab is selected and content is showing.
             If IsContentShowing = True Then
-              _businessLogic.RefreshGrids_GridTab()
+              _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
             End If
         End Select
 
-        ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+        ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
         SelectInitialControl()
 
@@ -201,7 +201,7 @@ Namespace Part.List
       End With
     End Sub
     Friend Sub SelectFirstFilter()
-      With CType(ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control)
+      With CType(ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control)
         ' Moves focus to the first selectable control after the collapse button inside the
         ' expanded filter panel.
         .SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
@@ -209,7 +209,7 @@ Namespace Part.List
     End Sub
     Friend Sub SetContentPanelVisibility(isVisible As Boolean)
       With Fields
-        Dim ctrl As Layout.Panels.LayoutPanel = CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+        Dim ctrl As Layout.Panels.LayoutPanel = CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 
         ' Does nothing if the content panel is not in the dock.
         If ctrl Is Nothing Then Exit Sub
@@ -228,7 +228,7 @@ Namespace Part.List
 #Region "Properties"
     Friend ReadOnly Property Screen As Object
       Get
-        Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+        Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
       End Get
     End Property
     Friend ReadOnly Property BusinessLogic As BusinessLogic

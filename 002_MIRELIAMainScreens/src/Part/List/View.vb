@@ -231,9 +231,9 @@ Public Class View
                                                              .Width = 100,
                                                              .Padding = New Padding(0, 0, 10, 0)})
 
-        ' Below 800 by 240 px the panel scrolls rather than shrinking the grid further.
+        ' Below 600 by 240 px the panel scrolls rather than shrinking the grid further.
         Return New CloudStreet.WinForms.Layout.Panels.Panel(sections) With
-        {.AutoScrollMinSize = New Size(800, 240),
+        {.AutoScrollMinSize = New Size(600, 240),
          .AutoScroll = True}
     End Function
 
