@@ -114,7 +114,7 @@ BEGIN
 END$$
 
 -- The user columns the DBUser silos read. Filters: False (0) means no filter.
-CREATE PROCEDURE usp_Permissions_GetDBUser(IN DBUserID INT, IN IsActive BOOLEAN, IN IsNotSystem BOOLEAN)
+CREATE PROCEDURE usp_Permissions_GetDBUser(IN DBUserID INT, IN IsActive BOOLEAN, IN IsEngineer BOOLEAN)
 BEGIN
   SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, u.DisplayName AS DISPLAYNAME, u.UserInitials AS USERINITIALS,
          u.EmailAddress AS EMAILADDRESS, u.OfficePhone AS OFFICEPHONE, u.RegionID AS REGIONID,
@@ -128,7 +128,7 @@ BEGIN
   JOIN UserStatus s ON s.UserStatusID = u.UserStatusID
   WHERE (DBUserID IS NULL OR u.DBUserID = DBUserID)
     AND (NOT IFNULL(IsActive, FALSE) OR u.IsActive)
-    AND (NOT IFNULL(IsNotSystem, FALSE) OR NOT r.IsSystem)
+    AND (NOT IFNULL(IsEngineer, FALSE) OR u.IsEngineer)
   ORDER BY u.DisplayName;
 END$$
 

@@ -33,9 +33,9 @@ Namespace Silos.DBUserRole
         ''' database. A failed query returns an item with Success False, and that item is never
         ''' cached.
         ''' </summary>
-        Public Function [Get](Optional IsNotWebUser As Boolean = False, Optional IsActive As Boolean = False, Optional IsNotSystem As Boolean = False, Optional UserRoleID As Integer? = Nothing) As CacheItem
+        Public Function [Get](Optional IsNotCurrent As Boolean = False, Optional IsNotSystem As Boolean = False, Optional IsWebUser As Boolean = False, Optional UserRoleID As Integer? = Nothing) As CacheItem
 
-            Dim cacheitem = New CacheItem(IsNotWebUser, IsActive, IsNotSystem, UserRoleID)
+            Dim cacheitem = New CacheItem(IsNotCurrent, IsNotSystem, IsWebUser, UserRoleID)
             cacheitem.ProcName = "usp_Permissions_GetDBUserRole"
             cacheitem.RootName = "DBUserRole"
             cacheitem.RootDisplayName = "DBUserRole"
@@ -53,7 +53,7 @@ Namespace Silos.DBUserRole
 
                 For Each item In CacheItemList.OrderByDescending(Function(n) n.ExpiryDateTime)
                     ' Cache item matches if all parameters match
-                    If GeneralHelpers.ExactMatch(item.IsNotWebUser, IsNotWebUser) AndAlso GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso GeneralHelpers.ExactMatch(item.IsNotSystem, IsNotSystem) AndAlso GeneralHelpers.ExactMatch(item.UserRoleID, UserRoleID) Then
+                    If GeneralHelpers.ExactMatch(item.IsNotCurrent, IsNotCurrent) AndAlso GeneralHelpers.ExactMatch(item.IsNotSystem, IsNotSystem) AndAlso GeneralHelpers.ExactMatch(item.IsWebUser, IsWebUser) AndAlso GeneralHelpers.ExactMatch(item.UserRoleID, UserRoleID) Then
                         cacheitem = item
                         Exit For
                     End If

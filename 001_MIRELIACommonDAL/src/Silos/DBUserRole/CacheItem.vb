@@ -3,7 +3,7 @@ Imports MIRELIA.Common.DAL.Helpers
 
 Namespace Silos.DBUserRole
 ''' <summary>
-''' Cache entry for usp_Permissions_GetDBUserRole; keyed by IsNotWebUser, IsActive, IsNotSystem,
+''' Cache entry for usp_Permissions_GetDBUserRole; keyed by IsNotCurrent, IsNotSystem, IsWebUser,
 ''' UserRoleID.
 ''' </summary>
 Public Class CacheItem
@@ -11,18 +11,18 @@ Public Class CacheItem
 
 #Region " Parameters and Linqable Properties "
 
-    Public Property IsNotWebUser As Boolean
-    Public Property IsActive As Boolean
+    Public Property IsNotCurrent As Boolean
     Public Property IsNotSystem As Boolean
+    Public Property IsWebUser As Boolean
     Public Property UserRoleID As Integer?
 
     ' Create the SQL parameters when required
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
             Dim params As New List(Of SqlParameter)
-            params.Add(ParameterHelper.CreateParameter("IsNotWebUser", SqlDbType.Bit, ParameterDirection.Input, IsNotWebUser))
-            params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            params.Add(ParameterHelper.CreateParameter("IsNotCurrent", SqlDbType.Bit, ParameterDirection.Input, IsNotCurrent))
             params.Add(ParameterHelper.CreateParameter("IsNotSystem", SqlDbType.Bit, ParameterDirection.Input, IsNotSystem))
+            params.Add(ParameterHelper.CreateParameter("IsWebUser", SqlDbType.Bit, ParameterDirection.Input, IsWebUser))
             params.Add(ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
             Return params
         End Get
@@ -45,11 +45,11 @@ Public Class CacheItem
         ' Do not set defaults here as these are reserved for the "default" cache
     End Sub
 
-    Public Sub New(IsNotWebUser As Boolean, IsActive As Boolean, IsNotSystem As Boolean, UserRoleID As Integer?)
+    Public Sub New(IsNotCurrent As Boolean, IsNotSystem As Boolean, IsWebUser As Boolean, UserRoleID As Integer?)
         Me.New()
-        Me.IsNotWebUser = IsNotWebUser
-        Me.IsActive = IsActive
+        Me.IsNotCurrent = IsNotCurrent
         Me.IsNotSystem = IsNotSystem
+        Me.IsWebUser = IsWebUser
         Me.UserRoleID = UserRoleID
     End Sub
 
