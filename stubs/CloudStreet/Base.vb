@@ -44,6 +44,18 @@ Namespace CloudStreet.WinForms.Base
             ScreenWindow?.SelectNextControl(ScreenWindow.ActiveControl, False, True, True, True)
         End Sub
 
+        ''' <summary>Ctrl+Tab / Ctrl+Shift+Tab go to SelectNext / SelectPrevious; True when keyData was one of them.</summary>
+        Friend Function ProcessTabKeys(keyData As Keys) As Boolean
+            If keyData = (Keys.Control Or Keys.Tab) Then
+                SelectNext()
+            ElseIf keyData = (Keys.Control Or Keys.Shift Or Keys.Tab) Then
+                SelectPrevious()
+            Else
+                Return False
+            End If
+            Return True
+        End Function
+
         Public Property ScreenTitle As String
         Public Property DialogWidth As Integer = 600
         Public Property DialogHeight As Integer = 400
@@ -368,15 +380,7 @@ Namespace CloudStreet.WinForms.Base
 
         Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
             If TopMenu.ProcessKey(keyData) Then Return True
-            If _activeWindow IsNot Nothing Then
-                If keyData = (Keys.Control Or Keys.Tab) Then
-                    _activeWindow.Configuration.SelectNext()
-                    Return True
-                ElseIf keyData = (Keys.Control Or Keys.Shift Or Keys.Tab) Then
-                    _activeWindow.Configuration.SelectPrevious()
-                    Return True
-                End If
-            End If
+            If _activeWindow IsNot Nothing AndAlso _activeWindow.Configuration.ProcessTabKeys(keyData) Then Return True
             Return MyBase.ProcessCmdKey(msg, keyData)
         End Function
 

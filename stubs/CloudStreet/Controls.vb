@@ -59,10 +59,15 @@ Namespace CloudStreet.WinForms.Controls.Base
             _prevText = Text
         End Sub
 
-        ''' <summary>Text boxes: ReadOnly keeps the text readable and selectable; Disabled greys it out.</summary>
-        Protected Sub ApplyToTextBox(box As TextBoxBase, permission As PermissionType)
+        ''' <summary>Hidden hides the control, Disabled greys it out.</summary>
+        Protected Sub ShowPermission(permission As PermissionType)
             Visible = permission <> PermissionType.Hidden
             Enabled = permission <> PermissionType.Disabled
+        End Sub
+
+        ''' <summary>Text boxes: ReadOnly keeps the text readable and selectable; Disabled greys it out.</summary>
+        Protected Sub ApplyToTextBox(box As TextBoxBase, permission As PermissionType)
+            ShowPermission(permission)
             box.ReadOnly = permission = PermissionType.ReadOnly
         End Sub
     End Class
@@ -117,8 +122,7 @@ Namespace CloudStreet.WinForms.Controls.Labels
         End Sub
 
         Protected Overrides Sub ApplyPermission(permission As PermissionType)
-            Visible = permission <> PermissionType.Hidden
-            Enabled = permission <> PermissionType.Disabled
+            ShowPermission(permission)
         End Sub
     End Class
 
@@ -416,8 +420,7 @@ Namespace CloudStreet.WinForms.Controls.CheckBoxes
         End Property
 
         Protected Overrides Sub ApplyPermission(permission As PermissionType)
-            Visible = permission <> PermissionType.Hidden
-            Enabled = permission <> PermissionType.Disabled
+            ShowPermission(permission)
             _box.AutoCheck = permission = PermissionType.Enabled
         End Sub
     End Class

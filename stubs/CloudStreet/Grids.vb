@@ -73,7 +73,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Friend ReadOnly Property ComboValueMember As String
         Friend ReadOnly Property ComboDisplayMember As String
         Friend ReadOnly Property FormatString As String
-        Friend ReadOnly Property EditFormatString As String
         Public ReadOnly Property ControlPermissions As ControlPermissions
         Friend ReadOnly Property MenuItems As List(Of DropDownButtonMenuItem)
 
@@ -102,15 +101,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
             Me.ComboValueMember = comboValueMember
             Me.ComboDisplayMember = comboDisplayMember
             Me.FormatString = formatString
-            Me.EditFormatString = editFormatString
             MenuItems = If(dropDownButtonMenuItems, New List(Of DropDownButtonMenuItem))
             ControlPermissions = New ControlPermissions(AddressOf ApplyPermission) With {.DesignPermissionType = permissionType, .SecurityGroup = securityGroup}
-            _isSortDisabled = isSortDisabled
-            _isWordWrap = isWordWrap
-            _nullText = nullText
         End Sub
-        Private ReadOnly _isSortDisabled, _isWordWrap As Boolean
-        Private ReadOnly _nullText As String
 
         Public ReadOnly Property Name As String
             Get
@@ -154,9 +147,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
             column.HeaderText = If(IsButton, "", Caption)
             column.DefaultCellStyle.Alignment = CType(TextAlignment, DataGridViewContentAlignment)
             column.DefaultCellStyle.Format = FormatString
-            column.DefaultCellStyle.NullValue = If(ColumnType = ColumnType.CheckBox, CObj(False), _nullText)
-            If _isWordWrap Then column.DefaultCellStyle.WrapMode = DataGridViewTriState.True
-            If _isSortDisabled Then column.SortMode = DataGridViewColumnSortMode.NotSortable
+            column.DefaultCellStyle.NullValue = If(ColumnType = ColumnType.CheckBox, CObj(False), Nothing)
             If Width.HasValue Then
                 column.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
                 column.Width = Math.Max(Width.Value, 2)
@@ -258,7 +249,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Inherits Base.BaseControl
 
         Private ReadOnly _view As New DataGridView With {.AutoGenerateColumns = False, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
-                                                         .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .RowHeadersVisible = False,
+                                                         .MultiSelect = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .RowHeadersVisible = False,
                                                          .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill, .BackgroundColor = SystemColors.Window,
                                                          .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize,
                                                          .EditMode = DataGridViewEditMode.EditOnEnter}
@@ -287,24 +278,18 @@ Namespace CloudStreet.WinForms.Controls.Grids
             _keyFieldName = keyFieldName
             ControlPermissions.DesignPermissionType = permissionType
             ControlPermissions.SecurityGroup = securityGroup
-            _view.MultiSelect = isMultiSelect
-            _view.ColumnHeadersVisible = Not isColumnHeaderHidden
-            _view.RowHeadersVisible = isRowHeaderVisible
             If isWordWrap Then
                 _view.DefaultCellStyle.WrapMode = DataGridViewTriState.True
                 _view.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
             End If
             _view.ReadOnly = Not isEditable
-            _view.AllowUserToDeleteRows = isDeletable
-            If backColor.HasValue Then _view.BackgroundColor = backColor.Value
             _isInsertable = isInsertable
-            _isSortDisabled = isSortDisabled
             _isEditable = isEditable
             Host(_view)
             Controls.Add(_summary)
             AddHandlers()
         End Sub
-        Private ReadOnly _isSortDisabled, _isEditable As Boolean
+        Private ReadOnly _isEditable As Boolean
 
         Friend ReadOnly Property KeyFieldName As String
             Get
@@ -377,9 +362,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 ' An auto-property's hidden backing field holds the same column as the property.
                 If column Is Nothing OrElse _columns.Contains(column) Then Continue For
                 _columns.Add(column)
-                Dim viewColumn = column.CreateGridViewColumn()
-                If _isSortDisabled Then viewColumn.SortMode = DataGridViewColumnSortMode.NotSortable
-                _view.Columns.Add(viewColumn)
+                _view.Columns.Add(column.CreateGridViewColumn())
             Next
             ' Columns pinned right go to the right-hand end.
             For Each column In _columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)
@@ -388,10 +371,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
             _IsInitialised = True
         End Sub
 
-        ''' <summary>Shows data (adding any column the grid has and the data lacks); the row with key selectKeyValue, or else the current row, stays selected.</summary>
+        ''' <summary>Shows data (adding any column the grid has and the data lacks); the current row stays selected.</summary>
         Public Sub RefreshGrid(data As DataTable, Optional selectKeyValue As Object = Nothing)
             If Not IsInitialised Then Initialise()
-            Dim key = If(selectKeyValue, CurrentRow(False)?.KeyValue)
+            Dim key = CurrentRow(False)?.KeyValue
             If data IsNot Nothing Then
                 For Each column In _columns.Where(Function(c) Not c.IsButton AndAlso Not data.Columns.Contains(c.ColumnName))
                     data.Columns.Add(column.ColumnName, If(column.ColumnType = ColumnType.CheckBox, GetType(Boolean), GetType(Object)))
@@ -478,8 +461,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         End Sub
 
         Protected Overrides Sub ApplyPermission(permission As PermissionType)
-            Visible = permission <> PermissionType.Hidden
-            Enabled = permission <> PermissionType.Disabled
+            ShowPermission(permission)
             _view.ReadOnly = Not _isEditable OrElse permission <> PermissionType.Enabled
             _view.AllowUserToAddRows = _isInsertable AndAlso permission = PermissionType.Enabled AndAlso Data IsNot Nothing
             If Not _view.ReadOnly Then
@@ -537,11 +519,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                         Dim column = ColumnOf(_view.CurrentCell.ColumnIndex), row = RowOf(_view.CurrentCell.RowIndex)
                                                         RaiseEvent_(Sub() RaiseEvent CellEditorInitialised(Me, column, row))
                                                     End Sub
-            AddHandler _view.UserDeletedRow, Sub(s, e)
-                                                 IsDirty = True
-                                                 UpdateSummary()
-                                                 RaiseEvent_(Sub() RaiseEvent GridChanged(Me, Nothing))
-                                             End Sub
             AddHandler _view.UserAddedRow, Sub(s, e)
                                                IsDirty = True
                                                Dim row = RowOf(e.Row.Index - 1)
@@ -590,6 +567,5 @@ Namespace CloudStreet.WinForms.Controls.Grids
             _summary.Text = String.Join("    ", parts)
         End Sub
     End Class
-
 
 End Namespace

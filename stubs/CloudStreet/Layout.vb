@@ -138,13 +138,13 @@ Namespace CloudStreet.WinForms.Layout.Panels
 
         ''' <summary>This panel or the first panel inside it whose Id is id; Nothing when there is none.</summary>
         Public Function FindPanelById(id As String, Optional from As Control = Nothing) As LayoutPanel
-            For Each found In FindAll(If(from, Me))
+            For Each found In FindAll(Me)
                 If found.Id = id Then Return found
             Next
             Return Nothing
         End Function
 
-        Friend Shared Iterator Function FindAll(root As Control) As IEnumerable(Of LayoutPanel)
+        Private Shared Iterator Function FindAll(root As Control) As IEnumerable(Of LayoutPanel)
             If TypeOf root Is LayoutPanel Then Yield DirectCast(root, LayoutPanel)
             For Each child As Control In root.Controls
                 For Each found In FindAll(child)
@@ -184,7 +184,6 @@ Namespace CloudStreet.WinForms.Layout.Panels
 
         Public Sub New(sections As List(Of Views.ViewSection), Optional backColor As Color? = Nothing, Optional padding As Padding? = Nothing)
             Dock = DockStyle.Fill
-            If padding.HasValue Then Me.Padding = padding.Value
             Controls.Add(New LayoutPanel(sections, backColor))
         End Sub
     End Class
@@ -343,15 +342,7 @@ Namespace CloudStreet.WinForms.Layout.Tabs
             Public Configuration As Base.Configuration
 
             Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
-                If Configuration IsNot Nothing Then
-                    If keyData = (Keys.Control Or Keys.Tab) Then
-                        Configuration.SelectNext()
-                        Return True
-                    ElseIf keyData = (Keys.Control Or Keys.Shift Or Keys.Tab) Then
-                        Configuration.SelectPrevious()
-                        Return True
-                    End If
-                End If
+                If Configuration IsNot Nothing AndAlso Configuration.ProcessTabKeys(keyData) Then Return True
                 Return MyBase.ProcessCmdKey(msg, keyData)
             End Function
         End Class

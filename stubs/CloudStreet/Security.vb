@@ -207,9 +207,9 @@ Namespace CloudStreet.WinForms.Helpers
         Private Sub New()
         End Sub
 
-        ''' <summary>Shows the message with an OK button; AbortAndCloseScreen marks it as the error that closes the screen.</summary>
+        ''' <summary>Shows the message with an OK button.</summary>
         Public Shared Function ShowOK(message As String, Optional AbortAndCloseScreen As Boolean = False) As DialogResult
-            Return MessageBox.Show(message, Application.ProductName, MessageBoxButtons.OK, If(AbortAndCloseScreen, MessageBoxIcon.Error, MessageBoxIcon.Information))
+            Return MessageBox.Show(message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Function
 
         ''' <summary>Asks a Yes/No question; isDefaultYes False makes No the default button.</summary>
@@ -222,7 +222,7 @@ Namespace CloudStreet.WinForms.Helpers
         Private Sub New()
         End Sub
 
-        ''' <summary>Opens a file (e.g. a report just written) with the program the system uses for it.</summary>
+        ''' <summary>Opens a file (e.g. a report just written) with the program the system uses for it (Mono hands it to xdg-open).</summary>
         Public Shared Sub ViewItem(filePath As String)
             Process.Start(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
         End Sub
@@ -233,8 +233,7 @@ Namespace CloudStreet.WinForms.Helpers
         End Sub
 
         Public Shared Function GetFont(Optional size As Single = 8.25F, Optional isBold As Boolean = False, Optional isItalic As Boolean = False) As Font
-            Dim style = If(isBold, FontStyle.Bold, FontStyle.Regular) Or If(isItalic, FontStyle.Italic, FontStyle.Regular)
-            Return New Font("Segoe UI", size, style)
+            Return New Font("Segoe UI", size, If(isBold, FontStyle.Bold, FontStyle.Regular))
         End Function
     End Class
 

@@ -99,21 +99,22 @@ Friend Class TdsSession
                 If m Is Nothing Then Exit Do
                 If m.Type = &H6 Then
                     Interlocked.Exchange(_attention, 1)
-                    Try
-                        _cmd?.Cancel()
-                    Catch ex As Exception
-                    End Try
+                    CancelCommand()
                 End If
                 _requests.Add(m)
             Loop
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is ObjectDisposedException
         End Try
         ' A client gone away leaves nothing to wait for.
+        CancelCommand()
+        _requests.Add(Nothing)
+    End Sub
+
+    Private Sub CancelCommand()
         Try
             _cmd?.Cancel()
         Catch ex As Exception
         End Try
-        _requests.Add(Nothing)
     End Sub
 
     Private Function ReadMessage() As Message
@@ -139,14 +140,14 @@ Friend Class TdsSession
     End Function
 
     ' Sends what the tokens wrote as one response message, in packets of the default size.
-    Private Sub Send(Optional type As Byte = &H4)
+    Private Sub Send()
         _w.Flush()
         Dim data = _out.ToArray()
         _out.SetLength(0)
         Dim pos = 0, id As Byte = 1
         Do
             Dim n = Math.Min(PacketSize - 8, data.Length - pos)
-            Dim header As Byte() = {type, CByte(If(pos + n >= data.Length, 1, 0)), CByte((n + 8) >> 8), CByte((n + 8) And &HFF), 0, 0, id, 0}
+            Dim header As Byte() = {4, CByte(If(pos + n >= data.Length, 1, 0)), CByte((n + 8) >> 8), CByte((n + 8) And &HFF), 0, 0, id, 0}
             _stream.Write(header, 0, 8)
             _stream.Write(data, pos, n)
             pos += n

@@ -11,7 +11,7 @@ Namespace CloudStreet.Reporting.Rendering
     Public Class CloudStreetReport
         Friend ReadOnly Sections As New List(Of KeyValuePair(Of Object, SpacerType))
         Friend ReadOnly Data As DataTable
-        Friend ReadOnly Footer As New FooterProperties
+        Friend ReadOnly RunDateTime As Date = Date.Now
         Public ReadOnly Property PageType As PageTypes
 
         Public Sub New(pageType As PageTypes, Optional dt As DataTable = Nothing)
@@ -38,9 +38,9 @@ Namespace CloudStreet.Reporting.Rendering
                                   Optional fontType As String = Nothing,
                                   Optional spacerType As SpacerType = SpacerType.Thin,
                                   Optional DoNotMarkForIndex As Boolean = False)
-            Sections.Add(New KeyValuePair(Of Object, SpacerType)(New TextSection With {.Text = Text, .FontSize = FontSizePoint,
-                .Alignment = AlignmentH, .Border = BorderType, .Bold = Bold, .Underline = Underline, .Italic = Italic, .FontType = fontType,
-                .Foreground = Foreground, .Background = Background, .DoNotMarkForIndex = DoNotMarkForIndex}, spacerType))
+            Sections.Add(New KeyValuePair(Of Object, SpacerType)(New TextSection With {.Text = Text, .Alignment = AlignmentH,
+                .Border = BorderType, .Bold = Bold, .Underline = Underline, .Foreground = Foreground, .Background = Background,
+                .DoNotMarkForIndex = DoNotMarkForIndex}, spacerType))
         End Sub
 
         Public Sub AddSection(section As ListSection, Optional spacerType As SpacerType = SpacerType.Normal)

@@ -51,8 +51,6 @@ Namespace CloudStreet.Reporting.Constants
 
     Public Enum ColumnSummaryType
         None
-        Sum
-        Count
     End Enum
 
     Public Enum ListSubTypes

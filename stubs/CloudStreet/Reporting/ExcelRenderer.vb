@@ -7,7 +7,7 @@ Namespace CloudStreet.Reporting.Rendering
 
     ''' <summary>
     ''' Writes a report to an XLSX workbook with EPPlus: one sheet with the sections in order (titles,
-    ''' texts, list records as label/value pairs, grids with their headings and summary), and, where the
+    ''' texts, list records as label/value pairs, grids with their headings), and, where the
     ''' report was given a table, a second sheet with that table.
     ''' </summary>
     Friend Module ExcelRenderer
@@ -23,7 +23,7 @@ Namespace CloudStreet.Reporting.Rendering
                         If Not String.IsNullOrEmpty(h.SubTitleText) Then row += 1 : SetText(ws.Cells(row, 1), h.SubTitleText, False, If(h.SubTitleFontSize, 10))
                     ElseIf TypeOf s.Key Is TextSection Then
                         Dim t = DirectCast(s.Key, TextSection)
-                        SetText(ws.Cells(row, 1), t.Text, t.Bold, If(t.FontSize, 10))
+                        SetText(ws.Cells(row, 1), t.Text, t.Bold, 10)
                     ElseIf TypeOf s.Key Is ListSection Then
                         row = ListRows(ws, DirectCast(s.Key, ListSection), row)
                     Else
@@ -58,7 +58,7 @@ Namespace CloudStreet.Reporting.Rendering
         End Function
 
         Private Function GridRows(ws As ExcelWorksheet, s As GridSection, row As Integer) As Integer
-            Dim cols = s.Columns.Concat(s.DetailColumns).Where(Function(c) Not c.ExcludeFromExcel).ToList()
+            Dim cols = s.Columns.Concat(s.DetailColumns).ToList()
             For c = 0 To cols.Count - 1
                 SetText(ws.Cells(row, c + 1), cols(c).Caption, True)
                 ws.Cells(row, c + 1).Style.Fill.PatternType = Style.ExcelFillStyle.Solid
@@ -77,18 +77,6 @@ Namespace CloudStreet.Reporting.Rendering
                     ws.Cells(row, c + 1).Style.WrapText = cols(c).ColumnType = Constants.ColumnType.LongString
                 Next
             Next
-            If cols.Any(Function(c) c.SummaryType <> Constants.ColumnSummaryType.None) Then
-                row += 1
-                SetText(ws.Cells(row, 1), s.SummaryCaption, True)
-                For c = 0 To cols.Count - 1
-                    Dim col = cols(c)
-                    If col.SummaryType = Constants.ColumnSummaryType.Sum Then
-                        SetValue(ws.Cells(row, c + 1), rows.Select(Function(r) col.Value(r)).Where(Function(v) ReportFormat.IsNumber(v)).Sum(Function(v) CDec(v)), col.SummaryFormat)
-                    ElseIf col.SummaryType = Constants.ColumnSummaryType.Count Then
-                        ws.Cells(row, c + 1).Value = rows.Count
-                    End If
-                Next
-            End If
             Return row
         End Function
 

@@ -5,8 +5,8 @@ Imports CloudStreet.Reporting.Interfaces
 Namespace CloudStreet.Reporting.Helpers
 
     ''' <summary>
-    ''' Renders a report to a file in the temp folder (or the given folder) and opens it with the
-    ''' system's program for that file type. A failure returns False with its reason in ErrorMessage.
+    ''' Renders a report to a file in the temp folder and opens it with the system's program for that
+    ''' file type. A failure returns False with its reason in ErrorMessage.
     ''' </summary>
     Public Class ReportHelper
         Private ReadOnly _report As IReport
@@ -17,21 +17,20 @@ Namespace CloudStreet.Reporting.Helpers
         End Sub
 
         Public Function OpenAsPDF(Optional fileName As String = Nothing, Optional folder As String = Nothing) As Boolean
-            Return Open(EmailReportAttachment.FileTypeOption.PDF, fileName, folder)
+            Return Open(EmailReportAttachment.FileTypeOption.PDF)
         End Function
 
         Public Function OpenAsExcel(Optional fileName As String = Nothing, Optional folder As String = Nothing) As Boolean
-            Return Open(EmailReportAttachment.FileTypeOption.XLSX, fileName, folder)
+            Return Open(EmailReportAttachment.FileTypeOption.XLSX)
         End Function
 
-        Private Function Open(fileType As EmailReportAttachment.FileTypeOption, fileName As String, folder As String) As Boolean
+        Private Function Open(fileType As EmailReportAttachment.FileTypeOption) As Boolean
             Dim filePath As String = Nothing
             Try
                 Dim rendered As New EmailReportAttachment(_report, fileType)
-                filePath = Path.Combine(If(folder, Path.GetTempPath()), If(fileName, rendered.FileName))
+                filePath = Path.Combine(Path.GetTempPath(), rendered.FileName)
                 File.WriteAllBytes(filePath, rendered.ByteData)
-                ' Mono hands a shell-execute on to xdg-open (or the desktop's like program).
-                Process.Start(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
+                WinForms.Helpers.MainFormHelpers.ViewItem(filePath)
                 ErrorMessage = Nothing
                 Return True
             Catch ex As Exception

@@ -105,7 +105,7 @@ Namespace CloudStreet.Reporting.Rendering
             Dim leftH = DrawLines(h.LeftText, Font(If(h.LeftFontSize, 9)), XBrushes.Black, Left, y, leftWidth, AlignmentH.Left)
             Dim rightH = DrawLines(h.RightText, Font(If(h.RightFontSize, 9)), XBrushes.Black, Left + leftWidth, y, Width - leftWidth, AlignmentH.Right)
             y += Math.Max(leftH, rightH) + 2
-            If Not h.HideSeparatorLine Then _gfx.DrawLine(XPens.Gray, Left, y, Left + Width, y)
+            _gfx.DrawLine(XPens.Gray, Left, y, Left + Width, y)
             _y = y + 8
         End Sub
 
@@ -116,8 +116,7 @@ Namespace CloudStreet.Reporting.Rendering
                     Dim y = _pageHeight - MARGIN - FOOTER_HEIGHT + 4
                     g.DrawLine(XPens.Gray, Left, y, Left + Width, y)
                     Dim r As New XRect(Left, y + 2, Width, 10)
-                    g.DrawString($"Run: {_report.Footer.RunDateTime:dd MMM yyyy HH:mm}", f, XBrushes.Black, r, XStringFormats.TopLeft)
-                    If Not String.IsNullOrEmpty(_report.Footer.FooterText) Then g.DrawString(_report.Footer.FooterText, f, XBrushes.Black, r, XStringFormats.TopCenter)
+                    g.DrawString($"Run: {_report.RunDateTime:dd MMM yyyy HH:mm}", f, XBrushes.Black, r, XStringFormats.TopLeft)
                     g.DrawString($"Page {i + 1} of {_doc.PageCount}", f, XBrushes.Black, r, XStringFormats.TopRight)
                 End Using
             Next
@@ -128,14 +127,13 @@ Namespace CloudStreet.Reporting.Rendering
 #Region " text section "
 
         Private Sub DrawText(t As TextSection)
-            Dim f = Font(If(t.FontSize, 10), t.Bold, t.Italic, t.FontType)
+            Dim f = Font(10, t.Bold)
             Dim lines = Wrap(t.Text, f, Width - 8)
             Dim h = lines.Count * LineHeight(f) + 6
             If _y + h > Bottom Then NewPage()
-            If t.Background.HasValue Then _gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(t.Background.Value.ToArgb())), Left, _y, Width, h)
-            Dim brush = If(t.Foreground.HasValue, New XSolidBrush(XColor.FromArgb(t.Foreground.Value.ToArgb())), XBrushes.Black)
-            DrawLines(lines, f, brush, Left + 4, _y + 3, Width - 8, t.Alignment, t.Underline)
-            DrawBorder(t.Border, "", Left, _y, Width, h)
+            If t.Background.HasValue Then _gfx.DrawRectangle(Brush(t.Background), Left, _y, Width, h)
+            DrawLines(lines, f, Brush(t.Foreground), Left + 4, _y + 3, Width - 8, t.Alignment, t.Underline)
+            DrawBorder(t.Border, Left, _y, Width, h)
             If Not t.DoNotMarkForIndex AndAlso Not String.IsNullOrWhiteSpace(t.Text) Then _doc.Outlines.Add(t.Text, _page, True)
             _y += h
         End Sub
@@ -170,27 +168,21 @@ Namespace CloudStreet.Reporting.Rendering
                     Dim raw As Object = If(it.FieldName Is Nothing OrElse dr Is Nothing, Nothing, dr(it.FieldName))
                     If Not it.ShowIfZero AndAlso ReportFormat.IsNumber(raw) AndAlso CDec(raw) = 0 Then Continue For
                     Dim value = If(it.StaticText, ReportFormat.FormatValue(raw, it.ItemFormat))
-                    Dim size = If(it.FontSize, If(c.FontSize, s.FontSize))
-                    Dim lf = Font(size, it.BoldLabel OrElse s.ShowDataHeadings)
-                    Dim vf = Font(size, it.Bold, it.Italic)
-                    Dim below = it.LineBreak.HasValue OrElse it.LabelColSpan > 1 OrElse
+                    Dim lf = Font(s.FontSize, it.BoldLabel)
+                    Dim vf = Font(s.FontSize, it.Bold, it.Italic)
+                    Dim below = it.LineBreak.HasValue OrElse
                         (Not it.FixedWidthColumn AndAlso _gfx.MeasureString(If(it.Label, ""), lf).Width > c.Width)
                     Dim labelLines = If(it.FixedWidthColumn, Wrap(it.Label, lf, c.Width), New List(Of String) From {If(it.Label, "")})
                     If below AndAlso String.IsNullOrEmpty(it.Label) Then labelLines.Clear()
                     Dim vx = x + c.PaddingL + If(below, 0, c.Width)
                     Dim vw = If(below, c.Width, 0) + valueWidths(i)
-                    For m = i + 1 To Math.Min(cols.Count, i + it.MergeColumns) - 1
-                        vw += cols(m).PaddingL + cols(m).Width + valueWidths(m) + cols(m).MarginR
-                    Next
                     Dim valueLines = Wrap(value, vf, vw)
                     Dim lh = LineHeight(vf)
                     Dim valueTop = y + If(below, labelLines.Count * lh, 0)
                     Dim h = Math.Max(If(below, labelLines.Count + valueLines.Count, Math.Max(labelLines.Count, valueLines.Count)), it.Lines) * lh
                     If draw Then
-                        Dim back = If(it.BackColour, c.BackColour)
-                        If back.HasValue Then _gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(back.Value.ToArgb())), x, y, c.PaddingL + c.Width + vw, h)
-                        DrawLines(labelLines, lf, Brush(If(it.LabelForeColour, c.ForeColour)), x + c.PaddingL, y, c.Width, it.AlignmentLabel)
-                        DrawLines(valueLines, vf, Brush(If(it.ForeColour, c.ForeColour)), vx, valueTop, vw, If(it.LineBreak, it.AlignmentValue), it.Underline)
+                        DrawLines(labelLines, lf, XBrushes.Black, x + c.PaddingL, y, c.Width, AlignmentH.Left)
+                        DrawLines(valueLines, vf, XBrushes.Black, vx, valueTop, vw, If(it.LineBreak, AlignmentH.Left))
                     End If
                     y += h
                 Next
@@ -199,7 +191,6 @@ Namespace CloudStreet.Reporting.Rendering
             Next
             height = Math.Max(height + 2, s.RecordHeight)
             If draw Then
-                If s.ShowBorder Then _gfx.DrawRectangle(XPens.Black, Left, top, Width, height)
                 If s.BorderTop <> BorderType.None Then _gfx.DrawLine(XPens.Black, Left, top, Left + Width, top)
                 If s.BorderBottom <> BorderType.None Then _gfx.DrawLine(XPens.Black, Left, top + height, Left + Width, top + height)
                 If s.BorderTop = BorderType.TopLeftRightBottom OrElse s.BorderBottom = BorderType.TopLeftRightBottom Then
@@ -215,7 +206,6 @@ Namespace CloudStreet.Reporting.Rendering
 #Region " grid section "
 
         Private Sub DrawGrid(s As GridSection)
-            If s.PageBreakBefore Then NewPage()
             Dim cols = s.Columns
             Dim sized = cols.Sum(Function(c) c.Width)
             Dim unsized = cols.LongCount(Function(c) c.Width <= 0)
@@ -225,23 +215,19 @@ Namespace CloudStreet.Reporting.Rendering
             Dim widths = cols.Select(Function(c) If(c.Width > 0, c.Width, unsizedWidth) * scale).ToArray()
             Dim rows = If(s.Data Is Nothing, New List(Of DataRow), s.Data.Rows.Cast(Of DataRow).ToList())
             Dim header = cols.Select(Function(c) c.Caption).ToArray()
-            Dim summary = If(cols.Any(Function(c) c.SummaryType <> ColumnSummaryType.None), SummaryRow(s, rows), Nothing)
 
-            If Not s.HideHeader Then GridLine(s, header, widths, 1, False)
-            If summary IsNot Nothing AndAlso s.GrandTotalAtTop Then GridLine(s, summary, widths, 2, False)
-            For r = 0 To rows.Count - 1
-                Dim dr = rows(r)
+            If Not s.HideHeader Then GridLine(s, header, widths, True)
+            For Each dr In rows
                 Dim cells = cols.Select(Function(c) c.Text(dr)).ToArray()
-                If _y + GridLine(s, cells, widths, 0, False, False) > Bottom Then
+                If _y + GridLine(s, cells, widths, False, False) > Bottom Then
                     NewPage()
-                    If Not s.HideHeader Then GridLine(s, header, widths, 1, False)
+                    If Not s.HideHeader Then GridLine(s, header, widths, True)
                 End If
-                GridLine(s, cells, widths, 0, s.AlternateRowShading AndAlso r Mod 2 = 1)
+                GridLine(s, cells, widths, False)
                 For Each d In s.DetailColumns
-                    Dim f = Font(s.FontSize, s.BoldRows, s.ItalicRows)
+                    Dim f = Font(s.FontSize)
                     Dim text = (If(d.Caption = "", "", d.Caption & " ") & d.Text(dr)).Trim()
                     Dim lines = Wrap(text, f, Width - 6)
-                    If d.NoWrap AndAlso lines.Count > 1 Then lines.RemoveRange(1, lines.Count - 1)
                     Dim h = lines.Count * LineHeight(f) + 4
                     If _y + h > Bottom Then NewPage()
                     DrawLines(lines, f, XBrushes.Black, Left + 3, _y + 2, Width - 6, AlignmentH.Left)
@@ -249,47 +235,23 @@ Namespace CloudStreet.Reporting.Rendering
                     _y += h
                 Next
             Next
-            If summary IsNot Nothing AndAlso Not s.GrandTotalAtTop Then GridLine(s, summary, widths, 2, False)
-            If s.ShowRowCount Then _y += DrawLines($"{rows.Count} rows", Font(s.FontSize), XBrushes.Black, Left, _y + 2, Width, AlignmentH.Left) + 2
         End Sub
 
-        Private Function SummaryRow(s As GridSection, rows As List(Of DataRow)) As String()
-            Dim ret = s.Columns.Select(Function(c)
-                                           Select Case c.SummaryType
-                                               Case ColumnSummaryType.Sum
-                                                   Dim sum = rows.Select(Function(r) c.Value(r)).Where(Function(v) ReportFormat.IsNumber(v)).Sum(Function(v) CDec(v))
-                                                   Return ReportFormat.FormatValue(sum, c.SummaryFormat)
-                                               Case ColumnSummaryType.Count
-                                                   Return rows.Count.ToString("n0")
-                                           End Select
-                                           Return ""
-                                       End Function).ToArray()
-            If ret.Length > 0 AndAlso ret(0) = "" Then ret(0) = s.SummaryCaption
-            Return ret
-        End Function
-
         ''' <summary>
-        ''' Measures (and with draw, draws) one grid line at _y; kind 0 = data, 1 = header, 2 = summary.
+        ''' Measures (and with draw, draws) one grid line at _y, the header line when isHeader.
         ''' A drawn line moves _y down. Returns the line's height.
         ''' </summary>
-        Private Function GridLine(s As GridSection, cells As String(), widths As Double(), kind As Integer, shade As Boolean, Optional draw As Boolean = True) As Double
+        Private Function GridLine(s As GridSection, cells As String(), widths As Double(), isHeader As Boolean, Optional draw As Boolean = True) As Double
             Dim cols = s.Columns
-            Dim fonts = cols.Select(Function(c) If(kind = 1, Font(If(c.HeaderFontSize, If(s.HeaderFontSize, s.FontSize)), True),
-                                                 Font(If(c.FontSize, s.FontSize), c.Bold OrElse s.BoldRows OrElse (kind = 2 AndAlso c.BoldSummary) OrElse kind = 2, c.Italic OrElse s.ItalicRows))).ToArray()
-            Dim lines = cols.Select(Function(c, i) Wrap(cells(i), fonts(i), widths(i) - 4)).ToArray()
-            For i = 0 To cols.Count - 1
-                If cols(i).NoWrap AndAlso lines(i).Count > 1 Then lines(i).RemoveRange(1, lines(i).Count - 1)
-            Next
-            Dim h = If(cols.Count = 0, 0, Enumerable.Range(0, cols.Count).Max(Function(i) lines(i).Count * LineHeight(fonts(i)))) + 4
+            Dim f = Font(s.FontSize, isHeader)
+            Dim lines = cols.Select(Function(c, i) Wrap(cells(i), f, widths(i) - 4)).ToArray()
+            Dim h = If(cols.Count = 0, 0, lines.Max(Function(l) l.Count) * LineHeight(f)) + 4
             If Not draw Then Return h
             Dim x = Left
             For i = 0 To cols.Count - 1
-                Dim c = cols(i)
-                Dim back = If(kind = 1, If(s.HeaderBackColour, Color.Gainsboro), If(c.BackColour, If(shade, Color.WhiteSmoke, s.RowBackColour)))
-                If back.HasValue Then _gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(back.Value.ToArgb())), x, _y, widths(i), h)
-                Dim fore = If(kind = 1, If(c.HeaderForeColour, s.HeaderForeColour), c.ForeColour)
-                DrawLines(lines(i), fonts(i), Brush(fore), x + 2, _y + 2, widths(i) - 4, If(kind = 1, c.AlignmentHeader, c.AlignmentCell))
-                DrawBorder(s.Border, c.Border, x, _y, widths(i), h)
+                If isHeader Then _gfx.DrawRectangle(XBrushes.Gainsboro, x, _y, widths(i), h)
+                DrawLines(lines(i), f, XBrushes.Black, x + 2, _y + 2, widths(i) - 4, If(isHeader, cols(i).AlignmentHeader, cols(i).AlignmentCell))
+                DrawBorder(s.Border, x, _y, widths(i), h)
                 x += widths(i)
             Next
             If s.SubType = ListSubTypes.GridLines_Horizontal Then _gfx.DrawLine(XPens.LightGray, Left, _y + h, x, _y + h)
@@ -301,9 +263,9 @@ Namespace CloudStreet.Reporting.Rendering
 
 #Region " drawing helpers "
 
-        Private Shared Function Font(size As Double, Optional bold As Boolean = False, Optional italic As Boolean = False, Optional family As String = Nothing) As XFont
+        Private Shared Function Font(size As Double, Optional bold As Boolean = False, Optional italic As Boolean = False) As XFont
             Dim style = If(bold, XFontStyleEx.Bold, XFontStyleEx.Regular) Or If(italic, XFontStyleEx.Italic, XFontStyleEx.Regular)
-            Return New XFont(If(family, ReportFontResolver.FAMILY), size, style)
+            Return New XFont(ReportFontResolver.FAMILY, size, style)
         End Function
 
         Private Shared Function Brush(colour As Color?) As XBrush
@@ -315,17 +277,14 @@ Namespace CloudStreet.Reporting.Rendering
         End Function
 
         ''' <summary>
-        ''' Lines around a cell: a whole box for Grid, top/left/right for TopLeftRightBorders, plus
-        ''' the sides named by the letters L, T, R, B.
+        ''' Lines around a cell: a whole box for Grid, top/left/right for TopLeftRightBorders.
         ''' </summary>
-        Private Sub DrawBorder(border As AbstractBorderType, sides As String, x As Double, y As Double, w As Double, h As Double)
-            If border = AbstractBorderType.Grid Then sides &= "LTRB"
-            If border = AbstractBorderType.TopLeftRightBorders Then sides &= "LTR"
-            sides = sides.ToUpperInvariant()
-            If sides.Contains("L") Then _gfx.DrawLine(XPens.Black, x, y, x, y + h)
-            If sides.Contains("T") Then _gfx.DrawLine(XPens.Black, x, y, x + w, y)
-            If sides.Contains("R") Then _gfx.DrawLine(XPens.Black, x + w, y, x + w, y + h)
-            If sides.Contains("B") Then _gfx.DrawLine(XPens.Black, x, y + h, x + w, y + h)
+        Private Sub DrawBorder(border As AbstractBorderType, x As Double, y As Double, w As Double, h As Double)
+            If border = AbstractBorderType.None_ Then Return
+            _gfx.DrawLine(XPens.Black, x, y, x, y + h)
+            _gfx.DrawLine(XPens.Black, x, y, x + w, y)
+            _gfx.DrawLine(XPens.Black, x + w, y, x + w, y + h)
+            If border = AbstractBorderType.Grid Then _gfx.DrawLine(XPens.Black, x, y + h, x + w, y + h)
         End Sub
 
         ''' <summary>

@@ -10,13 +10,10 @@ Namespace CloudStreet.Reporting.Sections
     ''' </summary>
     Friend Class TextSection
         Friend Text As String
-        Friend FontSize As Double?
         Friend Alignment As AlignmentH
         Friend Border As AbstractBorderType
         Friend Bold As Boolean
         Friend Underline As Boolean
-        Friend Italic As Boolean
-        Friend FontType As String
         Friend Foreground As Color?
         Friend Background As Color?
         Friend DoNotMarkForIndex As Boolean
@@ -34,8 +31,6 @@ Namespace CloudStreet.Reporting.Sections
         Friend ReadOnly Records As New List(Of DataRow)
         Friend ReadOnly Columns As New List(Of ListSectionColumn)
         Friend ReadOnly RecordHeight As Integer
-        Friend ReadOnly ShowBorder As Boolean
-        Friend ReadOnly ShowDataHeadings As Boolean
         Friend ReadOnly FontSize As Double
         Friend ReadOnly BorderTop As BorderType
         Friend ReadOnly BorderBottom As BorderType
@@ -57,8 +52,6 @@ Namespace CloudStreet.Reporting.Sections
                 Records.Add(Nothing)
             End If
             Me.RecordHeight = recordHeight
-            Me.ShowBorder = showBorder
-            Me.ShowDataHeadings = showDataHeadings
             Me.FontSize = If(fontSizeH > 0, fontSizeH, 8)
             Me.BorderTop = borderTop
             Me.BorderBottom = borderBottom
@@ -75,8 +68,7 @@ Namespace CloudStreet.Reporting.Sections
                                   Optional fontSize As Double? = Nothing,
                                   Optional foreColour As Color? = Nothing,
                                   Optional backColour As Color? = Nothing) As ListSectionColumn
-            Dim ret As New ListSectionColumn With {.Width = width, .WidthValue = width_value, .MarginR = marginR,
-                .PaddingL = paddingL, .FontSize = fontSize, .ForeColour = foreColour, .BackColour = backColour}
+            Dim ret As New ListSectionColumn With {.Width = width, .WidthValue = width_value, .MarginR = marginR, .PaddingL = paddingL}
             Columns.Add(ret)
             Return ret
         End Function
@@ -87,15 +79,11 @@ Namespace CloudStreet.Reporting.Sections
         Friend WidthValue As Integer?
         Friend MarginR As Integer
         Friend PaddingL As Integer
-        Friend FontSize As Double?
-        Friend ForeColour As Color?
-        Friend BackColour As Color?
         Friend ReadOnly Items As New List(Of ListSectionItem)
 
         ''' <summary>
         ''' A label and the value of fieldName (or staticText). lines is the least number of lines the
-        ''' item takes; lineBreak (or LabelColSpan above 1) puts the value on its own line below the
-        ''' label; MergeColumns lets the value run over the following columns.
+        ''' item takes; lineBreak puts the value on its own line below the label, aligned as it says.
         ''' </summary>
         Public Sub AddItem(label As String,
                            Optional fieldName As String = Nothing,
@@ -118,22 +106,16 @@ Namespace CloudStreet.Reporting.Sections
                            Optional fixedWidthColumn As Boolean = False,
                            Optional LabelColSpan As Integer = 1)
             Items.Add(New ListSectionItem With {.Label = label, .FieldName = fieldName, .StaticText = staticText,
-                .FontSize = fontSize, .ItemFormat = ItemFormat, .ForeColour = foreColour, .Lines = lines,
-                .AlignmentLabel = alignmentLabel, .AlignmentValue = alignmentValue, .Bold = bold, .Underline = underline,
-                .BoldLabel = boldLabel, .Italic = italic, .LineBreak = lineBreak, .BackColour = backColour,
-                .LabelForeColour = labelForeColour, .MergeColumns = MergeColumns, .ShowIfZero = showIfZero,
-                .FixedWidthColumn = fixedWidthColumn, .LabelColSpan = LabelColSpan})
+                .ItemFormat = ItemFormat, .Lines = lines, .Bold = bold, .BoldLabel = boldLabel, .Italic = italic,
+                .LineBreak = lineBreak, .ShowIfZero = showIfZero, .FixedWidthColumn = fixedWidthColumn})
         End Sub
     End Class
 
     Friend Class ListSectionItem
         Friend Label, FieldName, StaticText, ItemFormat As String
-        Friend FontSize As Double?
-        Friend ForeColour, BackColour, LabelForeColour As Color?
-        Friend Lines, MergeColumns, LabelColSpan As Integer
-        Friend AlignmentLabel, AlignmentValue As AlignmentH
+        Friend Lines As Integer
         Friend LineBreak As AlignmentH?
-        Friend Bold, Underline, BoldLabel, Italic, ShowIfZero, FixedWidthColumn As Boolean
+        Friend Bold, BoldLabel, Italic, ShowIfZero, FixedWidthColumn As Boolean
     End Class
 
 #End Region
@@ -141,19 +123,15 @@ Namespace CloudStreet.Reporting.Sections
 #Region " grid section "
 
     ''' <summary>
-    ''' A table of the given data: typed, formatted, aligned columns, an optional summary row, and
-    ''' borders by borderType, SubType and each column's border letters (L, T, R, B).
+    ''' A table of the given data: typed, formatted, aligned columns, and borders by borderType and SubType.
     ''' </summary>
     Public Class GridSection
         Friend ReadOnly Data As DataTable
         Friend ReadOnly Columns As New List(Of GridSectionColumn)
         Friend ReadOnly DetailColumns As New List(Of GridSectionColumn)
         Friend ReadOnly Border As AbstractBorderType
-        Friend ReadOnly HideHeader, AlternateRowShading, GrandTotalAtTop, ShowRowCount, BoldRows, ItalicRows, PageBreakBefore As Boolean
+        Friend ReadOnly HideHeader As Boolean
         Friend ReadOnly FontSize As Double
-        Friend ReadOnly HeaderFontSize As Double?
-        Friend ReadOnly HeaderBackColour, HeaderForeColour, RowBackColour As Color?
-        Friend ReadOnly SummaryCaption As String
         Friend ReadOnly SubType As ListSubTypes
 
         Public Sub New(pageType As PageTypes,
@@ -177,18 +155,7 @@ Namespace CloudStreet.Reporting.Sections
             Border = borderType
             Me.HideHeader = hideHeader
             FontSize = If(fontsizePoint > 0, fontsizePoint, 8)
-            Me.AlternateRowShading = alternateRowShading
-            Me.HeaderBackColour = headerBackColour
-            Me.GrandTotalAtTop = GrandTotalAtTop
-            Me.ShowRowCount = showRowCount
-            Me.SummaryCaption = SummaryCaption
-            Me.HeaderFontSize = headerFontSize
-            Me.HeaderForeColour = headerForeColour
-            Me.RowBackColour = rowBackColour
-            Me.BoldRows = boldRows
             Me.SubType = SubType
-            Me.ItalicRows = italicRows
-            Me.PageBreakBefore = pageBreakBefore
         End Sub
 
         ''' <summary>
@@ -217,13 +184,9 @@ Namespace CloudStreet.Reporting.Sections
                              Optional noWrap As Boolean = False,
                              Optional excludeFromExcel As Boolean = False,
                              Optional boldSummary As Boolean = False)
-            Columns.Add(New GridSectionColumn With {.FieldName = fieldName, .ColumnType = columnType, .SummaryType = summaryType,
-                .AlignmentCell = alignmentCell, .Caption = If(Caption, fieldName), .Border = If(border, ""),
-                .AlignmentHeader = If(alignmentHeader, alignmentCell), .Width = Width, .ForeColour = foreColour,
-                .BackColour = backColour, .ItemFormat = ItemFormat, .Bold = bold, .Italic = italic, .HideZero = hideZero,
-                .SummaryFormat = If(summaryFormat, ItemFormat), .HeaderFontSize = headerFontSize, .FontSize = fontSize,
-                .NullText = nullText, .HeaderForeColour = headerForeColour, .NoWrap = noWrap,
-                .ExcludeFromExcel = excludeFromExcel, .BoldSummary = boldSummary})
+            Columns.Add(New GridSectionColumn With {.FieldName = fieldName, .ColumnType = columnType, .AlignmentCell = alignmentCell,
+                .Caption = If(Caption, fieldName), .AlignmentHeader = If(alignmentHeader, alignmentCell), .Width = Width,
+                .ItemFormat = ItemFormat, .NullText = nullText})
         End Sub
 
         ''' <summary>
@@ -246,20 +209,15 @@ Namespace CloudStreet.Reporting.Sections
         Public Sub AddDetailColumn(columnType As ColumnType, fieldName As String,
                                    Optional Caption As String = Nothing,
                                    Optional ItemWordWrap As Boolean = True)
-            DetailColumns.Add(New GridSectionColumn With {.ColumnType = columnType, .FieldName = fieldName,
-                .Caption = If(Caption, ""), .NoWrap = Not ItemWordWrap, .Border = ""})
+            DetailColumns.Add(New GridSectionColumn With {.ColumnType = columnType, .FieldName = fieldName, .Caption = If(Caption, "")})
         End Sub
     End Class
 
     Friend Class GridSectionColumn
-        Friend FieldName, Caption, Border, ItemFormat, SummaryFormat, NullText As String
+        Friend FieldName, Caption, ItemFormat, NullText As String
         Friend ColumnType As ColumnType
-        Friend SummaryType As ColumnSummaryType
         Friend AlignmentCell, AlignmentHeader As AlignmentH
         Friend Width As Integer
-        Friend ForeColour, BackColour, HeaderForeColour As Color?
-        Friend HeaderFontSize, FontSize As Double?
-        Friend Bold, Italic, HideZero, NoWrap, ExcludeFromExcel, BoldSummary As Boolean
 
         ''' <summary>
         ''' The cell's value in a row: Nothing for a column with no field.
@@ -271,7 +229,6 @@ Namespace CloudStreet.Reporting.Sections
         Friend Function Text(dr As DataRow) As String
             Dim v = Value(dr)
             If v Is Nothing OrElse IsDBNull(v) Then Return If(NullText, "")
-            If HideZero AndAlso ReportFormat.IsNumber(v) AndAlso CDec(v) = 0 Then Return ""
             Return ReportFormat.FormatValue(v, ItemFormat)
         End Function
     End Class

@@ -67,7 +67,7 @@ Namespace AncillaryEquipment.List
                     End If
 
                     If e.Alt And e.KeyCode = Keys.F Then
-                        ' Alt+F is honoured only when the Filter button is ReadWrite, matching
+                        ' Alt+F is honoured only when the Filter button is Enabled, matching
                         ' what a mouse click allows.
                         If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             ' Selecting the button first moves focus off the current filter, so a
@@ -147,7 +147,7 @@ Namespace AncillaryEquipment.List
 
         ''' <summary>
         ''' A double-click runs the edit action only where clicking the button would. That means the
-        ''' button is ReadWrite, or it is ReadOnly and is neither a data action nor modal.
+        ''' button is Enabled, or it is ReadOnly and is neither a data action nor modal.
         ''' </summary>
         Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields

@@ -7,7 +7,7 @@ Namespace AncillaryEquipment.List
     Public Property MachineRangeID_CACHEITEM As CacheItem
     Public Property MachineID_CACHEITEM As CacheItem
     ''' <summary>
-    ''' A lookup's cache is checked only while its combo box is Visible; a hidden combo passes even
+    ''' A lookup's cache is checked only while its combo box is Enabled; a hidden combo passes even
     ''' with no cached item.
     ''' </summary>
     Public Function IsValid(fields As Fields) As Boolean

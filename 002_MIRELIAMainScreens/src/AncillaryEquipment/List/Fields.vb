@@ -188,8 +188,8 @@ Namespace AncillaryEquipment.List
                 .ClientIDFilterSelector = New NonMaskedTextBox With {.Name = "ClientIDFilterSelector",
                                                                    .IsFilter = True,
                                                                    .Height = 23}
-                ' The client selector and its label use Read, while every other filter control
-                ' here uses Hidden.
+                ' The client selector and its label use ReadOnly, while every other filter control
+                ' here uses Enabled.
                 .ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
                 .ClientIDFilterSelector_Label = New Label With {.ForeColor = Color.White,
                                                                   .Caption = "Client:"}

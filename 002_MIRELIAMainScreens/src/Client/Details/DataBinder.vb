@@ -321,7 +321,7 @@ Public Class DataBinder
                     If .ContactGrid.ErrorData.Rows.Count > errorList.Count Then
                         ' The error button stays visible when at least one error row made it back
                         ' onto the grid. For example, 3 error rows with 1 unmatched gives 3 > 1,
-                        ' so Read. 2 error rows with 2 unmatched hides it.
+                        ' so ReadOnly. 2 error rows with 2 unmatched hides it.
                         Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.ReadOnly
                     Else
                         Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
@@ -354,7 +354,7 @@ Public Class DataBinder
             Else
                 .ContactGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
             End If
-            ' Applied on both paths so the Enabled or Hidden setting above takes effect.
+            ' Applied on both paths so the Enabled or Disabled setting above takes effect.
             .ContactGrid.ControlPermissions.ApplyPermissionType()
 
         End With
@@ -476,7 +476,7 @@ Public Class DataBinder
             Else
                 .ContactLogGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
             End If
-            ' Applied on both paths so the Enabled or Hidden setting takes effect.
+            ' Applied on both paths so the Enabled or Disabled setting takes effect.
             .ContactLogGrid.ControlPermissions.ApplyPermissionType()
 
         End With

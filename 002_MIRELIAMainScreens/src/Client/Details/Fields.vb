@@ -176,8 +176,8 @@ Public Class Fields
         ClientReferenceNumberTextBox_Label = New Label() With {.Caption = "Customer Reference:"}
         ClientReferenceNumberTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-        ' Region names and all address fields below are Disabled at design and have no MaxLength,
-        ' unlike the Avail fields above.
+        ' Region names and all address fields below are ReadOnly at design and have no MaxLength,
+        ' unlike the Enabled fields above.
         InvoiceRegionNameTextBox = New NonMaskedTextBox() With {.Name = "InvoiceRegionNameTextBox", .Height = 23}
         InvoiceRegionNameTextBox.ControlPermissions.SecurityGroup = "Clients"
         InvoiceRegionNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
@@ -350,7 +350,7 @@ Public Class Fields
         ContactGrid_Columns.PreSeparator27160 = New GridColumn("PreSeparator27160", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' ControlChars.CrLf splits the header into two lines. The flag columns are Image type, 60
-        ' wide and centred. Unlike the Disabled text columns above, they are Avail.
+        ' wide and centred. Unlike the ReadOnly text columns above, they are Enabled.
         ContactGrid_Columns.IsInstallationContact = New GridColumn(MIRELIA.Common.DAL.Silos.Contact.Fields.ISINSTALLATIONCONTACT, ColumnType.CheckBox, "Installation" & ControlChars.CrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Clients", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ContactGrid_Columns.IsInvoiceContact = New GridColumn(MIRELIA.Common.DAL.Silos.Contact.Fields.ISINVOICECONTACT, ColumnType.CheckBox, "Invoice" & ControlChars.CrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Clients", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

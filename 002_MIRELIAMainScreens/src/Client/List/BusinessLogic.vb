@@ -114,7 +114,7 @@ Namespace Client.List
                         Exit Sub
                     ElseIf e.Alt = True And e.KeyCode = Keys.F Then
                         ' The shortcut runs the same handler as the button, and only while the
-                        ' button's permission is ENABLED.
+                        ' button's permission is Enabled.
                         If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.FilterPanelFilterButton.Select()
                             .BusinessLogic.FilterButton_Click(Nothing, Nothing)
@@ -122,7 +122,7 @@ Namespace Client.List
                         Exit Sub
                     ElseIf e.Alt = True And e.KeyCode = Keys.L Then
                         ' As with Alt+F, the shortcut is ignored unless the Clear button is
-                        ' ENABLED.
+                        ' Enabled.
                         If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                             .Fields.FilterPanelClearButton.Select()
                             .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
@@ -172,8 +172,8 @@ Namespace Client.List
 
         Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As GridRow)
             With _cfg.Fields
-                ' AndAlso binds tighter than OrElse, so an ENABLED button always opens the row,
-                ' while ENABLED_READONLY opens it only when the button is neither a data action
+                ' AndAlso binds tighter than OrElse, so an Enabled button always opens the row,
+                ' while ReadOnly opens it only when the button is neither a data action
                 ' nor modal.
                 If Fields.Grid_Columns.EditClientButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse Fields.Grid_Columns.EditClientButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso Not Fields.Grid_Columns.EditClientButton.IsDataAction AndAlso _
                         Not Fields.Grid_Columns.EditClientButton.ControlPermissions.IsModal Then Grid_ButtonClick(sender, "GRID_EDITCLIENTBUTTON", row)

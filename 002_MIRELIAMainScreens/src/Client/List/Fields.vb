@@ -156,7 +156,7 @@ Public Class Fields
       .ForeColor = System.Drawing.Color.FromArgb(255, 247, 91) _
     }
 
-    ' The filter panel labels, filter inputs and their captions all share the RowActive design
+    ' The filter panel labels, filter inputs and their captions all share the Enabled design
     ' permission.
     FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
     FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
@@ -251,8 +251,8 @@ Public Class Fields
     )
 
     ' Only the client name, relationship contact name and region name columns get a caption,
-    ' RowViewDesign and the "Clients" group. The ID and detail columns stay caption-less with
-    ' RowView.
+    ' ReadOnly and the "Clients" group. The ID and detail columns stay caption-less with
+    ' Hidden.
     Grid_Columns.ClientName = New GridColumn( _
         MIRELIA.Common.DAL.Silos.Client_List.Fields.CLIENTNAME, ColumnType.Text, _
         "Client", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, 100, Nothing, Nothing, _
@@ -319,7 +319,7 @@ Public Class Fields
     )
 
     ' The per-row edit button column is pinned right and shows ">>". Unlike the data columns, it
-    ' uses RowActive.
+    ' uses Enabled.
     Grid_Columns.EditClientButton = New GridColumn("GRID_EDITCLIENTBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled, True, False, False, False, Nothing, Nothing, Nothing, "Clients")
 
     ' The grid receives the Grid_Columns type rather than values, so every column above must be

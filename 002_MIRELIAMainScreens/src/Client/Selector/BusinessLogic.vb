@@ -110,8 +110,8 @@ Namespace Client.Selector
 
 		Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
 			With _cfg.Fields
-				' AndAlso binds tighter than OrElse, so this reads as ReadOnly, or else Modify
-				' with neither data action nor modal. Fields creates SelectButton as ReadOnly.
+				' AndAlso binds tighter than OrElse, so this reads as Enabled, or else ReadOnly
+				' with neither data action nor modal. Fields creates SelectButton as Enabled.
 				If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
 					Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
 					Not Fields.Grid_Columns.SelectButton.IsDataAction AndAlso

@@ -105,7 +105,7 @@ Namespace Client.Selector
 			  )
 
 			' The name "GRID_SELECTBUTTON" is repeated as a literal in Grid_RowDoubleClick.
-			' ReadOnly permission meets the first branch of the double-click check there.
+			' Enabled permission meets the first branch of the double-click check there.
 			Grid_Columns.SelectButton =
 			 New GridColumn(
 			  "GRID_SELECTBUTTON",

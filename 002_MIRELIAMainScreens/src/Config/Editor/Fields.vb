@@ -101,7 +101,7 @@ Namespace Config.Editor
                 }
             CompanyEmailAddressTextBox.Height = 23
             CompanyEmailAddressTextBox.ControlPermissions.SecurityGroup = "Admin"
-            ' Every input gets the Admin group together with a Hidden design permission, while its
+            ' Every input gets the Admin group together with an Enabled design permission, while its
             ' label gets the group alone. Give any new field the same pair so non-admins lose it
             ' the same way as the others.
             CompanyEmailAddressTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled

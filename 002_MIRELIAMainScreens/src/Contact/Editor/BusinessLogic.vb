@@ -66,7 +66,7 @@ Public Class BusinessLogic
           _cfg.Fields.MainSaveButton.Highlight()
           Exit Sub
         ElseIf e.Alt And e.KeyCode = System.Windows.Forms.Keys.S Then 'Save
-          ' The shortcut acts only when Save currently has Write permission; any other permission
+          ' The shortcut acts only when Save currently has Enabled permission; any other permission
           ' type makes it do nothing. MainSaveButton_Click has no Try of its own, so exceptions
           ' from a save started here are handled by the catches of this method.
           If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
@@ -432,7 +432,7 @@ Public Class BusinessLogic
       'The SAVE button is always enabled when the form is Dirty, unless:
       If _cfg.DataBinder.IsDirty Then
         If setReadonly Then
-          ' Dirty: Save is given Write modal permission.
+          ' Dirty: Save is given Enabled modal permission.
           .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Else
           .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
@@ -514,7 +514,7 @@ Public Class BusinessLogic
 #Region ")  Button Click Event Handlers  ("
 
   ''' <summary>
-  ''' Saves only when Save has Write permission and PreSave returns True; if either check fails it
+  ''' Saves only when Save has Enabled permission and PreSave returns True; if either check fails it
   ''' exits with nothing saved. After a successful save it closes, reloads or resets according to
   ''' the configuration flags. There is no Try here, so exceptions go to the caller.
   ''' </summary>

@@ -91,7 +91,7 @@ Namespace ContactLog_Client.Editor
                         .ContactIDComboBox.Initialize(SCREENDATA.ContactIDComboBox_CACHEITEM.Data, Contact_SimpleList.Fields.CONTACTID, Contact_SimpleList.Fields.CONTACTSHORTNAME)
                         WFSV.IsSuppressEvents = False
                     Else
-                        ' Without a client there is no contact list, so the combo is set Modal.
+                        ' Without a client there is no contact list, so the combo is set ReadOnly.
                         .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                     End If
                     If .ClientID.HasValue Then

@@ -10,7 +10,7 @@ Imports CloudStreet.WinForms.Helpers
 Namespace DBUser.Editor
 ''' <summary>
 ''' Holds the controls and record state of the user editor. Every input and its label name the
-''' "Admin" security group, and each input also sets ReadOnly as its design permission type, so a
+''' "Admin" security group, and each input also sets Enabled as its design permission type, so a
 ''' new field should copy both settings.
 ''' </summary>
 Public Class Fields

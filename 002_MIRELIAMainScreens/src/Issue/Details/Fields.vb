@@ -198,7 +198,7 @@ Namespace Issue.Details
             ActionPriorityIDComboBox_Label.ControlPermissions.SecurityGroup = "Issues"
 
             ' Only priority, due date, issue details and issue title get PermissionType.Enabled. The
-            ' other fields, starting with this one, get PartialView.
+            ' other fields, starting with this one, get ReadOnly.
             AddedByUserDisplayNameTextBox = New NonMaskedTextBox() With {
                 .Name = "AddedByUserDisplayNameTextBox",
                 .Height = 23}

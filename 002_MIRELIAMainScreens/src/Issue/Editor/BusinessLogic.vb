@@ -33,7 +33,7 @@ Namespace Issue.Editor
                     ElseIf e.KeyCode = Keys.F12 Then
                         _cfg.Fields.MainSaveButton.Highlight()
                     ElseIf e.Alt And e.KeyCode = Keys.S Then
-                        ' Alt+S does nothing unless Save is currently Activated, so the shortcut
+                        ' Alt+S does nothing unless Save is currently Enabled, so the shortcut
                         ' cannot save what the button itself would refuse.
                         If (.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled) Then
                             .Fields.MainSaveButton.Select()
@@ -164,8 +164,8 @@ Namespace Issue.Editor
         End Sub
 
         ''' <summary>
-        ''' Save is Activated only when the data is dirty and every required field is set; otherwise
-        ''' it is View. While dirty, Cancel is captioned "&amp;Cancel", giving it the Alt+C
+        ''' Save is Enabled only when the data is dirty and every required field is set; otherwise
+        ''' it is Disabled. While dirty, Cancel is captioned "&amp;Cancel", giving it the Alt+C
         ''' accelerator.
         ''' </summary>
         Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)

@@ -74,7 +74,7 @@ Public Class Fields
         ClientIDSelector = ClientIDSelectorTextBox
 
         ClientIDSelector.ControlPermissions.SecurityGroup = "Issues"
-        ' Unlike the title and machine controls, the client text box gets design permission None;
+        ' Unlike the title and machine controls, the client text box gets design permission ReadOnly;
         ' the binder fills it with the client's name from ClientID.
         ClientIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
@@ -112,8 +112,8 @@ Public Class Fields
         MachineIDComboBox = MachineIDComboBoxComboBox
 
         MachineIDComboBox.ControlPermissions.SecurityGroup = "Issues"
-        ' Design permission is Full, but the binder sets a dependency permission of None while no
-        ' client is chosen, and Full once one is.
+        ' Design permission is Enabled, but the binder sets a dependency permission of ReadOnly while no
+        ' client is chosen, and Enabled once one is.
         MachineIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         MachineIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Machine: *"}

@@ -80,7 +80,7 @@ Public Class Fields : Implements IFields
         ' height as the other inputs.
         ActionDetailsTextBox = New NonMaskedTextBox With {.Name = "ActionDetailsTextBox", .MaxLength = 2000, .IsMultiLine = True, .Height = 23}
         ActionDetailsTextBox.ControlPermissions.SecurityGroup = "Sales"
-        ' Only the four input controls are marked Required. Their labels just share the security
+        ' Only the four input controls are marked Enabled. Their labels just share the security
         ' group.
         ActionDetailsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         ActionDetailsTextBox_Label = New Label With {.Caption = "Action Details:"}

@@ -12,7 +12,7 @@ Namespace IssueAction_Add.Editor
     ''' <summary>
     ''' Builds every control on the add-action screen. Each input and its label belong to the
     ''' "Issues" security group, and each input, unlike its label, sets its design permission type
-    ''' to Hidden.
+    ''' to Enabled.
     ''' </summary>
     Public Class Fields
         Implements IFields

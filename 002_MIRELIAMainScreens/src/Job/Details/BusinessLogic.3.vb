@@ -397,8 +397,8 @@ Namespace Job.Details
 
         Friend Sub TimesheetSummaryGrid_RowDoubleClick(sender As Object, row As GridRow)
             With _cfg.Fields
-                ' Double-click acts only when the button would be usable. That means Modify
-                ' permission, or UpdateOnly when the button is neither a data action nor modal.
+                ' Double-click acts only when the button would be usable. That means Enabled
+                ' permission, or ReadOnly when the button is neither a data action nor modal.
                 If Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse _
                     (Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly _
                     AndAlso Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.IsDataAction = False _

@@ -160,8 +160,8 @@ Namespace Job.Details
                .AcceptanceCustomerContactIDComboBox.SelectedValue = Nothing
 
                If .ClientID.HasValue Then
-                  ' The contact combo only gets Write permission while a client is set. Without a
-                  ' client it gets None and its list is not reloaded.
+                  ' The contact combo only gets Enabled permission while a client is set. Without a
+                  ' client it gets ReadOnly and its list is not reloaded.
                   .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                   ' The second argument is True only while JobID has no value.
                   SCREENDATA. _

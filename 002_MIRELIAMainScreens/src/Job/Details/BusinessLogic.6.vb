@@ -68,8 +68,8 @@ Namespace Job.Details
                 Dim allowNonModalPermissionType As PermissionType
                 Dim allowModalPermissionType As PermissionType
 
-                ' While modal, navigation and entry controls get Inherited and action controls get
-                ' Denied. Leaving modal sets both to AllowAccess.
+                ' While modal, navigation and entry controls get ReadOnly and action controls get
+                ' Disabled. Leaving modal sets both to Enabled.
                 If isModal Then
                     allowNonModalPermissionType = Security.PermissionType.ReadOnly
                     allowModalPermissionType = Security.PermissionType.Disabled
@@ -80,8 +80,8 @@ Namespace Job.Details
 
                 ' Change security of controls on screen.
                 App.MainForm.SetNonActiveWindows(allowNonModalPermissionType)
-                ' The menus take the non-modal type, so they are Inherited while edits are
-                ' pending, not Denied.
+                ' The menus take the non-modal type, so they are ReadOnly while edits are
+                ' pending, not Disabled.
                 App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = allowNonModalPermissionType
                 App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = allowNonModalPermissionType
 
@@ -145,7 +145,7 @@ Namespace Job.Details
                 _cfg.Fields.Main_ViewTimesheetButton.ControlPermissions.ModalPermissionType = allowModalPermissionType
                 _cfg.Fields.Main_AddJobEngineerButton.ControlPermissions.ModalPermissionType = allowModalPermissionType
                 ' Unlike the two buttons above, AddTimesheetButton takes the non-modal type, so it
-                ' is Inherited while modal, not Denied.
+                ' is ReadOnly while modal, not Disabled.
                 Fields.TimesheetSummaryGrid_Columns.AddTimesheetButton.ControlPermissions.ModalPermissionType = allowNonModalPermissionType
 
             End If
@@ -153,15 +153,15 @@ Namespace Job.Details
             ' Update save / cancel button permission types.
             If Not isModal OrElse Not modelIsValid Then
                 ' Save needs pending edits and valid data. For example, a dirty tab with valid
-                ' data gets AllowAccess. A clean tab is Denied even when valid, and a dirty tab
-                ' with invalid data is also Denied.
+                ' data gets Enabled. A clean tab is Disabled even when valid, and a dirty tab
+                ' with invalid data is also Disabled.
                 _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             Else
                 _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             End If
 
             ' Cancel is allowed while edits are pending, or when JobID has no value (a job not yet
-            ' saved), even with nothing dirty. For a saved job with no edits it is Denied.
+            ' saved), even with nothing dirty. For a saved job with no edits it is Disabled.
             If isModal OrElse Not _cfg.Fields.JobID.HasValue Then
                 _cfg.Fields.MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
@@ -608,8 +608,8 @@ Namespace Job.Details
 
                 ' Entry controls which should be disabled and action controls which should be denied when modal.
                 _cfg.Fields.Service_JobEngineerIDFilterComboBox.ControlPermissions.ModalPermissionType = allowNonModalPermissionType
-                ' Completing the job or issuing the report is Denied while Service edits are
-                ' unsaved. The engineer filter is set to Inherited instead.
+                ' Completing the job or issuing the report is Disabled while Service edits are
+                ' unsaved. The engineer filter is set to ReadOnly instead.
                 _cfg.Fields.CloseJobButton.ControlPermissions.ModalPermissionType = allowModalPermissionType
                 _cfg.Fields.Service_JobCompleteButton.ControlPermissions.ModalPermissionType = allowModalPermissionType
                 _cfg.Fields.Service_IssueReportButton.ControlPermissions.ModalPermissionType = allowModalPermissionType

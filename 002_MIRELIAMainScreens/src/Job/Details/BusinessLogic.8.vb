@@ -80,7 +80,7 @@ Namespace Job.Details
 
           ' Set the new
           If _currentState.ClosedOrComplete Then
-            ' Every rule below only moves a control to Read_Only or Hidden and never back to
+            ' Every rule below only moves a control to ReadOnly or Hidden and never back to
             ' editable. Any one true flag is enough, and the order of the If blocks does not
             ' matter. To undo a lock, remove or narrow its rule; a later rule cannot override it.
             .ClientOrderNumberTextBox.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly

@@ -11,7 +11,7 @@ Partial Public Class BusinessLogic
         Dim continueSave As Boolean = True
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
-            ' Saving needs Edit permission; without it the click is ignored without a message.
+            ' Saving needs Enabled permission; without it the click is ignored without a message.
             If .MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
@@ -55,7 +55,7 @@ Partial Public Class BusinessLogic
         Dim continueSave As Boolean = True
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
-            ' Saving needs Edit permission; without it the click is ignored without a message.
+            ' Saving needs Enabled permission; without it the click is ignored without a message.
             If .MachineSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
@@ -78,7 +78,7 @@ Partial Public Class BusinessLogic
         Dim continueSave As Boolean = True
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
-            ' Saving needs Edit permission; without it the click is ignored without a message.
+            ' Saving needs Enabled permission; without it the click is ignored without a message.
             If .JobPmServiceSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
@@ -113,7 +113,7 @@ Partial Public Class BusinessLogic
         Dim continueSave As Boolean = True
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
-            ' Saving needs Edit permission; without it the click is ignored without a message.
+            ' Saving needs Enabled permission; without it the click is ignored without a message.
             If .InstallationSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
@@ -173,7 +173,7 @@ Partial Public Class BusinessLogic
         Dim continueSave As Boolean = True
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
-            ' Saving needs Edit permission; without it the click is ignored without a message.
+            ' Saving needs Enabled permission; without it the click is ignored without a message.
             If .DemonstrationSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If
@@ -227,7 +227,7 @@ Partial Public Class BusinessLogic
         Dim continueSave As Boolean = True
         Dim partialSuccess As Boolean = False
         With _cfg.Fields
-            ' Saving needs Edit permission; without it the click is ignored without a message.
+            ' Saving needs Enabled permission; without it the click is ignored without a message.
             If .ServiceSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 Return
             End If

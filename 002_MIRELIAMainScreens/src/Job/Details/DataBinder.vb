@@ -421,7 +421,7 @@ Namespace Job.Details
                 '===================================================================================================================================================='
                 If .ClientID IsNot Nothing Then
                     ' The contact list depends on the job's client, so it needs ClientID, which
-                    ' was read from the job row above. With no client the combo stays at View
+                    ' was read from the job row above. With no client the combo stays at ReadOnly
                     ' permission and is not filled.
                     .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
                     ' The second argument is True only for a new job, so the contact list is
@@ -594,7 +594,7 @@ Namespace Job.Details
                     .TimesheetSummaryGrid.ControlPermissions.DesignPermissionType = Security.PermissionType.Disabled
                 End If
 
-                ' Runs on both paths so a Hide set just above, or the Manage set after loading,
+                ' Runs on both paths so a Disabled set just above, or the Enabled set after loading,
                 ' takes effect.
                 .TimesheetSummaryGrid.ControlPermissions.ApplyPermissionType()
 

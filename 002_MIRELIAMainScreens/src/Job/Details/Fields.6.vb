@@ -381,7 +381,7 @@ Namespace Job.Details
 
 #Region "FUNCTIONS"
         ''' <summary>
-        ''' The PM section cache entry is required only while the filter combo box is Hidden. In any
+        ''' The PM section cache entry is required only while the filter combo box is Enabled. In any
         ''' other permission state this returns True whatever the entry holds. fields must not be
         ''' Nothing, and the CType throws if the combo box is not a BaseControl.
         ''' </summary>
@@ -415,7 +415,7 @@ Namespace Job.Details
 #Region "FUNCTIONS"
         ''' <summary>
         ''' Same rule as the PM section filter: the engineer list is checked only while its filter
-        ''' combo box is Hidden, and in that state an unset entry fails.
+        ''' combo box is Enabled, and in that state an unset entry fails.
         ''' </summary>
         Public Function IsValid(ByVal fields As Fields) As Boolean
             If CType(fields.Service_JobEngineerIDFilterComboBox, CloudStreet.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then

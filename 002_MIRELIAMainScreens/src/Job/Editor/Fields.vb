@@ -95,8 +95,8 @@ Namespace Job.Editor
             ClientIDSelector_Button.ControlPermissions.SecurityGroup = "Jobs"
             ClientIDSelector = New NonMaskedTextBox With {.IsRequired = True, .Name = "ClientIDSelector"}
             ClientIDSelector.ControlPermissions.SecurityGroup = "Jobs"
-            ' The client selector is the only input given EditableLookUp. The date, call type and
-            ' machine inputs are Readable.
+            ' The client selector is the only input given ReadOnly. The date, call type and
+            ' machine inputs are Enabled.
             ClientIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
             ' The trailing "*" in each caption marks a field whose control has IsRequired = True.

@@ -131,7 +131,7 @@ Public Class BusinessLogic
 			' The literal "GRID_EDITJOBBUTTON" must match Fields.Grid_Columns.EditJobButton.Name,
 			' or Grid_ButtonClick matches no case and a double-click does nothing. A double-click
 			' opens the job only when the edit button itself could be used: it is Enabled, or it
-			' is EnabledOrModal and is neither a data action nor modal.
+			' is ReadOnly and is neither a data action nor modal.
 			If Fields.Grid_Columns.EditJobButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled OrElse (Fields.Grid_Columns.EditJobButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly AndAlso Not Fields.Grid_Columns.EditJobButton.IsDataAction AndAlso Not Fields.Grid_Columns.EditJobButton.ControlPermissions.IsModal)  Then Grid_ButtonClick(sender, "GRID_EDITJOBBUTTON", row)
 		End With
 	End Sub

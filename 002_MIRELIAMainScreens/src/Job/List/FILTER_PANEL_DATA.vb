@@ -9,7 +9,7 @@ Friend Module FILTER_PANEL_DATA
   Public Property MainRegionID_CACHEITEM As CacheItem
 
 	''' <summary>
-	''' Filters without Yes permission are skipped, so their cache items may be Nothing and still
+	''' Filters without Enabled permission are skipped, so their cache items may be Nothing and still
 	''' pass. Returns False at the first failing filter; later filters are neither checked nor
 	''' cleared.
 	''' </summary>

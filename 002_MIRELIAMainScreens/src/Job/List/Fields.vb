@@ -91,7 +91,7 @@ Public Class Fields
 
         ' Set design permissions on Permanent Controls
         FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
-        ' The filter title labels and the validation label use PermOverride, as do all the filter
+        ' The filter title labels and the validation label use Enabled, as do all the filter
         ' controls below except the client filter.
         FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
@@ -136,8 +136,8 @@ Public Class Fields
         ' ========================================================================
         ClientIDFilterSelector = New NonMaskedTextBox With {.Name = "ClientIDFilterSelector", .IsFilter = True, .Height = 23}
         ' The client filter is the only one built from a text box with a ">>" button instead of a
-        ' combo box. It is also the only filter whose control and label use PermHide rather than
-        ' PermOverride.
+        ' combo box. It is also the only filter whose control and label use ReadOnly rather than
+        ' Enabled.
         ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         ClientIDFilterSelector_Label = New Label With {.ForeColor = Color.White, .Caption = "Client:"}
         ClientIDFilterSelector_Label.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
@@ -214,7 +214,7 @@ Public Class Fields
         ' REQUIRED FIELDS - do not remove
         Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The bookkeeping columns take their names as literal strings rather than Job_List.Fields
-        ' members. All of them are text, have no caption and use PermNone with no security group.
+        ' members. All of them are text, have no caption and use Hidden with no security group.
         Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -225,8 +225,8 @@ Public Class Fields
 
         ' OTHER GRID COLUMNS
         Grid_Columns.ClientID = New GridColumn(Job_List.Fields.ClientID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ' The ID columns are numeric, have no caption and use PermNone with no security group. The
-        ' captioned text columns from FullJobNumber down differ: they use PermHide and the "Jobs"
+        ' The ID columns are numeric, have no caption and use Hidden with no security group. The
+        ' captioned text columns from FullJobNumber down differ: they use ReadOnly and the "Jobs"
         ' group.
         Grid_Columns.JobID = New GridColumn(Job_List.Fields.JobID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         Grid_Columns.JobNumber = New GridColumn(Job_List.Fields.JobNumber, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

@@ -107,7 +107,7 @@ Namespace Machine.Details
 #Region "Event handling (special methods)"
         ''' <summary>
         ''' F12 and F11 only move focus to Save or Cancel. Alt+S and Alt+C also run the handler, but
-        ''' only on the Main tab and only when that button has Full permission.
+        ''' only on the Main tab and only when that button has Enabled permission.
         ''' </summary>
         Public Sub KeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
             Try
@@ -578,7 +578,7 @@ Namespace Machine.Details
             Dim bAfterNew As Boolean = False
 
             With _cfg.Fields
-                ' Nothing is saved unless the button currently has Full permission. This also
+                ' Nothing is saved unless the button currently has Enabled permission. This also
                 ' covers Alt+S, which calls this handler directly.
                 If (.MainSaveButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled) Then
                     ' Main_Save only runs when Main_PreSave succeeds. A failed pre-save leaves the

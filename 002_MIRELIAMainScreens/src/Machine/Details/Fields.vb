@@ -243,7 +243,7 @@ Namespace Machine.Details
             Main_EditSupplierButton = New Button With {.Caption = "E&DIT", .Name = "EditSupplier", .Height = 23, .IsDataAction = False}
             Main_EditSupplierButton.ControlPermissions.SecurityGroup = "Suppliers"
 
-            ' Each field sets SecurityGroup and a DesignPermissionType of View or Edit, while its
+            ' Each field sets SecurityGroup and a DesignPermissionType of ReadOnly or Enabled, while its
             ' label gets only the group. A new field should follow the same pattern so it is gated
             ' like its neighbours.
             ClientNameTextBox = New NonMaskedTextBox With {.Name = "ClientNameTextBox", .Height = 23}

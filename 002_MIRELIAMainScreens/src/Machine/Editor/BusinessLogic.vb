@@ -52,7 +52,7 @@ Public Class BusinessLogic
 					Exit Sub
 				End If
 
-				' Alt+S runs the save handler only while the save button has Edit permission. The
+				' Alt+S runs the save handler only while the save button has Enabled permission. The
 				' key is consumed either way.
 				If e.Alt And e.KeyCode = Keys.S Then
 					If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
@@ -164,8 +164,8 @@ Public Class BusinessLogic
 
 			'Permission for Save button and Cancel Button
 			If isDirty AndAlso isValid Then
-				' Save is enabled (Edit) only when there are unsaved changes and a target client
-				' is chosen. Otherwise it is held at WriteData.
+				' Save is enabled (Enabled) only when there are unsaved changes and a target client
+				' is chosen. Otherwise it is held at Disabled.
 				.MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
 			Else
 				.MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled

@@ -65,7 +65,7 @@ Namespace Machine.Editor
             ' together.
             ToClientIDSelector = New NonMaskedTextBox() With {.IsRequired = True, .Name = "ToClientIDSelector"}
             ToClientIDSelector.ControlPermissions.SecurityGroup = "Machines"
-            ' Only the text box gets a design permission type, Hidden. The label and lookup button
+            ' Only the text box gets a design permission type, ReadOnly. The label and lookup button
             ' beside it carry the security group alone.
             ToClientIDSelector.ControlPermissions.DesignPermissionType =
                 CloudStreet.WinForms.Security.PermissionType.ReadOnly

@@ -26,8 +26,8 @@ Namespace Machine.Editor
             ' subtitle second.
             sections(0).AddViewColumn(New ViewColumn() With {
                 .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
-                .BackColor = ApplicationColor,
-                .ForeColor = ForeColor,
+                .BackColor = MAINFORMSV.ApplicationColor,
+                .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(10, 10, 10, 10)
             })
             ' ViewRows(0) and ViewRows(1) index rows in the order AddViewRow is called. Each row

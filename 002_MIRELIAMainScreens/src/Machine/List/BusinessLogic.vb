@@ -328,7 +328,7 @@ Namespace Machine.List
 					_currentState = GetState()
 
 					' Reset first, then set the state permission, then apply. Applying before the
-					' reset would keep a Disabled state left over from the previous call.
+					' reset would keep a ReadOnly state left over from the previous call.
 					.GridTab.ControlPermissions.ResetState()
 					CType(.ExportMachineExportReportButton, CloudStreet.WinForms.Controls.Base.BaseControl).ControlPermissions.ResetState()
 

@@ -97,7 +97,7 @@ Namespace Machine.List
             ExportMachineExportReportButton = New CloudStreet.WinForms.Controls.Buttons.Button With {.Caption = "Export M&achine List", .Name = "ExportMachineExportReport", .Height = 29, .IsDataAction = False}
             ExportMachineExportReportButton.ControlPermissions.SecurityGroup = "Machines"
 
-            ' The client selector and its label are AlwaysEditable. The order number and search
+            ' The client selector and its label are ReadOnly. The order number and search
             ' boxes below are ReadOnly, so changing one filter's permission type does not change
             ' the others.
             ClientIDFilterSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientIDFilterSelector", .IsFilter = True, .Height = 23}
@@ -138,7 +138,7 @@ Namespace Machine.List
             ' Hidden, but MACHINEID is also the key field passed to the Grid constructor below.
             ' Removing this column would leave the grid's key without a matching column.
             Grid_Columns.MachineID = New CloudStreet.WinForms.Controls.Grids.GridColumn(MIRELIA.Common.DAL.Silos.Machine_List.Fields.MACHINEID, CloudStreet.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            ' The visible columns all share one pattern: a caption, AlwaysEditable, a numeric
+            ' The visible columns all share one pattern: a caption, ReadOnly, a numeric
             ' argument (202, 50, 100, 100, 30) and the "Machines" group. The grid itself is
             ' ReadOnly, so these permissions apply inside a read-only grid.
             Grid_Columns.MachineModelName = New CloudStreet.WinForms.Controls.Grids.GridColumn(MIRELIA.Common.DAL.Silos.Machine_List.Fields.MACHINEMODELNAME, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Machine Model", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, 202, Nothing, Nothing, "Machines", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

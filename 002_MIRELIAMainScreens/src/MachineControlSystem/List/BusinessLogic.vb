@@ -29,7 +29,7 @@ Public Class BusinessLogic
         Try
             With _cfg
                 ' F12 and F11 only move focus to the button. Alt+S and Alt+C also run the action,
-                ' and only when that button is Active and the Grid tab is showing.
+                ' and only when that button is Enabled and the Grid tab is showing.
                 If e.KeyCode = Keys.F12 Then '  Select the correct element if F12 is pressed.
                     'select correct GRID
                     If .Fields.Tabs.SelectedTab = "Grid" Then

@@ -26,7 +26,7 @@ Namespace MachineModel.List
         With _cfg
 
           ' F12 and F11 only move focus to Save or Cancel. Alt+S and Alt+C run the action, but
-          ' only on the Grid tab and only when the button is Required.
+          ' only on the Grid tab and only when the button is Enabled.
           If (e.KeyCode = Keys.F12) Then
             If (.Fields.Tabs.SelectedTab = "Grid") Then
               _cfg.Fields.GridSaveButton.Select()
@@ -193,8 +193,8 @@ Namespace MachineModel.List
 
     Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
       With _cfg.Fields
-        ' Double-click opens the merge dialog when the merge button is Required. It also opens it
-        ' when the button is Optional, not a data action and not modal.
+        ' Double-click opens the merge dialog when the merge button is Enabled. It also opens it
+        ' when the button is ReadOnly, not a data action and not modal.
         If Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse
         (Grid_Columns.EditMachineModel_MergeButton.ControlPermissions.CurrentPermissionType = PermissionType.ReadOnly AndAlso
          Not Grid_Columns.EditMachineModel_MergeButton.IsDataAction AndAlso
@@ -395,7 +395,7 @@ Namespace MachineModel.List
             refineForm = PermissionType.Enabled
           End If
           ' While modal, other windows, both menus, the filter inputs and the merge button drop to
-          ' Optional. This keeps the user on this screen until they save or cancel.
+          ' ReadOnly. This keeps the user on this screen until they save or cancel.
           CloudStreet.WinForms.Base.App.MainForm.SetNonActiveWindows(gridPermission)
 
           CloudStreet.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = gridPermission

@@ -92,7 +92,7 @@ Namespace MachineModel.List
                 .ForeColor = Color.FromArgb(255, 247, 91)
             }
 
-            ' The filter labels take the same hide permission type as the filter controls further
+            ' The filter labels take the same Enabled permission type as the filter controls further
             ' down.
             FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Enabled
@@ -130,7 +130,7 @@ Namespace MachineModel.List
             'Grid Filters:
 
             MachineRangeIDFilterComboBox = New ComboBoxes.ComboBox With {.Name = "MachineRangeIDFilterComboBox", .IsFilter = True, .Height = 23}
-            ' IsFilter marks the control as a filter input. Each filter and its label get the hide
+            ' IsFilter marks the control as a filter input. Each filter and its label get the Enabled
             ' permission type separately.
             MachineRangeIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 

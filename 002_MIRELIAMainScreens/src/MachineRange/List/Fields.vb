@@ -114,7 +114,7 @@ Public Class Fields : Implements IFields
         ' Grid below also receives MACHINERANGEID, so this column and that argument must name the
         ' same field.
         Grid_Columns.MachineRangeID = New GridColumn(MachineRangeSilo.Fields.MACHINERANGEID, ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ' Name and Active use PermissionType.Enabled, while the six columns above use ReadWrite.
+        ' Name and Active use PermissionType.Enabled, while the six columns above use Hidden.
         Grid_Columns.MachineRangeName = New GridColumn(MachineRangeSilo.Fields.MACHINERANGENAME, ColumnType.Text, "Machine Range", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, True, 100, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         Grid_Columns.IsActive = New GridColumn(MachineRangeSilo.Fields.ISACTIVE, ColumnType.ComboBox, "Active?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Machine Ranges", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The merge and delete columns are pinned right, so they stay at the grid's right edge

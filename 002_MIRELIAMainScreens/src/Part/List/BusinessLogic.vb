@@ -210,7 +210,7 @@ Namespace Part.List
             With _cfg.Fields
 
                 ' A double-click edits only when the edit button is enabled, or when it has
-                ' ReadRow permission and is neither a data action nor modal. Any other permission
+                ' ReadOnly permission and is neither a data action nor modal. Any other permission
                 ' makes the double-click do nothing.
                 If Fields.Grid_Columns.EditPartButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled OrElse
                   (Fields.Grid_Columns.EditPartButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly AndAlso

@@ -10,7 +10,7 @@ Namespace Part.List
         Public Property MachineRangeID_CACHEITEM As CacheItem
 
         ''' <summary>
-        ''' A drop-down's cache is checked only when its combo box is ReadOnly. For any other
+        ''' A drop-down's cache is checked only when its combo box is Enabled. For any other
         ''' permission that drop-down is skipped, even with no cache item.
         ''' </summary>
         Public Function IsValid(fields As Fields) As Boolean

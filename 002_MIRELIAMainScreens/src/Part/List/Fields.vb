@@ -148,8 +148,8 @@ Namespace Part.List
                 .IsFilter = True,
                 .Height = 23
             }
-            ' The client selector and its label are the only filter controls set to Read; every
-            ' other filter and filter label uses Update. The selector button gets no permission
+            ' The client selector and its label are the only filter controls set to ReadOnly; every
+            ' other filter and filter label uses Enabled. The selector button gets no permission
             ' setting at all.
             ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
 
@@ -272,7 +272,7 @@ Namespace Part.List
                                                    False, False, False, False, Nothing, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,
                                                    ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The name is a literal, not a data field, so no stored value sits behind this column.
-            ' It is pinned right, needs Update, and is 29 wide to match the height of the action
+            ' It is pinned right, needs Enabled, and is 29 wide to match the height of the action
             ' buttons.
             Grid_Columns.EditPartButton = New GridColumn("GRID_EDITPARTBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.Enabled,
                                                          True, False, False, False, Nothing, Nothing, Nothing, "Parts", ColumnSummaryType.None, Nothing, False, Nothing,

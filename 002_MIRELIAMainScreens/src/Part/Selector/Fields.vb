@@ -221,7 +221,7 @@ Public Class Fields
             Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' This is the only column that passes True in the first of the four flag arguments. It is
-        ' also the only one with ReadOnlyAccess.
+        ' also the only one with Enabled.
         Grid_Columns.SelectButton = New GridColumn(
             "GRID_SELECTBUTTON",
             ColumnType.Button,

@@ -469,7 +469,7 @@ Public Class BusinessLogic
 
                 _currentState = GetState()
 
-                ' Reset before applying, so a Disabled state left from an earlier edit does not
+                ' Reset before applying, so a ReadOnly state left from an earlier edit does not
                 ' carry over when the dialog is reset to a new record.
                 .MainSaveButton.ControlPermissions.ResetState()
                 .AdminNameTextBox.ControlPermissions.ResetState()

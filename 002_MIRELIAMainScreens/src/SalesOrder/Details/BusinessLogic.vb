@@ -232,7 +232,7 @@ Namespace SalesOrder.Details
 
 					Dim screenState As State = GetState()
 
-					' Both permissions are reset first so that a Hide from an earlier Confirmed or
+					' Both permissions are reset first so that a Disabled from an earlier Confirmed or
 					' Installed state does not persist.
 					_cfg.Fields.SalesOrderLineGrid.ControlPermissions.ResetState()
 					Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton.ControlPermissions.ResetState()
@@ -1240,8 +1240,8 @@ Namespace SalesOrder.Details
 					' CurrentState only reflects the last call.
 					_currentState = GetState()
 
-					' Every permission is reset before the rules below are applied, so a Hide or
-					' View from an earlier state does not stay after the status changes.
+					' Every permission is reset before the rules below are applied, so a Disabled or
+					' ReadOnly from an earlier state does not stay after the status changes.
 					.MainTab.ControlPermissions.ResetState()
 					.MachineTab.ControlPermissions.ResetState()
 					.SalesOrderLineTab.ControlPermissions.ResetState()
@@ -1289,7 +1289,7 @@ Namespace SalesOrder.Details
 					.Machine_EditSupplierButton.ControlPermissions.ResetState()
 					.SalesOrderLine_AddSalesOrderLineButton.ControlPermissions.ResetState()
 
-					' Each rule only sets View or Hide, and Allow comes from the reset above. The
+					' Each rule only sets ReadOnly or Disabled, and Enabled comes from the reset above. The
 					' order of rules within one control therefore does not matter; any matching
 					' rule locks the control.
 					If _currentState.OrderStatusID_Cancelled Then .ActualDeliveryDateDatePicker.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly

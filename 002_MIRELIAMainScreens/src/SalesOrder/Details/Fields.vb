@@ -140,7 +140,7 @@ Namespace SalesOrder.Details
 
     Property ClientNameTextBox_Label As New Labels.Label With {.Caption = "Client:"}
     ''' <summary>
-    ''' The client name is shown as text and is Disabled by design permission. The client key is
+    ''' The client name is shown as text and is ReadOnly by design permission. The client key is
     ''' held in ClientID.
     ''' </summary>
     Property ClientNameTextBox As New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {
@@ -358,7 +358,7 @@ Namespace SalesOrder.Details
 
     Property MachineControlSystemIDComboBox_Label As New Labels.Label With {.Caption = "Control System: *"}
     ''' <summary>
-    ''' The four machine combo boxes are required and ReadOnly by design.
+    ''' The four machine combo boxes are required and Enabled by design.
     ''' </summary>
     Property MachineControlSystemIDComboBox As New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {
       .Name = "MachineControlSystemIDComboBox",
@@ -434,7 +434,7 @@ Namespace SalesOrder.Details
     }
 
     ''' <summary>
-    ''' The supplier is chosen through the "&gt;&gt;" button, next to a text box that is Disabled by
+    ''' The supplier is chosen through the "&gt;&gt;" button, next to a text box that is ReadOnly by
     ''' design permission. The text box has no Height set, unlike the other inputs. SupplierID is a
     ''' separate nullable key, beside the text the box shows.
     ''' </summary>
@@ -565,9 +565,9 @@ Namespace SalesOrder.Details
       ActualExchangeReturnDateDatePicker.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       ActualExchangeReturnDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       ClientNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      ' Two design permissions are in use. Disabled goes to the client name, order status and
+      ' Two design permissions are in use. ReadOnly goes to the client name, order status and
       ' order type names, the goods, discount, profit, supplier price and order totals, the
-      ' installation date and the supplier selector. ReadOnly goes to the remaining inputs. Keep a
+      ' installation date and the supplier selector. Enabled goes to the remaining inputs. Keep a
       ' new field consistent with the fields of its kind.
       ClientNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
       ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
@@ -681,7 +681,7 @@ Namespace SalesOrder.Details
       SaleTypeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
       SaleTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
-      ' The six COLUMN_* bookkeeping columns are always Invisible String columns with no caption
+      ' The six COLUMN_* bookkeeping columns are always Hidden String columns with no caption
       ' or security group. They sit in the structure next to the data columns and go through the
       ' same type, so keep their names unchanged.
       SalesOrderLineGrid_Columns.COLUMN_ISVALID = New CloudStreet.WinForms.Controls.Grids.GridColumn(
@@ -705,7 +705,7 @@ Namespace SalesOrder.Details
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       ' The error button column is the only bookkeeping column with a width (21) and a pin (left).
-      ' It is still Invisible.
+      ' It is still Hidden.
       SalesOrderLineGrid_Columns.COLUMN_ERRORBUTTON = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         "COLUMN_ERRORBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.Text, Nothing, 21,
         Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
@@ -719,7 +719,7 @@ Namespace SalesOrder.Details
 
       ' The data column names come from SalesOrderLine_GridList.Fields, so they follow that list's
       ' field names. A renamed field reaches the grid without edits here. Both ID columns are
-      ' Decimal and Invisible.
+      ' Decimal and Hidden.
       SalesOrderLineGrid_Columns.SalesOrderID = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         MIRELIA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SalesOrderID, CloudStreet.WinForms.Controls.Grids.ColumnType.Decimal, Nothing, Nothing,
         Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
@@ -730,7 +730,7 @@ Namespace SalesOrder.Details
         Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False,
         Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
         ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      ' The visible data columns are Disabled and carry the "Sales" group. Here 254 is the value
+      ' The visible data columns are ReadOnly and carry the "Sales" group. Here 254 is the value
       ' given in that argument position, and the same position holds 153 and 100 for the next
       ' columns.
       SalesOrderLineGrid_Columns.MachineFullName = New CloudStreet.WinForms.Controls.Grids.GridColumn(
@@ -788,7 +788,7 @@ Namespace SalesOrder.Details
 
       ' This button column takes a literal name, not a SalesOrderLine_GridList field, so no data
       ' field backs it. It is pinned right at width 29, the same as the 29-high tab buttons.
-      ' Unlike the data columns, it is ReadOnly rather than Disabled.
+      ' Unlike the data columns, it is Enabled rather than ReadOnly.
       SalesOrderLineGrid_Columns.EditSalesOrderLineButton = New CloudStreet.WinForms.Controls.Grids.GridColumn(
         "SALESORDERLINEGRID_EDITSALESORDERLINEBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.Button, ">>", 29,
         Telerik.WinControls.UI.PinnedColumnPosition.Right, CloudStreet.WinForms.Security.PermissionType.Enabled, True, False, False, False,

@@ -139,8 +139,8 @@ Namespace SalesOrder.List
             OrderTypeIDFilterComboBox_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Order Type:"}
             OrderTypeIDFilterComboBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             ClientIDFilterSelector = New NonMaskedTextBox With {.Name = "ClientIDFilterSelector", .IsFilter = True, .Height = 23}
-            ' The client and supplier selectors use VIEW_ACCESS, where the other filters use
-            ' FULL_ACCESS. The selected IDs are held apart from the text in ClientID and
+            ' The client and supplier selectors use ReadOnly, where the other filters use
+            ' Enabled. The selected IDs are held apart from the text in ClientID and
             ' SupplierID, which this constructor leaves as Nothing.
             ClientIDFilterSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ClientIDFilterSelector_Label = New Label With {.ForeColor = Drawing.Color.White, .Caption = "Client:"}
@@ -175,7 +175,7 @@ Namespace SalesOrder.List
 
 
             ' The six COLUMN_ housekeeping columns use literal names rather than
-            ' SalesOrder_List.Fields constants. All are NO_ACCESS with no caption; only the error
+            ' SalesOrder_List.Fields constants. All are Hidden with no caption; only the error
             ' button gets a width (21) and is pinned left.
             Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -183,7 +183,7 @@ Namespace SalesOrder.List
             Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            ' These ID and flag columns are NO_ACCESS with no caption. They carry per-row values
+            ' These ID and flag columns are Hidden with no caption. They carry per-row values
             ' such as the IDs and the three flags the View Related menu reads.
             Grid_Columns.ClientID = New GridColumn(SalesOrder_List.Fields.CLIENTID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.IsAncillary = New GridColumn(SalesOrder_List.Fields.ISANCILLARY, ColumnType.CheckBox, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -228,7 +228,7 @@ Namespace SalesOrder.List
             ' Grid receives only the Grid_Columns type, not the column objects. The shared
             ' properties assigned above are what it has to work from, so every column must be
             ' built before this call. The row key is the SALESORDERID field, which is also
-            ' declared as a NO_ACCESS column.
+            ' declared as a Hidden column.
             Grid = New Grid("Grid", GetType(Grid_Columns), SalesOrder_List.Fields.SALESORDERID, PermissionType.Enabled, False, False, True, False, False, False, "Sales", False, Nothing, Nothing, Nothing, False, False)
             ' The "Grid" passed here matches GridTab.Name, so renaming the tab means changing
             ' both.

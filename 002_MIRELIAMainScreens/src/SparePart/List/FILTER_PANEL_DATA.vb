@@ -11,7 +11,7 @@ Friend Module FILTER_PANEL_DATA
     Public Property MachineID_CACHEITEM As CacheItem
 
     ''' <summary>
-    ''' A combo box's cache is checked only when its permission is ReadOnly; any other permission
+    ''' A combo box's cache is checked only when its permission is Enabled; any other permission
     ''' skips that check and counts as valid.
     ''' </summary>
     Public Function IsValid(fields As Fields) As Boolean

@@ -175,7 +175,7 @@ Namespace SparePart.List
             AddSalesOrderButton.ControlPermissions.SecurityGroup = "Sales"
 
             ' Only the client selector and its label get PermissionType.ReadOnly for design. The
-            ' other filter controls use Disable.
+            ' other filter controls use Enabled.
             ClientIDFilterSelector = New NonMaskedTextBox() With {
                 .Name = "ClientIDFilterSelector",
                 .IsFilter = True,
@@ -261,7 +261,7 @@ Namespace SparePart.List
             DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = PermissionType.Enabled
 
             ' These row state columns use literal names rather than DAL field constants. They are
-            ' DisplayOnly and pass no caption.
+            ' Hidden and pass no caption.
             Grid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -271,7 +271,7 @@ Namespace SparePart.List
             Grid_Columns.COLUMN_ERRORBUTTON = New GridColumn("COLUMN_ERRORBUTTON", Grids.ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", Grids.ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' The ID columns take their names from the SalesOrderLine_SparePartList field
-            ' constants, so they follow any rename in that list. They are DisplayOnly and have no
+            ' constants, so they follow any rename in that list. They are Hidden and have no
             ' caption.
             Grid_Columns.ClientID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.CLIENTID, Grids.ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             Grid_Columns.MachineID = New GridColumn(MIRELIA.Common.DAL.Silos.SalesOrderLine_SparePartList.Fields.MACHINEID, Grids.ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

@@ -244,7 +244,7 @@ Namespace Supplier.Details
             Throw New Structures.ScreenDataException(ContactGrid_DATA.CacheItem, False)
           End If
 
-          ' Runtime Write is set before the data is bound. Design Write is set after, and
+          ' Runtime Enabled is set before the data is bound. Design Enabled is set after, and
           ' ApplyPermissionType runs on both branches.
           .ContactGrid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
@@ -304,7 +304,7 @@ Namespace Supplier.Details
 
             ' The error button column is shown only if at least one error row was placed on the
             ' grid. For example, 3 error rows with 1 unlinked gives ReadOnly, and 3 with 3
-            ' unlinked gives Hidden. New rows are never unlinked, so any of them keeps the column
+            ' unlinked gives Disabled. New rows are never unlinked, so any of them keeps the column
             ' visible.
             If .ContactGrid.ErrorData.Rows.Count > unlinkedErrorRows.Count Then
               Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly

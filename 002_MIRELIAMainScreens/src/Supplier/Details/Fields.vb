@@ -190,7 +190,7 @@ Public Class Fields
         ContactLog_AddContactLog_SupplierButton.ControlPermissions.SecurityGroup = "Contact Log"
 
         ' The filter box and its label carry no security group and use a design permission of
-        ' None.
+        ' Enabled.
         ContactLog_ContactIDFilterComboBox = New ComboBox With {.Name = "ContactLog_ContactIDFilterComboBox", .IsFilter = True, .Height = 23}
         ContactLog_ContactIDFilterComboBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         ContactLog_ContactIDFilterComboBox_Label = New Labels.Label With {.Caption = "Contact:"}
@@ -200,7 +200,7 @@ Public Class Fields
         InvoiceRegionNameTextBox = New NonMaskedTextBox With {.Name = "InvoiceRegionNameTextBox", .Height = 23}
         InvoiceRegionNameTextBox.ControlPermissions.SecurityGroup = "Suppliers"
         ' The region box and every address box use PermissionType.ReadOnly and have no MaxLength. The
-        ' supplier's own fields use None and each has a MaxLength.
+        ' supplier's own fields use Enabled and each has a MaxLength.
         InvoiceRegionNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
         InvoiceRegionNameTextBox_Label = New Labels.Label With {.Caption = "Region:"}
         InvoiceRegionNameTextBox_Label.ControlPermissions.SecurityGroup = "Suppliers"
@@ -347,7 +347,7 @@ Public Class Fields
         ' Unlike the other two separators, this one is not pinned, so it scrolls with the flag
         ' columns that follow it.
         ContactGrid_Columns.PreSeparator27227 = New GridColumn("PreSeparator27227", ColumnType.Separator, Nothing, 5, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        ' The flag columns use PermissionType.Enabled where the text columns use Read. They are
+        ' The flag columns use PermissionType.Enabled where the text columns use ReadOnly. They are
         ' centred, and vbCrLf splits each header over two lines to fit a width of 60.
         ContactGrid_Columns.IsInstallationContact = New GridColumn(Contact.Fields.ISINSTALLATIONCONTACT, ColumnType.CheckBox, "Installation" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ContactGrid_Columns.IsInvoiceContact = New GridColumn(Contact.Fields.ISINVOICECONTACT, ColumnType.CheckBox, "Invoice" & vbCrLf & "Contact?", 60, PinnedColumnPosition.None, PermissionType.Enabled, False, False, False, False, Nothing, Nothing, Nothing, "Suppliers", ColumnSummaryType.None, Nothing, False, Nothing, Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

@@ -116,8 +116,8 @@ Namespace Timesheet.Editor
 
             Me.ClientIDSelector = New NonMaskedTextBox() With {.IsRequired = True, .Name = "ClientIDSelector"}
             Me.ClientIDSelector.ControlPermissions.SecurityGroup = "Timesheets"
-            ' The client selector is the only input given the Required permission type; every
-            ' other input uses Update.
+            ' The client selector is the only input given the ReadOnly permission type; every
+            ' other input uses Enabled.
             Me.ClientIDSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
             ' A trailing asterisk in a caption goes with IsRequired set on the matching input, so
             ' change the two together.

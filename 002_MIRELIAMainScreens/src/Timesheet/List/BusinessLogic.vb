@@ -157,7 +157,7 @@ Public Class BusinessLogic
         With _cfg.Fields
 
             ' A double-click opens the editor only when the edit button itself would be usable:
-            ' full access, or Modal access where the button is not a data action and is not
+            ' full access, or ReadOnly access where the button is not a data action and is not
             ' currently modal.
             If ((.Grid_Columns.EditTimesheetButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled) OrElse ((.Grid_Columns.EditTimesheetButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.ReadOnly) AndAlso (Not .Grid_Columns.EditTimesheetButton.IsDataAction) AndAlso (Not .Grid_Columns.EditTimesheetButton.ControlPermissions.IsModal))) Then
                 Grid_ButtonClick(sender, "GRID_EDITTIMESHEETBUTTON", row)
@@ -293,7 +293,7 @@ Public Class BusinessLogic
                     'Reset data so when it loads it will bring the correct data
                     .MachineIDFilterComboBox.Clear()
 
-                    ' With no client, the machine combo falls back to Modal access.
+                    ' With no client, the machine combo falls back to ReadOnly access.
                     .MachineIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.ReadOnly
                 End If
 

@@ -89,7 +89,7 @@ Public Class MenuManager
     End Sub
 
     ''' <summary>
-    ''' A menu entry is shown when the current user holds any permission other than Undefined on at
+    ''' A menu entry is shown when the current user holds any permission other than Hidden on at
     ''' least one of the listed groups, so read-only access is enough to see it. An empty list
     ''' always hides the entry.
     ''' </summary>
