@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
-# Starts MIRELIA with what it needs: installs what is missing (Mono, Xvfb, MariaDB, poppler-utils),
-# builds the solution, starts MariaDB and the SQL Server stand-in, loads the database when it is
-# not there yet, and runs the program (under Xvfb when there is no display).
+# Starts MIRELIA with what it needs: installs what is missing (Mono, Xvfb, MariaDB, poppler-utils,
+# the fonts the reports use), builds the solution, starts MariaDB and the SQL Server stand-in, loads
+# the database when it is not there yet, and runs the program (under Xvfb when there is no display).
 # With --install-only it stops after the installs (.ci/run uses that).
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -10,6 +10,7 @@ command -v mono >/dev/null || need+=(mono-complete)
 command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server mariadb-client)
 command -v pdftotext >/dev/null || need+=(poppler-utils)
+[ -d /usr/share/fonts/truetype/dejavu ] || need+=(fonts-dejavu-core)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y "${need[@]}"
 fi
