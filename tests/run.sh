@@ -7,6 +7,10 @@ dotnet build MIRELIA.sln -c Debug -nologo -v q 2>&1 | grep -E ' error |Error\(s\
 [ "${PIPESTATUS[0]}" -eq 0 ] || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/SqlServer/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash 001_MIRELIACommonDAL/Database/load.sh || { echo "0 passed, 1 failed"; exit 1; }
+# The database and application namespace load.sh took (MIRELIA_DATABASE, MIRELIA_APPNAMESPACE) go into the tests' settings.
+config=tests/MIRELIA.Tests/bin/Debug/net48/MIRELIA.Tests.dll.config
+sed -i -e "s/key=\"Database\" value=\"[^\"]*\"/key=\"Database\" value=\"${MIRELIA_DATABASE:-MIRELIA}\"/" \
+       -e "s/key=\"AppNamespace\" value=\"[^\"]*\"/key=\"AppNamespace\" value=\"${MIRELIA_APPNAMESPACE:-MIRELIA}\"/" "$config"
 runner=$(ls -d "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 out=$(mktemp)
 xvfb-run -a mono "$runner" tests/MIRELIA.Tests/bin/Debug/net48/MIRELIA.Tests.dll -noshadow -parallel none 2>&1 | tee "$out"

@@ -12,8 +12,10 @@ Public Module TestDatabase
     Public Const ADMIN_PASSWORD As String = "Mirelia1!"
 
     Public Function Credentials(Optional password As String = ADMIN_PASSWORD) As AppDBCredentials
-        Return New AppDBCredentials With {.APPNAMESPACE = "MIRELIA", .Server = "127.0.0.1,1433", .Database = "MIRELIA",
-                                          .UserName = "MIRELIA_" & ADMIN_USERNAME, .Password = password}
+        ' The program's settings as the tests' App.config holds them (tests/run.sh sets the database and namespace that load.sh took).
+        Dim settings = System.Configuration.ConfigurationManager.AppSettings
+        Return New AppDBCredentials With {.APPNAMESPACE = settings("AppNamespace"), .Server = settings("Server"), .Database = settings("Database"),
+                                          .UserName = settings("AppNamespace") & "_" & ADMIN_USERNAME, .Password = password}
     End Function
 
     Public Sub Open()
