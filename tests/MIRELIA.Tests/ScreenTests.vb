@@ -10,7 +10,7 @@ Imports MIRELIA.Common.Helpers
 ''' The program's dialogs driven as a user drives them, under Xvfb: each step fills in the open
 ''' dialog's fields and clicks, and a message box the program shows is closed and its text kept.
 ''' </summary>
-Public Class ScreenTests
+Partial Public Class ScreenTests
 
     Private ReadOnly _messages As New List(Of String)
     Private ReadOnly _mainForm As New MIRELIA.Main.BaseForms.MainForm
