@@ -1,5 +1,5 @@
--- MIRELIA database, parts area: order types, machine ranges and models, clients and parts, with
--- the procedures of the parts screens and their filters and selectors.
+-- MIRELIA database, parts area: order types, clients and parts, with the procedures of the parts
+-- screens and their filters and selectors (machine ranges and models are in 04_catalogues.sql).
 
 -- Tables --------------------------------------------------------------------------------------
 
@@ -8,19 +8,6 @@ CREATE TABLE OrderType (
   OrderTypeID   INT         NOT NULL PRIMARY KEY,
   OrderTypeName VARCHAR(50) NOT NULL,
   IsNonMachine  BOOLEAN     NOT NULL
-);
-
-CREATE TABLE MachineRange (
-  MachineRangeID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineRangeName VARCHAR(100) NOT NULL,
-  IsActive         BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
-CREATE TABLE MachineModel (
-  MachineModelID     INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelNumber VARCHAR(100) NOT NULL,
-  MachineRangeID     INT          NULL REFERENCES MachineRange (MachineRangeID),
-  IsActive           BOOLEAN      NOT NULL DEFAULT TRUE
 );
 
 CREATE TABLE Client (
@@ -52,10 +39,11 @@ CREATE TABLE Part (
 
 -- The part list's client and machine range filters and the part selector's machine model filter
 -- find parts through the sales order lines they were sold on. These are the keys of those
--- tables; the machines and sales areas add their other columns and their procedures.
+-- tables; the machines and sales areas add their other columns and their procedures. The machine
+-- models load after this file (04_catalogues.sql), so MachineModelID is a plain column here.
 CREATE TABLE Machine (
   MachineID      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelID INT NULL REFERENCES MachineModel (MachineModelID)
+  MachineModelID INT NULL
 );
 
 CREATE TABLE SalesOrder (
@@ -87,15 +75,6 @@ BEGIN
   WHERE (NOT IFNULL(IsNonMachine, FALSE) OR o.IsNonMachine)
     AND (OrderTypeID IS NULL OR o.OrderTypeID = OrderTypeID)
   ORDER BY o.OrderTypeID;
-END$$
-
-CREATE PROCEDURE usp_GetMachineRange(IN IsActive BOOLEAN, IN MachineRangeID INT)
-BEGIN
-  SELECT r.MachineRangeID AS MACHINERANGEID, r.MachineRangeName AS MACHINERANGENAME, r.IsActive AS ISACTIVE
-  FROM MachineRange r
-  WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive OR r.MachineRangeID = MachineRangeID)
-    AND (MachineRangeID IS NULL OR r.MachineRangeID = MachineRangeID)
-  ORDER BY r.MachineRangeName;
 END$$
 
 CREATE PROCEDURE usp_GetClient_Search(IN DBSearchText VARCHAR(100), IN ClientID INT)
