@@ -15,7 +15,8 @@ CREATE TABLE Region (
 
 CREATE TABLE Title (
   TitleID   INT         NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  TitleName VARCHAR(50) NOT NULL
+  TitleName VARCHAR(50) NOT NULL,
+  IsActive  BOOLEAN     NOT NULL DEFAULT TRUE
 );
 
 CREATE TABLE DeliveryOption (
@@ -92,6 +93,12 @@ CREATE TABLE PMSection (
 );
 
 -- Seed rows -----------------------------------------------------------------------------------
+
+-- The regions the clients area maps postcode areas to, and the contacts' titles.
+INSERT INTO Region (RegionID, RegionName) VALUES
+(1, 'Scotland'), (2, 'North'), (3, 'Midlands'), (4, 'Wales'), (5, 'South East'), (6, 'South West'), (7, 'Northern Ireland');
+
+INSERT INTO Title (TitleID, TitleName) VALUES (1, 'Mr'), (2, 'Mrs'), (3, 'Ms'), (4, 'Miss'), (5, 'Dr');
 
 INSERT INTO OrderStatus (OrderStatusID, OrderStatusName) VALUES
 (1, 'Request'), (2, 'Quote'), (3, 'Confirmed'), (4, 'Installed'), (5, 'Cancelled'), (6, 'Open');
@@ -212,32 +219,33 @@ BEGIN
   DELETE FROM Region WHERE Region.RegionID = RegionID;
 END$$
 
--- Titles
+-- Titles. IsActive True = active titles only.
 
-CREATE PROCEDURE usp_GetTitle()
+CREATE PROCEDURE usp_GetTitle(IN IsActive BOOLEAN)
 BEGIN
-  SELECT t.TitleID AS TITLEID, t.TitleName AS TITLENAME
+  SELECT t.TitleID AS TITLEID, t.TitleName AS TITLENAME, t.IsActive AS ISACTIVE
   FROM Title t
+  WHERE NOT IFNULL(IsActive, FALSE) OR t.IsActive
   ORDER BY t.TitleName;
 END$$
 
-CREATE PROCEDURE usp_SaveTitle(INOUT TitleID INT, IN TitleName VARCHAR(50))
+CREATE PROCEDURE usp_SaveTitle(IN IsActive BOOLEAN, INOUT TitleID INT, IN TitleName VARCHAR(50))
 BEGIN
   IF NULLIF(TRIM(TitleName), '') IS NULL THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a Title.';
   END IF;
   IF TitleID IS NULL THEN
-    INSERT INTO Title (TitleName) VALUES (TRIM(TitleName));
+    INSERT INTO Title (TitleName, IsActive) VALUES (TRIM(TitleName), IFNULL(IsActive, TRUE));
     SET TitleID = LAST_INSERT_ID();
   ELSE
-    UPDATE Title t SET t.TitleName = TRIM(TitleName) WHERE t.TitleID = TitleID;
+    UPDATE Title t SET t.TitleName = TRIM(TitleName), t.IsActive = IFNULL(IsActive, TRUE) WHERE t.TitleID = TitleID;
   END IF;
 END$$
 
 CREATE PROCEDURE usp_DeleteTitle(IN TitleID INT)
 BEGIN
   IF EXISTS (SELECT 1 FROM Contact c WHERE c.TitleID = TitleID) THEN
-    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This title is used by contacts and cannot be deleted.';
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This title is used by contacts and cannot be deleted. Please make it inactive instead.';
   END IF;
   DELETE FROM Title WHERE Title.TitleID = TitleID;
 END$$
