@@ -1,4 +1,4 @@
--- MIRELIA database, parts area: order types, machine ranges and models, clients and parts, with
+-- MIRELIA database, parts area: order types, machine ranges and models and parts, with
 -- the procedures of the parts screens and their filters and selectors.
 
 -- Tables --------------------------------------------------------------------------------------
@@ -23,23 +23,6 @@ CREATE TABLE MachineModel (
   IsActive           BOOLEAN      NOT NULL DEFAULT TRUE
 );
 
-CREATE TABLE Client (
-  ClientID               INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientName             VARCHAR(100) NOT NULL,
-  ClientNotes            TEXT         NULL,
-  ApplicationCode        VARCHAR(50)  NULL,
-  BusinessCode           VARCHAR(50)  NULL,
-  MaterialCode           VARCHAR(50)  NULL,
-  NatureOfBusiness       VARCHAR(255) NULL,
-  NumberOfEmployees      INT          NULL,
-  TelephoneNumber        VARCHAR(50)  NULL,
-  VATNumber              VARCHAR(50)  NULL,
-  IsRepeatCustomer       BOOLEAN      NOT NULL DEFAULT FALSE,
-  MainAddressID          INT          NULL,
-  InvoiceAddressID       INT          NULL,
-  RelationshipContactUID INT          NULL REFERENCES DBUser (DBUserID)
-);
-
 CREATE TABLE Part (
   PartID      INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
   PartCode    VARCHAR(50)  NULL,
@@ -52,7 +35,8 @@ CREATE TABLE Part (
 
 -- The part list's client and machine range filters and the part selector's machine model filter
 -- find parts through the sales order lines they were sold on. These are the keys of those
--- tables; the machines and sales areas add their other columns and their procedures.
+-- tables; the machines and sales areas add their other columns and their procedures. (Client is
+-- the clients area's table, loaded after this file.)
 CREATE TABLE Machine (
   MachineID      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   MachineModelID INT NULL REFERENCES MachineModel (MachineModelID)
@@ -60,7 +44,7 @@ CREATE TABLE Machine (
 
 CREATE TABLE SalesOrder (
   SalesOrderID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID     INT NULL REFERENCES Client (ClientID),
+  ClientID     INT NULL,
   OrderTypeID  INT NULL REFERENCES OrderType (OrderTypeID)
 );
 
@@ -96,15 +80,6 @@ BEGIN
   WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive OR r.MachineRangeID = MachineRangeID)
     AND (MachineRangeID IS NULL OR r.MachineRangeID = MachineRangeID)
   ORDER BY r.MachineRangeName;
-END$$
-
-CREATE PROCEDURE usp_GetClient_Search(IN DBSearchText VARCHAR(100), IN ClientID INT)
-BEGIN
-  SELECT c.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME
-  FROM Client c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR c.ClientName LIKE CONCAT('%', DBSearchText, '%'))
-  ORDER BY c.ClientName;
 END$$
 
 CREATE PROCEDURE usp_GetPart(IN PartID INT)
