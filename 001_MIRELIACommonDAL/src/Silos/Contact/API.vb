@@ -8,8 +8,8 @@ Imports MIRELIA.Common.Helpers
 Namespace Silos.Contact
 
     ''' <summary>
-    ''' Data access for the contacts of clients and suppliers: a cached read through usp_GetContact
-    ''' and a save through usp_SaveContact.
+    ''' Data access for the contacts of clients and suppliers: a cached read through usp_GetContact,
+    ''' a save through usp_SaveContact and a delete through usp_DeleteContact.
     ''' </summary>
     Public Class API
 
@@ -207,6 +207,65 @@ Namespace Silos.Contact
                     procResult.Finalise(errorMessages, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                End Try
+
+                Return procResult
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        ''' <summary>
+        ''' Deletes one contact. Nothing is read back: success means the procedure raised no error.
+        ''' </summary>
+        Public Function Delete(ContactID As Integer?) As ProcResult
+
+            Dim params As New List(Of SqlParameter)
+            Dim errorMessages As String = Nothing
+            APSV.LastActivityDateTime = Date.Now
+
+            Try
+                params.Add(ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
+                Dim procResult As New ProcResult With {
+                    .ProcName = "usp_DeleteContact",
+                    .RootName = "Contact",
+                    .Parameters = params,
+                    .ProcType = Enums.ProcType.DELETE
+                }
+
+                APSV.ShowDALHourGlass?.Invoke()
+                Dim conn As New Connection
+                Dim objCmd As SqlCommand = Nothing
+                Dim start As Long = Date.Now.Ticks
+
+                Try
+
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                        Throw New Exception(conn.ConnectionError)
+                    End If
+
+                    objCmd = New SqlCommand With {
+                        .Connection = conn.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2127),
+                        .CommandText = procResult.ProcName
+                    }
+                    objCmd.Parameters.AddRange(params.ToArray)
+
+                    objCmd.ExecuteNonQuery()
+
+                    procResult.Finalise(errorMessages, start)
+
+                Catch ex As SqlException
+                    procResult.Finalise(errorMessages, start, , , ex)
+                Catch ex As Exception
+                    procResult.Finalise(errorMessages, start, , ex)
+                Finally
+                    CacheExpiry.ExpireDeleteRelatedCache()
                     conn?.CloseConn()
                     conn.Dispose()
                 End Try
