@@ -492,12 +492,12 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
             Return -1
         End Function
 
-        ''' <summary>The value of the chosen row; Nothing when none is chosen.</summary>
-        Public Property SelectedValue As Object
+        ''' <summary>The value (an ID) of the chosen row; Nothing when none is chosen.</summary>
+        Public Property SelectedValue As Integer?
             Get
-                Return If(_box.SelectedIndex < 0, Nothing, DirectCast(_box.SelectedItem, Item).Value)
+                Return If(_box.SelectedIndex < 0, Nothing, CType(DirectCast(_box.SelectedItem, Item).Value, Integer?))
             End Get
-            Set(value As Object)
+            Set(value As Integer?)
                 _box.SelectedIndex = IndexOf(value)
             End Set
         End Property
