@@ -33,4 +33,28 @@ Partial Public Class ScreenTests
         Assert.Equal("West Yorkshire", APSV.DataLayer.Address.Get(addressID).GetSingleValue(Of String)(Silos.Address.Fields.COUNTY))
     End Sub
 
+    <Fact>
+    Public Sub ContactEditor_RefusesAContactWithoutAName_ThenAddsItToTheClient()
+        TestDatabase.Open()
+        Dim clientID As Integer? = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Contact Test Ltd", Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).ReturnValue
+        Dim result = RunDialog(GetType(MIRELIA.Main.Screens.Contact.Editor.Configuration), New MIRELIA.Main.Screens.Contact.Editor.SpawnParameters With {.ClientID = clientID},
+            Sub(fields)
+                fields.PositionTextBox.Value = "Buyer"
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub,
+            Sub(fields)
+                fields.FirstNameTextBox.Value = "Ann"
+                fields.IsKeyContactCheckBox.IsChecked = True
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub)
+
+        Assert.Equal(DialogResult.OK, result.Result)
+        Assert.Contains(_messages, Function(message) message.Contains("Please enter the contact's first or last name"))
+        With APSV.DataLayer.Contact.Get(clientID, Nothing, False, Nothing)
+            Assert.Equal(1, .RowCount)
+            Assert.Equal("Ann", .Data.Rows(0).Field(Of String)(Silos.Contact.Fields.CONTACTSHORTNAME))
+            Assert.True(.Data.Rows(0).Field(Of Boolean)(Silos.Contact.Fields.ISACTIVE))
+        End With
+    End Sub
+
 End Class
