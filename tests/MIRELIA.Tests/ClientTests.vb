@@ -57,4 +57,31 @@ Partial Public Class ScreenTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub ContactLogEditor_AddsAnEntry_ThenCompletesIt()
+        TestDatabase.Open()
+        Dim clientID As Integer? = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Contact Log Test Ltd", Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).ReturnValue
+        Dim added = RunDialog(GetType(MIRELIA.Main.Screens.ContactLog_Client.Editor.Configuration), New MIRELIA.Main.Screens.ContactLog_Client.Editor.SpawnParameters With {.ClientID = clientID},
+            Sub(fields)
+                Assert.Equal("Contact Log Test Ltd", fields.ClientNameTextBox.Value)
+                fields.SubjectTextBox.Value = "Quote for a lathe"
+                fields.NotesTextBox.Value = "Call back next week."
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub)
+        Assert.Equal(DialogResult.OK, added.Result)
+        Dim contactLogID As Integer? = added.Fields.ContactLogID
+
+        Dim completed = RunDialog(GetType(MIRELIA.Main.Screens.ContactLog_Client.Editor.Configuration), New MIRELIA.Main.Screens.ContactLog_Client.Editor.SpawnParameters With {.ContactLogID = contactLogID},
+            Sub(fields)
+                Assert.Equal("Quote for a lathe", fields.SubjectTextBox.Value)
+                fields.Main_CompleteContactLogButton.ButtonControl.PerformClick()
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub)
+        Assert.Equal(DialogResult.OK, completed.Result)
+        With APSV.DataLayer.ContactLog.Get(clientID, Nothing, Nothing, Nothing)
+            Assert.Equal("Completed", .GetSingleValue(Of String)(Silos.ContactLog.Fields.CONTACTLOGSTATUSNAME))
+            Assert.Equal("ADM", .GetSingleValue(Of String)(Silos.ContactLog.Fields.ADDEDBYUSERINITIALS))
+        End With
+    End Sub
+
 End Class

@@ -97,7 +97,7 @@ Namespace ContactLog_Client.Editor
                     If .ClientID.HasValue Then
                         ' Looks up the client name again each time the ID changes; with no client
                         ' the name is cleared.
-                        .ClientNameTextBox.Value = APSV.DataLayer.Client.Get(Nothing, .ClientID, Nothing, Nothing).GetSingleValue(Of String)(Client.Fields.CLIENTNAME, True)
+                        .ClientNameTextBox.Value = APSV.DataLayer.Client.Get(Nothing, .ClientID, Nothing, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.Client.Fields.CLIENTNAME, True)
                     Else
                         .ClientNameTextBox.Value = Nothing
                     End If
