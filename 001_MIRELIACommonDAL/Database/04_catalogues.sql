@@ -450,32 +450,6 @@ END$$
 
 DELIMITER ;
 
--- provisional: owned by 05_clients.sql
--- The contacts a title is used by (usp_DeleteTitle).
-CREATE TABLE IF NOT EXISTS Contact (
-  ContactID             INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID              INT          NULL,
-  SupplierID            INT          NULL,
-  TitleID               INT          NULL REFERENCES Title (TitleID),
-  FirstName             VARCHAR(100) NULL,
-  LastName              VARCHAR(100) NULL,
-  Position              VARCHAR(100) NULL,
-  Department            VARCHAR(100) NULL,
-  EmailAddress          VARCHAR(255) NULL,
-  OfficePhone           VARCHAR(50)  NULL,
-  MobilePhone           VARCHAR(50)  NULL,
-  HomePhone             VARCHAR(50)  NULL,
-  FaxNo                 VARCHAR(50)  NULL,
-  Notes                 TEXT         NULL,
-  IsKeyContact          BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsSalesContact        BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsTechnicalContact    BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsInstallationContact BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsInvoiceContact      BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsActive              BOOLEAN      NOT NULL DEFAULT TRUE
-);
--- end provisional
-
 -- provisional: owned by 07_machines.sql and 08_sales.sql
 -- The machines' control system and delivery option and the order lines' delivery option
 -- (usp_DeleteMachineControlSystem, usp_DeleteDeliveryOption, the control system merge).
