@@ -74,8 +74,10 @@ Public Class DataLayerTests
 
     <Fact>
     Public Sub Get_Failures_AreClassifiedByCause()
-        ' The database has no usp_GetClient yet: SQL Server's error 2812.
-        With APSV.DataLayer.Client.Get(ClientID:=1)
+        ' A database without usp_GetClient: SQL Server's error 2812.
+        Dim noProcedures = TestDatabase.Credentials()
+        noProcedures.Database = "information_schema"
+        With New Client.API(noProcedures).Get(ClientID:=1)
             Assert.False(.Success)
             Assert.True(.IsProcedureNotFound)
             Assert.Equal(Enums.ErrorType.SQLException, .ErrorType)
