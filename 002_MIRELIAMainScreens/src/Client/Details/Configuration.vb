@@ -257,7 +257,7 @@ Public Class Configuration
 
                     '++ Refresh the ContactLogTab tab grid data with current search criteria and rows ++
                     If MyBase.IsContentShowing Then
-                        BusinessLogic.RefreshGrids_ContactLogTab()
+                        BusinessLogic.RefreshGrids_ContactLogTab(Nothing, Nothing)
                     End If
 
                     ' Set after the first grid load, so later visits skip the filter rebuild
