@@ -1,0 +1,52 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports MIRELIA.Common.DAL.Silos
+Imports MIRELIA.Common.Helpers
+
+''' <summary>
+''' The suppliers slice: the supplier selector, list and details, the supplier contact log editor
+''' and the Internal Tasks list, driven as a user drives them.
+''' </summary>
+Partial Public Class ScreenTests
+
+    ''' <summary>Presses Enter in a framework control, as typing does.</summary>
+    Private Shared Sub PressEnter(control As Control)
+        Dim inner = control.Controls(0)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(inner, {New KeyEventArgs(Keys.Enter)})
+    End Sub
+
+    ''' <summary>Clicks the button of a grid's button column on the row whose key column holds keyValue.</summary>
+    Private Shared Sub ClickGridButton(grid As Control, buttonName As String, keyName As String, keyValue As Object)
+        Dim view = grid.Controls.OfType(Of DataGridView)().Single()
+        Dim row = view.Rows.Cast(Of DataGridViewRow)().Single(Function(r) Equals(CType(r.DataBoundItem, DataRowView).Row(keyName), keyValue))
+        Dim column = view.Columns.Cast(Of DataGridViewColumn)().Single(Function(c) c.DataPropertyName = buttonName OrElse c.Name = buttonName)
+        GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {New DataGridViewCellEventArgs(column.Index, row.Index)})
+    End Sub
+
+    Private Shared Function NewSupplier(name As String) As Integer
+        Dim result = APSV.DataLayer.Supplier.Save(Nothing, Nothing, Nothing, name, Nothing, Nothing, Nothing)
+        Assert.True(result.Success, result.UserErrorMessage)
+        Return CInt(result.ReturnValue)
+    End Function
+
+    <Fact>
+    Public Sub SupplierSelector_SearchesByText_AndReturnsTheChosenSupplier()
+        TestDatabase.Open()
+        Dim tag = (Date.Now.Ticks Mod 100000000).ToString
+        Dim turnerID = NewSupplier("Turner Tooling " & tag)
+        NewSupplier("Mill Spares " & tag)
+
+        Dim result = RunDialog(GetType(MIRELIA.Main.Screens.Supplier.Selector.Configuration), New MIRELIA.Main.Screens.Supplier.Selector.SpawnParameters With {.SupplierID = Nothing},
+            Sub(fields)
+                fields.SearchTextBox.Value = "Turner Tooling " & tag
+                PressEnter(fields.SearchTextBox)
+                ClickGridButton(fields.Grid, "GRID_SELECTBUTTON", Supplier_Search.Fields.SUPPLIERID, turnerID)
+            End Sub)
+
+        Assert.Equal(DialogResult.OK, result.Result)
+        Dim chosen = DirectCast(result.Fields, MIRELIA.Main.Screens.Supplier.Selector.Fields)
+        Assert.Equal(turnerID, chosen.SupplierID)
+        Assert.Equal("Turner Tooling " & tag, chosen.SupplierName)
+    End Sub
+
+End Class
