@@ -49,4 +49,32 @@ Partial Public Class ScreenTests
         Assert.Equal("Turner Tooling " & tag, chosen.SupplierName)
     End Sub
 
+    <Fact>
+    Public Sub SupplierContactLogEditor_RefusesABlankSubject_ThenSavesTheAction()
+        TestDatabase.Open()
+        Dim tag = (Date.Now.Ticks Mod 100000000).ToString
+        Dim supplierID = NewSupplier("Spindle Works " & tag)
+
+        Dim result = RunDialog(GetType(MIRELIA.Main.Screens.ContactLog_Supplier.Editor.Configuration), New MIRELIA.Main.Screens.ContactLog_Supplier.Editor.SpawnParameters With {.SupplierID = supplierID},
+            Sub(fields)
+                Assert.Equal("Spindle Works " & tag, fields.SupplierNameTextBox.Value)
+                fields.SubjectTextBox.Value = " "
+                fields.NotesTextBox.Value = "Asked for a quote on a spindle rebuild."
+                fields.ActionDateDatePicker.Value = Date.Today
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub,
+            Sub(fields)
+                fields.SubjectTextBox.Value = "Spindle quote " & tag
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub)
+
+        Assert.Equal(DialogResult.OK, result.Result)
+        Assert.Contains(_messages, Function(message) message.Contains("Please enter a Subject"))
+        With APSV.DataLayer.ContactLog.Get(SupplierID:=supplierID)
+            Assert.Equal(1, .RowCount)
+            Assert.Equal("Spindle quote " & tag, .Data.Rows(0).Field(Of String)(ContactLog.Fields.SUBJECT))
+            Assert.Equal(Date.Today, .Data.Rows(0).Field(Of Date)(ContactLog.Fields.ACTIONDATE))
+        End With
+    End Sub
+
 End Class

@@ -112,7 +112,7 @@ Public Class BusinessLogic
                     .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
                 If .SupplierID IsNot Nothing Then
-                    .SupplierNameTextBox.Value = APSV.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(Supplier.Fields.SUPPLIERNAME)
+                    .SupplierNameTextBox.Value = APSV.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(MIRELIA.Common.DAL.Silos.Supplier.Fields.SUPPLIERNAME)
                 Else
                     .SupplierNameTextBox.Value = Nothing
                 End If

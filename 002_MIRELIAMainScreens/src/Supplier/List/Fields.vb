@@ -237,7 +237,7 @@ Namespace Supplier.List
                     "Supplier",
                     Nothing,
                     Telerik.WinControls.UI.PinnedColumnPosition.None,
-                    CloudStreet.WinForms.Security.PermissionType.Hidden,
+                    CloudStreet.WinForms.Security.PermissionType.ReadOnly,
                     False,
                     False,
                     False,
