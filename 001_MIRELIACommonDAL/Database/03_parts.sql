@@ -1,5 +1,6 @@
--- MIRELIA database, parts area: order types, machine ranges and models and parts, with
--- the procedures of the parts screens and their filters and selectors.
+-- MIRELIA database, parts area: order types and parts, with the procedures of the parts screens
+-- and their filters and selectors (machine ranges and models are in 04_catalogues.sql, clients in
+-- 05_clients.sql).
 
 -- Tables --------------------------------------------------------------------------------------
 
@@ -8,19 +9,6 @@ CREATE TABLE OrderType (
   OrderTypeID   INT         NOT NULL PRIMARY KEY,
   OrderTypeName VARCHAR(50) NOT NULL,
   IsNonMachine  BOOLEAN     NOT NULL
-);
-
-CREATE TABLE MachineRange (
-  MachineRangeID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineRangeName VARCHAR(100) NOT NULL,
-  IsActive         BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
-CREATE TABLE MachineModel (
-  MachineModelID     INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelNumber VARCHAR(100) NOT NULL,
-  MachineRangeID     INT          NULL REFERENCES MachineRange (MachineRangeID),
-  IsActive           BOOLEAN      NOT NULL DEFAULT TRUE
 );
 
 CREATE TABLE Part (
@@ -35,11 +23,12 @@ CREATE TABLE Part (
 
 -- The part list's client and machine range filters and the part selector's machine model filter
 -- find parts through the sales order lines they were sold on. These are the keys of those
--- tables; the machines and sales areas add their other columns and their procedures. (Client is
--- the clients area's table, loaded after this file.)
+-- tables; the machines and sales areas add their other columns and their procedures. The machine
+-- models (04_catalogues.sql) and clients (05_clients.sql) load after this file, so their IDs are
+-- plain columns here.
 CREATE TABLE Machine (
   MachineID      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelID INT NULL REFERENCES MachineModel (MachineModelID)
+  MachineModelID INT NULL
 );
 
 CREATE TABLE SalesOrder (
@@ -71,15 +60,6 @@ BEGIN
   WHERE (NOT IFNULL(IsNonMachine, FALSE) OR o.IsNonMachine)
     AND (OrderTypeID IS NULL OR o.OrderTypeID = OrderTypeID)
   ORDER BY o.OrderTypeID;
-END$$
-
-CREATE PROCEDURE usp_GetMachineRange(IN IsActive BOOLEAN, IN MachineRangeID INT)
-BEGIN
-  SELECT r.MachineRangeID AS MACHINERANGEID, r.MachineRangeName AS MACHINERANGENAME, r.IsActive AS ISACTIVE
-  FROM MachineRange r
-  WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive OR r.MachineRangeID = MachineRangeID)
-    AND (MachineRangeID IS NULL OR r.MachineRangeID = MachineRangeID)
-  ORDER BY r.MachineRangeName;
 END$$
 
 CREATE PROCEDURE usp_GetPart(IN PartID INT)

@@ -24,70 +24,7 @@ CREATE TABLE ActionFilter (
   ActionFilterName VARCHAR(50) NOT NULL
 );
 
--- provisional: owned by 04_catalogues.sql
-CREATE TABLE IF NOT EXISTS Region (
-  RegionID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  RegionName VARCHAR(100) NOT NULL,
-  IsActive   BOOLEAN      NOT NULL DEFAULT TRUE
-);
-CREATE TABLE IF NOT EXISTS ActionPriority (
-  ActionPriorityID   INT         NOT NULL PRIMARY KEY,
-  ActionPriorityName VARCHAR(50) NOT NULL
-);
-INSERT IGNORE INTO ActionPriority (ActionPriorityID, ActionPriorityName) VALUES
-(1, 'Very High'), (2, 'High'), (3, 'Medium'), (4, 'Low'), (5, 'Very Low');
--- end provisional
 
--- provisional: owned by 05_clients.sql
-CREATE TABLE IF NOT EXISTS Address (
-  AddressID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  Address1  VARCHAR(100) NULL,
-  Address2  VARCHAR(100) NULL,
-  Address3  VARCHAR(100) NULL,
-  Town      VARCHAR(100) NULL,
-  County    VARCHAR(100) NULL,
-  Postcode  VARCHAR(20)  NULL,
-  Country   VARCHAR(100) NULL,
-  RegionID  INT          NULL
-);
-CREATE TABLE IF NOT EXISTS Contact (
-  ContactID             INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID              INT          NULL,
-  SupplierID            INT          NULL,
-  TitleID               INT          NULL,
-  FirstName             VARCHAR(50)  NULL,
-  LastName              VARCHAR(50)  NULL,
-  Position              VARCHAR(100) NULL,
-  Department            VARCHAR(100) NULL,
-  OfficePhone           VARCHAR(50)  NULL,
-  MobilePhone           VARCHAR(50)  NULL,
-  HomePhone             VARCHAR(50)  NULL,
-  FaxNo                 VARCHAR(50)  NULL,
-  EmailAddress          VARCHAR(255) NULL,
-  Notes                 TEXT         NULL,
-  IsActive              BOOLEAN      NOT NULL DEFAULT TRUE,
-  IsInstallationContact BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsInvoiceContact      BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsKeyContact          BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsSalesContact        BOOLEAN      NOT NULL DEFAULT FALSE,
-  IsTechnicalContact    BOOLEAN      NOT NULL DEFAULT FALSE
-);
-CREATE TABLE IF NOT EXISTS ContactLog (
-  ContactLogID      INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID          INT          NULL,
-  SupplierID        INT          NULL,
-  ContactID         INT          NULL,
-  Subject           VARCHAR(255) NOT NULL,
-  Notes             TEXT         NULL,
-  ActionDate        DATE         NULL,
-  ActionByUID       INT          NULL,
-  ActionPriorityID  INT          NULL,
-  CompletedDateTime DATETIME     NULL,
-  CompletedByUID    INT          NULL,
-  AddedDateTime     DATETIME     NOT NULL DEFAULT CURRENT_TIMESTAMP,
-  AddedByUID        INT          NULL
-);
--- end provisional
 
 -- Seed rows -----------------------------------------------------------------------------------
 
@@ -112,9 +49,9 @@ BEGIN
          (SELECT COUNT(*) FROM ContactLog l WHERE l.SupplierID = s.SupplierID) AS CONTACTLOGCOUNT
   FROM Supplier s
   LEFT JOIN Address ma ON ma.AddressID = s.MainAddressID
-  LEFT JOIN Region mr ON mr.RegionID = ma.RegionID
+  LEFT JOIN Region mr ON mr.RegionID = fn_PostcodeRegionID(ma.Postcode)
   LEFT JOIN Address ia ON ia.AddressID = s.InvoiceAddressID
-  LEFT JOIN Region ir ON ir.RegionID = ia.RegionID
+  LEFT JOIN Region ir ON ir.RegionID = fn_PostcodeRegionID(ia.Postcode)
   WHERE s.SupplierID = SupplierID;
 END$$
 
@@ -150,12 +87,12 @@ END$$
 -- Filters: text in the name; region of the main address; IsPelvavel True = the maker only.
 CREATE PROCEDURE usp_GetSupplier_List(IN DBSearchText VARCHAR(100), IN MainRegionID INT, IN IsPelvavel BOOLEAN)
 BEGIN
-  SELECT s.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME, a.RegionID AS MAINREGIONID,
+  SELECT s.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME, fn_PostcodeRegionID(a.Postcode) AS MAINREGIONID,
          s.IsPelvavel AS ISMAZAK
   FROM Supplier s
   LEFT JOIN Address a ON a.AddressID = s.MainAddressID
   WHERE (NULLIF(DBSearchText, '') IS NULL OR s.SupplierName LIKE CONCAT('%', DBSearchText, '%'))
-    AND (MainRegionID IS NULL OR a.RegionID = MainRegionID)
+    AND (MainRegionID IS NULL OR fn_PostcodeRegionID(a.Postcode) = MainRegionID)
     AND (NOT IFNULL(IsPelvavel, FALSE) OR s.IsPelvavel)
   ORDER BY s.SupplierName;
 END$$
@@ -183,8 +120,8 @@ BEGIN
   IF SupplierID IS NULL THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please choose a Supplier.';
   END IF;
-  IF NULLIF(TRIM(Subject), '') IS NULL THEN
-    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a Subject.';
+  IF NULLIF(TRIM(Subject), '') IS NULL OR NULLIF(TRIM(Notes), '') IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a Subject and Notes.';
   END IF;
   IF ContactLogID IS NULL THEN
     INSERT INTO ContactLog (SupplierID, ContactID, Subject, Notes, ActionDate, ActionByUID, ActionPriorityID,
@@ -210,15 +147,15 @@ END$$
 
 -- Open actions (an action date, not completed) of clients and suppliers, due within the filter's
 -- reach (Enums.ActionFilter: 1 today or overdue, 2 within 7 days, 3 within 30 days, 4 all).
--- Traffic light (Enums.TrafficLight): red overdue, amber due today, green later.
+-- Traffic light (Enums.TrafficLight) as the contact log's: overdue Red, due today Amber, otherwise White.
 CREATE PROCEDURE usp_GetContactLog_ActionList(IN ActionFilterID INT)
 BEGIN
   SELECT l.ContactLogID AS CONTACTLOGID, l.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME,
          l.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME,
          IFNULL(c.ClientName, s.SupplierName) AS COMPANYNAME,
-         CONCAT_WS(' ', ct.FirstName, ct.LastName) AS CONTACTNAME, l.Subject AS SUBJECT,
+         NULLIF(CONCAT_WS(' ', NULLIF(ct.FirstName, ''), NULLIF(ct.LastName, '')), '') AS CONTACTNAME, l.Subject AS SUBJECT,
          l.ActionDate AS ACTIONDATE, ab.UserInitials AS ACTIONBYUSERINITIALS, p.ActionPriorityName AS ACTIONPRIORITYNAME,
-         CASE WHEN l.ActionDate < CURDATE() THEN 3 WHEN l.ActionDate = CURDATE() THEN 2 ELSE 1 END AS TRAFFICLIGHTID
+         CASE WHEN l.ActionDate < CURDATE() THEN 3 WHEN l.ActionDate = CURDATE() THEN 2 ELSE 6 END AS TRAFFICLIGHTID
   FROM ContactLog l
   LEFT JOIN Client c ON c.ClientID = l.ClientID
   LEFT JOIN Supplier s ON s.SupplierID = l.SupplierID
@@ -231,111 +168,6 @@ BEGIN
   ORDER BY l.ActionDate, l.ActionPriorityID, l.ContactLogID;
 END$$
 
--- provisional: owned by 04_catalogues.sql
-CREATE PROCEDURE IF NOT EXISTS usp_GetRegion(IN IsActive BOOLEAN)
-BEGIN
-  SELECT r.RegionID AS REGIONID, r.RegionName AS REGIONNAME, r.IsActive AS ISACTIVE
-  FROM Region r WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive) ORDER BY r.RegionName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetActionPriority()
-BEGIN
-  SELECT p.ActionPriorityID AS ACTIONPRIORITYID, p.ActionPriorityName AS ACTIONPRIORITYNAME
-  FROM ActionPriority p ORDER BY p.ActionPriorityID;
-END$$
--- end provisional
 
--- provisional: owned by 05_clients.sql
-CREATE PROCEDURE IF NOT EXISTS usp_GetAddress(IN AddressID INT)
-BEGIN
-  SELECT a.AddressID AS ADDRESSID, a.Address1 AS ADDRESS1, a.Address2 AS ADDRESS2, a.Address3 AS ADDRESS3,
-         a.Town AS TOWN, a.County AS COUNTY, a.Postcode AS POSTCODE, a.Country AS COUNTRY, NULL AS POSTCODEURL
-  FROM Address a WHERE a.AddressID = AddressID;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_SaveAddress(IN Address1 VARCHAR(100), IN Address2 VARCHAR(100), IN Address3 VARCHAR(100),
-  INOUT AddressID INT, IN Country VARCHAR(100), IN County VARCHAR(100), IN Postcode VARCHAR(20), IN Town VARCHAR(100))
-BEGIN
-  IF AddressID IS NULL THEN
-    INSERT INTO Address (Address1, Address2, Address3, Town, County, Postcode, Country)
-    VALUES (Address1, Address2, Address3, Town, County, Postcode, Country);
-    SET AddressID = LAST_INSERT_ID();
-  ELSE
-    UPDATE Address a SET a.Address1 = Address1, a.Address2 = Address2, a.Address3 = Address3, a.Town = Town,
-      a.County = County, a.Postcode = Postcode, a.Country = Country WHERE a.AddressID = AddressID;
-  END IF;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetContact(IN ClientID INT, IN ContactID INT, IN IsActive BOOLEAN, IN SupplierID INT)
-BEGIN
-  SELECT c.ContactID AS CONTACTID, c.ClientID AS CLIENTID, c.SupplierID AS SUPPLIERID, c.TitleID AS TITLEID,
-         c.FirstName AS FIRSTNAME, c.LastName AS LASTNAME, CONCAT_WS(' ', c.FirstName, c.LastName) AS CONTACTSHORTNAME,
-         c.Position AS POSITION, c.Department AS DEPARTMENT, c.OfficePhone AS OFFICEPHONE, c.MobilePhone AS MOBILEPHONE,
-         c.HomePhone AS HOMEPHONE, c.FaxNo AS FAXNO, c.EmailAddress AS EMAILADDRESS, c.Notes AS NOTES,
-         c.IsActive AS ISACTIVE, c.IsInstallationContact AS ISINSTALLATIONCONTACT, c.IsInvoiceContact AS ISINVOICECONTACT,
-         c.IsKeyContact AS ISKEYCONTACT, c.IsSalesContact AS ISSALESCONTACT, c.IsTechnicalContact AS ISTECHNICALCONTACT
-  FROM Contact c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID) AND (SupplierID IS NULL OR c.SupplierID = SupplierID)
-    AND (ContactID IS NULL OR c.ContactID = ContactID) AND (NOT IFNULL(IsActive, FALSE) OR c.IsActive)
-  ORDER BY c.LastName, c.FirstName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_SaveContact(IN ClientID INT, INOUT ContactID INT, IN Department VARCHAR(100),
-  IN EmailAddress VARCHAR(255), IN FaxNo VARCHAR(50), IN FirstName VARCHAR(50), IN HomePhone VARCHAR(50), IN IsActive BOOLEAN,
-  IN IsInstallationContact BOOLEAN, IN IsInvoiceContact BOOLEAN, IN IsKeyContact BOOLEAN, IN IsSalesContact BOOLEAN,
-  IN IsTechnicalContact BOOLEAN, IN LastName VARCHAR(50), IN MobilePhone VARCHAR(50), IN Notes TEXT, IN OfficePhone VARCHAR(50),
-  IN Position VARCHAR(100), IN SupplierID INT, IN TitleID INT)
-BEGIN
-  IF NULLIF(TRIM(LastName), '') IS NULL THEN
-    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a Last Name.';
-  END IF;
-  IF ContactID IS NULL THEN
-    INSERT INTO Contact (ClientID, SupplierID, TitleID, FirstName, LastName, Position, Department, OfficePhone, MobilePhone,
-      HomePhone, FaxNo, EmailAddress, Notes, IsActive, IsInstallationContact, IsInvoiceContact, IsKeyContact, IsSalesContact,
-      IsTechnicalContact)
-    VALUES (ClientID, SupplierID, TitleID, FirstName, LastName, Position, Department, OfficePhone, MobilePhone, HomePhone,
-      FaxNo, EmailAddress, Notes, IFNULL(IsActive, TRUE), IFNULL(IsInstallationContact, FALSE), IFNULL(IsInvoiceContact, FALSE),
-      IFNULL(IsKeyContact, FALSE), IFNULL(IsSalesContact, FALSE), IFNULL(IsTechnicalContact, FALSE));
-    SET ContactID = LAST_INSERT_ID();
-  ELSE
-    UPDATE Contact c SET c.TitleID = TitleID, c.FirstName = FirstName, c.LastName = LastName, c.Position = Position,
-      c.Department = Department, c.OfficePhone = OfficePhone, c.MobilePhone = MobilePhone, c.HomePhone = HomePhone,
-      c.FaxNo = FaxNo, c.EmailAddress = EmailAddress, c.Notes = Notes, c.IsActive = IFNULL(IsActive, TRUE),
-      c.IsInstallationContact = IFNULL(IsInstallationContact, FALSE), c.IsInvoiceContact = IFNULL(IsInvoiceContact, FALSE),
-      c.IsKeyContact = IFNULL(IsKeyContact, FALSE), c.IsSalesContact = IFNULL(IsSalesContact, FALSE),
-      c.IsTechnicalContact = IFNULL(IsTechnicalContact, FALSE)
-    WHERE c.ContactID = ContactID;
-  END IF;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetContact_SimpleList(IN ClientID INT, IN IsActive BOOLEAN, IN SupplierID INT)
-BEGIN
-  SELECT c.ContactID AS CONTACTID, CONCAT_WS(' ', c.FirstName, c.LastName) AS CONTACTSHORTNAME
-  FROM Contact c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID) AND (SupplierID IS NULL OR c.SupplierID = SupplierID)
-    AND (NOT IFNULL(IsActive, FALSE) OR c.IsActive)
-  ORDER BY c.LastName, c.FirstName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetContactLog(IN ClientID INT, IN ContactID INT, IN ContactLogID INT, IN SupplierID INT)
-BEGIN
-  SELECT l.ContactLogID AS CONTACTLOGID, l.ClientID AS CLIENTID, l.SupplierID AS SUPPLIERID, l.ContactID AS CONTACTID,
-         CONCAT_WS(' ', ct.FirstName, ct.LastName) AS CONTACTNAME, l.Subject AS SUBJECT, l.Notes AS NOTES,
-         l.ActionDate AS ACTIONDATE, l.ActionByUID AS ACTIONBYUID, ab.UserInitials AS ACTIONBYUSERINITIALS,
-         l.ActionPriorityID AS ACTIONPRIORITYID, p.ActionPriorityName AS ACTIONPRIORITYNAME,
-         l.CompletedDateTime AS COMPLETEDDATETIME, l.CompletedByUID AS COMPLETEDBYUID,
-         l.AddedDateTime AS ADDEDDATETIME, ad.UserInitials AS ADDEDBYUSERINITIALS,
-         CASE WHEN l.CompletedDateTime IS NOT NULL THEN 'Completed' WHEN l.ActionDate IS NOT NULL THEN 'Open' ELSE 'Note' END
-           AS CONTACTLOGSTATUSNAME,
-         CASE WHEN l.CompletedDateTime IS NOT NULL OR l.ActionDate IS NULL THEN 12 WHEN l.ActionDate < CURDATE() THEN 3
-              WHEN l.ActionDate = CURDATE() THEN 2 ELSE 1 END AS TRAFFICLIGHTID
-  FROM ContactLog l
-  LEFT JOIN Contact ct ON ct.ContactID = l.ContactID
-  LEFT JOIN DBUser ab ON ab.DBUserID = l.ActionByUID
-  LEFT JOIN DBUser ad ON ad.DBUserID = l.AddedByUID
-  LEFT JOIN ActionPriority p ON p.ActionPriorityID = l.ActionPriorityID
-  WHERE (ClientID IS NULL OR l.ClientID = ClientID) AND (SupplierID IS NULL OR l.SupplierID = SupplierID)
-    AND (ContactID IS NULL OR l.ContactID = ContactID) AND (ContactLogID IS NULL OR l.ContactLogID = ContactLogID)
-  ORDER BY l.AddedDateTime DESC, l.ContactLogID DESC;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_DeleteContactLog(IN ContactLogID INT)
-BEGIN
-  DELETE FROM ContactLog WHERE ContactLog.ContactLogID = ContactLogID;
-END$$
--- end provisional
 
 DELIMITER ;
