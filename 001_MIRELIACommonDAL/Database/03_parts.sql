@@ -1,6 +1,5 @@
--- MIRELIA database, parts area: order types and parts, with the procedures of the parts screens
--- and their filters and selectors (machine ranges and models are in 04_catalogues.sql, clients in
--- 05_clients.sql).
+-- MIRELIA database, parts area: order types and parts, with the procedures of the parts
+-- screens and their filters and selectors (machine ranges and models are in 04_catalogues.sql).
 
 -- Tables --------------------------------------------------------------------------------------
 
@@ -24,8 +23,8 @@ CREATE TABLE Part (
 -- The part list's client and machine range filters and the part selector's machine model filter
 -- find parts through the sales order lines they were sold on. These are the keys of those
 -- tables; the machines and sales areas add their other columns and their procedures. The machine
--- models (04_catalogues.sql) and clients (05_clients.sql) load after this file, so their IDs are
--- plain columns here.
+-- models load after this file (04_catalogues.sql), so MachineModelID is a plain column here, and so
+-- do the clients (05_clients.sql), so ClientID is.
 CREATE TABLE Machine (
   MachineID      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   MachineModelID INT NULL

@@ -43,7 +43,7 @@ CREATE TABLE Contact (
   ContactID             INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
   ClientID              INT          NULL REFERENCES Client (ClientID),
   SupplierID            INT          NULL,
-  TitleID               INT          NULL,
+  TitleID               INT          NULL REFERENCES Title (TitleID),
   FirstName             VARCHAR(50)  NULL,
   LastName              VARCHAR(50)  NULL,
   Position              VARCHAR(100) NULL,
@@ -71,7 +71,7 @@ CREATE TABLE ContactLog (
   Notes             TEXT         NOT NULL,
   ActionDate        DATE         NULL,
   ActionByUID       INT          NULL REFERENCES DBUser (DBUserID),
-  ActionPriorityID  INT          NULL,
+  ActionPriorityID  INT          NULL REFERENCES ActionPriority (ActionPriorityID),
   CompletedDateTime DATETIME     NULL,
   CompletedByUID    INT          NULL REFERENCES DBUser (DBUserID),
   AddedDateTime     DATETIME     NOT NULL DEFAULT CURRENT_TIMESTAMP,
@@ -357,49 +357,9 @@ END$$
 
 DELIMITER ;
 
--- provisional: owned by 04_catalogues.sql ---------------------------------------------------
--- The lookups the client screens fill their combos from, until the catalogues area lands.
-CREATE TABLE IF NOT EXISTS Region (
-  RegionID   INT         NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  RegionName VARCHAR(50) NOT NULL,
-  IsActive   BOOLEAN     NOT NULL DEFAULT TRUE
-);
-CREATE TABLE IF NOT EXISTS Title (
-  TitleID   INT         NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  TitleName VARCHAR(20) NOT NULL,
-  IsActive  BOOLEAN     NOT NULL DEFAULT TRUE
-);
-CREATE TABLE IF NOT EXISTS ActionPriority (
-  ActionPriorityID   INT         NOT NULL PRIMARY KEY,
-  ActionPriorityName VARCHAR(50) NOT NULL
-);
-INSERT IGNORE INTO Region (RegionID, RegionName) VALUES
-(1, 'Scotland'), (2, 'North'), (3, 'Midlands'), (4, 'Wales'), (5, 'South East'), (6, 'South West'), (7, 'Northern Ireland');
-INSERT IGNORE INTO Title (TitleID, TitleName) VALUES (1, 'Mr'), (2, 'Mrs'), (3, 'Ms'), (4, 'Miss'), (5, 'Dr');
-INSERT IGNORE INTO ActionPriority (ActionPriorityID, ActionPriorityName) VALUES
-(1, 'Very High'), (2, 'High'), (3, 'Medium'), (4, 'Low'), (5, 'Very Low');
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetRegion(IN IsActive BOOLEAN)
-BEGIN
-  SELECT r.RegionID AS REGIONID, r.RegionName AS REGIONNAME, r.IsActive AS ISACTIVE
-  FROM Region r WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive) ORDER BY r.RegionName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetTitle(IN IsActive BOOLEAN)
-BEGIN
-  SELECT t.TitleID AS TITLEID, t.TitleName AS TITLENAME, t.IsActive AS ISACTIVE
-  FROM Title t WHERE (NOT IFNULL(IsActive, FALSE) OR t.IsActive) ORDER BY t.TitleName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetActionPriority()
-BEGIN
-  SELECT p.ActionPriorityID AS ACTIONPRIORITYID, p.ActionPriorityName AS ACTIONPRIORITYNAME
-  FROM ActionPriority p ORDER BY p.ActionPriorityID;
-END$$
-DELIMITER ;
--- end provisional -----------------------------------------------------------------------------
-
 -- Seed rows -----------------------------------------------------------------------------------
 
--- The postcode areas of the regions (by region name, as the catalogues area seeds them).
+-- The postcode areas of the regions (by region name, as 04_catalogues.sql seeds them).
 INSERT INTO RegionPostcodeArea (PostcodeArea, RegionID)
 SELECT a.PostcodeArea, r.RegionID
 FROM (SELECT 'AB' AS PostcodeArea, 'Scotland' AS RegionName UNION ALL SELECT 'DD', 'Scotland' UNION ALL SELECT 'DG', 'Scotland'
