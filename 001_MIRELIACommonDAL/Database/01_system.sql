@@ -192,7 +192,7 @@ INSERT INTO DBProcData (ProcID, ProcName, QueryTimeout, CacheExpiryMins, MaxRows
 (3555, 'usp_Admin_ProcessRefreshIndexes',                         30, NULL, NULL),
 (4062, 'usp_System_SaveCurrentVersion',                           30, NULL, NULL),
 (4127, 'usp_System_SaveErrorLog',                                 30, NULL, NULL),
-(4128, 'usp_System_GetErrorLog',                                  30, 900, NULL),
+(4128, 'usp_System_GetErrorLog',                                  30, 900, 1000),
 (10080, 'usp_System_GetErrorType',                                 30, 900, NULL),
 (10371, 'usp_System_GetDBScheduleJobTable',                        30, 900, NULL),
 (10372, 'usp_System_GetDBSchedule',                                30, 900, NULL),
