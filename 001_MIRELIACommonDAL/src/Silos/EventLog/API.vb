@@ -8,7 +8,8 @@ Imports MIRELIA.Common.Helpers
 Namespace Silos.EventLog
 
     ''' <summary>
-    ''' Data access for the job event log: a save through usp_System_SaveEventLog.
+    ''' Data access for the job event log: a cached read through usp_System_GetEventLog and a save
+    ''' through usp_System_SaveEventLog.
     ''' </summary>
     Public Class API
 
@@ -26,6 +27,111 @@ Namespace Silos.EventLog
                 Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
             End Get
         End Property
+
+        ''' <summary>
+        ''' Returns a cached item for the same parameters when there is one, otherwise queries the
+        ''' database. A failed query returns an item with Success False, and that item is never
+        ''' cached.
+        ''' </summary>
+        Public Function [Get](Optional EventLogID As Integer? = Nothing) As CacheItem
+
+            Dim cacheitem = New CacheItem(EventLogID)
+            cacheitem.ProcName = "usp_System_GetEventLog"
+            cacheitem.RootName = "EventLog"
+            cacheitem.RootDisplayName = "EventLog"
+
+            Dim errorMessages As String = Nothing
+            APSV.LastActivityDateTime = Date.Now
+
+            Try
+
+                ' Get rid of the stale records from the blocking collection
+                For Each item In (From n In CacheItemList
+                                  Where n.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(item)
+                Next
+
+                For Each item In CacheItemList.OrderByDescending(Function(n) n.ExpiryDateTime)
+                    ' Cache item matches if all parameters match
+                    If GeneralHelpers.ExactMatch(item.EventLogID, EventLogID) Then
+                        cacheitem = item
+                        Exit For
+                    End If
+                Next
+
+                ' Do we need to create this cache item?
+                If cacheitem.MasterData Is Nothing Then
+
+                    cacheitem.CacheItemID = Date.Now.Ticks
+                    cacheitem.QueryTimeout = APSV.DataLayer.GetQueryTimeout(3552)
+                    cacheitem.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(3552)
+                    cacheitem.MaxRows = APSV.DataLayer.GetMaxRows(3552)
+
+                    Dim conn = New Connection
+                    Dim objCmd As SqlCommand
+                    Dim da = New SqlDataAdapter
+                    Dim dt = New DataTable
+                    Dim start As Long = Date.Now.Ticks
+                    cacheitem.Parameters = cacheitem.SQLParameters
+
+                    Try
+
+                        APSV.ShowDALHourGlass?.Invoke()
+                        If conn.OpenConn(_appDbCredentials.Server,
+                                         _appDbCredentials.Database,
+                                         _appDbCredentials.UserName,
+                                         _appDbCredentials.Password) = False Then
+                            Throw New Exception(conn.ConnectionError)
+                        End If
+
+                        objCmd = New SqlCommand With {
+                            .Connection = conn.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = cacheitem.QueryTimeout,
+                            .CommandText = cacheitem.ProcName
+                        }
+                        objCmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
+                        da.SelectCommand = objCmd
+
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+
+                        ' Was the query truncated?
+                        If dt.Rows.Count > cacheitem.MaxRows Then
+                            cacheitem.IsMaxRows = True
+                            dt = (From n In dt
+                                  Take cacheitem.MaxRows).CopyToDataTable
+                        End If
+
+                        ' Add the cache item successfully
+                        cacheitem.MasterData = dt
+                        CacheItemList.Add(cacheitem)
+                        cacheitem.Finalise(errorMessages, start)
+
+                    Catch ex As SqlException
+                        cacheitem.Finalise(errorMessages, start, , , ex)
+                    Catch ex As Exception
+                        cacheitem.Finalise(errorMessages, start, , ex)
+                    Finally
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+
+                    If cacheitem.Success = False Then Return cacheitem
+
+                End If
+
+                If cacheitem.IsMaxRows Then APSV.HandleDALIsMaxRows?.Invoke(cacheitem)
+
+                Return cacheitem
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
 
         ''' <summary>
         ''' Saves one event log record. A Nothing EventLogID adds a new record; the procedure hands

@@ -9,7 +9,7 @@ Namespace Silos.RemoteServer
 
     ''' <summary>
     ''' Data access for the remote servers (email, blob storage) and their sign-in settings: a
-    ''' cached read through usp_System_GetRemoteServer.
+    ''' cached read through usp_System_GetRemoteServer and a save through usp_System_SaveRemoteServer.
     ''' </summary>
     Public Class API
 
@@ -133,12 +133,95 @@ Namespace Silos.RemoteServer
 
         End Function
 
+        ''' <summary>
+        ''' Saves one remote server. A Nothing RemoteServerID adds a new one; the procedure hands the
+        ''' saved ID back in ReturnValue.
+        ''' </summary>
+        Public Function Save(AdminName As String, DisplayName As String, EmailSignature As String, IsSecure As Boolean, LoginPassword As String, Port As Integer?, RemoteServerID As Integer?, RemoteServerTypeID As Integer?, RootFolder As String, ServerName As String, UNCFolder As String, UserName As String) As ProcResult
+
+            Dim params As New List(Of SqlParameter)
+            Dim errorMessages As String = Nothing
+            APSV.LastActivityDateTime = Date.Now
+
+            Try
+                params.Add(ParameterHelper.CreateParameter("AdminName", SqlDbType.VarChar, ParameterDirection.Input, AdminName))
+                params.Add(ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
+                params.Add(ParameterHelper.CreateParameter("EmailSignature", SqlDbType.VarChar, ParameterDirection.Input, EmailSignature))
+                params.Add(ParameterHelper.CreateParameter("IsSecure", SqlDbType.Bit, ParameterDirection.Input, IsSecure))
+                params.Add(ParameterHelper.CreateParameter("LoginPassword", SqlDbType.VarChar, ParameterDirection.Input, LoginPassword))
+                params.Add(ParameterHelper.CreateParameter("Port", SqlDbType.Int, ParameterDirection.Input, Port))
+                params.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.InputOutput, RemoteServerID))
+                params.Add(ParameterHelper.CreateParameter("RemoteServerTypeID", SqlDbType.Int, ParameterDirection.Input, RemoteServerTypeID))
+                params.Add(ParameterHelper.CreateParameter("RootFolder", SqlDbType.VarChar, ParameterDirection.Input, RootFolder))
+                params.Add(ParameterHelper.CreateParameter("ServerName", SqlDbType.VarChar, ParameterDirection.Input, ServerName))
+                params.Add(ParameterHelper.CreateParameter("UNCFolder", SqlDbType.VarChar, ParameterDirection.Input, UNCFolder))
+                params.Add(ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+                Dim procResult As New ProcResult With {
+                    .ProcName = "usp_System_SaveRemoteServer",
+                    .RootName = "RemoteServer",
+                    .Parameters = params,
+                    .ProcType = Enums.ProcType.SAVE,
+                    .IsHideParameterText = True
+                }
+
+                APSV.ShowDALHourGlass?.Invoke()
+                Dim conn As New Connection
+                Dim objCmd As SqlCommand = Nothing
+                Dim start As Long = Date.Now.Ticks
+
+                Try
+
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                        Throw New Exception(conn.ConnectionError)
+                    End If
+
+                    objCmd = New SqlCommand With {
+                        .Connection = conn.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = APSV.DataLayer.GetQueryTimeout(10888),
+                        .CommandText = procResult.ProcName
+                    }
+                    objCmd.Parameters.AddRange(params.ToArray)
+
+                    objCmd.ExecuteNonQuery()
+
+                    ' The procedure hands the saved ID back through the same parameter
+                    If objCmd.Parameters("@RemoteServerID").Value Is DBNull.Value Then
+                        Throw New Exception("No value was returned for RemoteServerID")
+                    Else
+                        procResult.ReturnValue = DirectCast(objCmd.Parameters("@RemoteServerID").Value, Integer?)
+                    End If
+
+                    procResult.Finalise(errorMessages, start)
+
+                Catch ex As SqlException
+                    procResult.Finalise(errorMessages, start, , , ex)
+                Catch ex As Exception
+                    procResult.Finalise(errorMessages, start, , ex)
+                Finally
+                    CacheExpiry.ExpireSaveRelatedCache()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                End Try
+
+                Return procResult
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
     End Class
 
     ''' <summary>
-    ''' Declares no members: reading RemoteServer changes nothing that other caches hold.
+    ''' Clears the remote server cache once a server changes.
     ''' </summary>
     Public Class CacheExpiry
+
+        Public Shared Sub ExpireSaveRelatedCache()
+            APSV.DataLayer.RemoteServer.CacheItemList.Clear()
+        End Sub
 
     End Class
 
