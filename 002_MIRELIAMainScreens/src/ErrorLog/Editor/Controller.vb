@@ -1,0 +1,16 @@
+Namespace ErrorLog.Editor
+
+    ''' <summary>
+    ''' Wires the Close button of the error log entry.
+    ''' </summary>
+    Public Class Controller
+
+        Public Sub New(config As Configuration)
+            With config
+                AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+            End With
+        End Sub
+
+    End Class
+
+End Namespace
