@@ -492,12 +492,13 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
             Return -1
         End Function
 
-        ''' <summary>The value of the chosen row; Nothing when none is chosen.</summary>
-        Public Property SelectedValue As Object
+        ''' <summary>The ID of the chosen row (callers read it as Integer?, e.g. SelectedValue.HasValue); Nothing when none is chosen.</summary>
+        Public Property SelectedValue As Integer?
             Get
-                Return If(_box.SelectedIndex < 0, Nothing, DirectCast(_box.SelectedItem, Item).Value)
+                Dim value As Object = If(_box.SelectedIndex < 0, Nothing, DirectCast(_box.SelectedItem, Item).Value)
+                Return If(value Is Nothing, Nothing, CType(Convert.ToInt32(value, CultureInfo.InvariantCulture), Integer?))
             End Get
-            Set(value As Object)
+            Set(value As Integer?)
                 _box.SelectedIndex = IndexOf(value)
             End Set
         End Property

@@ -86,7 +86,7 @@ Public Class Fields
         ServerTypeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         ServerTypeIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
-            .Caption = "Server Type *:"}
+            .Caption = "Server Type: *"}
         ServerTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "System"
 
         AdminNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {
@@ -98,7 +98,7 @@ Public Class Fields
         AdminNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         AdminNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
-            .Caption = "Admin Name *:"}
+            .Caption = "Admin Name: *"}
         AdminNameTextBox_Label.ControlPermissions.SecurityGroup = "System"
 
         ServerNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {
@@ -110,7 +110,7 @@ Public Class Fields
         ServerNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         ServerNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
-            .Caption = "Server Name *:"}
+            .Caption = "Server Name: *"}
         ServerNameTextBox_Label.ControlPermissions.SecurityGroup = "System"
 
         PortTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) With {
@@ -120,7 +120,7 @@ Public Class Fields
         PortTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         PortTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
-            .Caption = "Port *:"}
+            .Caption = "Port: *"}
         PortTextBox_Label.ControlPermissions.SecurityGroup = "System"
 
         IsSecureCheckBox = New CloudStreet.WinForms.Controls.CheckBoxes.CheckBox With {
@@ -142,7 +142,7 @@ Public Class Fields
         UserNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
         UserNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {
-            .Caption = "User Name *:"}
+            .Caption = "User Name: *"}
         UserNameTextBox_Label.ControlPermissions.SecurityGroup = "System"
 
         LoginPasswordTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {
