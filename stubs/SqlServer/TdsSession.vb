@@ -2,6 +2,7 @@
 ' encryption (pre-login, login, SQL batches, RPC, attention) and hands the work to MariaDB on a
 ' connection opened with the login's own user name and password.
 Imports System.Collections.Concurrent
+Imports System.Diagnostics
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Text
@@ -18,6 +19,7 @@ Friend Class TdsSession
     Private ReadOnly _w As BinaryWriter
     Private ReadOnly _requests As New BlockingCollection(Of Message)
     Private _db As MySqlConnection
+    Private _login As MySqlConnectionStringBuilder
     Private _cmd As MySqlCommand
     ' Set by the reader when an attention arrives; the handler answers it in place of the cut response.
     Private _attention As Integer
@@ -188,6 +190,7 @@ Friend Class TdsSession
             .AllowUserVariables = True, .GuidFormat = MySqlGuidFormat.None, .SslMode = MySqlSslMode.None,
             .DefaultCommandTimeout = 0, .ConvertZeroDateTime = True, .Pooling = False}
         If database <> "" AndAlso Not database.Equals("master", StringComparison.OrdinalIgnoreCase) Then csb.Database = database
+        _login = csb
         Try
             _db = New MySqlConnection(csb.ConnectionString)
             AddHandler _db.InfoMessage, AddressOf OnInfoMessage
@@ -276,7 +279,8 @@ Friend Class TdsSession
         cmd.CommandText = If(sets.Count > 0, "SET " & String.Join(", ", sets) & "; ", "") & $"CALL `{proc.Replace("`", "``")}`({String.Join(", ", callArgs)})"
 
         Dim affected As Long
-        If Not Execute(cmd, isRpc, affected) Then
+        If Not Execute(cmd, isRpc, affected) OrElse
+           (proc.Equals("usp_Admin_ProcessDatabaseBackup", StringComparison.OrdinalIgnoreCase) AndAlso Not Backup(args)) Then
             Done(finish, 2, 0, 0)
             Return
         End If
@@ -294,6 +298,28 @@ Friend Class TdsSession
         End If
         Done(finish, If(affected > 0, &H10, 0), 0, affected)
     End Sub
+
+    ''' <summary>
+    ''' What BACKUP DATABASE does in usp_Admin_ProcessDatabaseBackup on SQL Server, done once the
+    ''' procedure's own checks have passed: mariadb-dump writes the session's database, as the
+    ''' session's login, into the file @DatabaseBackupFileName names.
+    ''' </summary>
+    Private Function Backup(args As List(Of RpcArg)) As Boolean
+        Dim file = CStr(args.FirstOrDefault(Function(a) Same("DatabaseBackupFileName", a.Name))?.Value)
+        Dim dumpArgs = {$"--host={_login.Server}", $"--port={_login.Port}", $"--user={_login.UserID}", "--single-transaction",
+                        "--routines", "--triggers", $"--result-file={file}", _db.Database}
+        Dim dump As New ProcessStartInfo("mariadb-dump", String.Join(" ", dumpArgs.Select(Function(a) $"""{a.Replace("""", "\""")}"""))) With {
+            .UseShellExecute = False, .RedirectStandardError = True}
+        dump.Environment("MYSQL_PWD") = _login.Password
+        Using p = Process.Start(dump)
+            Dim errors = p.StandardError.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode = 0 Then Return True
+            ErrorToken(3201, 16, $"Cannot open backup device '{file}'. {errors.Trim()}")
+            ErrorToken(3013, 16, "BACKUP DATABASE is terminating abnormally.")
+            Return False
+        End Using
+    End Function
 
     Private Shared Function Same(formalName As Object, argName As String) As Boolean
         Return String.Equals(CStr(formalName), argName.TrimStart("@"c), StringComparison.OrdinalIgnoreCase)
