@@ -6,7 +6,7 @@
 # The seeded RemoteServer rows point at them. $MIRELIA_HOSTS_DIR defaults to /tmp/mirelia-hosts.
 set -euo pipefail
 dir=${MIRELIA_HOSTS_DIR:-/tmp/mirelia-hosts}
-mkdir -p "$dir/mail" "$dir/azurite"
+mkdir -p "$dir/mail/tmp" "$dir/mail/new" "$dir/mail/cur" "$dir/azurite"
 answers() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 wait_for() { for _ in $(seq 60); do answers "$1" && return 0; sleep 0.5; done; return 1; }
 

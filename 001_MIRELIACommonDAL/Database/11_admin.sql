@@ -365,3 +365,397 @@ BEGIN
 END$$
 
 DELIMITER ;
+
+-- =============================================================================================
+-- Background jobs (JobManager): the scheduler's task list, the procedures the jobs run, and the
+-- seeded scheduler, jobs and schedules that make each job due. A schedule is due at its latest
+-- slot (StartDateTime plus whole IntervalMinutes up to now) until a run of that slot is logged.
+-- =============================================================================================
+
+-- The backup blob storage (Enums.RemoteServer.BackupBlobStorage): Azurite's blob service on this
+-- machine with its development account and key.
+INSERT INTO RemoteServer (RemoteServerID, RemoteServerTypeID, AdminName, ServerName, Port, UserName, LoginPassword, DisplayName, IsSecure)
+VALUES (2, 2, 'Backup Blob Storage', '127.0.0.1', 10000, 'devstoreaccount1',
+        'Eby8vdM02xNOcqFlqUwJPLlmEtlCDXJ1OUzFT50uSRZ6IFsuFq2UVErCz4I6tq/K1SZFPTOtr/KBHBeksoGMGw==', 'Backup Blob Storage', FALSE);
+
+-- The e-mail helper sends only while a test address is set on a database that is not live; the
+-- SQL timeout alert goes to the administrators.
+UPDATE Config SET TestEmailAddress = 'test@mirelia.test' WHERE TestEmailAddress IS NULL;
+UPDATE DBUser SET EmailAddress = 'admin@mirelia.test' WHERE DBUserID = 1 AND EmailAddress IS NULL;
+
+INSERT INTO DBScheduler (SchedulerID, SchedulerName) VALUES (1, 'MIRELIA Scheduler');
+
+-- Enums.DBScheduleJobDef; operation subtypes as JobManager reads them (Enums.OperationSubType).
+INSERT INTO DBScheduleJobDef (JobDefID, JobDefName, OperationTypeID, OperationSubTypeID) VALUES
+(596, 'Security Refresh', 2, 45), (279, 'ExecProc ErrorLog Retry', 1, 54), (281, 'ExecProc ErrorLog Overnight', 1, 54),
+(280, 'ExecProc EventLog Overnight', 1, 54), (278, 'ExecProc LoginSession Overnight', 1, 54),
+(286, 'ExecProc Address DeleteOrphans', 1, 54), (688, 'ExecProc DBUser DeleteIsNotVerified', 1, 54),
+(614, 'ExecProc Overnight', 1, 54), (282, 'ExecProc RefreshIndexes', 1, 54), (703, 'SQL Timeout Alert', 2, 57),
+(491, 'Backup Database', 2, 30), (510, 'Manage Backups', 2, 33), (2, 'Backup To Blob', 2, 46),
+(515, 'Manage Blob Backups', 2, 49);
+
+-- Enums.DBScheduleJob (this server's jobs); JobManager picks an ExecProc job's class by JobID.
+INSERT INTO DBScheduleJob (JobID, JobDefID, JobName, OperationTypeID, OperationSubTypeID, BackupRetentionDays) VALUES
+(750, 596, 'Security Refresh', 2, 45, NULL), (851, 279, 'ExecProc ErrorLog Retry', 1, 54, NULL),
+(1665, 281, 'ExecProc ErrorLog Overnight', 1, 54, NULL), (1666, 280, 'ExecProc EventLog Overnight', 1, 54, NULL),
+(1667, 278, 'ExecProc LoginSession Overnight', 1, 54, NULL), (1905, 286, 'ExecProc Address DeleteOrphans', 1, 54, NULL),
+(2245, 688, 'ExecProc DBUser DeleteIsNotVerified', 1, 54, NULL), (1944, 614, 'ExecProc Overnight', 1, 54, NULL),
+(441, 282, 'ExecProc RefreshIndexes', 1, 54, NULL), (2309, 703, 'SQL Timeout Alert', 2, 57, NULL),
+(442, 491, 'Backup Database', 2, 30, NULL), (473, 510, 'Manage Backups', 2, 33, 7),
+(753, 2, 'Backup To Blob', 2, 46, NULL), (754, 515, 'Manage Blob Backups', 2, 49, 7);
+
+-- The jobs work on the database they are deployed into; its backups go to a folder and a blob
+-- container of its own.
+UPDATE DBScheduleJob
+SET FromServerShortName = 'LOCALHOST', FromDatabaseName = DATABASE(), ToDatabaseName = DATABASE(),
+    BackupFileFolder = IF(OperationSubTypeID IN (30, 33, 46), CONCAT('/tmp/mirelia-backups/', DATABASE()), NULL),
+    BackupContainerName = IF(OperationSubTypeID IN (46, 49), CONCAT(LOWER(REPLACE(DATABASE(), '_', '-')), '-backups'), NULL);
+
+-- Daily from 01:00 in this order; the error log retry hourly and the SQL timeout alert every 15 minutes.
+INSERT INTO DBSchedule (ScheduleID, ScheduleName, JobID, SchedulerID, StartDateTime, IntervalMinutes) VALUES
+(1, 'Daily 01:00', 750, 1, '2024-01-01 01:00:00', 1440), (2, 'Hourly', 851, 1, '2024-01-01 00:05:00', 60),
+(3, 'Daily 01:10', 1665, 1, '2024-01-01 01:10:00', 1440), (4, 'Daily 01:15', 1666, 1, '2024-01-01 01:15:00', 1440),
+(5, 'Daily 01:20', 1667, 1, '2024-01-01 01:20:00', 1440), (6, 'Daily 01:25', 1905, 1, '2024-01-01 01:25:00', 1440),
+(7, 'Daily 01:30', 2245, 1, '2024-01-01 01:30:00', 1440), (8, 'Daily 01:35', 1944, 1, '2024-01-01 01:35:00', 1440),
+(9, 'Daily 01:40', 441, 1, '2024-01-01 01:40:00', 1440), (10, 'Every 15 minutes', 2309, 1, '2024-01-01 00:00:00', 15),
+(11, 'Daily 02:00', 442, 1, '2024-01-01 02:00:00', 1440), (12, 'Daily 02:30', 473, 1, '2024-01-01 02:30:00', 1440),
+(13, 'Daily 03:00', 753, 1, '2024-01-01 03:00:00', 1440), (14, 'Daily 03:30', 754, 1, '2024-01-01 03:30:00', 1440);
+
+-- provisional: owned by 05_clients.sql
+CREATE TABLE IF NOT EXISTS Address (
+  AddressID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Address1  VARCHAR(100) NULL,
+  Address2  VARCHAR(100) NULL,
+  Address3  VARCHAR(100) NULL,
+  Town      VARCHAR(100) NULL,
+  County    VARCHAR(100) NULL,
+  Postcode  VARCHAR(20)  NULL,
+  Country   VARCHAR(100) NULL
+);
+-- end provisional
+
+DELIMITER $$
+
+-- The jobs due now for the scheduler (all schedulers when NULL), one row per due schedule with
+-- the slot it is due for, in schedule order. A job blocked until later is left out.
+CREATE PROCEDURE usp_System_GetDBScheduleJob_TaskList(IN SchedulerID INT)
+BEGIN
+  SELECT t.JobID AS JOBID, t.JobName AS JOBNAME, t.ScheduleID AS SCHEDULEID, t.ScheduleName AS SCHEDULENAME,
+         t.SlotDateTime AS SCHEDULEDATETIME, t.SchedulerID AS SCHEDULERID, t.SchedulerName AS SCHEDULERNAME
+  FROM (SELECT s.ScheduleID, s.ScheduleName, s.DayOfWeek, s.HourOfDay, j.JobID, j.JobName, j.BlockedUntilDateTime,
+               r.SchedulerID, r.SchedulerName,
+               IF(s.IntervalMinutes IS NULL, s.StartDateTime,
+                  s.StartDateTime + INTERVAL (FLOOR(TIMESTAMPDIFF(MINUTE, s.StartDateTime, NOW()) / s.IntervalMinutes) * s.IntervalMinutes) MINUTE) AS SlotDateTime
+        FROM DBSchedule s
+        JOIN DBScheduleJob j ON j.JobID = s.JobID
+        LEFT JOIN DBScheduler r ON r.SchedulerID = s.SchedulerID
+        WHERE s.IsActive AND j.IsActive AND IFNULL(r.IsActive, TRUE) AND s.StartDateTime <= NOW()
+          AND (SchedulerID IS NULL OR s.SchedulerID = SchedulerID)) t
+  WHERE (t.BlockedUntilDateTime IS NULL OR t.BlockedUntilDateTime <= NOW())
+    AND (t.DayOfWeek IS NULL OR DAYOFWEEK(t.SlotDateTime) = t.DayOfWeek)
+    AND (t.HourOfDay IS NULL OR HOUR(t.SlotDateTime) = t.HourOfDay)
+    AND NOT EXISTS (SELECT 1 FROM EventLog e WHERE e.ScheduleID = t.ScheduleID AND e.ScheduleDateTime >= t.SlotDateTime)
+  ORDER BY t.ScheduleID;
+END$$
+
+-- Checks the backup file name; the SQL Server stand-in then writes the backup into that file
+-- (BACKUP DATABASE on SQL Server, mariadb-dump here).
+CREATE PROCEDURE usp_Admin_ProcessDatabaseBackup(IN DatabaseBackupFileName VARCHAR(500))
+BEGIN
+  IF NULLIF(TRIM(DatabaseBackupFileName), '') IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'The backup file name has not been given.';
+  END IF;
+END$$
+
+-- Errors older than 90 days, and performance rows (ErrorTypeID 2) older than 7 days, are deleted.
+CREATE PROCEDURE usp_System_ProcessErrorLog_Overnight()
+BEGIN
+  DELETE FROM ErrorLog
+  WHERE ErrorDateTime < NOW() - INTERVAL 90 DAY OR (ErrorTypeID = 2 AND ErrorDateTime < NOW() - INTERVAL 7 DAY);
+END$$
+
+-- A call that succeeded when retried (ErrorTypeID 12, SQL Retry Success) is no error once a day has passed.
+CREATE PROCEDURE usp_System_ProcessErrorLog_Retry()
+BEGIN
+  DELETE FROM ErrorLog WHERE ErrorTypeID = 12 AND ErrorDateTime < NOW() - INTERVAL 1 DAY;
+END$$
+
+-- Finished runs older than 90 days are deleted.
+CREATE PROCEDURE usp_System_ProcessEventLog_Overnight()
+BEGIN
+  DELETE FROM EventLog WHERE StartDateTime < NOW() - INTERVAL 90 DAY AND EventStatusID NOT IN (1, 6);
+END$$
+
+-- Login sessions older than 30 days are deleted.
+CREATE PROCEDURE usp_System_ProcessLoginSession_Overnight()
+BEGIN
+  DELETE FROM LoginSession WHERE AddedDateTime < NOW() - INTERVAL 30 DAY;
+END$$
+
+-- Runs left in progress since before yesterday are closed as Missing, and forced log-outs of the
+-- days before are ended.
+CREATE PROCEDURE usp_System_ProcessOvernight()
+BEGIN
+  UPDATE EventLog SET EventStatusID = 5, EndDateTime = NOW()
+  WHERE EventStatusID = 1 AND StartDateTime < NOW() - INTERVAL 1 DAY;
+  UPDATE DBUser SET ForcedLogOutDateTime = NULL, LogOutNotes = NULL
+  WHERE ForcedLogOutDateTime < NOW() - INTERVAL 1 DAY;
+END$$
+
+-- Addresses that no ...AddressID column of another table refers to are deleted.
+CREATE PROCEDURE usp_ProcessAddress_DeleteOrphans()
+BEGIN
+  DECLARE refs TEXT;
+  SELECT GROUP_CONCAT(CONCAT('SELECT `', c.COLUMN_NAME, '` FROM `', c.TABLE_NAME, '` WHERE `', c.COLUMN_NAME, '` IS NOT NULL')
+                      SEPARATOR ' UNION ') INTO refs
+  FROM information_schema.COLUMNS c
+  JOIN information_schema.TABLES t ON t.TABLE_SCHEMA = c.TABLE_SCHEMA AND t.TABLE_NAME = c.TABLE_NAME AND t.TABLE_TYPE = 'BASE TABLE'
+  WHERE c.TABLE_SCHEMA = DATABASE() AND c.COLUMN_NAME LIKE '%AddressID' AND c.TABLE_NAME <> 'Address';
+  SET @deleteOrphans = CONCAT('DELETE FROM Address WHERE AddressID NOT IN (', IFNULL(refs, 'SELECT NULL FROM DUAL WHERE FALSE'), ')');
+  PREPARE stmt FROM @deleteOrphans;
+  EXECUTE stmt;
+  DEALLOCATE PREPARE stmt;
+END$$
+
+-- Users whose e-mail was never verified (Verify Email Pending, Not Verified) and who never logged
+-- in are deleted.
+CREATE PROCEDURE usp_Permissions_ProcessDBUser_DeleteIsNotVerified()
+BEGIN
+  DELETE FROM DBUser WHERE UserStatusID IN (1, 2) AND LastLoginDateTime IS NULL;
+END$$
+
+-- Rebuilds the indexes of every table of the database.
+CREATE PROCEDURE usp_Admin_ProcessRefreshIndexes()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE tableName VARCHAR(64);
+  DECLARE tables CURSOR FOR
+    SELECT t.TABLE_NAME FROM information_schema.TABLES t WHERE t.TABLE_SCHEMA = DATABASE() AND t.TABLE_TYPE = 'BASE TABLE';
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  OPEN tables;
+  refresh: LOOP
+    FETCH tables INTO tableName;
+    IF done THEN LEAVE refresh; END IF;
+    SET @refreshIndexes = CONCAT('ALTER TABLE `', REPLACE(tableName, '`', '``'), '` FORCE');
+    PREPARE stmt FROM @refreshIndexes;
+    EXECUTE stmt;
+    DEALLOCATE PREPARE stmt;
+  END LOOP;
+  CLOSE tables;
+END$$
+
+-- The SQL timeouts (ErrorTypeID 15) logged since the alert's last finished run (or the last hour):
+-- one row with the alert text when there were any, none otherwise.
+CREATE PROCEDURE usp_System_GetErrorLog_SQLTimeoutAlertText()
+BEGIN
+  DECLARE fromDateTime DATETIME;
+  DECLARE toDateTime DATETIME DEFAULT NOW();
+  DECLARE timeouts INT;
+  SELECT IFNULL(MAX(e.StartDateTime), toDateTime - INTERVAL 1 HOUR) INTO fromDateTime
+  FROM EventLog e JOIN DBScheduleJob j ON j.JobID = e.JobID
+  WHERE j.OperationSubTypeID = 57 AND e.EventStatusID IN (2, 7, 8);
+  SELECT COUNT(*) INTO timeouts FROM ErrorLog l
+  WHERE l.ErrorTypeID = 15 AND l.ErrorDateTime >= fromDateTime AND l.ErrorDateTime < toDateTime;
+  SELECT CONCAT(timeouts, ' SQL timeout', IF(timeouts = 1, ' was', 's were'), ' logged on ', DATABASE(), ' between ',
+                DATE_FORMAT(fromDateTime, '%d/%m/%Y %H:%i'), ' and ', DATE_FORMAT(toDateTime, '%d/%m/%Y %H:%i'), '.') AS TIMEOUTALERTTEXT,
+         fromDateTime AS FROMDATETIME, toDateTime AS TODATETIME, fn_Bit(TRUE) AS ISALERT, fn_Bit(FALSE) AS ISAUTOSQLTIMEOUTAZURELEVEL
+  FROM DUAL WHERE timeouts > 0;
+END$$
+
+-- The SQL timeouts between two times, one line per event with its count.
+CREATE PROCEDURE usp_System_GetErrorLog_SQLTimeoutList(IN FromDateTime DATETIME, IN ToDateTime DATETIME)
+BEGIN
+  SELECT CONCAT(IFNULL(l.EventName, '(no event)'), ': ', COUNT(*)) AS EVENTNAMECOUNT
+  FROM ErrorLog l
+  WHERE l.ErrorTypeID = 15 AND (FromDateTime IS NULL OR l.ErrorDateTime >= FromDateTime)
+    AND (ToDateTime IS NULL OR l.ErrorDateTime < ToDateTime)
+  GROUP BY l.EventName
+  ORDER BY COUNT(*) DESC, l.EventName;
+END$$
+
+-- Who gets the alerts: the active administrators with an e-mail address.
+CREATE PROCEDURE usp_System_GetConfig_SMSAlertRecipientList()
+BEGIN
+  SELECT u.DisplayName AS DISPLAYNAME, u.EmailAddress AS EMAILADDRESS
+  FROM DBUser u
+  WHERE u.IsActive AND u.UserRoleID = 1 AND NULLIF(u.EmailAddress, '') IS NOT NULL
+  ORDER BY u.DisplayName;
+END$$
+
+DELIMITER ;
+
+-- =============================================================================================
+-- Security refresh (SecurityHelper.ProcessAllSecurity, run by the SecurityRefresh job): which
+-- accounts, database users and roles are missing or invalid, and role memberships and grants.
+-- A SQL login is the MariaDB account {AppNamespace}_{UserName}@'%', its database user the
+-- account's rights on this database, a database role a MariaDB role. Only accounts of this
+-- database's namespace, and roles that no other database uses, are ever touched.
+-- =============================================================================================
+
+DELIMITER $$
+
+-- provisional: owned by 02_security.sql
+-- Asks for a new temporary password, which the security refresh sets on the account and e-mails
+-- (status 3; 5 when the user has no password yet; IsMissingLogin keeps the user's status).
+CREATE PROCEDURE IF NOT EXISTS usp_Permissions_ProcessDBUser_PasswordResetRequest(IN DBUserID INT, IN WebUID INT, IN IsMissingLogin BOOLEAN)
+BEGIN
+  UPDATE DBUser u SET u.TemporaryPassword = CONCAT('Tp', LEFT(REPLACE(UUID(), '-', ''), 8), '!'),
+                      u.UserStatusID = IF(u.PasswordHash IS NULL OR IFNULL(IsMissingLogin, FALSE), 5, 3)
+  WHERE u.DBUserID = IFNULL(DBUserID, WebUID);
+END$$
+-- end provisional
+
+-- The namespace's accounts: {AppNamespace}_ followed by the user name.
+CREATE FUNCTION fn_AccountPrefix() RETURNS VARCHAR(60) READS SQL DATA
+BEGIN
+  RETURN (SELECT CONCAT(c.AppNamespace, '_') FROM Config c ORDER BY c.ConfigID LIMIT 1);
+END$$
+
+-- The users that should have an account (IsActive True: the active ones only).
+CREATE PROCEDURE usp_Permissions_GetDBUser_SQLServerList(IN IsActive BOOLEAN)
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, fn_Bit(u.UserStatusID IN (3, 5, 9)) AS ISALLPASSWORDRESETEMAILPENDING
+  FROM DBUser u
+  WHERE NOT IFNULL(IsActive, FALSE) OR u.IsActive
+  ORDER BY u.UserName;
+END$$
+
+-- Database users of the namespace whose user is gone or inactive.
+CREATE PROCEDURE usp_Permissions_GetSQLUser_Invalid()
+BEGIN
+  SELECT DISTINCT SUBSTRING(d.User, CHAR_LENGTH(fn_AccountPrefix()) + 1) AS USERNAME
+  FROM mysql.db d
+  WHERE d.Db = DATABASE() AND LEFT(d.User, CHAR_LENGTH(fn_AccountPrefix())) = fn_AccountPrefix()
+    AND NOT EXISTS (SELECT 1 FROM DBUser u WHERE u.IsActive AND CONCAT(fn_AccountPrefix(), u.UserName) = d.User)
+  ORDER BY USERNAME;
+END$$
+
+-- Active users whose account exists but has no database user here.
+CREATE PROCEDURE usp_Permissions_GetSQLUser_Missing()
+BEGIN
+  SELECT u.UserName AS USERNAME
+  FROM DBUser u
+  JOIN mysql.global_priv g ON g.User = CONCAT(fn_AccountPrefix(), u.UserName) AND g.Host = '%'
+  WHERE u.IsActive AND NOT EXISTS (SELECT 1 FROM mysql.db d WHERE d.Db = DATABASE() AND d.User = g.User)
+  ORDER BY u.UserName;
+END$$
+
+-- Roles granted on this database (and no other) that no user role names any more.
+CREATE PROCEDURE usp_Permissions_GetSQLRole_Invalid()
+BEGIN
+  SELECT DISTINCT d.User AS SQLROLENAME
+  FROM mysql.db d
+  JOIN mysql.user m ON m.User = d.User AND m.is_role = 'Y'
+  WHERE d.Db = DATABASE()
+    AND NOT EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = d.User)
+    AND NOT EXISTS (SELECT 1 FROM mysql.db o WHERE o.User = d.User AND o.Db <> DATABASE());
+END$$
+
+-- Runs one statement built from names (GRANT, REVOKE), as the procedures' definer.
+CREATE PROCEDURE usp_Permissions_RunStatement(IN Statement TEXT)
+BEGIN
+  SET @permissionsStatement = Statement;
+  PREPARE stmt FROM @permissionsStatement;
+  EXECUTE stmt;
+  DEALLOCATE PREPARE stmt;
+END$$
+
+-- The procedures' definer is given the admin option on every user role's SQL role, so that it
+-- may grant and revoke the role whoever created it.
+CREATE PROCEDURE usp_Permissions_AdministerRoles()
+BEGIN
+  INSERT IGNORE INTO mysql.roles_mapping (Host, User, Role, Admin_option)
+  SELECT SUBSTRING_INDEX(CURRENT_USER(), '@', -1), SUBSTRING_INDEX(CURRENT_USER(), '@', 1), m.User, 'Y'
+  FROM mysql.user m
+  WHERE m.is_role = 'Y' AND EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = m.User);
+  IF ROW_COUNT() > 0 THEN
+    FLUSH PRIVILEGES;
+  END IF;
+END$$
+
+-- Every role membership of the namespace's accounts is revoked.
+CREATE PROCEDURE usp_Permissions_ProcessSQLRoleMember_DropAll()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE memberName, roleName VARCHAR(128);
+  DECLARE members CURSOR FOR
+    SELECT m.User, m.Role FROM mysql.roles_mapping m
+    WHERE m.Host = '%' AND LEFT(m.User, CHAR_LENGTH(fn_AccountPrefix())) = fn_AccountPrefix();
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  CALL usp_Permissions_AdministerRoles();
+  OPEN members;
+  drop_members: LOOP
+    FETCH members INTO memberName, roleName;
+    IF done THEN LEAVE drop_members; END IF;
+    CALL usp_Permissions_RunStatement(CONCAT('REVOKE ', QUOTE(roleName), ' FROM ', QUOTE(memberName), '@''%'''));
+  END LOOP;
+  CLOSE members;
+END$$
+
+-- Each active user's account becomes a member of its role's SQL role, its default role.
+CREATE PROCEDURE usp_Permissions_ProcessSQLRoleMember_AddAll()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE accountName, roleName VARCHAR(128);
+  DECLARE members CURSOR FOR
+    SELECT g.User, r.SQLRoleName
+    FROM DBUser u
+    JOIN UserRole r ON r.UserRoleID = u.UserRoleID
+    JOIN mysql.global_priv g ON g.User = CONCAT(fn_AccountPrefix(), u.UserName) AND g.Host = '%'
+    JOIN mysql.user m ON m.User = r.SQLRoleName AND m.is_role = 'Y'
+    WHERE u.IsActive;
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  CALL usp_Permissions_AdministerRoles();
+  OPEN members;
+  add_members: LOOP
+    FETCH members INTO accountName, roleName;
+    IF done THEN LEAVE add_members; END IF;
+    CALL usp_Permissions_RunStatement(CONCAT('GRANT ', QUOTE(roleName), ' TO ', QUOTE(accountName), '@''%'''));
+    CALL usp_Permissions_RunStatement(CONCAT('SET DEFAULT ROLE ', QUOTE(roleName), ' FOR ', QUOTE(accountName), '@''%'''));
+  END LOOP;
+  CLOSE members;
+END$$
+
+-- Each user role's SQL role may run this database's procedures; a role no user role names any
+-- more loses them.
+CREATE PROCEDURE usp_Permissions_ProcessRevokeAndGrant()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE roleName VARCHAR(128);
+  DECLARE isCurrent BOOLEAN;
+  DECLARE roles CURSOR FOR
+    SELECT m.User, EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = m.User)
+    FROM mysql.user m
+    WHERE m.is_role = 'Y'
+      AND (EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = m.User)
+           OR EXISTS (SELECT 1 FROM mysql.db d WHERE d.User = m.User AND d.Db = DATABASE()));
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  OPEN roles;
+  grant_roles: LOOP
+    FETCH roles INTO roleName, isCurrent;
+    IF done THEN LEAVE grant_roles; END IF;
+    CALL usp_Permissions_RunStatement(CONCAT(IF(isCurrent, 'GRANT EXECUTE ON ', 'REVOKE EXECUTE ON '),
+                                             '`', REPLACE(DATABASE(), '`', '``'), '`.* ', IF(isCurrent, 'TO ', 'FROM '), QUOTE(roleName)));
+  END LOOP;
+  CLOSE roles;
+END$$
+
+-- The users whose temporary password waits to be set on their account and e-mailed.
+CREATE PROCEDURE usp_Permissions_GetDBUser_IsAllPasswordResetEmailPending()
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS COMPOSITEUSERNAME, u.DisplayName AS DISPLAYNAME,
+         u.EmailAddress AS EMAILADDRESS, u.TemporaryPassword AS TEMPORARYPASSWORD
+  FROM DBUser u
+  WHERE u.IsActive AND u.UserStatusID IN (3, 5, 9) AND u.TemporaryPassword IS NOT NULL
+  ORDER BY u.UserName;
+END$$
+
+-- The temporary password has gone out: the pending e-mail is done (3 Valid, 5 Valid without a
+-- password of its own, 9 Locked until the password is changed).
+CREATE PROCEDURE usp_Permissions_ProcessDBUser_PasswordResetEmailSent(IN DBUserID INT)
+BEGIN
+  UPDATE DBUser u SET u.UserStatusID = CASE u.UserStatusID WHEN 3 THEN 7 WHEN 5 THEN 6 WHEN 9 THEN 10 ELSE u.UserStatusID END
+  WHERE u.DBUserID = DBUserID;
+END$$
+
+DELIMITER ;

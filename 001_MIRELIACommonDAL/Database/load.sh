@@ -38,5 +38,10 @@ GRANT EXECUTE ON \`$db\`.* TO '$account'@'%' WITH GRANT OPTION;
 GRANT CREATE USER ON *.* TO '$account'@'%';
 GRANT SELECT ON mysql.global_priv TO '$account'@'%';
 GRANT SELECT ON mysql.db TO '$account'@'%';
+GRANT SELECT ON mysql.user TO '$account'@'%';
+-- The backup (usp_Admin_ProcessDatabaseBackup, mariadb-dump behind the SQL Server stand-in) reads
+-- the whole database as a SQL Server backup operator would.
+GRANT SELECT, SHOW VIEW, TRIGGER, LOCK TABLES ON \`$db\`.* TO '$account'@'%';
+GRANT SELECT ON mysql.proc TO '$account'@'%';
 SQL
 echo "Database $db loaded; administrator login: ${ns}_${user} (user name $user)"

@@ -559,8 +559,9 @@ Namespace Global.MIRELIA.Common.Helpers
                 ' Client
                 smtpClient.EnableSsl = isSecure
                 ' A one-millisecond idle time closes the pooled connection almost at once instead
-                ' of keeping it open between sends.
-                smtpClient.ServicePoint.MaxIdleTime = 1
+                ' of keeping it open between sends. Mono's SmtpClient has no ServicePoint (it throws
+                ' NotImplementedException) and closes its connection after each message anyway.
+                If Type.GetType("Mono.Runtime") Is Nothing Then smtpClient.ServicePoint.MaxIdleTime = 1
                 ' Port 25 is used when the record stores no port.
                 smtpClient.Port = If(port, 25)
 
