@@ -333,7 +333,8 @@ Friend Class TdsSession
         ElseIf shape.ProcName IsNot Nothing Then
             RunProc(shape.ProcName, shape.Args, False)
         ElseIf shape.DropUser IsNot Nothing Then
-            ' A database user is its login's rights on the database, so dropping it revokes them.
+            ' A database user is its login's rights on the database (EXECUTE, as CREATE USER ... FOR LOGIN grants
+            ' them), so dropping it revokes them.
             Dim logins = Query(SqlShapes.UserLogins, shape.DropUser)
             If logins.Count = 0 Then
                 ErrorToken(15151, 16, $"Cannot drop the user '{shape.DropUser}', because it does not exist or you do not have permission.")
@@ -341,7 +342,7 @@ Friend Class TdsSession
                 Return
             End If
             For Each account In logins
-                Dim revoke As New MySqlCommand("REVOKE ALL PRIVILEGES ON * FROM @p0", _db), affected As Long
+                Dim revoke As New MySqlCommand("REVOKE EXECUTE ON * FROM @p0", _db), affected As Long
                 revoke.Parameters.AddWithValue("@p0", account(0))
                 If Not Execute(revoke, False, affected) Then
                     Done(&HFD, 2, 0, 0)
