@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Starts MIRELIA with what it needs: installs what is missing (Mono, Xvfb, MariaDB, poppler-utils,
-# the fonts the reports use), builds the solution, starts MariaDB and the SQL Server stand-in, loads
+# the fonts the reports use, the SMTP sink and Azurite), builds the solution, starts MariaDB, the
+# SQL Server stand-in, the SMTP sink and Azurite (hosts/start.sh), loads
 # the database when it is not there yet, and runs the program (under Xvfb when there is no display).
 # With --install-only it stops after the installs (.ci/run uses that).
 set -euo pipefail
@@ -11,13 +12,18 @@ command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server mariadb-client)
 command -v pdftotext >/dev/null || need+=(poppler-utils)
 [ -d /usr/share/fonts/truetype/dejavu ] || need+=(fonts-dejavu-core)
+[ -d /usr/lib/python3/dist-packages/aiosmtpd ] || need+=(python3-aiosmtpd)
+command -v npm >/dev/null || need+=(nodejs npm)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y "${need[@]}"
 fi
+# Azurite's blob service for the backup jobs (3.35 is the last release that runs on Node before 21).
+command -v azurite-blob >/dev/null || npm install -g azurite@3.35.0
 [ "${1:-}" = --install-only ] && exit 0
 
 dotnet build MIRELIA.sln -nologo -v q
 bash stubs/SqlServer/start.sh
+bash hosts/start.sh
 mariadb -e 'USE MIRELIA' 2>/dev/null || bash 001_MIRELIACommonDAL/Database/load.sh
 export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
