@@ -555,7 +555,7 @@ BEGIN
   FROM EventLog e JOIN DBScheduleJob j ON j.JobID = e.JobID
   WHERE j.OperationSubTypeID = 57 AND e.EventStatusID IN (2, 7, 8);
   SELECT COUNT(*) INTO timeouts FROM ErrorLog l
-  WHERE l.ErrorTypeID = 15 AND l.ErrorDateTime >= fromDateTime AND l.ErrorDateTime < toDateTime;
+  WHERE l.ErrorTypeID = 15 AND l.ErrorDateTime >= fromDateTime AND l.ErrorDateTime <= toDateTime;
   SELECT CONCAT(timeouts, ' SQL timeout', IF(timeouts = 1, ' was', 's were'), ' logged on ', DATABASE(), ' between ',
                 DATE_FORMAT(fromDateTime, '%d/%m/%Y %H:%i'), ' and ', DATE_FORMAT(toDateTime, '%d/%m/%Y %H:%i'), '.') AS TIMEOUTALERTTEXT,
          fromDateTime AS FROMDATETIME, toDateTime AS TODATETIME, fn_Bit(TRUE) AS ISALERT, fn_Bit(FALSE) AS ISAUTOSQLTIMEOUTAZURELEVEL
@@ -568,7 +568,7 @@ BEGIN
   SELECT CONCAT(IFNULL(l.EventName, '(no event)'), ': ', COUNT(*)) AS EVENTNAMECOUNT
   FROM ErrorLog l
   WHERE l.ErrorTypeID = 15 AND (FromDateTime IS NULL OR l.ErrorDateTime >= FromDateTime)
-    AND (ToDateTime IS NULL OR l.ErrorDateTime < ToDateTime)
+    AND (ToDateTime IS NULL OR l.ErrorDateTime <= ToDateTime)
   GROUP BY l.EventName
   ORDER BY COUNT(*) DESC, l.EventName;
 END$$
@@ -611,12 +611,13 @@ BEGIN
   RETURN (SELECT CONCAT(c.AppNamespace, '_') FROM Config c ORDER BY c.ConfigID LIMIT 1);
 END$$
 
--- The users that should have an account (IsActive True: the active ones only).
+-- The users that should have an account: all but those whose e-mail is not verified yet
+-- (IsActive True: the active ones only).
 CREATE PROCEDURE usp_Permissions_GetDBUser_SQLServerList(IN IsActive BOOLEAN)
 BEGIN
   SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, fn_Bit(u.UserStatusID IN (3, 5, 9)) AS ISALLPASSWORDRESETEMAILPENDING
   FROM DBUser u
-  WHERE NOT IFNULL(IsActive, FALSE) OR u.IsActive
+  WHERE (NOT IFNULL(IsActive, FALSE) OR u.IsActive) AND u.UserStatusID NOT IN (1, 2)
   ORDER BY u.UserName;
 END$$
 

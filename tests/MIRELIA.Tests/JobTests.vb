@@ -128,6 +128,7 @@ Public Class JobTests
         Assert.False(File.Exists(oldFile))
         Assert.True(File.Exists(backup.FullName))
 
+        blobs.DeleteFile(backup.Name)
         Run(753)
         Dim uploaded = New DirectoryInfo(folder).GetFiles("*.bak.gz").OrderByDescending(Function(f) f.LastWriteTime).First().Name
         Assert.Contains(uploaded, blobs.GetBlobList().Item2)
