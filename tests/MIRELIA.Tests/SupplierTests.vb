@@ -77,4 +77,26 @@ Partial Public Class ScreenTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub ActionList_ShowsOpenClientAndSupplierActions_AndDropsACompletedOne()
+        TestDatabase.Open()
+        Dim tag = (Date.Now.Ticks Mod 100000000).ToString
+        Dim supplierID = NewSupplier("Coolant Supplies " & tag)
+        Dim client = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Gear Cutters " & tag, Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Assert.True(client.Success, client.UserErrorMessage)
+        Dim clientLog = APSV.DataLayer.ContactLog_Client.Save(1, Date.Today.AddDays(20), 3, CInt(client.ReturnValue), Nothing, Nothing, Nothing, Nothing, "Call back", "Visit " & tag)
+        Dim supplierLog = APSV.DataLayer.ContactLog_Supplier.Save(1, Date.Today, 2, Nothing, Nothing, Nothing, Nothing, "Chase delivery", "Coolant " & tag, supplierID)
+        Assert.True(clientLog.Success AndAlso supplierLog.Success)
+
+        Dim subjects = Function(filter As Integer) APSV.DataLayer.ContactLog_ActionList.Get(filter).Data.AsEnumerable().Select(Function(r) r.Field(Of String)(ContactLog_ActionList.Fields.SUBJECT)).ToList()
+        Assert.Contains("Visit " & tag, subjects(MIRELIA.Common.DAL.Constants.Enums.ActionFilter.All))
+        Assert.Contains("Coolant " & tag, subjects(MIRELIA.Common.DAL.Constants.Enums.ActionFilter.All))
+        ' Due today: the supplier's action only.
+        Assert.DoesNotContain("Visit " & tag, subjects(MIRELIA.Common.DAL.Constants.Enums.ActionFilter.Today))
+        Assert.Contains("Coolant " & tag, subjects(MIRELIA.Common.DAL.Constants.Enums.ActionFilter.Today))
+
+        APSV.DataLayer.ContactLog_Supplier.Save(1, Date.Today, 2, 1, Date.Now, Nothing, CInt(supplierLog.ReturnValue), "Chase delivery", "Coolant " & tag, supplierID)
+        Assert.DoesNotContain("Coolant " & tag, subjects(MIRELIA.Common.DAL.Constants.Enums.ActionFilter.All))
+    End Sub
+
 End Class

@@ -1,0 +1,156 @@
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
+Imports MIRELIA.Common.Helpers
+
+Namespace Action.List
+  ''' <summary>
+  ''' Loads the filter lists and the grid data for the screen, and merges rows that failed to save
+  ''' back into the grid.
+  ''' </summary>
+  Public Class DataBinder
+
+    ''' <summary>
+    ''' Configuration.Refresh reloads the filters when this is True.
+    ''' </summary>
+    Public Property IsDirty As Boolean = False
+
+
+    Private ReadOnly _cfg As Configuration
+
+
+    Public Sub New(configuration As Configuration)
+
+      _cfg = configuration
+
+    End Sub
+
+    Public Sub Refresh_Grid()
+
+      With _cfg.Fields
+
+        ' The open actions within the chosen reach (Enums.ActionFilter).
+        Grid_DATA.CacheItem = APSV.DataLayer.ContactLog_ActionList.Get(.ActionFilterIDFilterComboBox.SelectedValue)
+
+
+        'VALIDATION CHECK
+        If Not Grid_DATA.CacheItem.Success Then Throw New Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
+
+        .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+
+        Dim gridTable = Grid_DATA.CacheItem.Data
+
+        ' Row-state columns. New rows default to valid, not deleted, unchanged and without error.
+        gridTable.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
+        gridTable.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+        gridTable.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+        gridTable.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+        gridTable.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
+
+
+        ' ErrorData holds rows that failed to save. They are merged into the fresh data.
+        If Not .Grid.ErrorData Is Nothing Then
+          Dim failedCheckContactLogIDList As New List(Of String)
+          For Each errorRow As DataRow In .Grid.ErrorData.Rows
+            Dim CheckContactLogID As Integer? = errorRow.Field(Of Integer?)(Fields.Grid_Columns.ContactLogID.ColumnName)
+            ' A row without a ContactLogID is placed at the top. Each one goes to index 0, so error
+            ' rows A then B end up as B, A.
+            If CheckContactLogID Is Nothing Then
+              Dim insertRow As DataRow = gridTable.NewRow
+              insertRow.ItemArray = errorRow.ItemArray
+              gridTable.Rows.InsertAt(insertRow, 0)
+              Continue For
+            End If
+            ' A row with an ID overwrites the first fresh row that has the same ContactLogID. This
+            ' relies on both tables having the same column layout.
+            Dim matchingRows = From row As DataRow In gridTable.Rows Where row.Field(Of Integer?)(Fields.Grid_Columns.ContactLogID.ColumnName) = CheckContactLogID Select row
+            If Not matchingRows.Any Then
+              Dim ErrorText As String = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
+              ' Rows missing from the fresh data are listed for the user, with the error text from
+              ' the first "*" onward.
+              failedCheckContactLogIDList.Add($"{Fields.Grid_Columns.ContactLogID.ColumnName}: {CheckContactLogID}{vbNewLine}{ErrorText.Substring(ErrorText.IndexOf("*")) & vbNewLine & ""}")
+            Else
+              gridTable.Rows(gridTable.Rows.IndexOf(matchingRows(0))).ItemArray = errorRow.ItemArray
+            End If
+          Next errorRow
+          If failedCheckContactLogIDList.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbCrLf & vbCrLf}Rows affected:{vbCrLf & vbCrLf}{String.Join(vbCrLf, failedCheckContactLogIDList.ToArray())}", False)
+          ' The error button shows when at least one error row stayed in the grid. For example, 3
+          ' error rows with 1 missing gives 3 > 1, so it shows. With 2 of 2 missing it is hidden.
+          If .Grid.ErrorData.Rows.Count > failedCheckContactLogIDList.Count Then
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+          Else
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+          End If
+          .Grid.IsDirty = True
+        Else
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+          .Grid.IsDirty = False
+        End If
+
+        ' ErrorData is cleared so each set of errors is merged only once.
+        .Grid.ErrorData = Nothing
+
+        .Grid.RefreshGrid(gridTable, Nothing)
+
+        .Grid.ControlPermissions.ApplyPermissionType()
+
+      End With
+
+    End Sub
+
+
+    Public Sub RefreshMainFilters()
+
+      With _cfg.Fields
+
+        ' Events are suppressed so that setting values and reloading lists does not fire the
+        ' filter change handlers.
+        WFSV.IsSuppressEvents = True
+
+        ' Filter values are reset only before the screen is initialised. Later refreshes keep the
+        ' user's choices.
+        If Not _cfg.IsInitialised Then
+
+          .ActionFilterIDFilterComboBox.SelectedValue = Nothing
+
+        End If
+
+        Filter_Panel_DATA.ActionFilterID_CACHEITEM = APSV.DataLayer.ActionFilter.Get()
+        'VALIDATION CHECK
+        If Not Filter_Panel_DATA.ActionFilterID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(Filter_Panel_DATA.ActionFilterID_CACHEITEM, False, False)
+        .ActionFilterIDFilterComboBox.Initialize(Filter_Panel_DATA.ActionFilterID_CACHEITEM.Data, Common.DAL.Silos.ActionFilter.Fields.ACTIONFILTERID, Common.DAL.Silos.ActionFilter.Fields.ACTIONFILTERNAME)
+        ' The list opens on every open action.
+        If Not _cfg.IsInitialised Then .ActionFilterIDFilterComboBox.SelectedValue = CInt(Common.DAL.Constants.Enums.ActionFilter.All)
+
+        WFSV.IsSuppressEvents = False
+
+        ' The Filter button is hidden while the filters are invalid.
+        If Not _cfg.DataBinder.Filters_IsValid() Then
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+        Else
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+        End If
+
+
+      End With
+
+    End Sub
+
+
+    Public Function Filters_IsValid() As Boolean
+
+      With _cfg.Fields
+
+        'VALIDATION CHECK
+
+      End With
+
+      ' There are no filter rules, so this is always True, the Filter button always shows, and
+      ' content visibility depends only on IsFilterButtonClicked.
+      Return True
+
+    End Function
+
+
+  End Class
+
+End Namespace
