@@ -34,6 +34,10 @@ INSERT INTO ActionFilter (ActionFilterID, ActionFilterName) VALUES
 -- Procedures ----------------------------------------------------------------------------------
 DELIMITER $$
 
+-- A count comes back as BIGINT (a bigint to the SQL Server stand-in); the counts the silos read as
+-- Integer? come back as INT through a function returning INT, as fn_Bit does for flags.
+CREATE FUNCTION fn_Int(Value BIGINT) RETURNS INT DETERMINISTIC RETURN Value$$
+
 CREATE PROCEDURE usp_GetSupplier(IN SupplierID INT)
 BEGIN
   SELECT s.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME, s.SupplierNotes AS SUPPLIERNOTES,
@@ -45,8 +49,8 @@ BEGIN
          s.InvoiceAddressID AS INVOICEADDRESSID, ia.Address1 AS INVOICEADDRESS1, ia.Address2 AS INVOICEADDRESS2,
          ia.Address3 AS INVOICEADDRESS3, ia.Town AS INVOICETOWN, ia.County AS INVOICECOUNTY,
          ia.Postcode AS INVOICEPOSTCODE, ir.RegionName AS INVOICEREGIONNAME,
-         (SELECT COUNT(*) FROM Contact c WHERE c.SupplierID = s.SupplierID) AS CONTACTCOUNT,
-         (SELECT COUNT(*) FROM ContactLog l WHERE l.SupplierID = s.SupplierID) AS CONTACTLOGCOUNT
+         fn_Int((SELECT COUNT(*) FROM Contact c WHERE c.SupplierID = s.SupplierID)) AS CONTACTCOUNT,
+         fn_Int((SELECT COUNT(*) FROM ContactLog l WHERE l.SupplierID = s.SupplierID)) AS CONTACTLOGCOUNT
   FROM Supplier s
   LEFT JOIN Address ma ON ma.AddressID = s.MainAddressID
   LEFT JOIN Region mr ON mr.RegionID = fn_PostcodeRegionID(ma.Postcode)
