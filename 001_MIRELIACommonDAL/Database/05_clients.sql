@@ -88,6 +88,13 @@ BEGIN
           WHERE a.PostcodeArea = REGEXP_SUBSTR(UPPER(TRIM(Postcode)), '^[A-Z]{1,2}'));
 END$$
 
+-- How many contacts and contact log entries a client has (INT, as the client screen reads them).
+CREATE FUNCTION fn_ClientContactCount(ClientID INT) RETURNS INT READS SQL DATA
+  RETURN (SELECT COUNT(*) FROM Contact t WHERE t.ClientID = ClientID)$$
+
+CREATE FUNCTION fn_ClientContactLogCount(ClientID INT) RETURNS INT READS SQL DATA
+  RETURN (SELECT COUNT(*) FROM ContactLog l WHERE l.ClientID = ClientID)$$
+
 -- An address as one text, its lines joined by commas.
 CREATE FUNCTION fn_FullAddress(AddressID INT) RETURNS VARCHAR(700) READS SQL DATA
 BEGIN
@@ -139,8 +146,7 @@ BEGIN
          c.InvoiceAddressID AS INVOICEADDRESSID, i.Address1 AS INVOICEADDRESS1, i.Address2 AS INVOICEADDRESS2,
          i.Address3 AS INVOICEADDRESS3, i.Town AS INVOICETOWN, i.County AS INVOICECOUNTY, i.Postcode AS INVOICEPOSTCODE,
          ir.RegionName AS INVOICEREGIONNAME,
-         (SELECT COUNT(*) FROM Contact t WHERE t.ClientID = c.ClientID) AS CONTACTCOUNT,
-         (SELECT COUNT(*) FROM ContactLog l WHERE l.ClientID = c.ClientID) AS CONTACTLOGCOUNT
+         fn_ClientContactCount(c.ClientID) AS CONTACTCOUNT, fn_ClientContactLogCount(c.ClientID) AS CONTACTLOGCOUNT
   FROM Client c
   LEFT JOIN Address m ON m.AddressID = c.MainAddressID
   LEFT JOIN Region mr ON mr.RegionID = fn_PostcodeRegionID(m.Postcode)
