@@ -130,6 +130,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
             End Get
         End Property
 
+        ''' <summary>Set by an editable grid: its Enabled tick-box columns can be ticked in place.</summary>
+        Friend Property IsInEditableGrid As Boolean
+
         Friend Function CreateGridViewColumn() As DataGridViewColumn
             Dim column As DataGridViewColumn
             Select Case ColumnType
@@ -165,7 +168,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Private Sub ApplyPermission(permission As PermissionType)
             If GridViewColumn Is Nothing Then Return
             GridViewColumn.Visible = permission >= PermissionType.ReadOnly AndAlso Not IsDataOnly
-            GridViewColumn.ReadOnly = IsButton OrElse Not IsEditable OrElse permission <> PermissionType.Enabled
+            GridViewColumn.ReadOnly = IsButton OrElse Not (IsEditable OrElse (ColumnType = ColumnType.CheckBox AndAlso IsInEditableGrid)) OrElse permission <> PermissionType.Enabled
         End Sub
     End Class
 
@@ -362,6 +365,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 ' An auto-property's hidden backing field holds the same column as the property.
                 If column Is Nothing OrElse _columns.Contains(column) Then Continue For
                 _columns.Add(column)
+                column.IsInEditableGrid = _isEditable
                 _view.Columns.Add(column.CreateGridViewColumn())
             Next
             ' Columns pinned right go to the right-hand end.
@@ -508,6 +512,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                    IsDirty = True
                                                    UpdateSummary()
                                                    Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
+                                                   ' The row is marked changed (COLUMN_HASCHANGED) for the screen's grid save.
+                                                   If row.DataRow IsNot Nothing AndAlso row.DataRow.Table.Columns.Contains("COLUMN_HASCHANGED") AndAlso
+                                                      Not True.Equals(row.DataRow("COLUMN_HASCHANGED")) Then row.DataRow("COLUMN_HASCHANGED") = True
                                                    RaiseEvent CellValueChanged(Me, column, row)
                                                    RaiseEvent GridChanged(Me, row)
                                                End Sub
