@@ -84,4 +84,45 @@ Partial Public Class ScreenTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub Client_RefusesABlankName_ThenDeleteTakesItsContactsLogAndAddresses()
+        TestDatabase.Open()
+        Dim refused = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "  ", Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Assert.False(refused.Success)
+        Assert.Contains("Please enter a Client Name", refused.UserErrorMessage)
+
+        Dim addressID As Integer? = APSV.DataLayer.Address.Save("1 Dock Road", Nothing, Nothing, Nothing, Nothing, Nothing, "BT3 9AA", "Belfast").ReturnValue
+        Dim clientID As Integer? = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Delete Test Ltd", Nothing, Nothing, False, addressID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).ReturnValue
+        Assert.Equal("Northern Ireland", APSV.DataLayer.Client.Get(ClientID:=clientID).GetSingleValue(Of String)(Silos.Client.Fields.MAINREGIONNAME))
+        APSV.DataLayer.Contact.Save(clientID, Nothing, Nothing, Nothing, Nothing, "Joe", Nothing, True, False, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        APSV.DataLayer.ContactLog_Client.Save(Nothing, Nothing, Nothing, clientID, Nothing, Nothing, Nothing, Nothing, "Notes", "Subject")
+
+        Assert.True(APSV.DataLayer.Client.Delete(clientID).Success)
+        Assert.Equal(0, APSV.DataLayer.Client.Get(ClientID:=clientID).RowCount)
+        Assert.Equal(0, APSV.DataLayer.Contact.Get(clientID, Nothing, False, Nothing).RowCount)
+        Assert.Equal(0, APSV.DataLayer.ContactLog.Get(clientID, Nothing, Nothing, Nothing).RowCount)
+        Assert.Equal(0, APSV.DataLayer.Address.Get(addressID).RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub ClientReports_RenderTheDatabasesClientsToPdfAndExcel()
+        TestDatabase.Open()
+        APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Report Test Ltd", Nothing, Nothing, False, Nothing, Nothing, "Gear cutting", Nothing, Nothing, Nothing, Nothing)
+
+        Dim pdf As New CloudStreet.Reporting.EmailReportAttachment(New MIRELIA.Common.Reports.Client.Custom.Report(Nothing, Nothing, "Report Test"), CloudStreet.Reporting.EmailReportAttachment.FileTypeOption.PDF)
+        Dim pdfPath = IO.Path.Combine(IO.Path.GetTempPath(), pdf.FileName)
+        IO.File.WriteAllBytes(pdfPath, pdf.ByteData)
+        Dim pdftotext = Process.Start(New ProcessStartInfo("pdftotext", $"-layout ""{pdfPath}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim text = pdftotext.StandardOutput.ReadToEnd()
+        pdftotext.WaitForExit()
+        Assert.Contains("Report Test Ltd", text)
+        Assert.Contains("Gear cutting", text)
+
+        Dim xlsx As New CloudStreet.Reporting.EmailReportAttachment(New MIRELIA.Common.Reports.ClientList.Excel.Report(Nothing, Nothing, "Report Test"), CloudStreet.Reporting.EmailReportAttachment.FileTypeOption.XLSX)
+        Using package As New OfficeOpenXml.ExcelPackage(xlsx.MemoryStream)
+            Dim cells = package.Workbook.Worksheets("Report").Cells
+            Assert.Contains(cells.Select(Function(cell) cell.Text), Function(value) value = "Report Test Ltd")
+        End Using
+    End Sub
+
 End Class
