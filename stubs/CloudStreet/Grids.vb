@@ -218,7 +218,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         ''' <summary>The empty row at the bottom where a new row is typed.</summary>
         Public ReadOnly Property IsNewRow As Boolean
             Get
-                Return GridViewRow.IsNewRow OrElse (DataRow IsNot Nothing AndAlso DataRow.RowState = DataRowState.Detached)
+                Return GridViewRow.IsNewRow OrElse (DataRow IsNot Nothing AndAlso (DataRow.RowState = DataRowState.Detached OrElse DataRow Is _grid.NewRowPlaceholder))
             End Get
         End Property
 
@@ -376,7 +376,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
             If Not IsInitialised Then Initialise()
             Dim key = CurrentRow(False)?.KeyValue
             If data IsNot Nothing Then
-                For Each column In _columns.Where(Function(c) Not c.IsButton AndAlso Not data.Columns.Contains(c.ColumnName))
+                ' The error button shows the row's error flag and holds no value of its own: the screens copy
+                ' failed rows back by position, so the data keeps only the columns they gave it.
+                For Each column In _columns.Where(Function(c) Not c.IsButton AndAlso c.ColumnName <> "COLUMN_ERRORBUTTON" AndAlso Not data.Columns.Contains(c.ColumnName))
                     data.Columns.Add(column.ColumnName, If(column.ColumnType = ColumnType.CheckBox, GetType(Boolean), GetType(Object)))
                 Next
             End If
@@ -384,9 +386,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
             WFSV.IsSuppressEvents = True
             Try
                 _view.DataSource = data
+                _placeholder = Nothing
             Finally
                 WFSV.IsSuppressEvents = suppress
             End Try
+            RefreshPlaceholder()
             If key IsNot Nothing Then SelectRow(key)
             UpdateSummary()
         End Sub
@@ -416,7 +420,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Public ReadOnly Property CurrentRow(Optional isIncludeNewRow As Boolean = True) As GridRow
             Get
                 Dim row = _view.CurrentRow
-                If row Is Nothing OrElse (row.IsNewRow AndAlso Not isIncludeNewRow) Then Return Nothing
+                If row Is Nothing OrElse ((row.IsNewRow OrElse (_placeholder IsNot Nothing AndAlso TryCast(row.DataBoundItem, DataRowView)?.Row Is _placeholder)) AndAlso
+                                          Not isIncludeNewRow) Then Return Nothing
                 Return New GridRow(Me, row)
             End Get
         End Property
@@ -462,8 +467,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
         Protected Overrides Sub ApplyPermission(permission As PermissionType)
             ShowPermission(permission)
-            _view.ReadOnly = Not _isEditable OrElse permission <> PermissionType.Enabled
-            _view.AllowUserToAddRows = _isInsertable AndAlso permission = PermissionType.Enabled AndAlso Data IsNot Nothing
+            Dim isReadOnly = Not _isEditable OrElse permission <> PermissionType.Enabled
+            If _view.ReadOnly <> isReadOnly Then _view.ReadOnly = isReadOnly
+            RefreshPlaceholder()
             If Not _view.ReadOnly Then
                 ' DataGridView.ReadOnly False clears the columns' own ReadOnly; put it back.
                 For Each column In _columns
@@ -508,6 +514,14 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                    IsDirty = True
                                                    UpdateSummary()
                                                    Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
+                                                   ' A row the user edits is marked changed, so the screen's save finds it.
+                                                   Dim dataRow = row?.DataRow
+                                                   If dataRow IsNot Nothing AndAlso dataRow.Table.Columns.Contains("COLUMN_HASCHANGED") Then dataRow("COLUMN_HASCHANGED") = True
+                                                   ' Typing into the new-row placeholder makes it a row of its own; a new placeholder follows.
+                                                   If dataRow IsNot Nothing AndAlso dataRow Is _placeholder Then
+                                                       _placeholder = Nothing
+                                                       RefreshPlaceholder()
+                                                   End If
                                                    RaiseEvent CellValueChanged(Me, column, row)
                                                    RaiseEvent GridChanged(Me, row)
                                                End Sub
@@ -524,10 +538,51 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                Dim row = RowOf(e.Row.Index - 1)
                                                RaiseEvent_(Sub() RaiseEvent GridChanged(Me, row))
                                            End Sub
+            AddHandler _view.Leave, Sub(s, e)
+                                        ' Leaving the grid commits the row being typed, as leaving the row does, so a save
+                                        ' that follows finds it in Data.
+                                        If _view.DataSource Is Nothing Then Return
+                                        If _view.IsCurrentRowDirty Then
+                                            _view.EndEdit()
+                                            DirectCast(_view.BindingContext(_view.DataSource), CurrencyManager).EndCurrentEdit()
+                                        End If
+                                    End Sub
             AddHandler _view.DataError, Sub(s, e)
                                             ' A value the cell cannot take (e.g. text in a number column) is refused, not thrown.
                                             e.ThrowException = False
                                         End Sub
+        End Sub
+
+        ''' <summary>
+        ''' The empty row at the end where a new row is typed. Mono's DataGridView adds stray empty rows of
+        ''' its own through its new-row line, so the grid keeps this row in Data itself instead; it is
+        ''' never marked changed, so the screens' saves pass over it until the user types into it.
+        ''' </summary>
+        Friend ReadOnly Property NewRowPlaceholder As DataRow
+            Get
+                Return _placeholder
+            End Get
+        End Property
+        Private _placeholder As DataRow
+
+        Private Sub RefreshPlaceholder()
+            Dim isAddable = _isInsertable AndAlso _isEditable AndAlso Data IsNot Nothing AndAlso
+                            ControlPermissions.CurrentPermissionType = PermissionType.Enabled
+            If _placeholder IsNot Nothing AndAlso (_placeholder.RowState = DataRowState.Detached OrElse _placeholder.RowState = DataRowState.Deleted OrElse
+                                                   _placeholder.Table IsNot Data) Then _placeholder = Nothing
+            If isAddable AndAlso _placeholder Is Nothing Then
+                Dim suppress = WFSV.IsSuppressEvents
+                WFSV.IsSuppressEvents = True
+                Try
+                    _placeholder = Data.NewRow()
+                    Data.Rows.Add(_placeholder)
+                Finally
+                    WFSV.IsSuppressEvents = suppress
+                End Try
+            ElseIf Not isAddable AndAlso _placeholder IsNot Nothing Then
+                Data.Rows.Remove(_placeholder)
+                _placeholder = Nothing
+            End If
         End Sub
 
         Private Sub ShowMenu(column As GridColumn, rowIndex As Integer)

@@ -8,7 +8,8 @@ Imports MIRELIA.Common.Helpers
 Namespace Silos.Region
 
     ''' <summary>
-    ''' Data access for regions: a cached read through usp_GetRegion.
+    ''' Data access for regions: a cached read through usp_GetRegion, and saves and deletes that
+    ''' clear the related caches.
     ''' </summary>
     Public Class API
 
@@ -125,6 +126,120 @@ Namespace Silos.Region
                 If cacheitem.IsMaxRows Then APSV.HandleDALIsMaxRows?.Invoke(cacheitem)
 
                 Return cacheitem.ApplyLinq(IsActive)
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        Public Function Save(RegionID As Integer?,
+                             RegionName As String,
+                             IsActive As Boolean) As ProcResult
+
+            Dim params As New List(Of SqlParameter)
+            Dim ret As ProcResult
+            Dim keyUsed As String = Nothing
+            APSV.LastActivityDateTime = DateTime.Now
+
+            Try
+
+                ' InputOutput lets the procedure write the ID back, and it is read after execution.
+                params.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.InputOutput, RegionID))
+                params.Add(ParameterHelper.CreateParameter("RegionName", SqlDbType.VarChar, ParameterDirection.Input, RegionName))
+                params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+
+                ret = New ProcResult With {.ProcName = "usp_SaveRegion", .RootName = "Region", .Parameters = params, .ProcType = Enums.ProcType.SAVE}
+
+                APSV.ShowDALHourGlass?.Invoke()
+
+                Dim cn As New Connection
+                Dim cmd As SqlCommand
+                Dim startTime As Long = Date.Now.Ticks
+
+                Try
+
+                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(cn.ConnectionError)
+                    End If
+
+                    cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2322), .CommandText = ret.ProcName}
+
+                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.ExecuteNonQuery()
+
+                    ' The lookup uses the @ name, so it relies on the name CreateParameter gives the
+                    ' parameter. A DBNull result is treated as a failed save.
+                    If cmd.Parameters("@RegionID").Value Is DBNull.Value Then
+                        Throw New Exception("No value was returned for RegionID")
+                    Else
+                        ret.ReturnValue = CType(cmd.Parameters("@RegionID").Value, Integer?)
+                    End If
+
+                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+
+                Catch e As SqlException
+                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, e, False)
+                Catch e As Exception
+                    ret.Finalise(keyUsed, startTime, Nothing, e, Nothing, False)
+                Finally
+                    ' In Finally, so related caches are cleared even when the save fails.
+                    CacheExpiry.ExpireSaveRelatedCache()
+                    If cn IsNot Nothing Then cn.CloseConn()
+                    cn.Dispose()
+                End Try
+
+                Return ret
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        Public Function Delete(RegionID As Integer?) As ProcResult
+
+            Dim params As New List(Of SqlParameter)
+            Dim ret As ProcResult
+            Dim keyUsed As String = Nothing
+            APSV.LastActivityDateTime = DateTime.Now
+
+            Try
+
+                params.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+
+                ret = New ProcResult With {.ProcName = "usp_DeleteRegion", .RootName = "Region", .Parameters = params, .ProcType = Enums.ProcType.DELETE}
+
+                APSV.ShowDALHourGlass?.Invoke()
+
+                Dim cn As New Connection
+                Dim cmd As SqlCommand
+                Dim startTime As Long = Date.Now.Ticks
+
+                Try
+
+                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(cn.ConnectionError)
+                    End If
+
+                    cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2317), .CommandText = ret.ProcName}
+                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.ExecuteNonQuery()
+
+                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+
+                Catch e As SqlException
+                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, e, False)
+                Catch e As Exception
+                    ret.Finalise(keyUsed, startTime, Nothing, e, Nothing, False)
+                Finally
+                    ' In Finally, so related caches are cleared even when the delete fails.
+                    CacheExpiry.ExpireDeleteRelatedCache()
+                    If cn IsNot Nothing Then cn.CloseConn()
+                    cn.Dispose()
+                End Try
+
+                Return ret
 
             Finally
                 APSV.HideDALHourGlass?.Invoke()

@@ -52,7 +52,7 @@ Namespace MachineModel.List
           ElseIf (e.KeyCode = Keys.F4) Then
             ' A filter panel column of zero width means the panel is collapsed, so F4 highlights
             ' Expand. Otherwise it highlights Collapse.
-            If (CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0) Then
+            If (CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0) Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -240,7 +240,7 @@ Namespace MachineModel.List
       CloudStreet.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
       ' After collapsing, focus moves to the first control of the content panel.
-      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
     End Sub
 

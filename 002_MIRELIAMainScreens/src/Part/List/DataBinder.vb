@@ -159,7 +159,7 @@ Namespace Part.List
           Throw New ScreenDataException(FILTER_PANEL_DATA.MachineRangeID_CACHEITEM)
         End If
 
-        .MachineRangeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineRangeID_CACHEITEM.Data, MachineRange.Fields.MACHINERANGEID, MachineRange.Fields.MACHINERANGENAME)
+        .MachineRangeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineRangeID_CACHEITEM.Data, Common.DAL.Silos.MachineRange.Fields.MACHINERANGEID, Common.DAL.Silos.MachineRange.Fields.MACHINERANGENAME)
 
         If _cfg.IsInitialised = False Then
           ' On first load the active filter defaults to checked, unless the screen was opened with

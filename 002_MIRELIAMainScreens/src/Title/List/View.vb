@@ -39,7 +39,7 @@ Public Class View
 
         With sections(0)
             .AddViewColumn(New ViewColumn With {
-                           .Id = Constants.View.HEADER_PANEL,
+                           .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
                            .BackColor = MAINFORMSV.ApplicationColor,
                            .ForeColor = MAINFORMSV.ForeColor,
                            .Padding = New Padding(10, 10, 10, 10)})
@@ -79,7 +79,7 @@ Public Class View
         sections.Add(New ViewSection())
         With sections(1)
             .AddViewColumn(New ViewColumn With {
-                           .Id = Constants.View.CONTENT_PANEL})
+                           .Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 
             ' Registers the grid panel under "Grid", the key Initialise selects.
             _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
@@ -91,7 +91,7 @@ Public Class View
 
         End With
 
-        Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 
