@@ -289,7 +289,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
             Controls.Add(_summary)
             AddHandlers()
         End Sub
-        Private ReadOnly _isEditable As Boolean
+        Private _isEditable As Boolean
 
         Friend ReadOnly Property KeyFieldName As String
             Get
@@ -364,6 +364,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 _columns.Add(column)
                 _view.Columns.Add(column.CreateGridViewColumn())
             Next
+            ' A grid with a column the user may edit is an editable grid.
+            If _columns.Any(Function(c) c.IsEditable) Then _isEditable = True
             ' Columns pinned right go to the right-hand end.
             For Each column In _columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)
                 column.GridViewColumn.DisplayIndex = _view.Columns.Count - 1
