@@ -32,7 +32,7 @@ CREATE TABLE Config (
   QuoteServiceExchangeText TEXT         NULL,
   ReportAddressText        TEXT         NULL,
   ReportContactText        TEXT         NULL,
-  ReportFileFolder         VARCHAR(260) NULL,
+  ReportFileFolder         VARCHAR(500) NULL,
   TestEmailAddress         VARCHAR(255) NULL,
   -- Application namespace: app users log in as the MariaDB account {AppNamespace}_{UserName}.
   AppNamespace             VARCHAR(50)  NULL
@@ -339,7 +339,7 @@ END$$
 CREATE PROCEDURE usp_System_SaveConfig(IN ApplicationTitle VARCHAR(100), IN CompanyEmailAddress VARCHAR(255),
   IN CompanyFooterText VARCHAR(500), INOUT ConfigID INT, IN CurrentDateTime DATETIME, IN OrderNumberPrefix VARCHAR(10),
   IN QuotePriceDetailsText TEXT, IN QuoteResponsibilityText TEXT, IN QuoteServiceExchangeText TEXT,
-  IN ReportFileFolder VARCHAR(260), IN TestEmailAddress VARCHAR(255), IN ReportAddressText TEXT, IN ReportContactText TEXT)
+  IN ReportFileFolder VARCHAR(500), IN TestEmailAddress VARCHAR(255), IN ReportAddressText TEXT, IN ReportContactText TEXT)
 BEGIN
   IF NULLIF(TRIM(ApplicationTitle), '') IS NULL THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter the Application Title.';

@@ -24,7 +24,8 @@ Public Class AdminTests
     Public Sub Config_SavedOptions_ReadBack_AndTheTestAddressReachesTheEmailServer()
         Dim config = APSV.DataLayer.Config.Get(1)
         Dim title = config.GetSingleValue(Of String)(Silos.Config.Fields.APPLICATIONTITLE, True)
-        Dim folder = "/tmp/reports" & Date.Now.Ticks
+        ' A UNC folder nearly as long as the screen lets a user type (500).
+        Dim folder = "\\fileserver\reports\" & New String("r"c, 450) & Date.Now.Ticks
         Dim save = APSV.DataLayer.Config.Save(title, Nothing, Nothing, 1, Nothing, "M", Nothing, Nothing, Nothing, folder, "test@localhost", Nothing, Nothing)
         Assert.True(save.Success, save.ExtendedErrorMessage)
 

@@ -50,7 +50,7 @@ Namespace About.Editor
             ClearAbortAndClose()
 
             DialogWidth = 520
-            DialogHeight = 320
+            DialogHeight = 284
             ScreenTitle = "About"
 
             Try

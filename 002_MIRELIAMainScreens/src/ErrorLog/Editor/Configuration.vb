@@ -50,7 +50,7 @@ Namespace ErrorLog.Editor
             ClearAbortAndClose()
 
             DialogWidth = 780
-            DialogHeight = 720
+            DialogHeight = 748
             ScreenTitle = "Error Log Entry"
 
             Try

@@ -50,7 +50,7 @@ Namespace EventLog.Editor
             ClearAbortAndClose()
 
             DialogWidth = 780
-            DialogHeight = 720
+            DialogHeight = 690
             ScreenTitle = "Event"
 
             Try

@@ -50,7 +50,7 @@ Namespace RemoteServer.Editor
             ClearAbortAndClose()
 
             DialogWidth = 620
-            DialogHeight = 560
+            DialogHeight = 574
             ScreenTitle = "Remote Server"
 
             Try
