@@ -27,6 +27,7 @@ CREATE TABLE SecurityGroup (
 );
 
 CREATE TABLE UserRoleSecurity (
+  UserRoleSecurityID INT NOT NULL AUTO_INCREMENT UNIQUE,
   UserRoleID       INT NOT NULL REFERENCES UserRole (UserRoleID),
   SecurityGroupID  INT NOT NULL REFERENCES SecurityGroup (SecurityGroupID),
   PermissionTypeID INT NOT NULL REFERENCES PermissionType (PermissionTypeID),
@@ -55,6 +56,7 @@ CREATE TABLE DBUser (
   IsSingleSignOn        BOOLEAN      NOT NULL DEFAULT FALSE,
   HasTwoFactor          BOOLEAN      NOT NULL DEFAULT FALSE,
   IsTestSystemUser      BOOLEAN      NOT NULL DEFAULT FALSE,
+  IsAutoCollapseFilterPanel BOOLEAN  NOT NULL DEFAULT FALSE,
   TemporaryPassword     VARCHAR(128) NULL,
   PasswordHash          CHAR(64)     NULL,
   PasswordDateTime      DATETIME     NULL,
@@ -76,7 +78,8 @@ CREATE TABLE LoginSession (
 
 INSERT INTO UserRole (UserRoleID, UserRoleName, UserRoleAdminName, SQLRoleName, IsSystem) VALUES
 (1, 'Admin',  'Administrator', 'Admin',  FALSE),
-(2, 'System', 'System',        'System', TRUE);
+(2, 'System', 'System',        'System', TRUE),
+(3, 'User',   'User',          'User',   FALSE);
 
 INSERT INTO PermissionType (PermissionTypeID, PermissionTypeName) VALUES
 (1, 'Full Access'), (2, 'Read Only'), (3, 'Access Denied');
@@ -88,9 +91,11 @@ INSERT INTO SecurityGroup (SecurityGroupID, SecurityGroupName) VALUES
 (115, 'Suppliers'), (116, 'Timesheets'), (117, 'Titles'),
 (142, 'System'), (143, 'Universal Full Access'), (144, 'Admin');
 
--- Both seeded roles have full access to every group.
+-- The Admin and System roles have full access to every group; the User role to every group but
+-- Admin and System, which it is denied.
 INSERT INTO UserRoleSecurity (UserRoleID, SecurityGroupID, PermissionTypeID)
-SELECT r.UserRoleID, g.SecurityGroupID, 1 FROM UserRole r CROSS JOIN SecurityGroup g;
+SELECT r.UserRoleID, g.SecurityGroupID, IF(r.UserRoleID = 3 AND g.SecurityGroupID IN (142, 144), 3, 1)
+FROM UserRole r CROSS JOIN SecurityGroup g;
 
 INSERT INTO UserStatus (UserStatusID, UserStatusName) VALUES
 (1, 'Verify Email Pending'), (2, 'Not Verified'), (3, 'Password Reset Email Pending'), (4, 'Two Factor Email Pending'),
@@ -122,7 +127,7 @@ BEGIN
          s.UserStatusName AS USERSTATUSNAME, u.IsActive AS ISACTIVE, u.IsEngineer AS ISENGINEER,
          u.IsRelationshipContact AS ISRELATIONSHIPCONTACT, u.IsSingleSignOn AS ISSINGLESIGNON,
          u.HasTwoFactor AS HASTWOFACTOR, r.IsWebUser AS ISWEBUSER, u.IsTestSystemUser AS ISTESTSYSTEMUSER,
-         u.TemporaryPassword AS TEMPORARYPASSWORD
+         u.TemporaryPassword AS TEMPORARYPASSWORD, u.IsAutoCollapseFilterPanel AS ISAUTOCOLLAPSEFILTERPANEL
   FROM DBUser u
   JOIN UserRole r ON r.UserRoleID = u.UserRoleID
   JOIN UserStatus s ON s.UserStatusID = u.UserStatusID
@@ -258,6 +263,129 @@ BEGIN
   UPDATE DBUser u SET u.PasswordHash = SHA2(CONCAT(u.UserName, ':', UserPassword), 256), u.PasswordDateTime = NOW(),
                       u.TemporaryPassword = NULL
   WHERE u.DBUserID = DBUserID;
+  -- The user's account ({AppNamespace}_{UserName}) takes the new password when it exists.
+  SET @account = (SELECT CONCAT(c.AppNamespace, '_', u.UserName) FROM DBUser u CROSS JOIN Config c
+                  WHERE u.DBUserID = DBUserID ORDER BY c.ConfigID LIMIT 1);
+  IF EXISTS (SELECT 1 FROM mysql.global_priv g WHERE g.User = @account AND g.Host = '%') THEN
+    SET @statement = CONCAT('ALTER USER ', QUOTE(@account), '@''%'' IDENTIFIED BY ', QUOTE(UserPassword));
+    PREPARE accountStatement FROM @statement;
+    EXECUTE accountStatement;
+    DEALLOCATE PREPARE accountStatement;
+  END IF;
+END$$
+
+-- Users: a new user gets a temporary password and waits for the security refresh to create its
+-- account and e-mail the password (status 5).
+CREATE PROCEDURE usp_Permissions_SaveDBUser(INOUT DBUserID INT, IN DisplayName VARCHAR(100), IN EmailAddress VARCHAR(255),
+  IN IsActive BOOLEAN, IN IsEngineer BOOLEAN, IN IsRelationshipContact BOOLEAN, IN OfficePhone VARCHAR(50), IN RegionID INT,
+  IN UserInitials VARCHAR(10), IN UserName VARCHAR(50), IN UserRoleID INT, IN HasTwoFactor BOOLEAN)
+BEGIN
+  IF NULLIF(TRIM(UserName), '') IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a User Name.';
+  ELSEIF NULLIF(TRIM(DisplayName), '') IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter a Display Name.';
+  ELSEIF NULLIF(TRIM(EmailAddress), '') IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please enter an Email Address.';
+  ELSEIF UserRoleID IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please choose a User Role.';
+  ELSEIF EXISTS (SELECT 1 FROM DBUser u WHERE u.UserName = TRIM(UserName) AND NOT u.DBUserID <=> DBUserID) THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This User Name is already taken.';
+  END IF;
+  IF DBUserID IS NULL THEN
+    INSERT INTO DBUser (UserName, DisplayName, UserInitials, EmailAddress, OfficePhone, RegionID, UserRoleID, UserStatusID,
+                        IsActive, IsEngineer, IsRelationshipContact, HasTwoFactor, TemporaryPassword)
+    VALUES (TRIM(UserName), DisplayName, UserInitials, EmailAddress, OfficePhone, RegionID, UserRoleID, 5,
+            IFNULL(IsActive, TRUE), IFNULL(IsEngineer, FALSE), IFNULL(IsRelationshipContact, FALSE), IFNULL(HasTwoFactor, FALSE),
+            CONCAT('Tp', LEFT(REPLACE(UUID(), '-', ''), 8), '!'));
+    SET DBUserID = LAST_INSERT_ID();
+  ELSE
+    UPDATE DBUser u SET u.UserName = TRIM(UserName), u.DisplayName = DisplayName, u.UserInitials = UserInitials,
+                        u.EmailAddress = EmailAddress, u.OfficePhone = OfficePhone, u.RegionID = RegionID, u.UserRoleID = UserRoleID,
+                        u.IsActive = IFNULL(IsActive, FALSE), u.IsEngineer = IFNULL(IsEngineer, FALSE),
+                        u.IsRelationshipContact = IFNULL(IsRelationshipContact, FALSE), u.HasTwoFactor = IFNULL(HasTwoFactor, FALSE)
+    WHERE u.DBUserID = DBUserID;
+  END IF;
+END$$
+
+CREATE PROCEDURE usp_Permissions_DeleteDBUser(IN DBUserID INT)
+BEGIN
+  IF DBUserID = fn_SessionDBUserID() THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*You cannot delete your own user.';
+  END IF;
+  DELETE FROM LoginSession WHERE LoginSession.DBUserID = DBUserID;
+  DELETE FROM DBUser WHERE DBUser.DBUserID = DBUserID;
+END$$
+
+-- Asks for a new temporary password, which the security refresh sets on the account and e-mails
+-- (status 3; 5 when the user has no password yet; IsMissingLogin keeps the user's status).
+CREATE PROCEDURE usp_Permissions_ProcessDBUser_PasswordResetRequest(IN DBUserID INT, IN WebUID INT, IN IsMissingLogin BOOLEAN)
+BEGIN
+  UPDATE DBUser u SET u.TemporaryPassword = CONCAT('Tp', LEFT(REPLACE(UUID(), '-', ''), 8), '!'),
+                      u.UserStatusID = IF(u.PasswordHash IS NULL OR IFNULL(IsMissingLogin, FALSE), 5, 3)
+  WHERE u.DBUserID = IFNULL(DBUserID, WebUID);
+END$$
+
+-- The user's own options, read back through usp_Permissions_GetDBUser.
+CREATE PROCEDURE usp_Permissions_SaveDBUser_Options(INOUT DBUserID INT, IN IsAutoCollapseFilterPanel BOOLEAN)
+BEGIN
+  SET DBUserID = IFNULL(DBUserID, fn_SessionDBUserID());
+  UPDATE DBUser u SET u.IsAutoCollapseFilterPanel = IFNULL(IsAutoCollapseFilterPanel, FALSE) WHERE u.DBUserID = DBUserID;
+END$$
+
+-- Roles
+CREATE PROCEDURE usp_Permissions_DeleteDBUserRole(IN UserRoleID INT)
+BEGIN
+  IF EXISTS (SELECT 1 FROM DBUser u WHERE u.UserRoleID = UserRoleID) THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*This role cannot be deleted while users hold it.';
+  ELSEIF EXISTS (SELECT 1 FROM UserRole r WHERE r.UserRoleID = UserRoleID AND r.IsSystem) THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*The System role cannot be deleted.';
+  END IF;
+  DELETE FROM UserRoleSecurity WHERE UserRoleSecurity.UserRoleID = UserRoleID;
+  DELETE FROM UserRole WHERE UserRole.UserRoleID = UserRoleID;
+END$$
+
+-- Role permissions: a row per role and security group.
+CREATE PROCEDURE usp_Permissions_GetDBUserRoleSecurity_List(IN UserRoleID INT)
+BEGIN
+  SELECT rs.UserRoleSecurityID AS USERROLESECURITYID, r.UserRoleID AS USERROLEID, r.UserRoleName AS USERROLENAME,
+         g.SecurityGroupID AS SECURITYGROUPID, g.SecurityGroupName AS SECURITYGROUPNAME,
+         p.PermissionTypeID AS PERMISSIONTYPEID, p.PermissionTypeName AS PERMISSIONTYPENAME
+  FROM UserRoleSecurity rs
+  JOIN UserRole r ON r.UserRoleID = rs.UserRoleID
+  JOIN SecurityGroup g ON g.SecurityGroupID = rs.SecurityGroupID
+  JOIN PermissionType p ON p.PermissionTypeID = rs.PermissionTypeID
+  WHERE UserRoleID IS NULL OR rs.UserRoleID = UserRoleID
+  ORDER BY r.UserRoleName, g.SecurityGroupName;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetDBUserRoleSecurity(IN UserRoleSecurityID INT)
+BEGIN
+  SELECT rs.UserRoleSecurityID AS USERROLESECURITYID, r.UserRoleName AS USERROLENAME,
+         g.SecurityGroupName AS SECURITYGROUPNAME, rs.PermissionTypeID AS PERMISSIONTYPEID
+  FROM UserRoleSecurity rs
+  JOIN UserRole r ON r.UserRoleID = rs.UserRoleID
+  JOIN SecurityGroup g ON g.SecurityGroupID = rs.SecurityGroupID
+  WHERE rs.UserRoleSecurityID = UserRoleSecurityID;
+END$$
+
+CREATE PROCEDURE usp_Permissions_SaveDBUserRoleSecurity(INOUT UserRoleSecurityID INT, IN PermissionTypeID INT)
+BEGIN
+  IF PermissionTypeID IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*Please choose a Permission Type.';
+  END IF;
+  UPDATE UserRoleSecurity rs SET rs.PermissionTypeID = PermissionTypeID WHERE rs.UserRoleSecurityID = UserRoleSecurityID;
+END$$
+
+CREATE PROCEDURE usp_Permissions_GetPermissionType(IN IsNotReadOnly BOOLEAN, IN PermissionTypeID INT)
+BEGIN
+  SELECT p.PermissionTypeID AS PERMISSIONTYPEID, p.PermissionTypeName AS PERMISSIONTYPENAME, p.PermissionTypeName AS ADMINNAME,
+         fn_Bit(p.PermissionTypeID <> 2) AS ISNOTREADONLY, fn_Bit(p.PermissionTypeID <> 3) AS ISNOTACCESSDENIED,
+         fn_Bit(p.PermissionTypeID = 3) AS ISACCESSDENIED, fn_Bit(p.PermissionTypeID = 1) AS ISFULLACCESS,
+         fn_Bit(p.PermissionTypeID = 2) AS ISREADONLY
+  FROM PermissionType p
+  WHERE (NOT IFNULL(IsNotReadOnly, FALSE) OR p.PermissionTypeID <> 2)
+    AND (PermissionTypeID IS NULL OR p.PermissionTypeID = PermissionTypeID)
+  ORDER BY p.PermissionTypeID;
 END$$
 
 DELIMITER ;

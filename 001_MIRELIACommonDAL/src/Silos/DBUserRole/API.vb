@@ -133,6 +133,64 @@ Namespace Silos.DBUserRole
 
         End Function
 
+
+        Public Function Delete(UserRoleID As Integer?) As ProcResult
+
+            Dim params As New List(Of SqlParameter)
+            Dim errorMessages As String = Nothing
+            APSV.LastActivityDateTime = Date.Now
+
+            Try
+                params.Add(ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+                Dim procResult As New ProcResult With {
+                    .ProcName = "usp_Permissions_DeleteDBUserRole",
+                    .RootName = "DBUserRole",
+                    .Parameters = params,
+                    .ProcType = Enums.ProcType.DELETE
+                }
+
+                APSV.ShowDALHourGlass?.Invoke()
+                Dim conn As New Connection
+                Dim objCmd As SqlCommand = Nothing
+                Dim start As Long = Date.Now.Ticks
+
+                Try
+
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                        Throw New Exception(conn.ConnectionError)
+                    End If
+
+                    objCmd = New SqlCommand With {
+                        .Connection = conn.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = APSV.DataLayer.GetQueryTimeout(2326),
+                        .CommandText = procResult.ProcName
+                    }
+                    objCmd.Parameters.AddRange(params.ToArray)
+
+                    objCmd.ExecuteNonQuery()
+
+                    procResult.Finalise(errorMessages, start)
+
+                Catch ex As SqlException
+                    procResult.Finalise(errorMessages, start, , , ex)
+                Catch ex As Exception
+                    procResult.Finalise(errorMessages, start, , ex)
+                Finally
+                    DBUser.CacheExpiry.ExpireSaveRelatedCache()
+                    CacheItemList.Clear()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                End Try
+
+                Return procResult
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
     End Class
 
     ''' <summary>

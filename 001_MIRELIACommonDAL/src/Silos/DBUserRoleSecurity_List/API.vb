@@ -1,11 +1,14 @@
 Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports MIRELIA.Common.DAL.Constants
 Imports MIRELIA.Common.DAL.Framework
+Imports MIRELIA.Common.DAL.Helpers
+Imports MIRELIA.Common.Helpers
 
 Namespace Silos.DBUserRoleSecurity_List
 
     ''' <summary>
-    ''' Holds the DBUserRoleSecurity_List cache list, which AppDBService and the cache expiry of
-    ''' other silos clear.
+    ''' Data access for the role permissions: a cached read through usp_Permissions_GetDBUserRoleSecurity_List, a row per role and security group.
     ''' </summary>
     Public Class API
 
@@ -16,7 +19,123 @@ Namespace Silos.DBUserRoleSecurity_List
         End Sub
 
         Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "DBUserRoleSecurity_List"
 
+        Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Returns a cached item for the same parameters when there is one, otherwise queries the
+        ''' database. A failed query returns an item with Success False, and that item is never
+        ''' cached.
+        ''' </summary>
+        Public Function [Get](Optional UserRoleID As Integer? = Nothing) As CacheItem
+
+            Dim cacheitem = New CacheItem(UserRoleID)
+            cacheitem.ProcName = "usp_Permissions_GetDBUserRoleSecurity_List"
+            cacheitem.RootName = "DBUserRoleSecurity_List"
+            cacheitem.RootDisplayName = "DBUserRoleSecurity_List"
+
+            Dim errorMessages As String = Nothing
+            APSV.LastActivityDateTime = Date.Now
+
+            Try
+
+                ' Get rid of the stale records from the blocking collection
+                For Each item In (From n In CacheItemList
+                                  Where n.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(item)
+                Next
+
+                For Each item In CacheItemList.OrderByDescending(Function(n) n.ExpiryDateTime)
+                    ' Cache item matches if all parameters match
+                    If GeneralHelpers.ExactMatch(item.UserRoleID, UserRoleID) Then
+                        cacheitem = item
+                        Exit For
+                    End If
+                Next
+
+                ' Do we need to create this cache item?
+                If cacheitem.MasterData Is Nothing Then
+
+                    cacheitem.CacheItemID = Date.Now.Ticks
+                    cacheitem.QueryTimeout = APSV.DataLayer.GetQueryTimeout(17439)
+                    cacheitem.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(17439)
+                    cacheitem.MaxRows = APSV.DataLayer.GetMaxRows(17439)
+
+                    Dim conn = New Connection
+                    Dim objCmd As SqlCommand
+                    Dim da = New SqlDataAdapter
+                    Dim dt = New DataTable
+                    Dim start As Long = Date.Now.Ticks
+                    cacheitem.Parameters = cacheitem.SQLParameters
+
+                    Try
+
+                        APSV.ShowDALHourGlass?.Invoke()
+                        If conn.OpenConn(_appDbCredentials.Server,
+                                         _appDbCredentials.Database,
+                                         _appDbCredentials.UserName,
+                                         _appDbCredentials.Password) = False Then
+                            Throw New Exception(conn.ConnectionError)
+                        End If
+
+                        objCmd = New SqlCommand With {
+                            .Connection = conn.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = cacheitem.QueryTimeout,
+                            .CommandText = cacheitem.ProcName
+                        }
+                        objCmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
+                        da.SelectCommand = objCmd
+
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+
+                        ' Was the query truncated?
+                        If dt.Rows.Count > cacheitem.MaxRows Then
+                            cacheitem.IsMaxRows = True
+                            dt = (From n In dt
+                                  Take cacheitem.MaxRows).CopyToDataTable
+                        End If
+
+                        ' Add the cache item successfully
+                        cacheitem.MasterData = dt
+                        CacheItemList.Add(cacheitem)
+                        cacheitem.Finalise(errorMessages, start)
+
+                    Catch ex As SqlException
+                        cacheitem.Finalise(errorMessages, start, , , ex)
+                    Catch ex As Exception
+                        cacheitem.Finalise(errorMessages, start, , ex)
+                    Finally
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+
+                    If cacheitem.Success = False Then Return cacheitem
+
+                End If
+
+                If cacheitem.IsMaxRows Then APSV.HandleDALIsMaxRows?.Invoke(cacheitem)
+
+                Return cacheitem
+
+            Finally
+                APSV.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        ''' <summary>
+        ''' Saves one user. A Nothing DBUserID adds a new user; the procedure hands the saved ID
+        ''' back in ReturnValue.
+        ''' </summary>
     End Class
 
 End Namespace

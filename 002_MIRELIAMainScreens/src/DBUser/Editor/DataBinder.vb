@@ -119,18 +119,18 @@ Namespace DBUser.Editor
                 If Not SCREENDATA.RegionIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.RegionIDComboBox_CACHEITEM)
                 ' The list is initialised before the stored region is selected, so the value is
                 ' matched against the loaded items.
-                .RegionIDComboBox.Initialize(SCREENDATA.RegionIDComboBox_CACHEITEM.Data, Region.Fields.REGIONID, Region.Fields.REGIONNAME)
+                .RegionIDComboBox.Initialize(SCREENDATA.RegionIDComboBox_CACHEITEM.Data, Silos.Region.Fields.REGIONID, Silos.Region.Fields.REGIONNAME)
                 If .DBUserID IsNot Nothing Then .RegionIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.DBUser.Fields.REGIONID)
                 If .DBUserID IsNot Nothing Then .UserInitialsTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.DBUser.Fields.USERINITIALS)
                 If .DBUserID IsNot Nothing Then .UserNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.DBUser.Fields.USERNAME)
                 SCREENDATA.UserRoleIDComboBox_CACHEITEM = APSV.DataLayer.DBUserRole.Get(False, True)
                 If Not SCREENDATA.UserRoleIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.UserRoleIDComboBox_CACHEITEM)
-                .UserRoleIDComboBox.Initialize(SCREENDATA.UserRoleIDComboBox_CACHEITEM.Data, DBUserRole.Fields.USERROLEID, DBUserRole.Fields.USERROLENAME)
+                .UserRoleIDComboBox.Initialize(SCREENDATA.UserRoleIDComboBox_CACHEITEM.Data, Silos.DBUserRole.Fields.USERROLEID, Silos.DBUserRole.Fields.USERROLENAME)
                 If .DBUserID IsNot Nothing Then .UserRoleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.DBUser.Fields.USERROLEID)
                 If .DBUserID IsNot Nothing Then .IsWebUser = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Silos.DBUser.Fields.ISWEBUSER)
                 ' For a new user, IsWebUser follows the selected role's ISWEBUSER flag, read by a
                 ' separate role lookup. With no role selected it stays False.
-                If .DBUserID Is Nothing AndAlso .UserRoleIDComboBox.SelectedValue IsNot Nothing Then .IsWebUser = APSV.DataLayer.DBUserRole.Get(False, False, False, .UserRoleIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(DBUserRole.Fields.ISWEBUSER)
+                If .DBUserID Is Nothing AndAlso .UserRoleIDComboBox.SelectedValue IsNot Nothing Then .IsWebUser = APSV.DataLayer.DBUserRole.Get(False, False, False, .UserRoleIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(Silos.DBUserRole.Fields.ISWEBUSER)
 
                 'Resume DataBindings, Events and Validations.
                 WFSV.IsSuppressEvents = False

@@ -16,7 +16,7 @@ Namespace DBUser.Editor
 Public Class Fields
     Implements IFields
 
-    Private ReadOnly _cfg As Configuration.Configuration
+    Private ReadOnly _cfg As Configuration
 
 
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
@@ -64,7 +64,7 @@ Public Class Fields
     Public Property UserRoleIDComboBox As ComboBox
 
 
-    Public Sub New(ByVal configuration As Configuration.Configuration)
+    Public Sub New(ByVal configuration As Configuration)
         _cfg = configuration
 
 

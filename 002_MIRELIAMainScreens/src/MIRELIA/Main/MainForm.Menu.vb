@@ -37,6 +37,8 @@ Partial Public Class MainForm
     ''' and details in the main window.
     ''' </summary>
     Private Sub MenuOption_Click(sender As Object, optionName As String)
+        ' Change Password is the current user's DBUserPassword editor.
+        If optionName = "ChangePassword" Then optionName = "DBUserPassword_Editor"
         Select Case optionName
             Case "RefreshCache"
                 APSV.DataLayer.ExpireAllCache()

@@ -65,6 +65,8 @@ Public NotInheritable Class Program
         If Not rolePermissions.Success Then Return rolePermissions.UserErrorMessage()
         If rolePermissions.IsEmpty Then Return rolePermissions.EmptyDataErrorMessage
 
+        WFSV.IsAutoCollapseFilterPanel = user.Data.Rows(0).Field(Of Boolean)(DBUser.Fields.ISAUTOCOLLAPSEFILTERPANEL)
+
         Dim loggedInUser As New CurrentUser With {
             .UserID = loginResult.ReturnValue.Value,
             .DisplayName = user.Data.Rows(0).Field(Of String)(DBUser.Fields.DISPLAYNAME),

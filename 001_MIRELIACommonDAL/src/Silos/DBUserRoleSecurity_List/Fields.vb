@@ -1,0 +1,15 @@
+Namespace Silos.DBUserRoleSecurity_List
+
+  Public Module Fields
+
+    Public USERROLESECURITYID As String = "USERROLESECURITYID"
+    Public USERROLEID As String = "USERROLEID"
+    Public USERROLENAME As String = "USERROLENAME"
+    Public SECURITYGROUPID As String = "SECURITYGROUPID"
+    Public SECURITYGROUPNAME As String = "SECURITYGROUPNAME"
+    Public PERMISSIONTYPEID As String = "PERMISSIONTYPEID"
+    Public PERMISSIONTYPENAME As String = "PERMISSIONTYPENAME"
+
+  End Module
+
+End Namespace

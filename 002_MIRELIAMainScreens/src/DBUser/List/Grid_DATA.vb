@@ -1,0 +1,24 @@
+Imports MIRELIA.Common.DAL.Framework
+Imports MIRELIA.Common.Helpers.APSV
+Namespace DBUser.List
+    Module Grid_DATA
+
+        Public Property CacheItem As CacheItem
+
+        Public Function IsValid() As Boolean
+
+            'check to see if we have a cache item
+            If CacheItem Is Nothing Then Return False
+
+            'check to see if the cache exists, and that it hasn't expired
+            If (Not DataLayer.DBUser_List.CacheExists(CacheItem.CacheItemID) Or DateTime.Compare(CacheItem.ExpiryDateTime, DateTime.Now) <= 0) Then
+                CacheItem = Nothing
+                Return False
+            End If
+
+            Return True
+
+        End Function
+
+    End Module
+End Namespace

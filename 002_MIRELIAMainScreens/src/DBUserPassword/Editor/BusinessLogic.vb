@@ -1,0 +1,122 @@
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports MIRELIA.Common.Structures
+
+Namespace DBUserPassword.Editor
+    ''' <summary>
+    ''' Screen logic for the change password dialog: typing enables Save; Save and Close.
+    ''' </summary>
+    Public Class BusinessLogic
+#Region "Member Variables"
+        Private ReadOnly _cfg As Configuration
+#End Region
+#Region "Constructors"
+        Public Sub New(ByVal config As Configuration)
+            Me._cfg = config
+        End Sub
+#End Region
+#Region "Events"
+        ''' <summary>
+        ''' F7 and F8 move focus backwards and forwards. F11 and F12 only highlight a button. Alt+C
+        ''' and Alt+S press it, but only when its permission is Enabled.
+        ''' </summary>
+        Public Sub KeyDown(ByVal e As KeyEventArgs)
+            Try
+                If e.KeyCode = Keys.F7 Then
+                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl, False)
+                ElseIf e.KeyCode = Keys.F8 Then
+                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
+                ElseIf e.KeyCode = Keys.F12 Then
+                    _cfg.Fields.MainSaveButton.Highlight()
+                ElseIf e.Alt And e.KeyCode = Keys.S Then
+                    If _cfg.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
+                        _cfg.Fields.MainSaveButton.Select()
+                        MainSaveButton_Click(Nothing, Nothing)
+                    End If
+                ElseIf e.KeyCode = Keys.F11 Then
+                    _cfg.Fields.MainCancelButton.Highlight()
+                ElseIf e.Alt And e.KeyCode = Keys.C Then
+                    If _cfg.Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
+                        _cfg.Fields.MainCancelButton.Select()
+                        CancelButton_Click(Nothing, Nothing)
+                    End If
+                End If
+            Catch ex1 As ScreenDataException
+                _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
+            Finally
+                If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+            End Try
+        End Sub
+        Public Sub CurrentPasswordTextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+            FieldChanged()
+        End Sub
+        Public Sub NewPasswordTextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+            FieldChanged()
+        End Sub
+        Public Sub ConfirmPasswordTextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+            FieldChanged()
+        End Sub
+        ''' <summary>
+        ''' Any edit marks the record dirty before permissions are refreshed, so Save becomes
+        ''' enabled.
+        ''' </summary>
+        Private Sub FieldChanged()
+            Try
+                _cfg.DataBinder.IsDirty = True
+                Main_RefreshControlPermissions(UserInteractionType.Entry)
+            Catch ex1 As ScreenDataException
+                _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
+            Finally
+                If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+            End Try
+        End Sub
+#End Region
+
+#Region "Main Business Methods"
+        ''' <summary>
+        ''' Save is enabled once something has changed; Close always.
+        ''' </summary>
+        Public Sub Main_RefreshControlPermissions(userInteractionType As UserInteractionType, Optional gridName As String = Nothing)
+            With _cfg.Fields
+                Dim isDirty As Boolean = _cfg.DataBinder.IsDirty
+
+                .MainSaveButton.ControlPermissions.ModalPermissionType = If(isDirty, PermissionType.Enabled, PermissionType.Disabled)
+
+                If Not isDirty Then
+                    .MainCancelButton.ResetCaption()
+                Else
+                    .MainCancelButton.Caption = "&Cancel"
+                End If
+                .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            End With
+        End Sub
+#End Region
+#Region "State"
+        Public Sub RefreshState()
+            With _cfg.Fields
+                .MainSaveButton.ControlPermissions.ResetState()
+                .MainSaveButton.ControlPermissions.ApplyPermissionType()
+            End With
+        End Sub
+#End Region
+#Region "Main Toolbar"
+        Public Sub MainSaveButton_Click(sender As System.Object, e As System.EventArgs)
+            With _cfg.Fields
+                If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then Return
+                If Not _cfg.DataBinder.Main_PreSave Then Return
+                If Not _cfg.DataBinder.Main_Save() Then Return
+
+                _cfg.DialogForm.DialogResult = DialogResult.OK
+            End With
+        End Sub
+        Public Sub CancelButton_Click(sender As System.Object, e As System.EventArgs)
+            _cfg.DialogForm.DialogResult = DialogResult.Cancel
+        End Sub
+#End Region
+
+    End Class
+End Namespace

@@ -1,0 +1,14 @@
+Namespace DBUserRoleSecurity.Editor
+    ''' <summary>
+    ''' Wires field and button events to BusinessLogic handlers and holds no state of its own.
+    ''' </summary>
+    Public Class Controller
+        Public Sub New(config As Configuration)
+            With config
+                AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+                AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+                AddHandler .Fields.PermissionTypeIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.PermissionTypeIDComboBox_SelectedValueChanged
+            End With
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,14 @@
+Namespace DBUser_Options.Editor
+    ''' <summary>
+    ''' Wires field and button events to BusinessLogic handlers and holds no state of its own.
+    ''' </summary>
+    Public Class Controller
+        Public Sub New(config As Configuration)
+            With config
+                AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+                AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+                AddHandler .Fields.IsAutoCollapseFilterPanelCheckBox.ToggleStateChanged, AddressOf .BusinessLogic.IsAutoCollapseFilterPanelCheckBox_ToggleStateChanged
+            End With
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,15 @@
+Imports MIRELIA.Common.DAL.Framework
+Namespace DBUser_Options.Editor
+Module SCREENDATA
+    Public Property CacheItem As CacheItem
+    Public Function IsValid() As Boolean
+        If CacheItem Is Nothing Then
+            Return False
+        ElseIf MIRELIA.Common.Helpers.APSV.DataLayer.DBUser.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= Date.Now Then
+            CacheItem = Nothing
+            Return False
+        End If
+        Return True
+    End Function
+End Module
+End Namespace
