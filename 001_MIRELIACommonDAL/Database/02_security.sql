@@ -261,7 +261,7 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = '*The user could not be found.';
   END IF;
   UPDATE DBUser u SET u.PasswordHash = SHA2(CONCAT(u.UserName, ':', UserPassword), 256), u.PasswordDateTime = NOW(),
-                      u.TemporaryPassword = NULL
+                      u.TemporaryPassword = NULL, u.UserStatusID = IF(u.UserStatusID IN (3, 5, 6), 7, u.UserStatusID)
   WHERE u.DBUserID = DBUserID;
   -- The user's account ({AppNamespace}_{UserName}) takes the new password when it exists.
   SET @account = (SELECT CONCAT(c.AppNamespace, '_', u.UserName) FROM DBUser u CROSS JOIN Config c

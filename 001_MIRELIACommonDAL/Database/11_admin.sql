@@ -421,19 +421,6 @@ INSERT INTO DBSchedule (ScheduleID, ScheduleName, JobID, SchedulerID, StartDateT
 (11, 'Daily 02:00', 442, 1, '2024-01-01 02:00:00', 1440), (12, 'Daily 02:30', 473, 1, '2024-01-01 02:30:00', 1440),
 (13, 'Daily 03:00', 753, 1, '2024-01-01 03:00:00', 1440), (14, 'Daily 03:30', 754, 1, '2024-01-01 03:30:00', 1440);
 
--- provisional: owned by 05_clients.sql
-CREATE TABLE IF NOT EXISTS Address (
-  AddressID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  Address1  VARCHAR(100) NULL,
-  Address2  VARCHAR(100) NULL,
-  Address3  VARCHAR(100) NULL,
-  Town      VARCHAR(100) NULL,
-  County    VARCHAR(100) NULL,
-  Postcode  VARCHAR(20)  NULL,
-  Country   VARCHAR(100) NULL
-);
--- end provisional
-
 DELIMITER $$
 
 -- The jobs due now for the scheduler (all schedulers when NULL), one row per due schedule with
@@ -593,17 +580,6 @@ DELIMITER ;
 -- =============================================================================================
 
 DELIMITER $$
-
--- provisional: owned by 02_security.sql
--- Asks for a new temporary password, which the security refresh sets on the account and e-mails
--- (status 3; 5 when the user has no password yet; IsMissingLogin keeps the user's status).
-CREATE PROCEDURE IF NOT EXISTS usp_Permissions_ProcessDBUser_PasswordResetRequest(IN DBUserID INT, IN WebUID INT, IN IsMissingLogin BOOLEAN)
-BEGIN
-  UPDATE DBUser u SET u.TemporaryPassword = CONCAT('Tp', LEFT(REPLACE(UUID(), '-', ''), 8), '!'),
-                      u.UserStatusID = IF(u.PasswordHash IS NULL OR IFNULL(IsMissingLogin, FALSE), 5, 3)
-  WHERE u.DBUserID = IFNULL(DBUserID, WebUID);
-END$$
--- end provisional
 
 -- The namespace's accounts: {AppNamespace}_ followed by the user name.
 CREATE FUNCTION fn_AccountPrefix() RETURNS VARCHAR(60) READS SQL DATA

@@ -77,19 +77,19 @@ Namespace DBUser.List
 
             '- Grid
             Grid_Columns.DBUserID = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser.Fields.DBUSERID, ColumnType.Integer, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
-            Grid_Columns.UserName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERNAME, ColumnType.Text, "User Name", 120, PinnedColumnPosition.Left, PermissionType.ReadOnly,
+            Grid_Columns.UserName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERNAME, ColumnType.Text, "User Name", 90, PinnedColumnPosition.Left, PermissionType.ReadOnly,
                                                    False, False, False, False, Nothing, Nothing, Nothing, "Admin")
-            Grid_Columns.DisplayName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.DISPLAYNAME, ColumnType.Text, "Display Name", 160, PinnedColumnPosition.None, PermissionType.ReadOnly,
+            Grid_Columns.DisplayName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.DISPLAYNAME, ColumnType.Text, "Display Name", 130, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                       False, False, False, False, Nothing, Nothing, Nothing, "Admin")
-            Grid_Columns.UserInitials = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERINITIALS, ColumnType.Text, "Initials", 60, PinnedColumnPosition.None, PermissionType.ReadOnly,
+            Grid_Columns.UserInitials = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERINITIALS, ColumnType.Text, "Initials", 50, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                        False, False, False, False, Nothing, Nothing, Nothing, "Admin")
-            Grid_Columns.UserRoleName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERROLENAME, ColumnType.Text, "User Role", 120, PinnedColumnPosition.None, PermissionType.ReadOnly,
+            Grid_Columns.UserRoleName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERROLENAME, ColumnType.Text, "User Role", 90, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                        False, False, False, False, Nothing, Nothing, Nothing, "Admin")
-            Grid_Columns.EmailAddress = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.EMAILADDRESS, ColumnType.Text, "Email Address", 200, PinnedColumnPosition.None, PermissionType.ReadOnly,
+            Grid_Columns.EmailAddress = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.EMAILADDRESS, ColumnType.Text, "Email Address", 160, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                        False, False, False, False, Nothing, Nothing, Nothing, "Admin")
-            Grid_Columns.OfficePhone = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.OFFICEPHONE, ColumnType.Text, "Office Phone", 100, PinnedColumnPosition.None, PermissionType.ReadOnly,
+            Grid_Columns.OfficePhone = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.OFFICEPHONE, ColumnType.Text, "Office Phone", 90, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                       False, False, False, False, Nothing, Nothing, Nothing, "Admin")
-            Grid_Columns.UserStatusName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERSTATUSNAME, ColumnType.Text, "Status", 150, PinnedColumnPosition.None, PermissionType.ReadOnly,
+            Grid_Columns.UserStatusName = New GridColumn(MIRELIA.Common.DAL.Silos.DBUser_List.Fields.USERSTATUSNAME, ColumnType.Text, "Status", 120, PinnedColumnPosition.None, PermissionType.ReadOnly,
                                                          False, False, False, False, Nothing, Nothing, Nothing, "Admin")
             Grid_Columns.ResetPasswordButton = New GridColumn(GRID_RESETPASSWORDBUTTON, ColumnType.Button, "Reset Password", 110, PinnedColumnPosition.Right, PermissionType.Enabled,
                                                               True, False, False, False, Nothing, Nothing, Nothing, "Admin")

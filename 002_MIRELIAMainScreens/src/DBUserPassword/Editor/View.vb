@@ -40,7 +40,7 @@ Namespace DBUserPassword.Editor
             Dim sections As New List(Of ViewSection) From {
                 New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 107}
             }
-            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 600, .Padding = New Padding(10, 10, 10, 10)})
+            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 500, .Padding = New Padding(10, 10, 10, 10)})
             With _cfg.Fields
                 AddFieldRow(sections(0).ViewColumns(0), .CurrentPasswordTextBox_Label, .CurrentPasswordTextBox)
                 AddFieldRow(sections(0).ViewColumns(0), .NewPasswordTextBox_Label, .NewPasswordTextBox)

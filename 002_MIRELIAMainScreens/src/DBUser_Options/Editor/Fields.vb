@@ -35,7 +35,7 @@ Public Class Fields
 
         IsAutoCollapseFilterPanelCheckBox = New CheckBox() With {.Name = "IsAutoCollapseFilterPanelCheckBox", .Height = 23}
         IsAutoCollapseFilterPanelCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
-        IsAutoCollapseFilterPanelCheckBox_Label = New Label() With {.Caption = "Collapse Filters After Filter?:"}
+        IsAutoCollapseFilterPanelCheckBox_Label = New Label() With {.Caption = "Collapse Filters?:"}
 
     End Sub
 

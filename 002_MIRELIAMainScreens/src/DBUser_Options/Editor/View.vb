@@ -40,7 +40,7 @@ Namespace DBUser_Options.Editor
             Dim sections As New List(Of ViewSection) From {
                 New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 49}
             }
-            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 600, .Padding = New Padding(10, 10, 10, 10)})
+            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 500, .Padding = New Padding(10, 10, 10, 10)})
             With _cfg.Fields
                 AddFieldRow(sections(0).ViewColumns(0), .IsAutoCollapseFilterPanelCheckBox_Label, .IsAutoCollapseFilterPanelCheckBox)
             End With
