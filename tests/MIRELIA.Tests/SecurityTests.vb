@@ -31,8 +31,9 @@ Partial Public Class ScreenTests
     ''' <summary>The security refresh creates the accounts of users waiting for one, with their temporary password.</summary>
     Private Shared Function RefreshSecurityAndGetTemporaryPassword(dbUserID As Integer) As String
         Dim temporaryPassword = APSV.DataLayer.DBUser.Get(dbUserID).GetSingleValue(Of String)(DBUser.Fields.TEMPORARYPASSWORD)
-        Dim result = Jobs.JobManager.Execute(jobID:=750)
-        Assert.True(result.Result = Constants.EventStatus.Completed, result.JobErrorMessage)
+        Dim errors As New List(Of String)
+        Dim result = SecurityHelper.ProcessAllSecurity(APSV.DataLayer, Sub(info, isNewLine) Return, Sub(warning) Return, AddressOf errors.Add)
+        Assert.False(result.IsCriticalError, String.Join(vbLf, errors))
         Return temporaryPassword
     End Function
 
@@ -93,7 +94,7 @@ Partial Public Class ScreenTests
         Dim temporaryPassword = RefreshSecurityAndGetTemporaryPassword(dbUserID)
         Dim titles = APSV.DataLayer.DBUserRoleSecurity_List.Get(3).Data.AsEnumerable().Single(Function(row) row.Field(Of String)(DBUserRoleSecurity_List.Fields.SECURITYGROUPNAME) = "Titles")
 
-        Dim save = APSV.DataLayer.DBUserRoleSecurity.Save(titles.Field(Of Integer)(DBUserRoleSecurity_List.Fields.USERROLESECURITYID), CInt(Constants.DBPermissionType.AccessDenied))
+        Dim save = APSV.DataLayer.DBUserRoleSecurity.Save(titles.Field(Of Integer)(DBUserRoleSecurity_List.Fields.USERROLESECURITYID), CInt(MIRELIA.Common.DAL.Constants.DBPermissionType.AccessDenied))
         Assert.True(save.Success, save.ErrorMessage)
         Dim delete = APSV.DataLayer.DBUserRole.Delete(3)
         Assert.False(delete.Success)
@@ -105,7 +106,7 @@ Partial Public Class ScreenTests
             Assert.Equal(PermissionType.Enabled, WFSV.CurrentUser.SecurityContext.GetPermissionType("Parts", True))
         Finally
             LogInAsAdministrator()
-            APSV.DataLayer.DBUserRoleSecurity.Save(titles.Field(Of Integer)(DBUserRoleSecurity_List.Fields.USERROLESECURITYID), CInt(Constants.DBPermissionType.FullAccess))
+            APSV.DataLayer.DBUserRoleSecurity.Save(titles.Field(Of Integer)(DBUserRoleSecurity_List.Fields.USERROLESECURITYID), CInt(MIRELIA.Common.DAL.Constants.DBPermissionType.FullAccess))
         End Try
     End Sub
 
