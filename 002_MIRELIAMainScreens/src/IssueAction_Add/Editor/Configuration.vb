@@ -646,7 +646,7 @@ Namespace IssueAction_Add.Editor
                 SCREENDATA.AddedByUIDComboBox_CACHEITEM = APSV.DataLayer.JobEngineer.Get(JobID:=f.JobID)
                 If Not SCREENDATA.AddedByUIDComboBox_CACHEITEM.Success Then Throw New MIRELIA.Common.Structures.ScreenDataException(SCREENDATA.AddedByUIDComboBox_CACHEITEM)
                 ' Item values are engineer UIDs, displayed by the engineer's display name.
-                f.AddedByUIDComboBox.Initialize(SCREENDATA.AddedByUIDComboBox_CACHEITEM.Data, JobEngineer.Fields.ENGINEERUID, JobEngineer.Fields.ENGINEERUSERDISPLAYNAME)
+                f.AddedByUIDComboBox.Initialize(SCREENDATA.AddedByUIDComboBox_CACHEITEM.Data, Common.DAL.Silos.JobEngineer.Fields.ENGINEERUID, Common.DAL.Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME)
             Else
                 f.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             End If

@@ -308,7 +308,7 @@ Namespace Job.Details
          ' including a row that changes from valid back to invalid.
          If row IsNot Nothing Then row.Value(Fields.TimesheetSummaryGrid_Columns.COLUMN_ISVALID) = TimesheetSummaryGrid_RowIsValid(row)
 
-         Main_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.TimesheetSummaryGrid.Name)
+         Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.TimesheetSummaryGrid.Name)
 
       End Sub
 
@@ -320,7 +320,7 @@ Namespace Job.Details
 
          If row IsNot Nothing Then row.Value(Fields.JobPmServiceGrid_Columns.COLUMN_ISVALID) = JobPmServiceGrid_RowIsValid(row)
 
-         JobPmService_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.JobPmServiceGrid.Name)
+         JobPmService_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.JobPmServiceGrid.Name)
 
       End Sub
       ''' <summary>
@@ -331,7 +331,7 @@ Namespace Job.Details
 
          If row IsNot Nothing Then row.Value(Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ISVALID) = JobCheckList_ItemsCheckedGrid_RowIsValid(row)
 
-         Installation_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.JobCheckList_ItemsCheckedGrid.Name)
+         Installation_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.JobCheckList_ItemsCheckedGrid.Name)
 
       End Sub
 
@@ -339,14 +339,14 @@ Namespace Job.Details
 
          If row IsNot Nothing Then row.Value(Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ISVALID) = MachineInstallation_LatheGrid_RowIsValid(row)
 
-         Installation_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.MachineInstallation_LatheGrid.Name)
+         Installation_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.MachineInstallation_LatheGrid.Name)
 
       End Sub
       Public Sub MachineInstallation_MachiningCentreGrid_GridChanged(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
          If row IsNot Nothing Then row.Value(Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ISVALID) = MachineInstallation_MachiningCentreGrid_RowIsValid(row)
 
-         Installation_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.MachineInstallation_MachiningCentreGrid.Name)
+         Installation_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.MachineInstallation_MachiningCentreGrid.Name)
 
       End Sub
       ''' <summary>
@@ -357,21 +357,21 @@ Namespace Job.Details
 
          If row IsNot Nothing Then row.Value(Fields.AdditionalDemoItemGrid_Columns.COLUMN_ISVALID) = AdditionalDemoItemGrid_RowIsValid(row)
 
-         Demonstration_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.AdditionalDemoItemGrid.Name)
+         Demonstration_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.AdditionalDemoItemGrid.Name)
 
       End Sub
       Public Sub JobCheckList_ItemsDemonstratedGrid_GridChanged(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
          If row IsNot Nothing Then row.Value(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ISVALID) = JobCheckList_ItemsDemonstratedGrid_RowIsValid(row)
 
-         Demonstration_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.Name)
+         Demonstration_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.JobCheckList_ItemsDemonstratedGrid.Name)
 
       End Sub
       Public Sub JobOperatorGrid_GridChanged(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
          If row IsNot Nothing Then row.Value(Fields.JobOperatorGrid_Columns.COLUMN_ISVALID) = JobOperatorGrid_RowIsValid(row)
 
-         Demonstration_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.JobOperatorGrid.Name)
+         Demonstration_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.JobOperatorGrid.Name)
 
       End Sub
       ''' <summary>

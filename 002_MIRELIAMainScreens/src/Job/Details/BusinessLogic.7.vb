@@ -217,27 +217,27 @@ Namespace Job.Details
         ''' </summary>
         Protected Function GetState() As State
             With _cfg.Fields
-                ' If1 and If3 are complements: If1 is set for a job with no ID yet and If3 for one
-                ' that has an ID. Or10 is set for every job of type 5, while Or12 narrows that to
-                ' those whose software-upgrade box is unchecked. Or11 is true for every role other
-                ' than 1 and 2.
-                Return New State(If1:=Not .JobID.HasValue,
-                                If2:=ExactMatch(.JobStatusID, 4) OrElse .JobStatusID = 5,
-                                If3:=.JobID.HasValue,
-                                If4:=Not .EngineerUID.HasValue,
-                                Or1:=ExactMatch(.JobTypeID, 4) OrElse .JobTypeID = 3,
-                                Or2:=ExactMatch(.IsNewPMService, True),
-                                Or3:=ExactMatch(.IsNewPMService, False),
-                                Or4:=ExactMatch(.JobStatusID, 2),
-                                Or5:=ExactMatch(.JobStatusID, 5),
-                                Or6:=ExactMatch(.JobStatusID, 3),
-                                Or7:=ExactMatch(.JobStatusID, 1),
-                                Or8:=ExactMatch(.JobTypeID, 2),
-                                Or9:=ExactMatch(.JobTypeID, 1),
-                                Or10:=ExactMatch(.JobTypeID, 5),
-                                Or11:=Not (CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 1 OrElse
+                ' Add and Edit are complements: Add is set for a job with no ID yet and Edit for one
+                ' that has an ID. JobTypeID_Service is set for every job of type 5, while
+                ' ServiceNotSoftwareUpgrade narrows that to those whose software-upgrade box is
+                ' unchecked. NotAdminUser is true for every role other than 1 and 2.
+                Return New State(Add:=Not .JobID.HasValue,
+                                ClosedOrComplete:=ExactMatch(.JobStatusID, 4) OrElse .JobStatusID = 5,
+                                Edit:=.JobID.HasValue,
+                                HasNoEngineerUID:=Not .EngineerUID.HasValue,
+                                InterimPmService:=ExactMatch(.JobTypeID, 4) OrElse .JobTypeID = 3,
+                                IsNewPmService:=ExactMatch(.IsNewPMService, True),
+                                IsNotNewPMService:=ExactMatch(.IsNewPMService, False),
+                                JobStatusID_Assigned:=ExactMatch(.JobStatusID, 2),
+                                JobStatusID_Closed:=ExactMatch(.JobStatusID, 5),
+                                JobStatusID_InProgress:=ExactMatch(.JobStatusID, 3),
+                                JobStatusID_Unassigned:=ExactMatch(.JobStatusID, 1),
+                                JobTypeID_Demonstration:=ExactMatch(.JobTypeID, 2),
+                                JobTypeID_Installation:=ExactMatch(.JobTypeID, 1),
+                                JobTypeID_Service:=ExactMatch(.JobTypeID, 5),
+                                NotAdminUser:=Not (CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 1 OrElse
                                            CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRoleID = 2),
-                                Or12:=ExactMatch(.JobTypeID, 5) AndAlso Not .IsSoftwareUpgradeCheckBox.IsChecked)
+                                ServiceNotSoftwareUpgrade:=ExactMatch(.JobTypeID, 5) AndAlso Not .IsSoftwareUpgradeCheckBox.IsChecked)
             End With
         End Function
 

@@ -312,7 +312,7 @@ Namespace Job.Details
         ''' every call, and data is reloaded only when the screen is not yet initialised, the grid
         ''' is dirty, or its cached data is not valid.
         ''' </summary>
-        Public Sub RefreshGrids_MainTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Public Sub RefreshGrids_MainTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
             'ensure init
             If Not _cfg.Fields.TimesheetSummaryGrid.IsInitialised Then _cfg.Fields.TimesheetSummaryGrid.Initialise()
             'ensure state
@@ -325,7 +325,7 @@ Namespace Job.Details
             End If
         End Sub
 
-        Public Sub RefreshGrids_JobPmServiceTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Public Sub RefreshGrids_JobPmServiceTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
             'exclusion
             If _cfg.IsScreenTabFilterRefreshInProgress Then Exit Sub
             If _cfg.TabFilterEventTally.HasEvents Then Exit Sub
@@ -353,7 +353,7 @@ Namespace Job.Details
         ''' The three grids are refreshed one after another and independently. Each one checks its
         ''' own init, dirty and data-valid conditions.
         ''' </summary>
-        Public Sub RefreshGrids_InstallationTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Public Sub RefreshGrids_InstallationTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
             'ensure init
             If Not _cfg.Fields.JobCheckList_ItemsCheckedGrid.IsInitialised Then _cfg.Fields.JobCheckList_ItemsCheckedGrid.Initialise()
             'ensure state
@@ -390,7 +390,7 @@ Namespace Job.Details
         ''' Same per-grid pattern as the Installation tab, applied to the demonstration item,
         ''' demonstrated checklist and operator grids.
         ''' </summary>
-        Public Sub RefreshGrids_DemonstrationTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Public Sub RefreshGrids_DemonstrationTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
             'ensure init
             If Not _cfg.Fields.AdditionalDemoItemGrid.IsInitialised Then _cfg.Fields.AdditionalDemoItemGrid.Initialise()
             'ensure state
@@ -426,7 +426,7 @@ Namespace Job.Details
         ''' <summary>
         ''' Same per-grid pattern for the single machine issue grid.
         ''' </summary>
-        Public Sub RefreshGrids_MachineIssueTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Public Sub RefreshGrids_MachineIssueTab(Optional ByVal sender As System.Object = Nothing, Optional ByVal e As System.EventArgs = Nothing)
             'ensure init
             If Not _cfg.Fields.MachineIssueGrid.IsInitialised Then _cfg.Fields.MachineIssueGrid.Initialise()
             'ensure state

@@ -38,7 +38,7 @@ Namespace Job.Details
             With _cfg.Fields
 
                 If .JobID IsNot Nothing Then
-                    Dim jobCacheItem As CacheItem = DataLayer.Job.Get(.JobID)
+                    Dim jobCacheItem As CacheItem = APSV.DataLayer.Job.Get(.JobID)
                     If jobCacheItem.Success = False Then
                         Throw New ScreenDataException(jobCacheItem, False, False)
                     End If
@@ -335,13 +335,13 @@ Namespace Job.Details
                 ' When nothing is selected, the value from the first-pass clear stays.
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .EngineerUID = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ENGINEERUID, True)
+                        .EngineerUID = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ENGINEERUID, True)
                     End If
                 End If
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .JobEngineerID = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.JOBENGINEERID, True)
+                        .JobEngineerID = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.JOBENGINEERID, True)
                     End If
                 End If
 
@@ -354,19 +354,19 @@ Namespace Job.Details
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .AcceptanceEngineerTextBox.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME, True)
+                        .AcceptanceEngineerTextBox.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME, True)
                     End If
                 End If
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .CustomerRemarksTextBox.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.CUSTOMERREMARKS, True)
+                        .CustomerRemarksTextBox.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.CUSTOMERREMARKS, True)
                     End If
                 End If
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .EngineerRemarksTextBox.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERREMARKS, True)
+                        .EngineerRemarksTextBox.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERREMARKS, True)
                     End If
                 End If
 
@@ -387,7 +387,7 @@ Namespace Job.Details
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .IsMachineFullyOperationalCheckBox.IsChecked = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISMACHINEFULLYOPERATIONAL, True)
+                        .IsMachineFullyOperationalCheckBox.IsChecked = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISMACHINEFULLYOPERATIONAL, True)
                     End If
                 End If
 
@@ -405,13 +405,13 @@ Namespace Job.Details
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .IsSafetyFunctionsOperationalCheckBox.IsChecked = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISSAFETYFUNCTIONSOPERATIONAL, True)
+                        .IsSafetyFunctionsOperationalCheckBox.IsChecked = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISSAFETYFUNCTIONSOPERATIONAL, True)
                     End If
                 End If
 
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .ReportIssueDateDatePicker.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of DateTime?)(Silos.JobEngineer.Fields.REPORTISSUEDATE, True)
+                        .ReportIssueDateDatePicker.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of DateTime?)(Silos.JobEngineer.Fields.REPORTISSUEDATE, True)
                     End If
                 End If
 
@@ -426,7 +426,7 @@ Namespace Job.Details
                     .AcceptanceCustomerContactIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
                     ' The second argument is True only for a new job, so the contact list is
                     ' fetched differently for a new job than for an existing one.
-                    SCREENDATA.AcceptanceCustomerContactIDComboBox_CACHEITEM = DataLayer.Contact_SimpleList.Get(.ClientID, (.JobID Is Nothing), Nothing)
+                    SCREENDATA.AcceptanceCustomerContactIDComboBox_CACHEITEM = APSV.DataLayer.Contact_SimpleList.Get(.ClientID, (.JobID Is Nothing), Nothing)
 
                     If SCREENDATA.AcceptanceCustomerContactIDComboBox_CACHEITEM.Success = True Then
                         .AcceptanceCustomerContactIDComboBox.Initialize(SCREENDATA.AcceptanceCustomerContactIDComboBox_CACHEITEM.Data, Silos.Contact_SimpleList.Fields.CONTACTID, Silos.Contact_SimpleList.Fields.CONTACTSHORTNAME)
@@ -444,7 +444,7 @@ Namespace Job.Details
                 ' client's contacts, so the value can match an item in the list.
                 If .JobID Is Nothing Then
                     If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                        .AcceptanceCustomerContactIDComboBox.SelectedValue = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ACCEPTANCECUSTOMERCONTACTID, True)
+                        .AcceptanceCustomerContactIDComboBox.SelectedValue = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ACCEPTANCECUSTOMERCONTACTID, True)
                     End If
                 End If
 
@@ -480,7 +480,7 @@ Namespace Job.Details
             With _cfg.Fields
                 If .JobID IsNot Nothing Then
 
-                    TimesheetSummaryGrid_DATA.CacheItem = DataLayer.TimesheetSummary.Get(.JobID)
+                    TimesheetSummaryGrid_DATA.CacheItem = APSV.DataLayer.TimesheetSummary.Get(.JobID)
 
                     If TimesheetSummaryGrid_DATA.CacheItem.Success = True Then
 
@@ -618,7 +618,7 @@ Namespace Job.Details
 
                     ' Rows are limited to the section chosen in the PM service tab filter.
                     ' Changing that filter therefore needs a refresh of this grid.
-                    JobPmServiceGrid_DATA.CacheItem = DataLayer.JobPMService_Details.Get(.JobID, Nothing, .JobPmService_PMSectionIDFilterComboBox.SelectedValue)
+                    JobPmServiceGrid_DATA.CacheItem = APSV.DataLayer.JobPMService_Details.Get(.JobID, Nothing, .JobPmService_PMSectionIDFilterComboBox.SelectedValue)
 
                     If JobPmServiceGrid_DATA.CacheItem.Success = True Then
 
@@ -718,7 +718,7 @@ Namespace Job.Details
 
                     ' This grid and JobCheckList_ItemsDemonstratedGrid both load from
                     ' JobCheckList.Get for the same job. Each keeps its own cache item and table.
-                    JobCheckList_ItemsCheckedGrid_DATA.CacheItem = DataLayer.JobCheckList.Get(.JobID)
+                    JobCheckList_ItemsCheckedGrid_DATA.CacheItem = APSV.DataLayer.JobCheckList.Get(.JobID)
 
                     If JobCheckList_ItemsCheckedGrid_DATA.CacheItem.Success = True Then
 
@@ -819,7 +819,7 @@ Namespace Job.Details
                     ' Uses the MachineID read from the job row and the lathe type ID set on the
                     ' first pass of RefreshControls. RefreshControls must therefore run before
                     ' this method.
-                    MachineInstallation_LatheGrid_DATA.CacheItem = DataLayer.MachineInstallationDetails.Get(.MachineID, .MachineInstallationTypeID_Lathe)
+                    MachineInstallation_LatheGrid_DATA.CacheItem = APSV.DataLayer.MachineInstallationDetails.Get(.MachineID, .MachineInstallationTypeID_Lathe)
 
                     If MachineInstallation_LatheGrid_DATA.CacheItem.Success = True Then
 
@@ -917,7 +917,7 @@ Namespace Job.Details
             With _cfg.Fields
                 If .JobID IsNot Nothing Then
 
-                    MachineInstallation_MachiningCentreGrid_DATA.CacheItem = DataLayer.MachineInstallationDetails.Get(.MachineID, .MachineInstallationTypeID_MachiningCentre)
+                    MachineInstallation_MachiningCentreGrid_DATA.CacheItem = APSV.DataLayer.MachineInstallationDetails.Get(.MachineID, .MachineInstallationTypeID_MachiningCentre)
 
                     If MachineInstallation_MachiningCentreGrid_DATA.CacheItem.Success = True Then
 
@@ -1015,7 +1015,7 @@ Namespace Job.Details
             With _cfg.Fields
                 If .JobID IsNot Nothing Then
 
-                    AdditionalDemoItemGrid_DATA.CacheItem = DataLayer.AdditionalDemoItem.Get(.JobID)
+                    AdditionalDemoItemGrid_DATA.CacheItem = APSV.DataLayer.AdditionalDemoItem.Get(.JobID)
 
                     If AdditionalDemoItemGrid_DATA.CacheItem.Success = True Then
 
@@ -1118,7 +1118,7 @@ Namespace Job.Details
             With _cfg.Fields
                 If .JobID IsNot Nothing Then
 
-                    JobCheckList_ItemsDemonstratedGrid_DATA.CacheItem = DataLayer.JobCheckList.Get(.JobID)
+                    JobCheckList_ItemsDemonstratedGrid_DATA.CacheItem = APSV.DataLayer.JobCheckList.Get(.JobID)
 
                     If JobCheckList_ItemsDemonstratedGrid_DATA.CacheItem.Success = True Then
 
@@ -1216,7 +1216,7 @@ Namespace Job.Details
             With _cfg.Fields
                 If .JobID IsNot Nothing Then
 
-                    JobOperatorGrid_DATA.CacheItem = DataLayer.JobOperator.Get(.JobID)
+                    JobOperatorGrid_DATA.CacheItem = APSV.DataLayer.JobOperator.Get(.JobID)
 
                     If JobOperatorGrid_DATA.CacheItem.Success = True Then
 
@@ -1317,7 +1317,7 @@ Namespace Job.Details
             With _cfg.Fields
                 If .JobID IsNot Nothing Then
 
-                    MachineIssueGrid_DATA.CacheItem = DataLayer.MachineIssue.Get(.JobID, .MachineID)
+                    MachineIssueGrid_DATA.CacheItem = APSV.DataLayer.MachineIssue.Get(.JobID, .MachineID)
 
                     If MachineIssueGrid_DATA.CacheItem.Success = True Then
 
@@ -1417,28 +1417,28 @@ Namespace Job.Details
 
                 ' THESE FIELDS ARE AUTONOMOUSLY BOUND IN THE GRID - HOWEVER WE NEED TO EXPLICITLY DEFINE THEIR DATA SOURCES
 
-                JobPmServiceGrid_DATA.CheckAdjustActionTypeID_CACHEITEM = DataLayer.PMActionType.Get
+                JobPmServiceGrid_DATA.CheckAdjustActionTypeID_CACHEITEM = APSV.DataLayer.PMActionType.Get
                 If JobPmServiceGrid_DATA.CheckAdjustActionTypeID_CACHEITEM.Success = True Then
                     .JobPmServiceGrid.SetComboData(Fields.JobPmServiceGrid_Columns.CheckAdjustActionTypeID, JobPmServiceGrid_DATA.CheckAdjustActionTypeID_CACHEITEM?.Data)
                 Else
                     Throw New ScreenDataException(JobPmServiceGrid_DATA.CheckAdjustActionTypeID_CACHEITEM, False, False)
                 End If
 
-                JobPmServiceGrid_DATA.CleanActionTypeID_CACHEITEM = DataLayer.PMActionType.Get
+                JobPmServiceGrid_DATA.CleanActionTypeID_CACHEITEM = APSV.DataLayer.PMActionType.Get
                 If JobPmServiceGrid_DATA.CleanActionTypeID_CACHEITEM.Success = True Then
                     .JobPmServiceGrid.SetComboData(Fields.JobPmServiceGrid_Columns.CleanActionTypeID, JobPmServiceGrid_DATA.CleanActionTypeID_CACHEITEM?.Data)
                 Else
                     Throw New ScreenDataException(JobPmServiceGrid_DATA.CleanActionTypeID_CACHEITEM, False, False)
                 End If
 
-                JobPmServiceGrid_DATA.ReplaceActionTypeID_CACHEITEM = DataLayer.PMActionType.Get
+                JobPmServiceGrid_DATA.ReplaceActionTypeID_CACHEITEM = APSV.DataLayer.PMActionType.Get
                 If JobPmServiceGrid_DATA.ReplaceActionTypeID_CACHEITEM.Success = True Then
                     .JobPmServiceGrid.SetComboData(Fields.JobPmServiceGrid_Columns.ReplaceActionTypeID, JobPmServiceGrid_DATA.ReplaceActionTypeID_CACHEITEM?.Data)
                 Else
                     Throw New ScreenDataException(JobPmServiceGrid_DATA.ReplaceActionTypeID_CACHEITEM, False, False)
                 End If
 
-                JobPmServiceGrid_DATA.FurtherActionTypeID_CACHEITEM = DataLayer.PMActionType.Get
+                JobPmServiceGrid_DATA.FurtherActionTypeID_CACHEITEM = APSV.DataLayer.PMActionType.Get
                 If JobPmServiceGrid_DATA.FurtherActionTypeID_CACHEITEM.Success = True Then
                     .JobPmServiceGrid.SetComboData(Fields.JobPmServiceGrid_Columns.FurtherActionTypeID, JobPmServiceGrid_DATA.FurtherActionTypeID_CACHEITEM?.Data)
                 Else
@@ -1456,7 +1456,7 @@ Namespace Job.Details
         Public Sub RefreshTabFilters_JobPmServiceTab()
             Try
                 With _cfg.Fields
-                    TAB_JOBPMSERVICE_FILTER_DATA.PMSectionID_CACHEITEM = DataLayer.PMSection.Get
+                    TAB_JOBPMSERVICE_FILTER_DATA.PMSectionID_CACHEITEM = APSV.DataLayer.PMSection.Get
                     If TAB_JOBPMSERVICE_FILTER_DATA.PMSectionID_CACHEITEM.Success = True Then
                         ' Suppressed only around Initialize, so filling the combo and setting its
                         ' first selection does not trigger a grid refresh through its change
@@ -1494,7 +1494,7 @@ Namespace Job.Details
                     ' The first argument is Nothing and the second is the job, so the list is
                     ' every engineer on this job. Elsewhere the selected row is fetched by putting
                     ' its ID in the first argument.
-                    TAB_SERVICE_FILTER_DATA.JobEngineerID_CACHEITEM = DataLayer.JobEngineer.Get(Nothing, .JobID)
+                    TAB_SERVICE_FILTER_DATA.JobEngineerID_CACHEITEM = APSV.DataLayer.JobEngineer.Get(Nothing, .JobID)
                     If TAB_SERVICE_FILTER_DATA.JobEngineerID_CACHEITEM.Success = True Then
                         Settings.WFSV.IsSuppressEvents = True
                         .Service_JobEngineerIDFilterComboBox.Initialize(TAB_SERVICE_FILTER_DATA.JobEngineerID_CACHEITEM.Data, Silos.JobEngineer.Fields.JOBENGINEERID, Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME)
@@ -1524,35 +1524,35 @@ Namespace Job.Details
                 ' Each field makes its own JobEngineer.Get call with the selected ID, so one
                 ' selection change makes eight lookups.
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .EngineerUID = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ENGINEERUID, True)
+                    .EngineerUID = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ENGINEERUID, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .JobEngineerID = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.JOBENGINEERID, True)
+                    .JobEngineerID = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.JOBENGINEERID, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .AcceptanceEngineerTextBox.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME, True)
+                    .AcceptanceEngineerTextBox.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERUSERDISPLAYNAME, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .CustomerRemarksTextBox.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.CUSTOMERREMARKS, True)
+                    .CustomerRemarksTextBox.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.CUSTOMERREMARKS, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .EngineerRemarksTextBox.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERREMARKS, True)
+                    .EngineerRemarksTextBox.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of String)(Silos.JobEngineer.Fields.ENGINEERREMARKS, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .IsMachineFullyOperationalCheckBox.IsChecked = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISMACHINEFULLYOPERATIONAL, True)
+                    .IsMachineFullyOperationalCheckBox.IsChecked = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISMACHINEFULLYOPERATIONAL, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .IsSafetyFunctionsOperationalCheckBox.IsChecked = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISSAFETYFUNCTIONSOPERATIONAL, True)
+                    .IsSafetyFunctionsOperationalCheckBox.IsChecked = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Boolean)(Silos.JobEngineer.Fields.ISSAFETYFUNCTIONSOPERATIONAL, True)
                 End If
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .ReportIssueDateDatePicker.Value = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of DateTime?)(Silos.JobEngineer.Fields.REPORTISSUEDATE, True)
+                    .ReportIssueDateDatePicker.Value = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of DateTime?)(Silos.JobEngineer.Fields.REPORTISSUEDATE, True)
                 End If
 
                 ' COMBOBOX
                 '===================================================================================================================================================
 
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    .AcceptanceCustomerContactIDComboBox.SelectedValue = DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ACCEPTANCECUSTOMERCONTACTID, True)
+                    .AcceptanceCustomerContactIDComboBox.SelectedValue = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ACCEPTANCECUSTOMERCONTACTID, True)
                 End If
 
             End With
@@ -1637,7 +1637,7 @@ Namespace Job.Details
                 ' The check boxes and IsJobClosed are read with .Value, so each must hold True or
                 ' False at save time. RefreshControls sets them on the first pass so they are not
                 ' empty.
-                Dim result As ProcResult = DataLayer.Job.Save(.ClientOrderNumberTextBox.Value, .COANoTextBox.Value, .GeneralComments, .IsRepairCheckBox.IsChecked.Value, .IsSoftwareUpgradeCheckBox.IsChecked.Value, .IsWarrantyCheckBox.IsChecked.Value, .JobDateDatePicker.Value, .JobID, .LadderTextBox.Value, .MachineID, .MainASoftwareTextBox.Value, .MainBSoftwareTextBox.Value, .NCControlUnitTextBox.Value, .NCModelTextBox.Value, .NCSerialNoTextBox.Value, .NotesTextBox.Value, .OEMNoTextBox.Value, .ClientID, .JobTypeID, .IsJobClosed.Value, .JobClosedByUID, .JobClosedDate)
+                Dim result As ProcResult = APSV.DataLayer.Job.Save(.ClientOrderNumberTextBox.Value, .COANoTextBox.Value, .GeneralComments, .IsRepairCheckBox.IsChecked.Value, .IsSoftwareUpgradeCheckBox.IsChecked.Value, .IsWarrantyCheckBox.IsChecked.Value, .JobDateDatePicker.Value, .JobID, .LadderTextBox.Value, .MachineID, .MainASoftwareTextBox.Value, .MainBSoftwareTextBox.Value, .NCControlUnitTextBox.Value, .NCModelTextBox.Value, .NCSerialNoTextBox.Value, .NotesTextBox.Value, .OEMNoTextBox.Value, .ClientID, .JobTypeID, .IsJobClosed.Value, .JobClosedByUID, .JobClosedDate)
 
                 If result.Success Then
 
@@ -1672,7 +1672,7 @@ Namespace Job.Details
         Public Function Machine_Save() As Boolean
             With _cfg.Fields
 
-                Dim result As ProcResult = DataLayer.Job.Save(.ClientOrderNumberTextBox.Value, .COANoTextBox.Value, .GeneralComments, .IsRepairCheckBox.IsChecked.Value, .IsSoftwareUpgradeCheckBox.IsChecked.Value, .IsWarrantyCheckBox.IsChecked.Value, .JobDateDatePicker.Value, .JobID, .LadderTextBox.Value, .MachineID, .MainASoftwareTextBox.Value, .MainBSoftwareTextBox.Value, .NCControlUnitTextBox.Value, .NCModelTextBox.Value, .NCSerialNoTextBox.Value, .NotesTextBox.Value, .OEMNoTextBox.Value, .ClientID, .JobTypeID, .IsJobClosed.Value, .JobClosedByUID, .JobClosedDate)
+                Dim result As ProcResult = APSV.DataLayer.Job.Save(.ClientOrderNumberTextBox.Value, .COANoTextBox.Value, .GeneralComments, .IsRepairCheckBox.IsChecked.Value, .IsSoftwareUpgradeCheckBox.IsChecked.Value, .IsWarrantyCheckBox.IsChecked.Value, .JobDateDatePicker.Value, .JobID, .LadderTextBox.Value, .MachineID, .MainASoftwareTextBox.Value, .MainBSoftwareTextBox.Value, .NCControlUnitTextBox.Value, .NCModelTextBox.Value, .NCSerialNoTextBox.Value, .NotesTextBox.Value, .OEMNoTextBox.Value, .ClientID, .JobTypeID, .IsJobClosed.Value, .JobClosedByUID, .JobClosedDate)
 
                 If result.Success Then
 
@@ -1701,7 +1701,7 @@ Namespace Job.Details
 
                 ' The two sign-off check boxes are read with .Value, so each must hold True or
                 ' False here.
-                Dim result As ProcResult = DataLayer.JobEngineer.Save(.AcceptanceCustomerContactIDComboBox.SelectedValue, .CustomerRemarksTextBox.Value, .EngineerRemarksTextBox.Value, .EngineerUID, .IsMachineFullyOperationalCheckBox.IsChecked.Value, .IsSafetyFunctionsOperationalCheckBox.IsChecked.Value, .JobEngineerID, .JobID, .ReportIssueDateDatePicker.Value)
+                Dim result As ProcResult = APSV.DataLayer.JobEngineer.Save(.AcceptanceCustomerContactIDComboBox.SelectedValue, .CustomerRemarksTextBox.Value, .EngineerRemarksTextBox.Value, .EngineerUID, .IsMachineFullyOperationalCheckBox.IsChecked.Value, .IsSafetyFunctionsOperationalCheckBox.IsChecked.Value, .JobEngineerID, .JobID, .ReportIssueDateDatePicker.Value)
 
                 If result.Success Then
 
@@ -1738,7 +1738,7 @@ Namespace Job.Details
                         For Each rowToDelete As DataRow In .TimesheetSummaryGrid.Data.AsEnumerable.Where(Function(deletedRow) deletedRow.Field(Of Boolean?)(Fields.TimesheetSummaryGrid_Columns.COLUMN_ISDELETED.ColumnName) = True).Select(Function(deletedRow) deletedRow)
                             ' The key comes from the row, so the delete targets the engineer
                             ' record loaded with that row.
-                            Dim result As ProcResult = DataLayer.JobEngineer.Delete(rowToDelete.Field(Of Integer?)(Silos.TimesheetSummary.Fields.JOBENGINEERID))
+                            Dim result As ProcResult = APSV.DataLayer.JobEngineer.Delete(rowToDelete.Field(Of Integer?)(Silos.TimesheetSummary.Fields.JOBENGINEERID))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1785,7 +1785,7 @@ Namespace Job.Details
                             ' An empty ISCHECKADJUST, ISCLEAN or ISREPLACE is sent as False
                             ' through GetValueOrDefault. The job and action IDs are taken from the
                             ' row itself.
-                            Dim result As ProcResult = DataLayer.PMAction_Update.Execute(rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.CHECKADJUSTACTIONTYPEID), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.CLEANACTIONTYPEID), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.FURTHERACTIONTYPEID), rowToSave.Field(Of Boolean?)(Silos.JobPMService_Details.Fields.ISCHECKADJUST).GetValueOrDefault, rowToSave.Field(Of Boolean?)(Silos.JobPMService_Details.Fields.ISCLEAN).GetValueOrDefault, rowToSave.Field(Of Boolean?)(Silos.JobPMService_Details.Fields.ISREPLACE).GetValueOrDefault, rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.JOBID), rowToSave.Field(Of String)(Silos.JobPMService_Details.Fields.NOTES), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.PMACTIONID), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.REPLACEACTIONTYPEID))
+                            Dim result As ProcResult = APSV.DataLayer.PMAction_Update.Execute(rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.CHECKADJUSTACTIONTYPEID), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.CLEANACTIONTYPEID), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.FURTHERACTIONTYPEID), rowToSave.Field(Of Boolean?)(Silos.JobPMService_Details.Fields.ISCHECKADJUST).GetValueOrDefault, rowToSave.Field(Of Boolean?)(Silos.JobPMService_Details.Fields.ISCLEAN).GetValueOrDefault, rowToSave.Field(Of Boolean?)(Silos.JobPMService_Details.Fields.ISREPLACE).GetValueOrDefault, rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.JOBID), rowToSave.Field(Of String)(Silos.JobPMService_Details.Fields.NOTES), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.PMACTIONID), rowToSave.Field(Of Integer?)(Silos.JobPMService_Details.Fields.REPLACEACTIONTYPEID))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1820,7 +1820,7 @@ Namespace Job.Details
                         .JobCheckList_ItemsCheckedGrid.ResetCounts()
                         For Each rowToSave As DataRow In .JobCheckList_ItemsCheckedGrid.Data.AsEnumerable.Where(Function(changedRow) changedRow.Field(Of Boolean?)(Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True And changedRow.Field(Of Boolean?)(Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(changedRow) changedRow)
                             ' An empty ISCHECKED is sent as False.
-                            Dim result As ProcResult = DataLayer.JobCheckList.Save(rowToSave.Field(Of Integer?)(Silos.JobCheckList.Fields.JOBCHECKLISTID), rowToSave.Field(Of Boolean?)(Silos.JobCheckList.Fields.ISCHECKED).GetValueOrDefault)
+                            Dim result As ProcResult = APSV.DataLayer.JobCheckList.Save(rowToSave.Field(Of Integer?)(Silos.JobCheckList.Fields.JOBCHECKLISTID), rowToSave.Field(Of Boolean?)(Silos.JobCheckList.Fields.ISCHECKED).GetValueOrDefault)
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1855,7 +1855,7 @@ Namespace Job.Details
                     If .MachineInstallation_LatheGrid.IsDirty Then
                         .MachineInstallation_LatheGrid.ResetCounts()
                         For Each rowToSave As DataRow In .MachineInstallation_LatheGrid.Data.AsEnumerable.Where(Function(changedRow) changedRow.Field(Of Boolean?)(Fields.MachineInstallation_LatheGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True And changedRow.Field(Of Boolean?)(Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(changedRow) changedRow)
-                            Dim result As ProcResult = DataLayer.MachineInstallation.Save(rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONKEYID), rowToSave.Field(Of String)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONVALUE))
+                            Dim result As ProcResult = APSV.DataLayer.MachineInstallation.Save(rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONKEYID), rowToSave.Field(Of String)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONVALUE))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1890,7 +1890,7 @@ Namespace Job.Details
                     If .MachineInstallation_MachiningCentreGrid.IsDirty Then
                         .MachineInstallation_MachiningCentreGrid.ResetCounts()
                         For Each rowToSave As DataRow In .MachineInstallation_MachiningCentreGrid.Data.AsEnumerable.Where(Function(changedRow) changedRow.Field(Of Boolean?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True And changedRow.Field(Of Boolean?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(changedRow) changedRow)
-                            Dim result As ProcResult = DataLayer.MachineInstallation.Save(rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONKEYID), rowToSave.Field(Of String)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONVALUE))
+                            Dim result As ProcResult = APSV.DataLayer.MachineInstallation.Save(rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONID), rowToSave.Field(Of Integer?)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONKEYID), rowToSave.Field(Of String)(Silos.MachineInstallationDetails.Fields.MACHINEINSTALLATIONVALUE))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1927,7 +1927,7 @@ Namespace Job.Details
                         ' Deleted rows are sent before changed rows. The save loop below skips any
                         ' row marked deleted, so a row both edited and deleted is only deleted.
                         For Each rowToDelete As DataRow In .AdditionalDemoItemGrid.Data.AsEnumerable.Where(Function(deletedRow) deletedRow.Field(Of Boolean?)(Fields.AdditionalDemoItemGrid_Columns.COLUMN_ISDELETED.ColumnName) = True).Select(Function(deletedRow) deletedRow)
-                            Dim result As ProcResult = DataLayer.AdditionalDemoItem.Delete(rowToDelete.Field(Of Integer?)(Silos.AdditionalDemoItem.Fields.ADDITIONALDEMOITEMID))
+                            Dim result As ProcResult = APSV.DataLayer.AdditionalDemoItem.Delete(rowToDelete.Field(Of Integer?)(Silos.AdditionalDemoItem.Fields.ADDITIONALDEMOITEMID))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1948,7 +1948,7 @@ Namespace Job.Details
                         ' refresh, so loaded rows and rows merged from ErrorData always carry a
                         ' value for this filter.
                         For Each rowToSave As DataRow In .AdditionalDemoItemGrid.Data.AsEnumerable.Where(Function(changedRow) changedRow.Field(Of Boolean?)(Fields.AdditionalDemoItemGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True And changedRow.Field(Of Boolean?)(Fields.AdditionalDemoItemGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(changedRow) changedRow)
-                            Dim result As ProcResult = DataLayer.AdditionalDemoItem.Save(rowToSave.Field(Of Integer?)(Silos.AdditionalDemoItem.Fields.ADDITIONALDEMOITEMID), rowToSave.Field(Of String)(Silos.AdditionalDemoItem.Fields.ADDITIONALDEMOITEMNAME), rowToSave.Field(Of Integer?)(Silos.AdditionalDemoItem.Fields.JOBID))
+                            Dim result As ProcResult = APSV.DataLayer.AdditionalDemoItem.Save(rowToSave.Field(Of Integer?)(Silos.AdditionalDemoItem.Fields.ADDITIONALDEMOITEMID), rowToSave.Field(Of String)(Silos.AdditionalDemoItem.Fields.ADDITIONALDEMOITEMNAME), rowToSave.Field(Of Integer?)(Silos.AdditionalDemoItem.Fields.JOBID))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -1983,7 +1983,7 @@ Namespace Job.Details
                     If .JobCheckList_ItemsDemonstratedGrid.IsDirty Then
                         .JobCheckList_ItemsDemonstratedGrid.ResetCounts()
                         For Each rowToDelete As DataRow In .JobCheckList_ItemsDemonstratedGrid.Data.AsEnumerable.Where(Function(deletedRow) deletedRow.Field(Of Boolean?)(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ISDELETED.ColumnName) = True).Select(Function(deletedRow) deletedRow)
-                            Dim result As ProcResult = DataLayer.JobCheckList.Delete(rowToDelete.Field(Of Integer?)(Silos.JobCheckList.Fields.JOBCHECKLISTID))
+                            Dim result As ProcResult = APSV.DataLayer.JobCheckList.Delete(rowToDelete.Field(Of Integer?)(Silos.JobCheckList.Fields.JOBCHECKLISTID))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -2001,7 +2001,7 @@ Namespace Job.Details
                         Next
 
                         For Each rowToSave As DataRow In .JobCheckList_ItemsDemonstratedGrid.Data.AsEnumerable.Where(Function(changedRow) changedRow.Field(Of Boolean?)(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True And changedRow.Field(Of Boolean?)(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(changedRow) changedRow)
-                            Dim result As ProcResult = DataLayer.JobCheckList.Save(rowToSave.Field(Of Integer?)(Silos.JobCheckList.Fields.JOBCHECKLISTID), rowToSave.Field(Of Boolean?)(Silos.JobCheckList.Fields.ISCHECKED).GetValueOrDefault)
+                            Dim result As ProcResult = APSV.DataLayer.JobCheckList.Save(rowToSave.Field(Of Integer?)(Silos.JobCheckList.Fields.JOBCHECKLISTID), rowToSave.Field(Of Boolean?)(Silos.JobCheckList.Fields.ISCHECKED).GetValueOrDefault)
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -2037,7 +2037,7 @@ Namespace Job.Details
                         .JobOperatorGrid.ResetCounts()
                         For Each rowToDelete As DataRow In .JobOperatorGrid.Data.AsEnumerable.Where(Function(deletedRow) deletedRow.Field(Of Boolean?)(Fields.JobOperatorGrid_Columns.COLUMN_ISDELETED.ColumnName) = True).Select(Function(deletedRow) deletedRow)
                             ' Operators are deleted by OperatorID alone, read from the row.
-                            Dim result As ProcResult = DataLayer.JobOperator.Delete(rowToDelete.Field(Of Integer?)(Silos.JobOperator.Fields.OPERATORID))
+                            Dim result As ProcResult = APSV.DataLayer.JobOperator.Delete(rowToDelete.Field(Of Integer?)(Silos.JobOperator.Fields.OPERATORID))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)
@@ -2055,7 +2055,7 @@ Namespace Job.Details
                         Next
 
                         For Each rowToSave As DataRow In .JobOperatorGrid.Data.AsEnumerable.Where(Function(changedRow) changedRow.Field(Of Boolean?)(Fields.JobOperatorGrid_Columns.COLUMN_HASCHANGED.ColumnName) = True And changedRow.Field(Of Boolean?)(Fields.JobOperatorGrid_Columns.COLUMN_ISDELETED.ColumnName) <> True).Select(Function(changedRow) changedRow)
-                            Dim result As ProcResult = DataLayer.JobOperator.Save(rowToSave.Field(Of Integer?)(Silos.JobOperator.Fields.JOBID), rowToSave.Field(Of Integer?)(Silos.JobOperator.Fields.OPERATORID), rowToSave.Field(Of String)(Silos.JobOperator.Fields.OPERATORNAME))
+                            Dim result As ProcResult = APSV.DataLayer.JobOperator.Save(rowToSave.Field(Of Integer?)(Silos.JobOperator.Fields.JOBID), rowToSave.Field(Of Integer?)(Silos.JobOperator.Fields.OPERATORID), rowToSave.Field(Of String)(Silos.JobOperator.Fields.OPERATORNAME))
                             If result.Success = False Then
                                 If result.IsNotValidation Then
                                     Call MainForm.LogScreenProcResultError(result)

@@ -32,7 +32,7 @@ Namespace Job.Editor
       ' refreshed.
       If IsScheduleRepair OrElse IsMaintenance Then
 
-        Dim JobChecklistUpdate As Framework.ProcResult = DataLayer.JobChecklist_Update.Execute(fields.JobID)
+        Dim JobChecklistUpdate As Framework.ProcResult = Common.Helpers.APSV.DataLayer.JobChecklist_Update.Execute(fields.JobID)
 
         If Not JobChecklistUpdate.Success Then Return New CustomMethodError(JobChecklistUpdate)
 
@@ -40,7 +40,7 @@ Namespace Job.Editor
 
       If fields.JobTypeIDComboBox.SelectedValue = 3 OrElse fields.JobTypeIDComboBox.SelectedValue = 4 Then
 
-        Dim UpdateMeterReadingResult As Framework.ProcResult = DataLayer.PMAction_Update.Execute(1, 1, _
+        Dim UpdateMeterReadingResult As Framework.ProcResult = Common.Helpers.APSV.DataLayer.PMAction_Update.Execute(1, 1, _
                                                                                   1, False, False, False, fields.JobID, , , 1)
 
         If Not UpdateMeterReadingResult.Success Then Return New CustomMethodError(UpdateMeterReadingResult)
@@ -50,7 +50,7 @@ Namespace Job.Editor
       Return New CustomMethodSuccess
     End Function
 
-    Friend Function UpdateDependantFields(sender As Object, e As EventArgs) As ICustomMethodResult
+    Friend Function UpdateDependantFields(sender As Object, Optional e As EventArgs = Nothing) As ICustomMethodResult
       Dim fields As Fields = DirectCast(_cfg.Fields, Fields)
 
       ' Warranty dates reload only when the machine changes. A job date change reuses the dates
@@ -59,7 +59,7 @@ Namespace Job.Editor
 
         If fields.MachineIDComboBox.SelectedValue.HasValue Then
 
-          Dim result As Framework.CacheItem = DataLayer.Machine.Get(fields.MachineIDComboBox.SelectedValue)
+          Dim result As Framework.CacheItem = Common.Helpers.APSV.DataLayer.Machine.Get(fields.MachineIDComboBox.SelectedValue)
           If Not result.Success Then Return New CustomMethodError(result)
           ' The machine lookup must return exactly one row before row 0 is read.
           If Not result.IsSingleRow Then Return New CustomMethodSingleRowDataError(result)

@@ -178,7 +178,7 @@ Public Class Configuration
       Select Case Fields.Tabs.SelectedTab
         Case "Grid"
           ' Only the Grid tab loads data, and only while content is visible.
-          If IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+          If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
       End Select
 
       ScreenWindow.ScreenPanel.FindPanelById(FILTER_PANEL).ResetScrollbars()

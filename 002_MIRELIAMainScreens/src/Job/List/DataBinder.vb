@@ -238,7 +238,7 @@ Namespace Job.List
                     ' blank.
                     Dim dt As DataTable = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
 
-                    If dt.IsNotEmpty Then
+                    If IsNotEmpty(dt) Then
                         .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
                     Else
                         .ClientIDFilterSelector.Value = Nothing

@@ -66,7 +66,7 @@ Public Class BusinessLogic
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' A zero-width expanded filter column means the panel is collapsed. F4
                         ' then highlights Expand, and otherwise Collapse.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -218,7 +218,7 @@ Public Class BusinessLogic
             .EngineerUIDFilterComboBox.SelectedValue = Nothing
             ' The From date goes back to seven days before SysDate; for example, 15/03 gives
             ' 08/03. If SysDate is Nothing, the ?. leaves From empty. The To date is left open.
-            .FromDateFilterDatePicker.Value = SysDate?.AddDays(-7)
+            .FromDateFilterDatePicker.Value = APSV.SysDate?.AddDays(-7)
             .ToDateFilterDatePicker.Value = Nothing
 
             ' The flag must be reset before Refresh, for the same reason it is set before Refresh
@@ -235,7 +235,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
         ' The filters are now hidden, so focus moves to the first control in the content panel.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As System.EventArgs)

@@ -19,7 +19,7 @@ Namespace Timesheet.List
 			' Or evaluates both sides, so CacheExists runs even for an expired item. An expiry
 			' equal to now counts as expired. The item is cleared so later calls stop at the
 			' Nothing check.
-			If Not DataLayer.TimesheetList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+			If Not Common.Helpers.APSV.DataLayer.TimesheetList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
 				CacheItem = Nothing
 				Return False
 			Else
@@ -44,7 +44,7 @@ Namespace Timesheet.List
 			' makes the cache invalid, even when its item is Nothing.
 			If fields.MachineIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 				If MachineID_CACHEITEM Is Nothing Then Return False
-				If Not DataLayer.Machine_SimpleList.CacheExists(MachineID_CACHEITEM.CacheItemID) Or MachineID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+				If Not Common.Helpers.APSV.DataLayer.Machine_SimpleList.CacheExists(MachineID_CACHEITEM.CacheItemID) Or MachineID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 					MachineID_CACHEITEM = Nothing
 					Return False
 				End If
@@ -52,7 +52,7 @@ Namespace Timesheet.List
 
 			If fields.EngineerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
 				If EngineerUID_CACHEITEM Is Nothing Then Return False
-				If Not DataLayer.DBUser_SimpleList.CacheExists(EngineerUID_CACHEITEM.CacheItemID) Or EngineerUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+				If Not Common.Helpers.APSV.DataLayer.DBUser_SimpleList.CacheExists(EngineerUID_CACHEITEM.CacheItemID) Or EngineerUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 					EngineerUID_CACHEITEM = Nothing
 					Return False
 				End If
