@@ -213,6 +213,15 @@ CREATE FUNCTION fn_MachineInstallationValue(MachineID INT, MachineInstallationKe
 RETURN (SELECT i.MachineInstallationValue FROM MachineInstallation i
         WHERE i.MachineID = MachineID AND i.MachineInstallationKeyID = MachineInstallationKeyID)$$
 
+-- The PM lines of a call with something done or an action recorded, and the issues with an action
+-- on the call (counts come back as INT through a function, not as BIGINT).
+CREATE FUNCTION fn_JobPMServiceCount(JobID INT) RETURNS INT READS SQL DATA
+RETURN (SELECT COUNT(*) FROM PMAction a WHERE a.JobID = JobID
+        AND (a.IsCheckAdjust OR a.IsClean OR a.IsReplace OR a.FurtherActionTypeID <> 1))$$
+
+CREATE FUNCTION fn_JobIssueCount(JobID INT) RETURNS INT READS SQL DATA
+RETURN (SELECT COUNT(DISTINCT a.IssueID) FROM IssueAction a WHERE a.JobID = JobID AND a.IssueID IS NOT NULL)$$
+
 -- Nothing on a closed call may change: raises the message when the call is closed.
 CREATE PROCEDURE usp_Job_CheckNotClosed(IN JobID INT)
 BEGIN
@@ -243,9 +252,7 @@ BEGIN
          fn_Bit(NOT j.IsComplete AND j.JobTypeID = 5) AS ISNOTCOMPLETEANDSERVICE,
          j.JobClosedByUID AS JOBCLOSEDBYUID, j.JobClosedDate AS JOBCLOSEDDATE,
          j.CreatedDateTime AS CREATEDDATETIME, cu.DisplayName AS JOBCREATEDBYUSERDISPLAYNAME,
-         (SELECT COUNT(*) FROM PMAction a WHERE a.JobID = j.JobID
-            AND (a.IsCheckAdjust OR a.IsClean OR a.IsReplace OR a.FurtherActionTypeID <> 1)) AS JOBPMSERVICECOUNT,
-         (SELECT COUNT(DISTINCT a.IssueID) FROM IssueAction a WHERE a.JobID = j.JobID AND a.IssueID IS NOT NULL) AS COUNTISSUES,
+         fn_JobPMServiceCount(j.JobID) AS JOBPMSERVICECOUNT, fn_JobIssueCount(j.JobID) AS COUNTISSUES,
          CONCAT(fn_FullJobNumber(j.JobNumber), ' - ', t.JobTypeName, ' - ', c.ClientName, ' - ',
                 fn_MachineFullName(mm.MachineModelNumber, m.SerialNo)) AS SUBTITLETEXT
   FROM Job j
