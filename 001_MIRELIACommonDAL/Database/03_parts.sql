@@ -51,26 +51,8 @@ CREATE TABLE Part (
 );
 
 -- The part list's client and machine range filters and the part selector's machine model filter
--- find parts through the sales order lines they were sold on. These are the keys of those
--- tables; the machines and sales areas add their other columns and their procedures.
-CREATE TABLE Machine (
-  MachineID      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelID INT NULL REFERENCES MachineModel (MachineModelID)
-);
-
-CREATE TABLE SalesOrder (
-  SalesOrderID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID     INT NULL REFERENCES Client (ClientID),
-  OrderTypeID  INT NULL REFERENCES OrderType (OrderTypeID)
-);
-
-CREATE TABLE SalesOrderLine (
-  SalesOrderLineID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  SalesOrderID     INT NOT NULL REFERENCES SalesOrder (SalesOrderID),
-  OrderTypeID      INT NULL REFERENCES OrderType (OrderTypeID),
-  PartID           INT NULL REFERENCES Part (PartID),
-  MachineID        INT NULL REFERENCES Machine (MachineID)
-);
+-- find parts through the sales order lines they were sold on: Machine (07_machines.sql),
+-- SalesOrder and SalesOrderLine (08_sales.sql).
 
 -- Seed rows -----------------------------------------------------------------------------------
 
