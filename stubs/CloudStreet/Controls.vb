@@ -492,12 +492,15 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
             Return -1
         End Function
 
-        ''' <summary>The value of the chosen row; Nothing when none is chosen.</summary>
-        Public Property SelectedValue As Object
+        ''' <summary>The value (an ID, as every list's value column is) of the chosen row; Nothing when none is chosen.</summary>
+        Public Property SelectedValue As Integer?
             Get
-                Return If(_box.SelectedIndex < 0, Nothing, DirectCast(_box.SelectedItem, Item).Value)
+                If _box.SelectedIndex < 0 Then Return Nothing
+                Dim v = DirectCast(_box.SelectedItem, Item).Value
+                If v Is Nothing OrElse TypeOf v Is DBNull Then Return Nothing
+                Return Convert.ToInt32(v, CultureInfo.InvariantCulture)
             End Get
-            Set(value As Object)
+            Set(value As Integer?)
                 _box.SelectedIndex = IndexOf(value)
             End Set
         End Property
