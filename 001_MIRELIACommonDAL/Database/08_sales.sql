@@ -476,27 +476,7 @@ DELIMITER ;
 -- end provisional: owned by 04_catalogues.sql
 
 -- provisional: owned by 05_clients.sql ---------------------------------------------------------
-CREATE TABLE IF NOT EXISTS Contact (
-  ContactID    INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID     INT          NULL,
-  SupplierID   INT          NULL,
-  FirstName    VARCHAR(50)  NULL,
-  LastName     VARCHAR(50)  NULL,
-  EmailAddress VARCHAR(255) NULL,
-  FaxNo        VARCHAR(50)  NULL,
-  IsActive     BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
 DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetContact_SimpleList(IN ClientID INT, IN IsActive BOOLEAN, IN SupplierID INT)
-BEGIN
-  SELECT c.ContactID AS CONTACTID, TRIM(CONCAT_WS(' ', c.FirstName, c.LastName)) AS CONTACTSHORTNAME
-  FROM Contact c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID) AND (SupplierID IS NULL OR c.SupplierID = SupplierID)
-    AND (NOT IFNULL(IsActive, FALSE) OR c.IsActive)
-  ORDER BY c.FirstName, c.LastName;
-END$$
-
 CREATE PROCEDURE IF NOT EXISTS usp_GetClient(IN DBSearchText VARCHAR(100), IN ClientID INT, IN MainRegionID INT, IN RelationshipContactUID INT)
 BEGIN
   SELECT c.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME, c.TelephoneNumber AS TELEPHONENUMBER,
@@ -507,35 +487,6 @@ BEGIN
 END$$
 DELIMITER ;
 -- end provisional: owned by 05_clients.sql
-
--- provisional: owned by 06_suppliers.sql -------------------------------------------------------
-CREATE TABLE IF NOT EXISTS Supplier (
-  SupplierID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  SupplierName VARCHAR(100) NOT NULL,
-  IsMazak      BOOLEAN      NOT NULL DEFAULT FALSE,
-  MainRegionID INT          NULL
-);
-
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetSupplier_Search(IN DBSearchText VARCHAR(100), IN SupplierID INT)
-BEGIN
-  SELECT s.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME
-  FROM Supplier s
-  WHERE (SupplierID IS NULL OR s.SupplierID = SupplierID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR s.SupplierName LIKE CONCAT('%', DBSearchText, '%'))
-  ORDER BY s.SupplierName;
-END$$
-
-CREATE PROCEDURE IF NOT EXISTS usp_GetSupplier_List(IN DBSearchText VARCHAR(100), IN MainRegionID INT, IN IsPelvavel BOOLEAN)
-BEGIN
-  SELECT s.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME, s.IsMazak AS ISMAZAK, s.MainRegionID AS MAINREGIONID
-  FROM Supplier s
-  WHERE (NOT IFNULL(IsPelvavel, FALSE) OR s.IsMazak) AND (MainRegionID IS NULL OR s.MainRegionID = MainRegionID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR s.SupplierName LIKE CONCAT('%', DBSearchText, '%'))
-  ORDER BY s.SupplierName;
-END$$
-DELIMITER ;
--- end provisional: owned by 06_suppliers.sql
 
 -- provisional: owned by 09_service.sql ---------------------------------------------------------
 CREATE TABLE IF NOT EXISTS Job (

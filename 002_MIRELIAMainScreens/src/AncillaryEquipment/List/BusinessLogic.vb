@@ -58,7 +58,7 @@ Namespace AncillaryEquipment.List
                         ' A zero-width filter column means the panel is collapsed, so F4
                         ' highlights Expand; otherwise it highlights Collapse. The button is only
                         ' highlighted, not clicked.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -254,7 +254,7 @@ Namespace AncillaryEquipment.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
             ' Select a predetermined control
-            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), Control), True)
+            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), Control), True)
         End Sub
 
 #End Region

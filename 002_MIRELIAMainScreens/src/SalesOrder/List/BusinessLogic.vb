@@ -55,7 +55,7 @@ Namespace SalesOrder.List
                         Return
                     ElseIf e.KeyCode = Windows.Forms.Keys.F4 Then
                         ' Collapse / Expand the FilterPanel
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             ' The expanded filter column has zero width when the panel is
                             ' collapsed, so F4 highlights whichever button toggles it the other
                             ' way.
@@ -239,7 +239,7 @@ Namespace SalesOrder.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing, focus moves to the first control in the content panel; the panel
             ' must hold at least one control.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), Windows.Forms.TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), Windows.Forms.TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -42,7 +42,7 @@ Namespace SalesOrder.List
 
         Friend ReadOnly Property Screen() As Object
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+                Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -207,7 +207,7 @@ Namespace SalesOrder.List
                 End Select
 
                 '  Manage Filter scrollbars
-                ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 ' Set up initial control focus.
                 SelectInitialControl()
@@ -304,7 +304,7 @@ Namespace SalesOrder.List
         Friend Sub SelectFirstFilter()
             ' The search starts at the collapse button, so focus lands on the first tab-stop
             ' control after it, wrapping round the expanded filter panel.
-            CType(ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+            CType(ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
         End Sub
 
 #End Region
@@ -314,7 +314,7 @@ Namespace SalesOrder.List
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
 
             With Fields
-                Dim panel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+                Dim panel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
                 ' Returns quietly if the content panel is not in the dock yet.
                 If panel Is Nothing Then Return
 

@@ -84,7 +84,7 @@ Namespace SparePart.List
                     If e.KeyCode = Keys.F4 Then
                         ' A zero-width filter column means the panel is collapsed, so F4 toggles
                         ' it by triggering the opposite button.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             'either expand pannel
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
@@ -266,7 +266,7 @@ Namespace SparePart.List
         Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing the panel, focus goes to the first control of the content panel.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
 #End Region

@@ -46,6 +46,7 @@ Namespace Global.MIRELIA.Common.Helpers
 
 #Region " DataTables "
 
+        <Extension>
         Public Function IsEmpty(table As DataTable) As Boolean
             Return table Is Nothing OrElse table.Rows.Count = 0
         End Function
