@@ -48,8 +48,8 @@ CREATE TABLE SalesOrderLine (
   OrderTypeID       INT           NULL REFERENCES OrderType (OrderTypeID),
   PartID            INT           NULL REFERENCES Part (PartID),
   MachineID         INT           NULL REFERENCES Machine (MachineID),
-  SupplierID        INT           NULL,
-  DeliveryOptionID  INT           NULL,
+  SupplierID        INT           NULL REFERENCES Supplier (SupplierID),
+  DeliveryOptionID  INT           NULL REFERENCES DeliveryOption (DeliveryOptionID),
   Quantity          INT           NULL,
   SupplierUnitPrice DECIMAL(19,4) NULL,
   SupplierLinePrice DECIMAL(19,4) NULL,
@@ -262,15 +262,6 @@ BEGIN
   WHERE s.SalesOrderID = SalesOrderID;
 END$$
 
--- The sale types a machine of the order can take: the active ones and the one it has.
-CREATE PROCEDURE usp_GetSaleType_BySalesOrder(IN SalesOrderID INT)
-BEGIN
-  SELECT SalesOrderID AS SALESORDERID, t.SaleTypeID AS SALETYPEID, t.SaleTypeName AS SALETYPENAME
-  FROM SaleType t
-  WHERE t.IsActive OR EXISTS (SELECT 1 FROM Machine m WHERE m.SalesOrderID = SalesOrderID AND m.SaleTypeID = t.SaleTypeID)
-  ORDER BY t.SaleTypeID;
-END$$
-
 CREATE PROCEDURE usp_GetSalesOrderLine(IN SalesOrderLineID INT)
 BEGIN
   SELECT l.SalesOrderLineID AS SALESORDERLINEID, l.SalesOrderID AS SALESORDERID, s.ClientID AS CLIENTID,
@@ -411,69 +402,6 @@ BEGIN
 END$$
 
 DELIMITER ;
-
--- provisional: owned by 04_catalogues.sql ------------------------------------------------------
-CREATE TABLE IF NOT EXISTS OrderStatus (
-  OrderStatusID   INT         NOT NULL PRIMARY KEY,
-  OrderStatusName VARCHAR(50) NOT NULL
-);
-INSERT IGNORE INTO OrderStatus (OrderStatusID, OrderStatusName) VALUES
-(1, 'Request'), (2, 'Quote'), (3, 'Confirmed'), (4, 'Installed'), (5, 'Cancelled'), (6, 'Open');
-
-CREATE TABLE IF NOT EXISTS SaleType (
-  SaleTypeID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  SaleTypeName VARCHAR(100) NOT NULL,
-  IsActive     BOOLEAN      NOT NULL DEFAULT TRUE
-);
-INSERT IGNORE INTO SaleType (SaleTypeID, SaleTypeName) VALUES (1, 'New'), (2, 'Ex-Demonstration'), (3, 'Used');
-
-CREATE TABLE IF NOT EXISTS MachineControlSystem (
-  MachineControlSystemID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineControlSystemName VARCHAR(100) NOT NULL,
-  IsActive                 BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
-CREATE TABLE IF NOT EXISTS DeliveryOption (
-  DeliveryOptionID        INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  DeliveryOptionName      VARCHAR(100) NOT NULL,
-  DeliveryOptionShortName VARCHAR(20)  NULL,
-  IsActive                BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetOrderStatus()
-BEGIN
-  SELECT o.OrderStatusID AS ORDERSTATUSID, o.OrderStatusName AS ORDERSTATUSNAME FROM OrderStatus o ORDER BY o.OrderStatusID;
-END$$
-
-CREATE PROCEDURE IF NOT EXISTS usp_GetMachineControlSystem(IN IsActive BOOLEAN, IN MachineControlSystemID INT)
-BEGIN
-  SELECT s.MachineControlSystemID AS MACHINECONTROLSYSTEMID, s.MachineControlSystemName AS MACHINECONTROLSYSTEMNAME,
-         s.IsActive AS ISACTIVE
-  FROM MachineControlSystem s
-  WHERE (NOT IFNULL(IsActive, FALSE) OR s.IsActive) AND (MachineControlSystemID IS NULL OR s.MachineControlSystemID = MachineControlSystemID)
-  ORDER BY s.MachineControlSystemName;
-END$$
-
-CREATE PROCEDURE IF NOT EXISTS usp_GetMachineModel(IN DBSearchText VARCHAR(100), IN IsActive BOOLEAN, IN MachineModelID INT, IN MachineRangeID INT)
-BEGIN
-  SELECT mm.MachineModelID AS MACHINEMODELID, mm.MachineModelNumber AS MACHINEMODELNUMBER, mm.MachineRangeID AS MACHINERANGEID,
-         r.MachineRangeName AS MACHINERANGENAME, mm.IsActive AS ISACTIVE
-  FROM MachineModel mm LEFT JOIN MachineRange r ON r.MachineRangeID = mm.MachineRangeID
-  WHERE (NOT IFNULL(IsActive, FALSE) OR mm.IsActive) AND (MachineModelID IS NULL OR mm.MachineModelID = MachineModelID)
-    AND (MachineRangeID IS NULL OR mm.MachineRangeID = MachineRangeID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR mm.MachineModelNumber LIKE CONCAT('%', DBSearchText, '%'))
-  ORDER BY mm.MachineModelNumber;
-END$$
-
-CREATE PROCEDURE IF NOT EXISTS usp_GetDeliveryOption(IN IsActive BOOLEAN)
-BEGIN
-  SELECT d.DeliveryOptionID AS DELIVERYOPTIONID, d.DeliveryOptionName AS DELIVERYOPTIONNAME,
-         d.DeliveryOptionShortName AS DELIVERYOPTIONSHORTNAME, d.IsActive AS ISACTIVE
-  FROM DeliveryOption d WHERE NOT IFNULL(IsActive, FALSE) OR d.IsActive ORDER BY d.DeliveryOptionName;
-END$$
-DELIMITER ;
--- end provisional: owned by 04_catalogues.sql
 
 -- provisional: owned by 05_clients.sql ---------------------------------------------------------
 DELIMITER $$
