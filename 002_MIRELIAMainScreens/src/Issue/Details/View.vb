@@ -49,8 +49,8 @@ Public Class View
 
         sections(0).AddViewColumn(New ViewColumn With {
             .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
-            .BackColor = ApplicationColor,
-            .ForeColor = ForeColor,
+            .BackColor = MAINFORMSV.ApplicationColor,
+            .ForeColor = MAINFORMSV.ForeColor,
             .Padding = New Padding(10, 10, 10, 10)
             })
 

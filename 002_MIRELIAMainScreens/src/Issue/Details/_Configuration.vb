@@ -126,13 +126,13 @@ Partial Public Class Configuration
 
 
     'RESETS ALL COMBOXES WHERE CLEARDATA IS NOT REQUIRED
-    Me.SCREENDATA.CacheItem = Nothing
+    SCREENDATA.CacheItem = Nothing
 
     'NB BIND THESE AS SOON AS WE HAVE A CACHEITEM
 
 
-    Me.SCREENDATA.ActionPriorityIDComboBox_CACHEITEM = Nothing
-    Me.IssueActionGrid_DATA.CacheItem = Nothing
+    SCREENDATA.ActionPriorityIDComboBox_CACHEITEM = Nothing
+    IssueActionGrid_DATA.CacheItem = Nothing
 
     'CLEAR GRIDS
     Me.Fields.IssueActionGrid.Clear()
@@ -159,7 +159,7 @@ Partial Public Class Configuration
       Me.Fields.Tabs.SuspendDrawing()
 
       'Refresh the screen data.
-      If Me.IsInitialised = False OrElse Me._dataBinder.IsDirty OrElse Me.SCREENDATA.IsValid() = False Then
+      If Me.IsInitialised = False OrElse Me._dataBinder.IsDirty OrElse SCREENDATA.IsValid() = False Then
         Me._dataBinder.RefreshControls()
       End If
 

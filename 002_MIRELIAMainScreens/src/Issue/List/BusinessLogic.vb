@@ -53,7 +53,7 @@ Namespace Issue.List
           ElseIf e.KeyCode = Keys.F4 Then
             ' A zero width on the expanded filter column means the panel is collapsed. F4 then
             ' highlights the expand button, otherwise the collapse button.
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               .Fields.FilterPanelExpandButton.Highlight()
             Else
               .Fields.FilterPanelCollapseButton.Highlight()
@@ -186,7 +186,7 @@ Namespace Issue.List
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' Focus moves to the first control in the content panel so it is not left inside the
       ' collapsed filter panel.
-      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As System.EventArgs)

@@ -160,7 +160,7 @@ Public Class Configuration
             End Select
 
             ' Reset scrollbars on panels when screen is first displayed.
-            ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL, Nothing).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
 
             SelectInitialControl()
 
@@ -222,7 +222,7 @@ Public Class Configuration
 #Region "  Private Properties"
     Friend ReadOnly Property Screen()
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing)
+            Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing)
         End Get
     End Property
 
@@ -262,12 +262,12 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' Searching forward from the collapse button with wrap on lands on the first tab-stop
         ' control after it, which is the first filter.
-        CType(ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+        CType(ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
         With Fields
-            Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+            Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             ' Before the content panel is docked there is nothing to show or hide, and the
             ' collapse button permission is left unchanged.
             If contentPanel Is Nothing Then Exit Sub

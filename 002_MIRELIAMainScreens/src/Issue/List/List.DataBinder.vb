@@ -224,7 +224,7 @@ Namespace Issue.List
 
                     ' If the client lookup finds no row, the selector shows nothing instead of
                     ' failing.
-                    If qClient.IsNotEmpty Then
+                    If IsNotEmpty(qClient) Then
                         .ClientIDFilterSelector.Value = qClient.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
                     Else
                         .ClientIDFilterSelector.Value = Nothing

@@ -90,10 +90,10 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 '--------------------------------------------------
-                .ClientID = If(.IssueID IsNot Nothing, DataLayer.Issue.Get(.IssueID).GetSingleValue(Of Int32?)(Common.DAL.Silos.Issue.Fields.CLIENTID, True), Nothing)
+                .ClientID = If(.IssueID IsNot Nothing, APSV.DataLayer.Issue.Get(.IssueID).GetSingleValue(Of Int32?)(Common.DAL.Silos.Issue.Fields.CLIENTID, True), Nothing)
                 ClientID_TextChanged(sender, e)
                 '--------------------------------------------------
-                .MachineID = If(.IssueID IsNot Nothing, DataLayer.Issue.Get(.IssueID).GetSingleValue(Of Int32?)(Common.DAL.Silos.Issue.Fields.MACHINEID, True), Nothing)
+                .MachineID = If(.IssueID IsNot Nothing, APSV.DataLayer.Issue.Get(.IssueID).GetSingleValue(Of Int32?)(Common.DAL.Silos.Issue.Fields.MACHINEID, True), Nothing)
                 ' ClientID_TextChanged above reloaded the job list with the previous MachineID,
                 ' because MachineID was only set on the line before this one. This second reload
                 ' sees both new values, so its list is the one that remains.
@@ -147,7 +147,7 @@ Public Class BusinessLogic
                 '--------------------------------------------------
                 .JobIDComboBox.SelectedValue = Nothing
                 .JobIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
-                SCREENDATA.JobIDComboBox_CACHEITEM = DataLayer.Job_SimpleList.Get(.ClientID, True, .MachineID)
+                SCREENDATA.JobIDComboBox_CACHEITEM = APSV.DataLayer.Job_SimpleList.Get(.ClientID, True, .MachineID)
                 ' A failed job lookup throws here and ends in the catch block below, which aborts
                 ' and closes the screen.
                 If Not SCREENDATA.JobIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.JobIDComboBox_CACHEITEM, False, False)
@@ -176,7 +176,7 @@ Public Class BusinessLogic
                 '--------------------------------------------------
                 .JobIDComboBox.SelectedValue = Nothing
                 .JobIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
-                SCREENDATA.JobIDComboBox_CACHEITEM = DataLayer.Job_SimpleList.Get(.ClientID, True, .MachineID)
+                SCREENDATA.JobIDComboBox_CACHEITEM = APSV.DataLayer.Job_SimpleList.Get(.ClientID, True, .MachineID)
                 If Not SCREENDATA.JobIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.JobIDComboBox_CACHEITEM, False, False)
                 WFSV.IsSuppressEvents = True
                 .JobIDComboBox.Initialize(
@@ -207,7 +207,7 @@ Public Class BusinessLogic
                     .AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                     ' A failed engineer lookup throws here and ends in the catch block below,
                     ' which aborts and closes the screen.
-                    SCREENDATA.AddedByUIDComboBox_CACHEITEM = DataLayer.JobEngineer_List.Get(.JobIDComboBox.SelectedValue)
+                    SCREENDATA.AddedByUIDComboBox_CACHEITEM = APSV.DataLayer.JobEngineer_List.Get(.JobIDComboBox.SelectedValue)
                     If Not SCREENDATA.AddedByUIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.AddedByUIDComboBox_CACHEITEM, False, False)
                     WFSV.IsSuppressEvents = True
                     .AddedByUIDComboBox.Initialize(
@@ -420,7 +420,7 @@ Public Class BusinessLogic
             Dim allSuccessful As Boolean = True
             Dim result As ProcResult
 
-            result = DataLayer.Issue_Close.Execute(.IssueID)
+            result = APSV.DataLayer.Issue_Close.Execute(.IssueID)
             If Not result.Success Then
                 allSuccessful = False
                 ' Only errors that are not validation errors are logged. The user sees the message

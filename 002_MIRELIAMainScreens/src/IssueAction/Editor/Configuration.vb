@@ -171,7 +171,7 @@ Namespace IssueAction.Editor
 				Me.IsContentShowing = True
 				
 				' Runs even when the reload above was skipped.
-				_businessLogic.Main_RefreshControlPermissions()
+				_businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Both)
 				_businessLogic.RefreshState()
 
 

@@ -170,7 +170,7 @@ Namespace IssueAction.Editor
 						.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
 					Else
 						.AddedByUIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
-						SCREENDATA.AddedByUIDComboBox_CACHEITEM = APSV.DataLayer.JobEngineer_List.Get(.JobIDComboBox.SelectedValue)
+						SCREENDATA.AddedByUIDComboBox_CACHEITEM = APSV.DataLayer.JobEngineer_List.Get(CType(.JobIDComboBox.SelectedValue, Integer?))
 						If Not SCREENDATA.AddedByUIDComboBox_CACHEITEM.Success Then
 							Throw New MIRELIA.Common.Structures.ScreenDataException(SCREENDATA.AddedByUIDComboBox_CACHEITEM, False, False)
 						End If
@@ -213,7 +213,7 @@ Namespace IssueAction.Editor
 			With _cfg.Fields
 				' After success the returned value becomes ActionID, so the next refresh reads the
 				' saved row by key.
-				Dim result As ProcResult = APSV.DataLayer.IssueAction.Save(CType(.ActionDetailsTextBox.Value, String), .ActionID, .AddedByUIDComboBox.SelectedValue, .IssueID, .JobIDComboBox.SelectedValue)
+				Dim result As ProcResult = APSV.DataLayer.IssueAction.Save(CType(.ActionDetailsTextBox.Value, String), .ActionID, CType(.AddedByUIDComboBox.SelectedValue, Integer?), .IssueID, CType(.JobIDComboBox.SelectedValue, Integer?))
 
 
 				If result.Success Then
