@@ -340,24 +340,6 @@ END$$
 DELIMITER ;
 -- end provisional -----------------------------------------------------------------------------
 
--- provisional: owned by 07_machines.sql -------------------------------------------------------
-ALTER TABLE Machine ADD COLUMN IF NOT EXISTS SalesOrderID INT NULL, ADD COLUMN IF NOT EXISTS SerialNo VARCHAR(50) NULL;
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetMachine_SimpleList(IN ClientID INT, IN IsConfirmedOrder BOOLEAN, IN MachineID INT,
-  IN MachineRangeID INT)
-BEGIN
-  SELECT m.MachineID AS MACHINEID, fn_IssueMachineFullName(m.MachineID) AS MACHINEFULLNAME, so.ClientID AS CLIENTID,
-         m.MachineModelID AS MACHINEMODELID, mm.MachineRangeID AS MACHINERANGEID, fn_Bit(1) AS ISCONFIRMEDORDER
-  FROM Machine m
-  LEFT JOIN MachineModel mm ON mm.MachineModelID = m.MachineModelID
-  LEFT JOIN SalesOrder so ON so.SalesOrderID = m.SalesOrderID
-  WHERE (ClientID IS NULL OR so.ClientID = ClientID)
-    AND (MachineID IS NULL OR m.MachineID = MachineID)
-    AND (MachineRangeID IS NULL OR mm.MachineRangeID = MachineRangeID);
-END$$
-DELIMITER ;
--- end provisional -----------------------------------------------------------------------------
-
 -- provisional: owned by 09_service.sql --------------------------------------------------------
 CREATE TABLE IF NOT EXISTS Job (
   JobID         INT      NOT NULL AUTO_INCREMENT PRIMARY KEY,
