@@ -28,14 +28,14 @@ Namespace SalesOrderLine.Editor
             End If
 
             If DeliveryOptionIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not DeliveryOption.CacheExists(DeliveryOptionIDComboBox_CACHEITEM.CacheItemID) Or DeliveryOptionIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not MIRELIA.Common.Helpers.APSV.DataLayer.DeliveryOption.CacheExists(DeliveryOptionIDComboBox_CACHEITEM.CacheItemID) Or DeliveryOptionIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     DeliveryOptionIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If MachineIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not Machine_SimpleList.CacheExists(MachineIDComboBox_CACHEITEM.CacheItemID) Or MachineIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not MIRELIA.Common.Helpers.APSV.DataLayer.Machine_SimpleList.CacheExists(MachineIDComboBox_CACHEITEM.CacheItemID) Or MachineIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                     MachineIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
