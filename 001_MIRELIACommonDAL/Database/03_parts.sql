@@ -1,4 +1,4 @@
--- MIRELIA database, parts area: order types, clients and parts, with the procedures of the parts
+-- MIRELIA database, parts area: order types and parts, with the procedures of the parts
 -- screens and their filters and selectors (machine ranges and models are in 04_catalogues.sql).
 
 -- Tables --------------------------------------------------------------------------------------
@@ -8,23 +8,6 @@ CREATE TABLE OrderType (
   OrderTypeID   INT         NOT NULL PRIMARY KEY,
   OrderTypeName VARCHAR(50) NOT NULL,
   IsNonMachine  BOOLEAN     NOT NULL
-);
-
-CREATE TABLE Client (
-  ClientID               INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientName             VARCHAR(100) NOT NULL,
-  ClientNotes            TEXT         NULL,
-  ApplicationCode        VARCHAR(50)  NULL,
-  BusinessCode           VARCHAR(50)  NULL,
-  MaterialCode           VARCHAR(50)  NULL,
-  NatureOfBusiness       VARCHAR(255) NULL,
-  NumberOfEmployees      INT          NULL,
-  TelephoneNumber        VARCHAR(50)  NULL,
-  VATNumber              VARCHAR(50)  NULL,
-  IsRepeatCustomer       BOOLEAN      NOT NULL DEFAULT FALSE,
-  MainAddressID          INT          NULL,
-  InvoiceAddressID       INT          NULL,
-  RelationshipContactUID INT          NULL REFERENCES DBUser (DBUserID)
 );
 
 CREATE TABLE Part (
@@ -56,15 +39,6 @@ BEGIN
   WHERE (NOT IFNULL(IsNonMachine, FALSE) OR o.IsNonMachine)
     AND (OrderTypeID IS NULL OR o.OrderTypeID = OrderTypeID)
   ORDER BY o.OrderTypeID;
-END$$
-
-CREATE PROCEDURE usp_GetClient_Search(IN DBSearchText VARCHAR(100), IN ClientID INT)
-BEGIN
-  SELECT c.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME
-  FROM Client c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR c.ClientName LIKE CONCAT('%', DBSearchText, '%'))
-  ORDER BY c.ClientName;
 END$$
 
 CREATE PROCEDURE usp_GetPart(IN PartID INT)

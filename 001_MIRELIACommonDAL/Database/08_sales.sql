@@ -402,16 +402,3 @@ BEGIN
 END$$
 
 DELIMITER ;
-
--- provisional: owned by 05_clients.sql ---------------------------------------------------------
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetClient(IN DBSearchText VARCHAR(100), IN ClientID INT, IN MainRegionID INT, IN RelationshipContactUID INT)
-BEGIN
-  SELECT c.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME, c.TelephoneNumber AS TELEPHONENUMBER,
-         CAST(NULL AS CHAR(500)) AS MAINFULLADDRESS
-  FROM Client c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR c.ClientName LIKE CONCAT('%', DBSearchText, '%'));
-END$$
-DELIMITER ;
--- end provisional: owned by 05_clients.sql
