@@ -450,11 +450,3 @@ END$$
 
 DELIMITER ;
 
--- provisional: owned by 07_machines.sql and 08_sales.sql
--- The machines' control system and delivery option and the order lines' delivery option
--- (usp_DeleteMachineControlSystem, usp_DeleteDeliveryOption, the control system merge).
-ALTER TABLE Machine ADD COLUMN IF NOT EXISTS MachineControlSystemID INT NULL REFERENCES MachineControlSystem (MachineControlSystemID),
-                    ADD COLUMN IF NOT EXISTS DeliveryOptionID INT NULL REFERENCES DeliveryOption (DeliveryOptionID),
-                    ADD FOREIGN KEY (MachineModelID) REFERENCES MachineModel (MachineModelID);
-ALTER TABLE SalesOrderLine ADD COLUMN IF NOT EXISTS DeliveryOptionID INT NULL REFERENCES DeliveryOption (DeliveryOptionID);
--- end provisional

@@ -31,9 +31,8 @@ Partial Public Class ScreenTests
     ''' <summary>The security refresh creates the accounts of users waiting for one, with their temporary password.</summary>
     Private Shared Function RefreshSecurityAndGetTemporaryPassword(dbUserID As Integer) As String
         Dim temporaryPassword = APSV.DataLayer.DBUser.Get(dbUserID).GetSingleValue(Of String)(DBUser.Fields.TEMPORARYPASSWORD)
-        Dim errors As New List(Of String)
-        Dim result = SecurityHelper.ProcessAllSecurity(APSV.DataLayer, Sub(info, isNewLine) Return, Sub(warning) Return, AddressOf errors.Add)
-        Assert.False(result.IsCriticalError, String.Join(vbLf, errors))
+        Dim result = SecurityHelper.ProcessAllSecurity(APSV.DataLayer, Sub(info, isNewLine) Return, Sub(warning) Return, Sub([error]) Return)
+        Assert.False(result.IsCriticalError, result.CriticalErrorMessage)
         Return temporaryPassword
     End Function
 

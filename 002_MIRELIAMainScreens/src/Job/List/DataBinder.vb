@@ -171,7 +171,7 @@ Namespace Job.List
                 '-- Main Region
                 FILTER_PANEL_DATA.MainRegionID_CACHEITEM = APSV.DataLayer.Region.Get(False)
                 If Not FILTER_PANEL_DATA.MainRegionID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.MainRegionID_CACHEITEM, False, False)
-                .MainRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MainRegionID_CACHEITEM.Data, Region.Fields.REGIONID, Region.Fields.REGIONNAME)
+                .MainRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MainRegionID_CACHEITEM.Data, Silos.Region.Fields.REGIONID, Silos.Region.Fields.REGIONNAME)
 
                 '-- Filters dependant on ClientID
                 If .ClientID IsNot Nothing Then
@@ -238,7 +238,7 @@ Namespace Job.List
                     ' blank.
                     Dim dt As DataTable = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
 
-                    If dt.IsNotEmpty Then
+                    If IsNotEmpty(dt) Then
                         .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
                     Else
                         .ClientIDFilterSelector.Value = Nothing
