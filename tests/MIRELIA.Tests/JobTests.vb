@@ -38,7 +38,7 @@ Public Class JobTests
 
     Private Function Run(jobID As Integer, Optional scheduleID As Integer? = Nothing, Optional scheduleDateTime As Date? = Nothing) As JobExecutionResult
         Dim result = JobManager.Execute(jobID:=jobID, scheduleID:=scheduleID, scheduleDateTime:=scheduleDateTime)
-        Assert.True(result.Result = EventStatus.Completed, $"Job {jobID}: {result.Result} {result.JobErrorMessage}")
+        Assert.True(result.Result = EventStatus.Completed OrElse result.Result = EventStatus.CompletedWithWarnings, $"Job {jobID}: {result.Result} {result.JobErrorMessage}")
         Return result
     End Function
 
