@@ -124,9 +124,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
             End Get
         End Property
 
+        ''' <summary>Button, drop-down button and link columns: bound to no data, their click raises the grid's ButtonClick.</summary>
         Friend ReadOnly Property IsButton As Boolean
             Get
-                Return ColumnType = ColumnType.Button OrElse ColumnType = ColumnType.DropDownButton
+                Return ColumnType = ColumnType.Button OrElse ColumnType = ColumnType.DropDownButton OrElse ColumnType = ColumnType.HyperLink
             End Get
         End Property
 
@@ -137,7 +138,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
                                                                                      .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
                 Case ColumnType.Button, ColumnType.DropDownButton : column = New DataGridViewButtonColumn With {.Text = If(Caption, ""), .UseColumnTextForButtonValue = True}
-                Case ColumnType.HyperLink : column = New DataGridViewLinkColumn
+                Case ColumnType.HyperLink : column = New DataGridViewLinkColumn With {.Text = If(Caption, ""), .UseColumnTextForLinkValue = True}
                 Case Else
                     column = New DataGridViewTextBoxColumn
                     If MaxLength.HasValue Then DirectCast(column, DataGridViewTextBoxColumn).MaxInputLength = MaxLength.Value
