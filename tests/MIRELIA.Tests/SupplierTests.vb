@@ -29,6 +29,61 @@ Partial Public Class ScreenTests
         Return CInt(result.ReturnValue)
     End Function
 
+    ''' <summary>
+    ''' Runs ask half-way between two ticks of the dialogs' message timer (which closes a question
+    ''' unanswered) and answers Yes to the question it asks.
+    ''' </summary>
+    Private Shared Sub AnswerYes(ask As Action)
+        Dim answer As EventHandler = Nothing
+        answer = Sub()
+                     Dim question = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(form) form.GetType().Name = "MessageBoxForm")
+                     If question Is Nothing Then Return
+                     RemoveHandler Application.Idle, answer
+                     question.DialogResult = DialogResult.Yes
+                 End Sub
+        Dim delay As New Timer With {.Interval = 50}
+        AddHandler delay.Tick, Sub()
+                                   delay.Stop()
+                                   AddHandler Application.Idle, answer
+                                   ask()
+                                   delay.Dispose()
+                               End Sub
+        delay.Start()
+    End Sub
+
+    <Fact>
+    Public Sub SupplierDetails_RefusesABlankName_SavesTheSupplier_ThenDeletesIt()
+        ' The screen shows the user and their permissions: logged in as the program's start does.
+        If CloudStreet.WinForms.Settings.WFSV.CurrentUser Is Nothing Then
+            APSV.AppNamespace = System.Configuration.ConfigurationManager.AppSettings("AppNamespace")
+            Assert.Null(MIRELIA.Main.Program.LogIn(TestDatabase.ADMIN_USERNAME, TestDatabase.ADMIN_PASSWORD))
+        End If
+        Dim name = "Bar Feeders " & (Date.Now.Ticks Mod 100000000).ToString
+        Dim supplierID As Integer? = Nothing
+
+        RunDialog(GetType(MIRELIA.Main.Screens.Supplier.Details.Configuration), New MIRELIA.Main.Screens.Supplier.Details.SpawnParameters,
+            Sub(fields)
+                fields.SupplierNameTextBox.Value = " "
+                fields.MainSaveButton.ButtonControl.PerformClick()
+                Assert.Null(fields.SupplierID)
+            End Sub,
+            Sub(fields)
+                fields.SupplierNameTextBox.Value = name
+                fields.TelephoneNumberTextBox.Value = "01632 960123"
+                fields.MainSaveButton.ButtonControl.PerformClick()
+                supplierID = fields.SupplierID
+                Assert.NotNull(supplierID)
+                Assert.Equal("01632 960123", APSV.DataLayer.Supplier.Get(supplierID).GetSingleValue(Of String)(Supplier.Fields.TELEPHONENUMBER))
+            End Sub,
+            Sub(fields)
+                AnswerYes(Sub() fields.DeleteButton.ButtonControl.PerformClick())
+            End Sub)
+
+        Assert.Contains(_messages, Function(message) message.Contains("Please enter a Supplier Name"))
+        Assert.NotNull(supplierID)
+        Assert.Equal(0, APSV.DataLayer.Supplier.Get(supplierID).RowCount)
+    End Sub
+
     <Fact>
     Public Sub SupplierSelector_SearchesByText_AndReturnsTheChosenSupplier()
         TestDatabase.Open()
