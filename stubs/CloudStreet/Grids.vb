@@ -138,7 +138,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
                                                                                      .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
                 Case ColumnType.Button, ColumnType.DropDownButton : column = New DataGridViewButtonColumn With {.Text = If(Caption, ""), .UseColumnTextForButtonValue = True}
-                Case ColumnType.HyperLink : column = New DataGridViewLinkColumn With {.Text = If(Caption, ""), .UseColumnTextForLinkValue = True}
+                Case ColumnType.HyperLink : column = New DataGridViewLinkColumn
                 Case Else
                     column = New DataGridViewTextBoxColumn
                     If MaxLength.HasValue Then DirectCast(column, DataGridViewTextBoxColumn).MaxInputLength = MaxLength.Value
@@ -364,6 +364,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 If column Is Nothing OrElse _columns.Contains(column) Then Continue For
                 _columns.Add(column)
                 _view.Columns.Add(column.CreateGridViewColumn())
+                ' A link column shows its caption as the link; Mono takes the text only once the column is in its grid.
+                Dim link = TryCast(column.GridViewColumn, DataGridViewLinkColumn)
+                If link IsNot Nothing Then link.UseColumnTextForLinkValue = True : link.Text = If(column.Caption, "")
             Next
             ' Columns pinned right go to the right-hand end.
             For Each column In _columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)
