@@ -364,9 +364,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
                 If column Is Nothing OrElse _columns.Contains(column) Then Continue For
                 _columns.Add(column)
                 _view.Columns.Add(column.CreateGridViewColumn())
-                ' A link column shows its caption as the link; Mono takes the text only once the column is in its grid.
-                Dim link = TryCast(column.GridViewColumn, DataGridViewLinkColumn)
-                If link IsNot Nothing Then link.UseColumnTextForLinkValue = True : link.Text = If(column.Caption, "")
             Next
             ' Columns pinned right go to the right-hand end.
             For Each column In _columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)
@@ -497,6 +494,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                        RaiseEvent_(Sub() RaiseEvent ButtonClick(Me, column.ColumnName, row))
                                                    End If
                                                End Sub
+            AddHandler _view.CellFormatting, Sub(s, e)
+                                                 ' A link column shows its caption as each row's link (Mono's link cells keep no column text).
+                                                 Dim column = ColumnOf(e.ColumnIndex)
+                                                 If column Is Nothing OrElse column.ColumnType <> ColumnType.HyperLink OrElse e.RowIndex < 0 Then Return
+                                                 e.Value = column.Caption
+                                                 e.FormattingApplied = True
+                                             End Sub
             AddHandler _view.CellClick, Sub(s, e)
                                             If e.RowIndex < 0 Then Return
                                             Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
