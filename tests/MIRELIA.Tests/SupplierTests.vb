@@ -85,6 +85,21 @@ Partial Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub SupplierList_RegionFilter_KeepsTheRegionsSuppliers_AndSkipsOnesWithoutAnAddress()
+        TestDatabase.Open()
+        Dim tag = (Date.Now.Ticks Mod 100000000).ToString
+        Dim address = APSV.DataLayer.Address.Save("1 Mill Lane", Nothing, Nothing, Nothing, Nothing, Nothing, "B12 0QT", "Birmingham")
+        Assert.True(APSV.DataLayer.Supplier.Save(Nothing, CInt(address.ReturnValue), Nothing, "Gauges " & tag, Nothing, Nothing, Nothing).Success)
+        NewSupplier("Chucks " & tag)
+
+        ' As the list screen asks: first every region (kept in the cache), then the region filter
+        ' over the cached rows. Region 3 is the Midlands, the region of postcode area B.
+        Assert.Equal(2, APSV.DataLayer.Supplier_List.Get(tag).RowCount)
+        Dim names = APSV.DataLayer.Supplier_List.Get(tag, 3, False).Data.AsEnumerable().Select(Function(r) r.Field(Of String)(Supplier_List.Fields.SUPPLIERNAME))
+        Assert.Equal({"Gauges " & tag}, names)
+    End Sub
+
+    <Fact>
     Public Sub SupplierSelector_SearchesByText_AndReturnsTheChosenSupplier()
         TestDatabase.Open()
         Dim tag = (Date.Now.Ticks Mod 100000000).ToString

@@ -65,8 +65,9 @@ Public Class CacheItem
 
             Try
                 ' A Nothing region keeps every row, and a False flag keeps every row. Example:
-                ' cached rows with regions 1, 1, 2 and MainRegionID 1 leave two rows.
-                query = MasterData.AsEnumerable.Where(Function(row) (filteredCacheItem.MainRegionID Is Nothing OrElse (Not filteredCacheItem.MainRegionID Is Nothing AndAlso row.Field(Of Integer?)(Fields.MAINREGIONID) = filteredCacheItem.MainRegionID)) AndAlso (Not filteredCacheItem.IsPelvavel OrElse (filteredCacheItem.IsPelvavel AndAlso row.Field(Of Boolean)(Fields.ISMAZAK) = filteredCacheItem.IsPelvavel))).Select(Function(row) row)
+                ' cached rows with regions 1, 1, 2 and MainRegionID 1 leave two rows; a row without
+                ' a region (no main address) matches no region.
+                query = MasterData.AsEnumerable.Where(Function(row) (filteredCacheItem.MainRegionID Is Nothing OrElse (Not filteredCacheItem.MainRegionID Is Nothing AndAlso row.Field(Of Integer?)(Fields.MAINREGIONID).Equals(filteredCacheItem.MainRegionID))) AndAlso (Not filteredCacheItem.IsPelvavel OrElse (filteredCacheItem.IsPelvavel AndAlso row.Field(Of Boolean)(Fields.ISMAZAK) = filteredCacheItem.IsPelvavel))).Select(Function(row) row)
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Supplier_List", ex)
             End Try
