@@ -326,6 +326,9 @@ Namespace CloudStreet.WinForms.Base
             ' vanishing tab.
             If ActiveControl Is _screens OrElse _screens.Contains(ActiveControl) Then ActiveControl = Nothing
             If _screens.TabCount = 1 Then _screens.SelectedIndex = -1
+            ' Mono takes the selected page out before it moves the selection (the last page's index then
+            ' points past the end), so the page before it (or after the first) is brought to the front first.
+            If _screens.TabCount > 1 AndAlso _screens.SelectedTab Is page Then _screens.SelectedIndex = If(_screens.SelectedIndex > 0, _screens.SelectedIndex - 1, 1)
             _screens.TabPages.Remove(page)
             page.Dispose()
             If _screens.TabCount = 0 Then _activeWindow = Nothing
