@@ -251,7 +251,9 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
                 Return _box.ForeColor
             End Get
             Set(value As Color)
-                _box.ForeColor = value
+                ' An empty colour means the default: the inner box would otherwise ask this control,
+                ' which asks the box again.
+                _box.ForeColor = If(value.IsEmpty, SystemColors.WindowText, value)
             End Set
         End Property
 

@@ -326,7 +326,7 @@ End Try
     Public Function Main_IsValid() As Boolean
         With _cfg.Fields
             If Not .MachineID.HasValue Then Return False
-            If Not .ActionPriorityIDComboBox.SelectedValue.HasValue Then Return False
+            If .ActionPriorityIDComboBox.SelectedValue Is Nothing Then Return False
             If .IssueTitleTextBox.Value Is Nothing Then Return False
 
             Return True

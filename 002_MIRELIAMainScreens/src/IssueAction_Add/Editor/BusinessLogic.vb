@@ -314,7 +314,7 @@ Public Class BusinessLogic
     With _cfg.Fields
 
       'Action Priority ID
-      If Not .ActionPriorityIDComboBox.SelectedValue.HasValue Then
+      If .ActionPriorityIDComboBox.SelectedValue Is Nothing Then
         Return False
       End If
 
