@@ -325,7 +325,12 @@ Namespace CloudStreet.WinForms.Base
             ' Focus leaves the page and the last page is deselected first, so removing it does not move focus into a
             ' vanishing tab.
             If ActiveControl Is _screens OrElse _screens.Contains(ActiveControl) Then ActiveControl = Nothing
-            If _screens.TabCount = 1 Then _screens.SelectedIndex = -1
+            If _screens.TabCount = 1 Then
+                _screens.SelectedIndex = -1
+            ElseIf _screens.SelectedTab Is page Then
+                ' Mono keeps the index of a removed selected page, past the end when it was the last one.
+                _screens.SelectedIndex = If(_screens.SelectedIndex > 0, _screens.SelectedIndex - 1, 1)
+            End If
             _screens.TabPages.Remove(page)
             page.Dispose()
             If _screens.TabCount = 0 Then _activeWindow = Nothing
