@@ -1,5 +1,5 @@
--- MIRELIA database, parts area: order types, machine ranges and models, clients and parts, with
--- the procedures of the parts screens and their filters and selectors.
+-- MIRELIA database, parts area: order types and parts, with the procedures of the parts
+-- screens and their filters and selectors (machine ranges and models are in 04_catalogues.sql).
 
 -- Tables --------------------------------------------------------------------------------------
 
@@ -8,36 +8,6 @@ CREATE TABLE OrderType (
   OrderTypeID   INT         NOT NULL PRIMARY KEY,
   OrderTypeName VARCHAR(50) NOT NULL,
   IsNonMachine  BOOLEAN     NOT NULL
-);
-
-CREATE TABLE MachineRange (
-  MachineRangeID   INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineRangeName VARCHAR(100) NOT NULL,
-  IsActive         BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
-CREATE TABLE MachineModel (
-  MachineModelID     INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelNumber VARCHAR(100) NOT NULL,
-  MachineRangeID     INT          NULL REFERENCES MachineRange (MachineRangeID),
-  IsActive           BOOLEAN      NOT NULL DEFAULT TRUE
-);
-
-CREATE TABLE Client (
-  ClientID               INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientName             VARCHAR(100) NOT NULL,
-  ClientNotes            TEXT         NULL,
-  ApplicationCode        VARCHAR(50)  NULL,
-  BusinessCode           VARCHAR(50)  NULL,
-  MaterialCode           VARCHAR(50)  NULL,
-  NatureOfBusiness       VARCHAR(255) NULL,
-  NumberOfEmployees      INT          NULL,
-  TelephoneNumber        VARCHAR(50)  NULL,
-  VATNumber              VARCHAR(50)  NULL,
-  IsRepeatCustomer       BOOLEAN      NOT NULL DEFAULT FALSE,
-  MainAddressID          INT          NULL,
-  InvoiceAddressID       INT          NULL,
-  RelationshipContactUID INT          NULL REFERENCES DBUser (DBUserID)
 );
 
 CREATE TABLE Part (
@@ -51,26 +21,8 @@ CREATE TABLE Part (
 );
 
 -- The part list's client and machine range filters and the part selector's machine model filter
--- find parts through the sales order lines they were sold on. These are the keys of those
--- tables; the machines and sales areas add their other columns and their procedures.
-CREATE TABLE Machine (
-  MachineID      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  MachineModelID INT NULL REFERENCES MachineModel (MachineModelID)
-);
-
-CREATE TABLE SalesOrder (
-  SalesOrderID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  ClientID     INT NULL REFERENCES Client (ClientID),
-  OrderTypeID  INT NULL REFERENCES OrderType (OrderTypeID)
-);
-
-CREATE TABLE SalesOrderLine (
-  SalesOrderLineID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  SalesOrderID     INT NOT NULL REFERENCES SalesOrder (SalesOrderID),
-  OrderTypeID      INT NULL REFERENCES OrderType (OrderTypeID),
-  PartID           INT NULL REFERENCES Part (PartID),
-  MachineID        INT NULL REFERENCES Machine (MachineID)
-);
+-- find parts through the sales order lines they were sold on: Machine (07_machines.sql),
+-- SalesOrder and SalesOrderLine (08_sales.sql).
 
 -- Seed rows -----------------------------------------------------------------------------------
 
@@ -87,24 +39,6 @@ BEGIN
   WHERE (NOT IFNULL(IsNonMachine, FALSE) OR o.IsNonMachine)
     AND (OrderTypeID IS NULL OR o.OrderTypeID = OrderTypeID)
   ORDER BY o.OrderTypeID;
-END$$
-
-CREATE PROCEDURE usp_GetMachineRange(IN IsActive BOOLEAN, IN MachineRangeID INT)
-BEGIN
-  SELECT r.MachineRangeID AS MACHINERANGEID, r.MachineRangeName AS MACHINERANGENAME, r.IsActive AS ISACTIVE
-  FROM MachineRange r
-  WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive OR r.MachineRangeID = MachineRangeID)
-    AND (MachineRangeID IS NULL OR r.MachineRangeID = MachineRangeID)
-  ORDER BY r.MachineRangeName;
-END$$
-
-CREATE PROCEDURE usp_GetClient_Search(IN DBSearchText VARCHAR(100), IN ClientID INT)
-BEGIN
-  SELECT c.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME
-  FROM Client c
-  WHERE (ClientID IS NULL OR c.ClientID = ClientID)
-    AND (NULLIF(DBSearchText, '') IS NULL OR c.ClientName LIKE CONCAT('%', DBSearchText, '%'))
-  ORDER BY c.ClientName;
 END$$
 
 CREATE PROCEDURE usp_GetPart(IN PartID INT)
