@@ -14,8 +14,8 @@ CREATE TABLE Issue (
   MachineID        INT           NOT NULL REFERENCES Machine (MachineID),
   IssueTitle       VARCHAR(500)  NOT NULL,
   IssueDetails     VARCHAR(2500) NULL,
-  ActionPriorityID INT           NULL,
-  IssueStatusID    INT           NOT NULL DEFAULT 1,
+  ActionPriorityID INT           NULL REFERENCES ActionPriority (ActionPriorityID),
+  IssueStatusID    INT           NOT NULL DEFAULT 1 REFERENCES IssueStatus (IssueStatusID),
   DueDate          DATE          NULL,
   AddedDateTime    DATETIME      NOT NULL DEFAULT CURRENT_TIMESTAMP,
   AddedByUID       INT           NULL REFERENCES DBUser (DBUserID),
@@ -27,7 +27,7 @@ CREATE TABLE Issue (
 CREATE TABLE IssueAction (
   ActionID      INT           NOT NULL AUTO_INCREMENT PRIMARY KEY,
   IssueID       INT           NULL REFERENCES Issue (IssueID),
-  JobID         INT           NULL,
+  JobID         INT           NULL REFERENCES Job (JobID),
   ActionDetails VARCHAR(2000) NULL,
   AddedByUID    INT           NULL REFERENCES DBUser (DBUserID),
   AddedDateTime DATETIME      NOT NULL DEFAULT CURRENT_TIMESTAMP
@@ -55,13 +55,6 @@ BEGIN
           ORDER BY a.AddedDateTime DESC, a.ActionID DESC LIMIT 1);
 END$$
 
--- The machine as the issue screens name it: model and serial number.
-CREATE FUNCTION fn_IssueMachineFullName(MachineID INT) RETURNS VARCHAR(300) READS SQL DATA
-BEGIN
-  RETURN (SELECT CONCAT_WS(' - ', mm.MachineModelNumber, m.SerialNo) FROM Machine m
-          LEFT JOIN MachineModel mm ON mm.MachineModelID = m.MachineModelID WHERE m.MachineID = MachineID);
-END$$
-
 CREATE PROCEDURE usp_GetIssue(IN IssueID INT)
 BEGIN
   SELECT i.IssueID AS ISSUEID, i.IssueNumber AS ISSUENUMBER, i.IssueTitle AS ISSUETITLE,
@@ -70,11 +63,12 @@ BEGIN
          i.AddedDateTime AS ADDEDDATETIME, au.DisplayName AS ADDEDBYUSERDISPLAYNAME,
          i.CompletedDate AS COMPLETEDDATE, cu.DisplayName AS COMPLETEDBYUSERDISPLAYNAME,
          fn_Bit(i.IssueStatusID = 4) AS ISCOMPLETE, fn_Bit(i.IssueStatusID <> 4) AS ISNOTCOMPLETE,
-         i.MachineID AS MACHINEID, fn_IssueMachineFullName(i.MachineID) AS MACHINEFULLNAME,
+         i.MachineID AS MACHINEID, fn_MachineFullName(mm.MachineModelNumber, m.SerialNo) AS MACHINEFULLNAME,
          c.ClientID AS CLIENTID, c.ClientName AS CLIENTNAME,
          fn_IssueTrafficLightID(i.IssueStatusID, i.DueDate) AS TRAFFICLIGHTID
   FROM Issue i
   JOIN Machine m ON m.MachineID = i.MachineID
+  LEFT JOIN MachineModel mm ON mm.MachineModelID = m.MachineModelID
   LEFT JOIN SalesOrder so ON so.SalesOrderID = m.SalesOrderID
   LEFT JOIN Client c ON c.ClientID = so.ClientID
   LEFT JOIN IssueStatus s ON s.IssueStatusID = i.IssueStatusID
@@ -135,7 +129,7 @@ END$$
 CREATE PROCEDURE usp_GetIssue_List(IN ActionPriorityID INT, IN ClientID INT, IN IssueNumber INT, IN JobID INT, IN MachineID INT,
   IN RegionID INT, IN FilterIssueStatusID INT)
 BEGIN
-  SELECT x.*, j.JobDate AS JOBDATE, CAST(j.JobNumber AS CHAR) AS FULLJOBNUMBER,
+  SELECT x.*, j.JobDate AS JOBDATE, fn_FullJobNumber(j.JobNumber) AS FULLJOBNUMBER,
          fn_Bit(x.JOBID IS NOT NULL) AS HASJOB, fn_Bit(x.JOBID IS NULL) AS HASNOJOB,
          (SELECT GROUP_CONCAT(u.DisplayName ORDER BY u.DisplayName SEPARATOR ', ') FROM JobEngineer je
           JOIN DBUser u ON u.DBUserID = je.EngineerUID WHERE je.JobID = x.JOBID) AS ENGINEERUSERDISPLAYNAME
@@ -281,103 +275,3 @@ END$$
 
 DELIMITER ;
 
--- provisional: owned by 04_catalogues.sql -----------------------------------------------------
-CREATE TABLE IF NOT EXISTS Region (
-  RegionID   INT         NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  RegionName VARCHAR(50) NOT NULL,
-  IsActive   BOOLEAN     NOT NULL DEFAULT TRUE
-);
-CREATE TABLE IF NOT EXISTS ActionPriority (
-  ActionPriorityID   INT         NOT NULL PRIMARY KEY,
-  ActionPriorityName VARCHAR(50) NOT NULL
-);
-CREATE TABLE IF NOT EXISTS IssueStatus (
-  IssueStatusID   INT         NOT NULL PRIMARY KEY,
-  IssueStatusName VARCHAR(50) NOT NULL
-);
-INSERT IGNORE INTO Region (RegionID, RegionName) VALUES
-(1, 'Scotland'), (2, 'North'), (3, 'Midlands'), (4, 'Wales'), (5, 'South East'), (6, 'South West'), (7, 'Northern Ireland');
-INSERT IGNORE INTO ActionPriority (ActionPriorityID, ActionPriorityName) VALUES
-(1, 'Very High'), (2, 'High'), (3, 'Medium'), (4, 'Low'), (5, 'Very Low');
-INSERT IGNORE INTO IssueStatus (IssueStatusID, IssueStatusName) VALUES
-(1, 'Open'), (2, 'Scheduled'), (3, 'In Progress'), (4, 'Complete');
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetRegion(IN IsActive BOOLEAN)
-BEGIN
-  SELECT r.RegionID AS REGIONID, r.RegionName AS REGIONNAME, r.IsActive AS ISACTIVE
-  FROM Region r WHERE (NOT IFNULL(IsActive, FALSE) OR r.IsActive) ORDER BY r.RegionName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetActionPriority()
-BEGIN
-  SELECT p.ActionPriorityID AS ACTIONPRIORITYID, p.ActionPriorityName AS ACTIONPRIORITYNAME
-  FROM ActionPriority p ORDER BY p.ActionPriorityID;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetIssueStatus()
-BEGIN
-  SELECT s.IssueStatusID AS ISSUESTATUSID, s.IssueStatusName AS ISSUESTATUSNAME
-  FROM IssueStatus s ORDER BY s.IssueStatusID;
-END$$
-DELIMITER ;
--- end provisional -----------------------------------------------------------------------------
-
--- provisional: owned by 05_clients.sql --------------------------------------------------------
-CREATE TABLE IF NOT EXISTS Address (
-  AddressID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  Address1  VARCHAR(100) NULL,
-  Town      VARCHAR(100) NULL,
-  Postcode  VARCHAR(20)  NULL
-);
-CREATE TABLE IF NOT EXISTS RegionPostcodeArea (
-  PostcodeArea VARCHAR(2) NOT NULL PRIMARY KEY,
-  RegionID     INT        NOT NULL
-);
-DELIMITER $$
-CREATE FUNCTION IF NOT EXISTS fn_PostcodeRegionID(Postcode VARCHAR(20)) RETURNS INT READS SQL DATA
-BEGIN
-  RETURN (SELECT a.RegionID FROM RegionPostcodeArea a
-          WHERE a.PostcodeArea = REGEXP_SUBSTR(UPPER(TRIM(Postcode)), '^[A-Z]{1,2}'));
-END$$
-DELIMITER ;
--- end provisional -----------------------------------------------------------------------------
-
--- provisional: owned by 09_service.sql --------------------------------------------------------
-CREATE TABLE IF NOT EXISTS Job (
-  JobID         INT      NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  JobNumber     INT      NULL,
-  ClientID      INT      NULL,
-  MachineID     INT      NULL,
-  JobDate       DATE     NULL,
-  JobClosedDate DATE     NULL
-);
-CREATE TABLE IF NOT EXISTS JobEngineer (
-  JobEngineerID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  JobID         INT NOT NULL,
-  EngineerUID   INT NOT NULL
-);
-DELIMITER $$
-CREATE PROCEDURE IF NOT EXISTS usp_GetJob_SimpleList(IN ClientID INT, IN IsNotClosed BOOLEAN, IN MachineID INT)
-BEGIN
-  SELECT j.JobID AS JOBID, CAST(j.JobNumber AS CHAR) AS FULLJOBNUMBER, j.ClientID AS CLIENTID, j.MachineID AS MACHINEID,
-         fn_Bit(j.JobClosedDate IS NULL) AS ISNOTCLOSED
-  FROM Job j
-  WHERE (ClientID IS NULL OR j.ClientID = ClientID)
-    AND (NOT IFNULL(IsNotClosed, FALSE) OR j.JobClosedDate IS NULL)
-    AND (MachineID IS NULL OR j.MachineID = MachineID)
-  ORDER BY j.JobNumber DESC;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetJobEngineer_List(IN JobID INT)
-BEGIN
-  SELECT je.JobID AS JOBID, je.EngineerUID AS ENGINEERUID, u.DisplayName AS ENGINEERUSERDISPLAYNAME
-  FROM JobEngineer je JOIN DBUser u ON u.DBUserID = je.EngineerUID
-  WHERE je.JobID = JobID ORDER BY u.DisplayName;
-END$$
-CREATE PROCEDURE IF NOT EXISTS usp_GetJobEngineer(IN JobEngineerID INT, IN JobID INT)
-BEGIN
-  SELECT je.JobEngineerID AS JOBENGINEERID, je.JobID AS JOBID, je.EngineerUID AS ENGINEERUID,
-         u.DisplayName AS ENGINEERUSERDISPLAYNAME
-  FROM JobEngineer je JOIN DBUser u ON u.DBUserID = je.EngineerUID
-  WHERE (JobEngineerID IS NULL OR je.JobEngineerID = JobEngineerID) AND (JobID IS NULL OR je.JobID = JobID)
-  ORDER BY u.DisplayName;
-END$$
-DELIMITER ;
--- end provisional -----------------------------------------------------------------------------

@@ -9,14 +9,14 @@ Imports MIRELIA.Common.Helpers
 Partial Public Class ScreenTests
 
     ''' <summary>
-    ''' A client with one machine sold to it, written straight into the test database (the client
+    ''' A client with one machine on a confirmed order, written straight into the test database (the client
     ''' and machine screens are other areas'); returns the client's and the machine's IDs.
     ''' </summary>
     Private Shared Function IssueFixture() As (ClientID As Integer, MachineID As Integer)
         TestDatabase.Open()
         Dim name = "Issue client " & Date.Now.Ticks
         Dim sql = $"INSERT INTO Client (ClientName) VALUES ('{name}'); SET @c = LAST_INSERT_ID();
-                    INSERT INTO SalesOrder (ClientID, OrderTypeID) VALUES (@c, 1);
+                    INSERT INTO SalesOrder (ClientID, OrderTypeID, OrderStatusID) VALUES (@c, 1, 3);
                     INSERT INTO Machine (SalesOrderID, SerialNo) VALUES (LAST_INSERT_ID(), 'SN-{name}');
                     SELECT CONCAT(@c, ' ', LAST_INSERT_ID());"
         Dim info As New ProcessStartInfo("mariadb", $"-N -B {System.Configuration.ConfigurationManager.AppSettings("Database")}") With {
