@@ -517,8 +517,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                   Dim row = RowOf(e.RowIndex)
                                                   RaiseEvent_(Sub() RaiseEvent RowDoubleClick(Me, row))
                                               End Sub
+            AddHandler _view.CellBeginEdit, Sub(s, e) _editCell = (e.RowIndex, e.ColumnIndex, CellText(e.RowIndex, e.ColumnIndex))
             AddHandler _view.CellValueChanged, Sub(s, e)
                                                    If e.RowIndex < 0 OrElse WFSV.IsSuppressEvents Then Return
+                                                   ' Mono's grid commits the cell being edited on every Leave, changed or not; only a
+                                                   ' value that differs from the one the edit began with is a change.
+                                                   Dim text = CellText(e.RowIndex, e.ColumnIndex)
+                                                   If _editCell.Row = e.RowIndex AndAlso _editCell.Column = e.ColumnIndex Then
+                                                       If text = _editCell.Text Then Return
+                                                       _editCell.Text = text
+                                                   End If
                                                    IsDirty = True
                                                    UpdateSummary()
                                                    Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
@@ -555,11 +563,37 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                             DirectCast(_view.BindingContext(_view.DataSource), CurrencyManager).EndCurrentEdit()
                                         End If
                                     End Sub
+            AddHandler _view.CellFormatting, Sub(s, e)
+                                                 ' A row marked for deletion is struck through; a row the save refused shows its red error button.
+                                                 Dim dataRow = RowOf(e.RowIndex)?.DataRow
+                                                 If dataRow Is Nothing OrElse dataRow.RowState = DataRowState.Deleted Then Return
+                                                 If dataRow.Table.Columns.Contains("COLUMN_ISDELETED") AndAlso Equals(dataRow("COLUMN_ISDELETED"), True) Then
+                                                     If _deletedFont Is Nothing Then _deletedFont = New Font(_view.Font, FontStyle.Strikeout)
+                                                     e.CellStyle.Font = _deletedFont
+                                                     e.CellStyle.ForeColor = SystemColors.GrayText
+                                                 End If
+                                                 If _view.Columns(e.ColumnIndex).Name = "COLUMN_ERRORBUTTON" AndAlso dataRow.Table.Columns.Contains("COLUMN_ERRORFLAG") AndAlso
+                                                    Equals(dataRow("COLUMN_ERRORFLAG"), True) Then
+                                                     e.CellStyle.BackColor = Color.Red
+                                                     e.CellStyle.SelectionBackColor = Color.Red
+                                                     e.Value = "!"
+                                                     e.FormattingApplied = True
+                                                 End If
+                                             End Sub
             AddHandler _view.DataError, Sub(s, e)
                                             ' A value the cell cannot take (e.g. text in a number column) is refused, not thrown.
                                             e.ThrowException = False
                                         End Sub
         End Sub
+
+        Private _deletedFont As Font
+        Private _editCell As (Row As Integer, Column As Integer, Text As String) = (-1, -1, Nothing)
+
+        ''' <summary>A cell's value as text, an empty (DBNull) value as "".</summary>
+        Private Function CellText(rowIndex As Integer, columnIndex As Integer) As String
+            If rowIndex < 0 OrElse columnIndex < 0 OrElse rowIndex >= _view.Rows.Count Then Return Nothing
+            Return Convert.ToString(_view.Rows(rowIndex).Cells(columnIndex).Value, Globalization.CultureInfo.InvariantCulture)
+        End Function
 
         ''' <summary>
         ''' The empty row at the end where a new row is typed. Mono's DataGridView adds stray empty rows of
