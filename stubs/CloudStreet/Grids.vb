@@ -137,7 +137,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
             Dim column As DataGridViewColumn
             Select Case ColumnType
                 Case ColumnType.CheckBox : column = New DataGridViewCheckBoxColumn
-                Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
+                Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboBoxCell, .ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
                                                                                      .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
                 Case ColumnType.Button, ColumnType.DropDownButton : column = New DataGridViewButtonColumn With {.Text = If(Caption, ""), .UseColumnTextForButtonValue = True}
                 Case ColumnType.HyperLink : column = New DataGridViewLinkColumn
@@ -170,6 +170,18 @@ Namespace CloudStreet.WinForms.Controls.Grids
             GridViewColumn.Visible = permission >= PermissionType.ReadOnly AndAlso Not IsDataOnly
             GridViewColumn.ReadOnly = IsButton OrElse Not (IsEditable OrElse (ColumnType = ColumnType.CheckBox AndAlso IsInEditableGrid)) OrElse permission <> PermissionType.Enabled
         End Sub
+    End Class
+
+    ''' <summary>A combo box cell left on no choice gives back an empty value, not text its column cannot take.</summary>
+    Friend Class ComboBoxCell
+        Inherits DataGridViewComboBoxCell
+
+        Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
+                                                      formattedValueTypeConverter As System.ComponentModel.TypeConverter,
+                                                      valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+            If String.IsNullOrEmpty(TryCast(formattedValue, String)) Then Return DBNull.Value
+            Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End Function
     End Class
 
     ''' <summary>One row of a Grid; Value(column) reads and writes the bound DataTable row.</summary>

@@ -146,8 +146,9 @@ Namespace MachineRange.List
                         'note that the ORDER can be important when saving multiple grid rows/records
                         For Each changedRow As DataRow In (From cr As DataRow In .Grid.Data Where cr.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName) = True AndAlso cr.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName) <> True Select cr)
 
-                            ' A null IsActive is saved as False.
-                            Dim result = DataLayer.MachineRange.Save(changedRow.Field(Of Boolean?)(Common.DAL.Silos.MachineRange.Fields.ISACTIVE).GetValueOrDefault(), changedRow.Field(Of Integer?)(Common.DAL.Silos.MachineRange.Fields.MACHINERANGEID), changedRow.Field(Of String)(Common.DAL.Silos.MachineRange.Fields.MACHINERANGENAME))
+                            ' The Active? column offers no choice, so a new row's null IsActive is saved as True (active,
+                            ' as the table's default), which the machine models' range combo needs.
+                            Dim result = DataLayer.MachineRange.Save(changedRow.Field(Of Boolean?)(Common.DAL.Silos.MachineRange.Fields.ISACTIVE).GetValueOrDefault(True), changedRow.Field(Of Integer?)(Common.DAL.Silos.MachineRange.Fields.MACHINERANGEID), changedRow.Field(Of String)(Common.DAL.Silos.MachineRange.Fields.MACHINERANGENAME))
 
                             If Not result.Success Then
                                 If result.IsNotValidation Then
