@@ -130,7 +130,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
             End Get
         End Property
 
-        ''' <summary>Set by an editable grid: its Enabled tick-box columns can be ticked in place.</summary>
+        ''' <summary>Set by a grid made editable (isEditable): its Enabled columns can be edited in place.</summary>
         Friend Property IsInEditableGrid As Boolean
 
         Friend Function CreateGridViewColumn() As DataGridViewColumn
@@ -168,18 +168,50 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Private Sub ApplyPermission(permission As PermissionType)
             If GridViewColumn Is Nothing Then Return
             GridViewColumn.Visible = permission >= PermissionType.ReadOnly AndAlso Not IsDataOnly
-            GridViewColumn.ReadOnly = IsButton OrElse Not (IsEditable OrElse (ColumnType = ColumnType.CheckBox AndAlso IsInEditableGrid)) OrElse permission <> PermissionType.Enabled
+            GridViewColumn.ReadOnly = IsButton OrElse Not (IsEditable OrElse IsInEditableGrid) OrElse permission <> PermissionType.Enabled
         End Sub
     End Class
 
-    ''' <summary>A combo box cell left on no choice gives back an empty value, not text its column cannot take.</summary>
+    ''' <summary>A combo box cell gives back the value of the row chosen, or an empty value when none is chosen.</summary>
     Friend Class ComboBoxCell
         Inherits DataGridViewComboBoxCell
+
+        Protected Overrides Function GetFormattedValue(value As Object, rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle,
+                                                       valueTypeConverter As System.ComponentModel.TypeConverter,
+                                                       formattedValueTypeConverter As System.ComponentModel.TypeConverter,
+                                                       context As DataGridViewDataErrorContexts) As Object
+            ' A value shows as its row's display member (Mono shows the value itself).
+            Dim row = RowOfValue(value)
+            If row IsNot Nothing Then Return Convert.ToString(row(DisplayMember))
+            Return MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+        End Function
+
+        Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, cellStyle As DataGridViewCellStyle)
+            MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, cellStyle)
+            ' The box starts on the cell's own choice, or on none (Mono's starts on the first row and so changes the cell).
+            Dim combo = TryCast(DataGridView?.EditingControl, System.Windows.Forms.ComboBox)
+            Dim row = RowOfValue(GetValue(rowIndex))
+            If combo IsNot Nothing Then combo.SelectedIndex = If(row Is Nothing, -1, row.Table.Rows.IndexOf(row))
+        End Sub
+
+        Private Function RowOfValue(value As Object) As DataRow
+            Dim table = TryCast(DataSource, DataTable)
+            If table Is Nothing OrElse value Is Nothing OrElse IsDBNull(value) OrElse Not table.Columns.Contains(DisplayMember) OrElse
+               Not table.Columns.Contains(ValueMember) Then Return Nothing
+            Return table.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) Convert.ToString(r(ValueMember)) = Convert.ToString(value))
+        End Function
 
         Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
                                                       formattedValueTypeConverter As System.ComponentModel.TypeConverter,
                                                       valueTypeConverter As System.ComponentModel.TypeConverter) As Object
             If String.IsNullOrEmpty(TryCast(formattedValue, String)) Then Return DBNull.Value
+            ' The text chosen is a row's display member: the cell's value is that row's value member (Mono parses the text itself).
+            Dim table = TryCast(DataSource, DataTable)
+            If table IsNot Nothing AndAlso table.Columns.Contains(DisplayMember) AndAlso table.Columns.Contains(ValueMember) Then
+                For Each row As DataRow In table.Rows
+                    If Convert.ToString(row(DisplayMember)) = CStr(formattedValue) Then Return row(ValueMember)
+                Next
+            End If
             Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
         End Function
     End Class
@@ -300,11 +332,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
             _view.ReadOnly = Not isEditable
             _isInsertable = isInsertable
             _isEditable = isEditable
+            _isMadeEditable = isEditable
             Host(_view)
             Controls.Add(_summary)
             AddHandlers()
         End Sub
         Private _isEditable As Boolean
+        Private ReadOnly _isMadeEditable As Boolean
 
         Friend ReadOnly Property KeyFieldName As String
             Get
@@ -381,7 +415,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
             ' A grid with a column the user may edit is an editable grid.
             If _columns.Any(Function(c) c.IsEditable) Then _isEditable = True
             For Each column In _columns
-                column.IsInEditableGrid = _isEditable
+                column.IsInEditableGrid = _isMadeEditable
                 _view.Columns.Add(column.CreateGridViewColumn())
             Next
             ' Columns pinned right go to the right-hand end.
