@@ -64,6 +64,14 @@ Partial Public Class ScreenTests
         Return DirectCast(fields.Grid, Control).Controls.OfType(Of DataGridView)().Single()
     End Function
 
+    ''' <summary>Types text into a cell as a user does: in the cell's editor, taken when the edit ends.</summary>
+    Private Shared Sub TypeInto(cell As DataGridViewCell, text As String)
+        cell.DataGridView.CurrentCell = cell
+        cell.DataGridView.BeginEdit(True)
+        cell.DataGridView.EditingControl.Text = text
+        cell.DataGridView.EndEdit()
+    End Sub
+
     ''' <summary>Clicks the X of the row where column holds value.</summary>
     Private Shared Sub ClickDelete(view As DataGridView, column As String, value As Object)
         view.CurrentCell = view.Rows.Cast(Of DataGridViewRow)().Single(Function(r) Equals(r.Cells(column).Value, value)).Cells(column)
@@ -98,11 +106,11 @@ Partial Public Class ScreenTests
                 Dim newRow = view.Rows(view.Rows.Count - 1)
                 If editor.Item4 IsNot Nothing Then newRow.Cells(editor.Item4).Value = range
                 newRow.Cells("ISACTIVE").Value = True
-                newRow.Cells(column).Value = name
+                TypeInto(newRow.Cells(column), name)
             Next
             SaveList(fields)
             view = GridView(fields)
-            view.Rows.Cast(Of DataGridViewRow)().Single(Function(r) Equals(r.Cells(column).Value, "One " & tag)).Cells(column).Value = "One " & tag & " changed"
+            TypeInto(view.Rows.Cast(Of DataGridViewRow)().Single(Function(r) Equals(r.Cells(column).Value, "One " & tag)).Cells(column), "One " & tag & " changed")
             ClickDelete(view, column, "Two " & tag)
             SaveList(fields)
             Assert.Equal("One " & tag & " changed", Sql($"SELECT GROUP_CONCAT({editor.Item3}) FROM {editor.Item2} WHERE {editor.Item3} LIKE '% {tag}%'"))
