@@ -131,14 +131,14 @@ Namespace CloudStreet.WinForms.Controls.Grids
             End Get
         End Property
 
-        ''' <summary>Set by an editable grid: its Enabled tick-box columns can be ticked in place.</summary>
+        ''' <summary>Set by a grid made editable (isEditable): its Enabled columns can be edited in place.</summary>
         Friend Property IsInEditableGrid As Boolean
 
         Friend Function CreateGridViewColumn() As DataGridViewColumn
             Dim column As DataGridViewColumn
             Select Case ColumnType
                 Case ColumnType.CheckBox : column = New DataGridViewCheckBoxColumn
-                Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
+                Case ColumnType.ComboBox : column = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboBoxCell, .ValueMember = ComboValueMember, .DisplayMember = ComboDisplayMember,
                                                                                      .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
                 Case ColumnType.Button, ColumnType.DropDownButton : column = New DataGridViewButtonColumn With {.Text = If(Caption, ""), .UseColumnTextForButtonValue = True}
                 Case ColumnType.HyperLink : column = New DataGridViewLinkColumn
@@ -169,8 +169,52 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Private Sub ApplyPermission(permission As PermissionType)
             If GridViewColumn Is Nothing Then Return
             GridViewColumn.Visible = permission >= PermissionType.ReadOnly AndAlso Not IsDataOnly
-            GridViewColumn.ReadOnly = IsButton OrElse Not (IsEditable OrElse (ColumnType = ColumnType.CheckBox AndAlso IsInEditableGrid)) OrElse permission <> PermissionType.Enabled
+            GridViewColumn.ReadOnly = IsButton OrElse Not (IsEditable OrElse IsInEditableGrid) OrElse permission <> PermissionType.Enabled
         End Sub
+    End Class
+
+    ''' <summary>A combo box cell gives back the value of the row chosen, or an empty value when none is chosen.</summary>
+    Friend Class ComboBoxCell
+        Inherits DataGridViewComboBoxCell
+
+        Protected Overrides Function GetFormattedValue(value As Object, rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle,
+                                                       valueTypeConverter As System.ComponentModel.TypeConverter,
+                                                       formattedValueTypeConverter As System.ComponentModel.TypeConverter,
+                                                       context As DataGridViewDataErrorContexts) As Object
+            ' A value shows as its row's display member (Mono shows the value itself).
+            Dim row = RowOfValue(value)
+            If row IsNot Nothing Then Return Convert.ToString(row(DisplayMember))
+            Return MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+        End Function
+
+        Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, cellStyle As DataGridViewCellStyle)
+            MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, cellStyle)
+            ' The box starts on the cell's own choice, or on none (Mono's starts on the first row and so changes the cell).
+            Dim combo = TryCast(DataGridView?.EditingControl, System.Windows.Forms.ComboBox)
+            Dim row = RowOfValue(GetValue(rowIndex))
+            If combo IsNot Nothing Then combo.SelectedIndex = If(row Is Nothing, -1, row.Table.Rows.IndexOf(row))
+        End Sub
+
+        Private Function RowOfValue(value As Object) As DataRow
+            Dim table = TryCast(DataSource, DataTable)
+            If table Is Nothing OrElse value Is Nothing OrElse IsDBNull(value) OrElse Not table.Columns.Contains(DisplayMember) OrElse
+               Not table.Columns.Contains(ValueMember) Then Return Nothing
+            Return table.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) Convert.ToString(r(ValueMember)) = Convert.ToString(value))
+        End Function
+
+        Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
+                                                      formattedValueTypeConverter As System.ComponentModel.TypeConverter,
+                                                      valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+            If String.IsNullOrEmpty(TryCast(formattedValue, String)) Then Return DBNull.Value
+            ' The text chosen is a row's display member: the cell's value is that row's value member (Mono parses the text itself).
+            Dim table = TryCast(DataSource, DataTable)
+            If table IsNot Nothing AndAlso table.Columns.Contains(DisplayMember) AndAlso table.Columns.Contains(ValueMember) Then
+                For Each row As DataRow In table.Rows
+                    If Convert.ToString(row(DisplayMember)) = CStr(formattedValue) Then Return row(ValueMember)
+                Next
+            End If
+            Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End Function
     End Class
 
     ''' <summary>One row of a Grid; Value(column) reads and writes the bound DataTable row.</summary>
@@ -289,11 +333,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
             _view.ReadOnly = Not isEditable
             _isInsertable = isInsertable
             _isEditable = isEditable
+            _isMadeEditable = isEditable
             Host(_view)
             Controls.Add(_summary)
             AddHandlers()
         End Sub
         Private _isEditable As Boolean
+        Private ReadOnly _isMadeEditable As Boolean
 
         Friend ReadOnly Property KeyFieldName As String
             Get
@@ -370,7 +416,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
             ' A grid with a column the user may edit is an editable grid.
             If _columns.Any(Function(c) c.IsEditable) Then _isEditable = True
             For Each column In _columns
-                column.IsInEditableGrid = _isEditable
+                column.IsInEditableGrid = _isMadeEditable
                 _view.Columns.Add(column.CreateGridViewColumn())
             Next
             ' Columns pinned right go to the right-hand end.
@@ -525,8 +571,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                   Dim row = RowOf(e.RowIndex)
                                                   RaiseEvent_(Sub() RaiseEvent RowDoubleClick(Me, row))
                                               End Sub
+            AddHandler _view.CellBeginEdit, Sub(s, e) _editCell = (e.RowIndex, e.ColumnIndex, CellText(e.RowIndex, e.ColumnIndex))
             AddHandler _view.CellValueChanged, Sub(s, e)
                                                    If e.RowIndex < 0 OrElse WFSV.IsSuppressEvents Then Return
+                                                   ' Mono's grid commits the cell being edited on every Leave, changed or not; only a
+                                                   ' value that differs from the one the edit began with is a change.
+                                                   Dim text = CellText(e.RowIndex, e.ColumnIndex)
+                                                   If _editCell.Row = e.RowIndex AndAlso _editCell.Column = e.ColumnIndex Then
+                                                       If text = _editCell.Text Then Return
+                                                       _editCell.Text = text
+                                                   End If
                                                    IsDirty = True
                                                    UpdateSummary()
                                                    Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)
@@ -563,11 +617,37 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                             DirectCast(_view.BindingContext(_view.DataSource), CurrencyManager).EndCurrentEdit()
                                         End If
                                     End Sub
+            AddHandler _view.CellFormatting, Sub(s, e)
+                                                 ' A row marked for deletion is struck through; a row the save refused shows its red error button.
+                                                 Dim dataRow = RowOf(e.RowIndex)?.DataRow
+                                                 If dataRow Is Nothing OrElse dataRow.RowState = DataRowState.Deleted Then Return
+                                                 If dataRow.Table.Columns.Contains("COLUMN_ISDELETED") AndAlso Equals(dataRow("COLUMN_ISDELETED"), True) Then
+                                                     If _deletedFont Is Nothing Then _deletedFont = New Font(_view.Font, FontStyle.Strikeout)
+                                                     e.CellStyle.Font = _deletedFont
+                                                     e.CellStyle.ForeColor = SystemColors.GrayText
+                                                 End If
+                                                 If _view.Columns(e.ColumnIndex).Name = "COLUMN_ERRORBUTTON" AndAlso dataRow.Table.Columns.Contains("COLUMN_ERRORFLAG") AndAlso
+                                                    Equals(dataRow("COLUMN_ERRORFLAG"), True) Then
+                                                     e.CellStyle.BackColor = Color.Red
+                                                     e.CellStyle.SelectionBackColor = Color.Red
+                                                     e.Value = "!"
+                                                     e.FormattingApplied = True
+                                                 End If
+                                             End Sub
             AddHandler _view.DataError, Sub(s, e)
                                             ' A value the cell cannot take (e.g. text in a number column) is refused, not thrown.
                                             e.ThrowException = False
                                         End Sub
         End Sub
+
+        Private _deletedFont As Font
+        Private _editCell As (Row As Integer, Column As Integer, Text As String) = (-1, -1, Nothing)
+
+        ''' <summary>A cell's value as text, an empty (DBNull) value as "".</summary>
+        Private Function CellText(rowIndex As Integer, columnIndex As Integer) As String
+            If rowIndex < 0 OrElse columnIndex < 0 OrElse rowIndex >= _view.Rows.Count Then Return Nothing
+            Return Convert.ToString(_view.Rows(rowIndex).Cells(columnIndex).Value, Globalization.CultureInfo.InvariantCulture)
+        End Function
 
         ''' <summary>
         ''' The empty row at the end where a new row is typed. Mono's DataGridView adds stray empty rows of

@@ -15,10 +15,9 @@ Partial Public Class ScreenTests
 
     Private Shared ReadOnly Suffix As String = (Date.Now.Ticks Mod 100000000).ToString
 
-    ''' <summary>Back to the administrator's data layer after a test logged in as another user.</summary>
+    ''' <summary>Back to the administrator, data layer and current user, after a test logged in as another user.</summary>
     Private Shared Sub LogInAsAdministrator()
-        APSV.DataLayer = Nothing
-        TestDatabase.Open()
+        Assert.Null(MIRELIA.Main.Program.LogIn(TestDatabase.ADMIN_USERNAME, TestDatabase.ADMIN_PASSWORD))
         APSV.DataLayer.ExpireAllCache()
     End Sub
 
