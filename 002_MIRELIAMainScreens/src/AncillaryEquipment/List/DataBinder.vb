@@ -167,7 +167,7 @@ Public Class DataBinder
             End If
             ' The combo is given its data before the spawn value is selected, so the selection can
             ' match an item.
-            .MachineRangeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineRangeID_CACHEITEM.Data, MachineRange.Fields.MACHINERANGEID, MachineRange.Fields.MACHINERANGENAME)
+            .MachineRangeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.MachineRangeID_CACHEITEM.Data, Silos.MachineRange.Fields.MACHINERANGEID, Silos.MachineRange.Fields.MACHINERANGENAME)
             If Not _cfg.IsInitialised Then
                 If _cfg.SpawnParameters.HasSpawnCallValue Then
                     .MachineRangeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.MachineRangeID
