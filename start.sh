@@ -18,6 +18,7 @@ fi
 
 dotnet build MIRELIA.sln -nologo -v q
 bash stubs/SqlServer/start.sh
+bash stubs/Outlook/start.sh
 mariadb -e 'USE MIRELIA' 2>/dev/null || bash 001_MIRELIACommonDAL/Database/load.sh
 export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then

@@ -6,6 +6,7 @@ export MONO_IOMAP=all
 dotnet build MIRELIA.sln -c Debug -nologo -v q 2>&1 | grep -E ' error |Error\(s\)|Warn.*\(s\)' | sort -u
 [ "${PIPESTATUS[0]}" -eq 0 ] || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/SqlServer/start.sh || { echo "0 passed, 1 failed"; exit 1; }
+bash stubs/Outlook/start.sh >/dev/null || { echo "0 passed, 1 failed"; exit 1; }
 bash 001_MIRELIACommonDAL/Database/load.sh || { echo "0 passed, 1 failed"; exit 1; }
 # The database and application namespace load.sh took (MIRELIA_DATABASE, MIRELIA_APPNAMESPACE) go into the tests' settings.
 config=tests/MIRELIA.Tests/bin/Debug/net48/MIRELIA.Tests.dll.config

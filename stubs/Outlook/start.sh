@@ -12,12 +12,13 @@ exe=${exe:-$here/bin/Debug/net48/outlook.exe}
 [ -f "$exe" ] || { echo "start.sh: $exe not found; build stubs/Outlook/Outlook.vbproj first" >&2; exit 1; }
 run=$here/run
 mkdir -p "$run"
-if [ ! -x "$run/outlook.exe" ] || [ "$exe" -nt "$run/outlook.exe" ]; then
-  mkbundle --simple -o "$run/outlook.exe" "$exe" --machine-config /etc/mono/4.5/machine.config --config /etc/mono/config >/dev/null
-fi
 for p in /proc/[0-9]*; do
   [ "$(cat "$p/comm" 2>/dev/null)" = "outlook.exe" ] && { echo "Outlook stand-in already running (pid ${p#/proc/})"; exit 0; }
 done
+# Bundled again only while it is not running: the running program's file must stay in place.
+if [ ! -x "$run/outlook.exe" ] || [ "$exe" -nt "$run/outlook.exe" ]; then
+  mkbundle --simple -o "$run/outlook.exe" "$exe" --machine-config /etc/mono/4.5/machine.config --config /etc/mono/config >/dev/null
+fi
 cd "$run"
 nohup ./outlook.exe >/dev/null 2>&1 &
 echo "Outlook stand-in (pid $!) running; outbox: ${MIRELIA_OUTBOX:-$HOME/MIRELIA/Outbox}"

@@ -391,8 +391,10 @@ Namespace Global.MIRELIA.Common.Helpers
                 End If
 
                 Dim oproc As Process = New Process
-                ' Outlook is started from the executable path of the running Outlook process.
-                oproc.StartInfo.FileName = String.Format($"""{outlookProcess.Modules(0).FileName}""")
+                ' Outlook is started from the executable path of the running Outlook process; the
+                ' path is given as it is (Process.Start finds a path with spaces by itself, while
+                ' quotes around it make Mono's Process.Start miss the file).
+                oproc.StartInfo.FileName = outlookProcess.Modules(0).FileName
                 oproc.StartInfo.Arguments = str
                 oproc.Start()
                 ' This only releases the handle, and Outlook keeps running.
