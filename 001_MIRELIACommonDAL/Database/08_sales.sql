@@ -85,7 +85,7 @@ BEGIN
          s.ProfitTotal AS PROFITTOTAL, s.QuotedByUID AS QUOTEDBYUID, s.QuotedDate AS QUOTEDDATE,
          s.RequisitionByUID AS REQUISITIONBYUID, s.RequisitionDate AS REQUISITIONDATE, s.ConfirmedByUID AS CONFIRMEDBYUID,
          s.ConfirmedDateTime AS CONFIRMEDDATETIME, s.CancelledByUID AS CANCELLEDBYUID, s.CancelledDateTime AS CANCELLEDDATETIME,
-         CAST((SELECT COUNT(*) FROM SalesOrderLine l WHERE l.SalesOrderID = s.SalesOrderID) AS INT) AS SALESORDERLINECOUNT,
+         fn_Int((SELECT COUNT(*) FROM SalesOrderLine l WHERE l.SalesOrderID = s.SalesOrderID)) AS SALESORDERLINECOUNT,
          fn_Bit(EXISTS (SELECT 1 FROM SalesOrderLine l WHERE l.SalesOrderID = s.SalesOrderID)) AS HASSALESORDERLINE,
          fn_Bit(s.OrderTypeID = 2) AS ISANCILLARY, fn_Bit(s.OrderTypeID = 3) AS ISSPAREPART,
          fn_Bit(s.OrderStatusID = 3) AS ISCONFIRMED, fn_Bit(s.OrderStatusID IN (1, 2, 6)) AS ISNOTCONFIRMED,

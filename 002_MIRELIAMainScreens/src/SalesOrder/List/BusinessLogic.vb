@@ -36,7 +36,7 @@ Namespace SalesOrder.List
                     ' on to the details screen. A cancelled or unsaved new order opens nothing.
                     If res.Result <> Windows.Forms.DialogResult.Cancel AndAlso .SalesOrderID.HasValue Then
                         ' If the new details were saved to DB, open the details screen with the new SalesOrder ID
-                        MainForm.OpenScreen(GetType(Details.Configuration), New Details.SpawnParameters With {.SalesOrderID = .SalesOrderID})
+                        MainForm.OpenScreen(GetType(Details.Configuration), New Details.SpawnParameters With {.SalesOrderID = CType(res.Fields, Main.Screens.SalesOrder.Editor.Fields).SalesOrderID})
                     End If
                 End With
             End With

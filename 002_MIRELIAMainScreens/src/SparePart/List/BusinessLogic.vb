@@ -55,7 +55,7 @@ Namespace SparePart.List
                         If .SalesOrderID.HasValue Then
 
                             MainForm.OpenScreen(GetType(Screens.SalesOrder.Details.Configuration), _
-                                           New Screens.SalesOrder.Details.SpawnParameters() With {.SalesOrderID = .SalesOrderID}, False)
+                                           New Screens.SalesOrder.Details.SpawnParameters() With {.SalesOrderID = CType(result.Fields, Screens.SalesOrder.Editor.Fields).SalesOrderID}, False)
 
                         End If
 
