@@ -21,8 +21,8 @@ Public Class DataBinder
 
             Grid_DATA.CacheItem = APSV.DataLayer.SalesOrderLine_AncillaryList.Get(
             .DBSearchTextFilterTextBox.Value,
-            DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value,
-            DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value,
+            DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value,
+            DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value,
             .ClientID, .MachineIDFilterComboBox.SelectedValue, .MachineRangeIDFilterComboBox.SelectedValue)
 
 
@@ -148,8 +148,8 @@ Public Class DataBinder
                 .ClientID = Nothing
                 .MachineRangeIDFilterComboBox.SelectedValue = Nothing
                 .MachineIDFilterComboBox.SelectedValue = Nothing
-                DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
-                DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
+                DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value = Nothing
+                DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value = Nothing
                 .DBSearchTextFilterTextBox.Value = Nothing
             End If
 
@@ -176,13 +176,13 @@ Public Class DataBinder
 
             If Not _cfg.IsInitialised Then
                 If _cfg.SpawnParameters.HasSpawnCallValue Then
-                    DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = _cfg.SpawnParameters.FromDate
+                    DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value = _cfg.SpawnParameters.FromDate
                 End If
             End If
 
             If Not _cfg.IsInitialised Then
                 If _cfg.SpawnParameters.HasSpawnCallValue Then
-                    DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = _cfg.SpawnParameters.ToDate
+                    DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value = _cfg.SpawnParameters.ToDate
                 End If
             End If
 
@@ -226,11 +226,11 @@ Public Class DataBinder
     ''' </summary>
     Public Function Filters_IsValid() As Boolean
         With _cfg.Fields
-            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then Return False
-            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then Return False
+            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value < DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).MinValue Then Return False
+            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value.HasValue AndAlso DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value > DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).MaxValue Then Return False
 
-            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then Return False
-            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then Return False
+            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value < DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).MinValue Then Return False
+            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value.HasValue AndAlso DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value > DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).MaxValue Then Return False
 
             If Not Filters_IsSelected() Then Return False
 
@@ -248,8 +248,8 @@ Public Class DataBinder
             If .ClientID IsNot Nothing Then Return True
             If .MachineRangeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
             If .MachineIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
-            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing Then Return True
-            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing Then Return True
+            If DirectCast(.FromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value IsNot Nothing Then Return True
+            If DirectCast(.ToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DatePicker).Value IsNot Nothing Then Return True
             If Not .DBSearchTextFilterTextBox.Value Is Nothing Then Return True
             .Filter_ValidationLabel.Caption = "Please select at least one filter"
             Return False

@@ -189,7 +189,7 @@ Namespace SalesOrder.List
 
                     ' A supplier ID picked earlier is dropped when the selector text has been
                     ' cleared, so the filter never applies a supplier the user can no longer see.
-                    If .SupplierIDFilterSelector.Value.ToString() = "" Then
+                    If .SupplierIDFilterSelector.Value = "" Then
                         .SupplierID = Nothing
                     End If
                     ' Refresh the screen
