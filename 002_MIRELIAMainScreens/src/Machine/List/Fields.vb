@@ -97,9 +97,8 @@ Namespace Machine.List
             ExportMachineExportReportButton = New CloudStreet.WinForms.Controls.Buttons.Button With {.Caption = "Export M&achine List", .Name = "ExportMachineExportReport", .Height = 29, .IsDataAction = False}
             ExportMachineExportReportButton.ControlPermissions.SecurityGroup = "Machines"
 
-            ' The client selector and its label are ReadOnly. The order number and search
-            ' boxes below are ReadOnly, so changing one filter's permission type does not change
-            ' the others.
+            ' The client selector and its label are ReadOnly (the client is chosen with >>). The
+            ' order number and search boxes below are typed into, so they are Enabled.
             ClientIDFilterSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientIDFilterSelector", .IsFilter = True, .Height = 23}
             ClientIDFilterSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             ClientIDFilterSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.ForeColor = Color.White, .Caption = "Client:"}
@@ -109,12 +108,12 @@ Namespace Machine.List
             ClientIDFilterSelector_Button = New CloudStreet.WinForms.Controls.Buttons.Button With {.Caption = ">>"}
 
             OrderNoFilterTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "OrderNoFilterTextBox", .IsFilter = True, .Height = 23}
-            OrderNoFilterTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.[ReadOnly]
+            OrderNoFilterTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             OrderNoFilterTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.ForeColor = Color.White, .Caption = "Order No:"}
             OrderNoFilterTextBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.[ReadOnly]
 
             DBSearchTextFilterTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DBSearchTextFilterTextBox", .IsFilter = True, .Height = 23}
-            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.[ReadOnly]
+            DBSearchTextFilterTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             DBSearchTextFilterTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.ForeColor = Color.White, .Caption = "Search:"}
             DBSearchTextFilterTextBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.[ReadOnly]
 
