@@ -129,6 +129,12 @@ Namespace CloudStreet.WinForms.Layout.Panels
                 table.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
                 Controls.Add(table, 0, r)
             Next
+            ' Rows of fixed heights keep them: the space left goes to an empty last row (a table
+            ' would give it to the last row, whose label then sits in its middle).
+            If column.ViewRows.Count > 0 AndAlso column.ViewRows.All(Function(row) row.HeightSizeType = SizeType.Absolute) Then
+                RowCount += 1
+                RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+            End If
         End Sub
 
         Private Shared Function NewTable(columns As Integer, rows As Integer) As TableLayoutPanel
