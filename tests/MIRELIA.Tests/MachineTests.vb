@@ -13,7 +13,7 @@ Public Class MachineTests
     End Sub
 
     ''' <summary>A confirmed machine order for a new client with its machine (model VTC-x, serial no given).</summary>
-    Private Shared Function NewMachine(serialNo As String, ByRef clientID As Integer?) As Integer?
+    Friend Shared Function NewMachine(serialNo As String, ByRef clientID As Integer?) As Integer?
         Dim supplierID As Integer?
         Dim salesOrderID = SalesTests.NewOrder(1, clientID, supplierID)
         Dim rangeID = APSV.DataLayer.MachineRange.Save(True, Nothing, "Range " & serialNo).ReturnValue

@@ -13,20 +13,20 @@ Public Class SalesTests
         TestDatabase.Open()
     End Sub
 
-    ''' <summary>A client, a supplier, a spare part and a new spare part order for them.</summary>
+    ''' <summary>A new order of the type for a client and a supplier (new ones unless given).</summary>
     Friend Shared Function NewOrder(orderTypeID As Integer, ByRef clientID As Integer?, ByRef supplierID As Integer?) As Integer?
         Dim stamp = (Date.Now.Ticks Mod 100000000).ToString
-        clientID = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Client " & stamp, Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).ReturnValue
-        supplierID = APSV.DataLayer.Supplier.Save(Nothing, Nothing, Nothing, "Supplier " & stamp, Nothing, Nothing, Nothing).ReturnValue
+        If Not clientID.HasValue Then clientID = APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Client " & stamp, Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).ReturnValue
+        If Not supplierID.HasValue Then supplierID = APSV.DataLayer.Supplier.Save(Nothing, Nothing, Nothing, "Supplier " & stamp, Nothing, Nothing, Nothing).ReturnValue
         Dim order = APSV.DataLayer.SalesOrder.Save(Nothing, Nothing, "PO " & stamp, Nothing, Nothing, False, Date.Now, Nothing, orderTypeID, Nothing, Nothing,
                                                     Nothing, Nothing, Nothing, clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         Assert.True(order.Success, order.UserErrorMessage)
         Return order.ReturnValue
     End Function
 
-    Private Shared Function NewLine(salesOrderID As Integer?, supplierID As Integer?, partName As String, quantity As Integer, supplierUnit As Decimal, customerUnit As Decimal, Optional lineID As Integer? = Nothing) As Integer?
+    Friend Shared Function NewLine(salesOrderID As Integer?, supplierID As Integer?, partName As String, quantity As Integer, supplierUnit As Decimal, customerUnit As Decimal, Optional lineID As Integer? = Nothing, Optional machineID As Integer? = Nothing) As Integer?
         Dim partID = APSV.DataLayer.Part.Save(3, Nothing, Nothing, Nothing, partName, Nothing, True).ReturnValue
-        Dim line = APSV.DataLayer.SalesOrderLine.Save(quantity * customerUnit, customerUnit, Nothing, Nothing, Nothing, partID, quantity, salesOrderID, lineID, supplierID, quantity * supplierUnit, supplierUnit)
+        Dim line = APSV.DataLayer.SalesOrderLine.Save(quantity * customerUnit, customerUnit, Nothing, machineID, Nothing, partID, quantity, salesOrderID, lineID, supplierID, quantity * supplierUnit, supplierUnit)
         Assert.True(line.Success, line.UserErrorMessage)
         Return line.ReturnValue
     End Function
@@ -151,6 +151,36 @@ Partial Public Class ScreenTests
             Assert.Equal(clientID, .Field(Of Integer?)(SalesOrder.Fields.CLIENTID))
             Assert.Equal(3, .Field(Of Integer?)(SalesOrder.Fields.ORDERTYPEID))
             Assert.Equal(6, .Field(Of Integer?)(SalesOrder.Fields.ORDERSTATUSID))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub SalesOrderLineEditor_ComputesTheLinePricesAsTheQuantityChanges_ThenSavesTheLineAndTheTotals()
+        TestDatabase.Open()
+        ' A spare part line is for a machine of the client's confirmed machine order.
+        Dim clientID, supplierID As Integer?
+        Dim machineID = MachineTests.NewMachine("SN" & (Date.Now.Ticks Mod 100000000).ToString, clientID)
+        Dim salesOrderID = SalesTests.NewOrder(3, clientID, supplierID)
+        Dim lineID = SalesTests.NewLine(salesOrderID, supplierID, "Tool clamp", 2, 8D, 12.5D, Nothing, machineID)
+        Dim linePrices As Decimal?() = Nothing
+        ' The quantity is typed and the box left, as a user moves on to the next box.
+        Dim result = RunDialog(GetType(MIRELIA.Main.Screens.SalesOrderLine.Editor.Configuration), New MIRELIA.Main.Screens.SalesOrderLine.Editor.SpawnParameters With {.SalesOrderLineID = lineID},
+            Sub(fields)
+                fields.QuantityTextBox.Focus()
+                fields.QuantityTextBox.Value = 3
+                fields.SupplierUnitPriceTextBox.Focus()
+            End Sub,
+            Sub(fields)
+                linePrices = {fields.CustomerLinePriceTextBox.Value, fields.SupplierLinePriceTextBox.Value}
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub)
+
+        Assert.Equal(37.5D, CDec(linePrices(0)))
+        Assert.Equal(24D, CDec(linePrices(1)))
+        Assert.Equal(System.Windows.Forms.DialogResult.OK, result.Result)
+        With APSV.DataLayer.SalesOrder.Get(salesOrderID).Data.Rows(0)
+            Assert.Equal(37.5D, CDec(.Field(Of Decimal?)(SalesOrder.Fields.GOODSTOTAL)))
+            Assert.Equal(24D, CDec(.Field(Of Decimal?)(SalesOrder.Fields.SUPPLIERPRICETOTAL)))
         End With
     End Sub
 
