@@ -24,6 +24,7 @@ command -v azurite-blob >/dev/null || npm install -g azurite@3.35.0
 dotnet build MIRELIA.sln -nologo -v q
 bash stubs/SqlServer/start.sh
 bash hosts/start.sh
+bash stubs/Outlook/start.sh
 mariadb -e 'USE MIRELIA' 2>/dev/null || bash 001_MIRELIACommonDAL/Database/load.sh
 export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
