@@ -18,7 +18,11 @@ Module Program
         listener.Start()
         Console.WriteLine($"SQL Server stand-in listening on {address}:{port}, handing the work to MariaDB at {MariaDbHost}:{MariaDbPort}")
         Do
-            Dim session As New TdsSession(listener.AcceptTcpClient())
+            Dim client = listener.AcceptTcpClient()
+            ' Closed with a reset, also when this process ends, so that the client sees a pooled connection
+            ' is gone before it sends on it and logs in again (the session recovery that TdsSession acknowledges).
+            client.LingerState = New LingerOption(True, 0)
+            Dim session As New TdsSession(client)
             Dim worker As New Thread(AddressOf session.Run) With {.IsBackground = True}
             worker.Start()
         Loop

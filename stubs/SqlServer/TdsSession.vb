@@ -90,6 +90,8 @@ Friend Class TdsSession
             Console.Error.WriteLine(ex)
         Finally
             _db?.Dispose()
+            ' Ended here, the session closes gracefully so that what it sent last arrives (see Program).
+            If _client.Connected Then _client.LingerState = New LingerOption(False, 0)
             _client.Close()
         End Try
     End Sub
@@ -210,9 +212,24 @@ Friend Class TdsSession
         BVarChar(progName) : _w.Write(New Byte() {15, 0, &H7, &HD0})
         EnvChange(1, If(csb.Database = "", "master", csb.Database), "master")
         _w.Write(CByte(&HE3)) : _w.Write(CUShort(8)) : _w.Write(CByte(7)) : _w.Write(CByte(5)) : _w.Write(TdsType.Collation) : _w.Write(CByte(0))
+        ' As SQL Server 2014 and later, session recovery is acknowledged when the login asks for it, so the
+        ' client logs a pooled connection in again when its session is gone (this stand-in restarted) rather
+        ' than failing on it with "Snix_Read".
+        If SessionRecoveryRequested(data) Then _w.Write(CByte(&HAE)) : _w.Write(CByte(1)) : _w.Write(0) : _w.Write(CByte(&HFF))
         Done(&HFD, 0, 0, 0)
         Send()
         Return True
+    End Function
+
+    ' The login's feature extension (flag 0x10 of OptionFlags3; ibExtension points at its offset) names feature 1.
+    Private Shared Function SessionRecoveryRequested(data As Byte()) As Boolean
+        If (data(27) And &H10) = 0 Then Return False
+        Dim at = BitConverter.ToInt32(data, BitConverter.ToUInt16(data, 56))
+        While at < data.Length AndAlso data(at) <> &HFF
+            If data(at) = 1 Then Return True
+            at += 5 + BitConverter.ToInt32(data, at + 1)
+        End While
+        Return False
     End Function
 
 #End Region
