@@ -124,9 +124,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
             End Get
         End Property
 
+        ''' <summary>Button, drop-down button and link columns: bound to no data, their click raises the grid's ButtonClick.</summary>
         Friend ReadOnly Property IsButton As Boolean
             Get
-                Return ColumnType = ColumnType.Button OrElse ColumnType = ColumnType.DropDownButton
+                Return ColumnType = ColumnType.Button OrElse ColumnType = ColumnType.DropDownButton OrElse ColumnType = ColumnType.HyperLink
             End Get
         End Property
 
@@ -507,6 +508,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
                                                        RaiseEvent_(Sub() RaiseEvent ButtonClick(Me, column.ColumnName, row))
                                                    End If
                                                End Sub
+            AddHandler _view.CellFormatting, Sub(s, e)
+                                                 ' A link column shows its caption as each row's link (Mono's link cells keep no column text).
+                                                 Dim column = ColumnOf(e.ColumnIndex)
+                                                 If column Is Nothing OrElse column.ColumnType <> ColumnType.HyperLink OrElse e.RowIndex < 0 Then Return
+                                                 e.Value = column.Caption
+                                                 e.FormattingApplied = True
+                                             End Sub
             AddHandler _view.CellClick, Sub(s, e)
                                             If e.RowIndex < 0 Then Return
                                             Dim column = ColumnOf(e.ColumnIndex), row = RowOf(e.RowIndex)

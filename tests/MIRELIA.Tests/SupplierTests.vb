@@ -29,6 +29,76 @@ Partial Public Class ScreenTests
         Return CInt(result.ReturnValue)
     End Function
 
+    ''' <summary>
+    ''' Runs ask half-way between two ticks of the dialogs' message timer (which closes a question
+    ''' unanswered) and answers Yes to the question it asks.
+    ''' </summary>
+    Private Shared Sub AnswerYes(ask As Action)
+        Dim answer As EventHandler = Nothing
+        answer = Sub()
+                     Dim question = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(form) form.GetType().Name = "MessageBoxForm")
+                     If question Is Nothing Then Return
+                     RemoveHandler Application.Idle, answer
+                     question.DialogResult = DialogResult.Yes
+                 End Sub
+        Dim delay As New Timer With {.Interval = 50}
+        AddHandler delay.Tick, Sub()
+                                   delay.Stop()
+                                   AddHandler Application.Idle, answer
+                                   ask()
+                                   delay.Dispose()
+                               End Sub
+        delay.Start()
+    End Sub
+
+    <Fact>
+    Public Sub SupplierDetails_RefusesABlankName_SavesTheSupplier_ThenDeletesIt()
+        ' The screen shows the user and their permissions: logged in as the program's start does.
+        If CloudStreet.WinForms.Settings.WFSV.CurrentUser Is Nothing Then
+            APSV.AppNamespace = System.Configuration.ConfigurationManager.AppSettings("AppNamespace")
+            Assert.Null(MIRELIA.Main.Program.LogIn(TestDatabase.ADMIN_USERNAME, TestDatabase.ADMIN_PASSWORD))
+        End If
+        Dim name = "Bar Feeders " & (Date.Now.Ticks Mod 100000000).ToString
+        Dim supplierID As Integer? = Nothing
+
+        RunDialog(GetType(MIRELIA.Main.Screens.Supplier.Details.Configuration), New MIRELIA.Main.Screens.Supplier.Details.SpawnParameters,
+            Sub(fields)
+                fields.SupplierNameTextBox.Value = " "
+                fields.MainSaveButton.ButtonControl.PerformClick()
+                Assert.Null(fields.SupplierID)
+            End Sub,
+            Sub(fields)
+                fields.SupplierNameTextBox.Value = name
+                fields.TelephoneNumberTextBox.Value = "01632 960123"
+                fields.MainSaveButton.ButtonControl.PerformClick()
+                supplierID = fields.SupplierID
+                Assert.NotNull(supplierID)
+                Assert.Equal("01632 960123", APSV.DataLayer.Supplier.Get(supplierID).GetSingleValue(Of String)(Supplier.Fields.TELEPHONENUMBER))
+            End Sub,
+            Sub(fields)
+                AnswerYes(Sub() fields.DeleteButton.ButtonControl.PerformClick())
+            End Sub)
+
+        Assert.Contains(_messages, Function(message) message.Contains("Please enter a Supplier Name"))
+        Assert.NotNull(supplierID)
+        Assert.Equal(0, APSV.DataLayer.Supplier.Get(supplierID).RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub SupplierList_RegionFilter_KeepsTheRegionsSuppliers_AndSkipsOnesWithoutAnAddress()
+        TestDatabase.Open()
+        Dim tag = (Date.Now.Ticks Mod 100000000).ToString
+        Dim address = APSV.DataLayer.Address.Save("1 Mill Lane", Nothing, Nothing, Nothing, Nothing, Nothing, "B12 0QT", "Birmingham")
+        Assert.True(APSV.DataLayer.Supplier.Save(Nothing, CInt(address.ReturnValue), Nothing, "Gauges " & tag, Nothing, Nothing, Nothing).Success)
+        NewSupplier("Chucks " & tag)
+
+        ' As the list screen asks: first every region (kept in the cache), then the region filter
+        ' over the cached rows. Region 3 is the Midlands, the region of postcode area B.
+        Assert.Equal(2, APSV.DataLayer.Supplier_List.Get(tag).RowCount)
+        Dim names = APSV.DataLayer.Supplier_List.Get(tag, 3, False).Data.AsEnumerable().Select(Function(r) r.Field(Of String)(Supplier_List.Fields.SUPPLIERNAME))
+        Assert.Equal({"Gauges " & tag}, names)
+    End Sub
+
     <Fact>
     Public Sub SupplierSelector_SearchesByText_AndReturnsTheChosenSupplier()
         TestDatabase.Open()
