@@ -251,7 +251,8 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
                 Return _box.ForeColor
             End Get
             Set(value As Color)
-                _box.ForeColor = value
+                ' Empty is the text box's own colour: left empty, the inner box would ask this control for it (Mono).
+                _box.ForeColor = If(value.IsEmpty, SystemColors.WindowText, value)
             End Set
         End Property
 
