@@ -154,6 +154,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
             column.DefaultCellStyle.NullValue = If(ColumnType = ColumnType.CheckBox, CObj(False), Nothing)
             If Width.HasValue Then
                 column.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                ' Narrower than the default minimum (a separator column is 4 wide): Mono refuses a width below it.
+                column.MinimumWidth = Math.Min(column.MinimumWidth, Math.Max(Width.Value, 2))
                 column.Width = Math.Max(Width.Value, 2)
             Else
                 column.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
