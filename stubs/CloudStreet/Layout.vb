@@ -324,16 +324,26 @@ Namespace CloudStreet.WinForms.Layout.Tabs
         ''' <summary>Puts a tab back in its place on the strip or takes it off.</summary>
         Friend Sub ShowTab(page As Tab, isShown As Boolean)
             If isShown = _dock.TabPages.Contains(page) Then Return
-            If Not isShown Then
-                _dock.TabPages.Remove(page)
-                Return
-            End If
-            Dim position = _tabs.IndexOf(page)
-            Dim index = 0
-            While index < _dock.TabPages.Count AndAlso _tabs.IndexOf(DirectCast(_dock.TabPages(index), Tab)) < position
-                index += 1
-            End While
-            _dock.TabPages.Insert(index, page)
+            ' Mono keeps the selected index, not the selected tab, when a tab before it comes or goes: the tab stays
+            ' selected, and the strip's own changes raise no TabChanged (the screen's refresh would show and hide tabs again).
+            Dim selected = _dock.SelectedTab
+            Dim wasSilent = _isSilent
+            _isSilent = True
+            Try
+                If Not isShown Then
+                    _dock.TabPages.Remove(page)
+                Else
+                    Dim position = _tabs.IndexOf(page)
+                    Dim index = 0
+                    While index < _dock.TabPages.Count AndAlso _tabs.IndexOf(DirectCast(_dock.TabPages(index), Tab)) < position
+                        index += 1
+                    End While
+                    _dock.TabPages.Insert(index, page)
+                End If
+                If selected IsNot Nothing AndAlso selected IsNot page AndAlso _dock.SelectedTab IsNot selected Then _dock.SelectedTab = selected
+            Finally
+                _isSilent = wasSilent
+            End Try
         End Sub
 
         Private Class TabDockControl
