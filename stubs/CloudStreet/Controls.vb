@@ -522,11 +522,19 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
         Protected ReadOnly Picker As New System.Windows.Forms.DateTimePicker With {.ShowCheckBox = True, .Checked = False, .Format = DateTimePickerFormat.Short}
 
         Public Sub New()
-            AddHandler Picker.ValueChanged, Sub(s, e)
-                                                Text = If(Picker.Checked, Picker.Text, "")
-                                                RaiseEvent_(Sub() RaiseEvent ValueChanged(Me, EventArgs.Empty))
-                                            End Sub
+            AddHandler Picker.ValueChanged, Sub(s, e) OnPickerChanged()
+            ' Ticking or clearing the box changes the value too (Mono raises no ValueChanged for it).
+            AddHandler Picker.MouseUp, Sub(s, e) If Picker.Checked <> _wasChecked Then OnPickerChanged()
+            AddHandler Picker.KeyUp, Sub(s, e) If Picker.Checked <> _wasChecked Then OnPickerChanged()
             Host(Picker)
+        End Sub
+
+        Private _wasChecked As Boolean
+
+        Private Sub OnPickerChanged()
+            _wasChecked = Picker.Checked
+            Text = If(Picker.Checked, Picker.Text, "")
+            RaiseEvent_(Sub() RaiseEvent ValueChanged(Me, EventArgs.Empty))
         End Sub
 
         Public Event ValueChanged As EventHandler
@@ -545,6 +553,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
                 Else
                     Picker.Checked = False
                 End If
+                _wasChecked = Picker.Checked
                 Text = If(Picker.Checked, Picker.Text, "")
             End Set
         End Property
