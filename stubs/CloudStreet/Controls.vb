@@ -547,13 +547,10 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
                 Return Picker.Value
             End Get
             Set(value As Date?)
-                If value.HasValue Then
-                    Picker.Value = If(value.Value < Picker.MinDate, Picker.MinDate, If(value.Value > Picker.MaxDate, Picker.MaxDate, value.Value))
-                    Picker.Checked = True
-                Else
-                    Picker.Checked = False
-                End If
-                _wasChecked = Picker.Checked
+                ' Ticked first, so that ValueChanged finds the new value; ticking or clearing alone is a change too.
+                Picker.Checked = value.HasValue
+                If value.HasValue Then Picker.Value = If(value.Value < Picker.MinDate, Picker.MinDate, If(value.Value > Picker.MaxDate, Picker.MaxDate, value.Value))
+                If Picker.Checked <> _wasChecked Then OnPickerChanged()
                 Text = If(Picker.Checked, Picker.Text, "")
             End Set
         End Property
@@ -621,11 +618,19 @@ Namespace CloudStreet.WinForms.Controls.TimePickers
                                                                                   .Format = DateTimePickerFormat.Time}
 
         Public Sub New()
-            AddHandler _picker.ValueChanged, Sub(s, e)
-                                                 Text = If(_picker.Checked, _picker.Text, "")
-                                                 RaiseEvent_(Sub() RaiseEvent ValueChanged(Me, EventArgs.Empty))
-                                             End Sub
+            AddHandler _picker.ValueChanged, Sub(s, e) OnPickerChanged()
+            ' As the date picker: ticking or clearing the box changes the value too.
+            AddHandler _picker.MouseUp, Sub(s, e) If _picker.Checked <> _wasChecked Then OnPickerChanged()
+            AddHandler _picker.KeyUp, Sub(s, e) If _picker.Checked <> _wasChecked Then OnPickerChanged()
             Host(_picker)
+        End Sub
+
+        Private _wasChecked As Boolean
+
+        Private Sub OnPickerChanged()
+            _wasChecked = _picker.Checked
+            Text = If(_picker.Checked, _picker.Text, "")
+            RaiseEvent_(Sub() RaiseEvent ValueChanged(Me, EventArgs.Empty))
         End Sub
 
         Public Event ValueChanged As EventHandler
@@ -638,8 +643,10 @@ Namespace CloudStreet.WinForms.Controls.TimePickers
                 Return _picker.Value.TimeOfDay
             End Get
             Set(value As TimeSpan?)
-                If value.HasValue Then _picker.Value = Date.Today.Add(value.Value)
+                ' Ticked first, so that ValueChanged finds the new value; ticking or clearing alone is a change too.
                 _picker.Checked = value.HasValue
+                If value.HasValue Then _picker.Value = Date.Today.Add(value.Value)
+                If _picker.Checked <> _wasChecked Then OnPickerChanged()
                 Text = If(_picker.Checked, _picker.Text, "")
             End Set
         End Property

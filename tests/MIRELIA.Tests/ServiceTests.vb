@@ -110,6 +110,31 @@ Partial Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub TimesheetEditor_WorksOutTheWorkTimeFromTimeInAndOut_ThenSavesTheEntry()
+        Dim fixture = ServiceFixture()
+        Dim jobID = NewJob(fixture, 5)
+        Assert.True(APSV.DataLayer.JobEngineer.Save(Nothing, Nothing, Nothing, fixture.EngineerUID, False, False, Nothing, jobID, Nothing).Success)
+        Dim result = RunDialog(GetType(MIRELIA.Main.Screens.Timesheet.Editor.Configuration),
+                               New MIRELIA.Main.Screens.Timesheet.Editor.SpawnParameters With {.ClientID = fixture.ClientID, .MachineID = fixture.MachineID,
+                                                                                               .JobID = jobID, .EngineerUID = fixture.EngineerUID},
+            Sub(fields)
+                fields.TimeInTimeTimePicker.Value = New TimeSpan(8, 0, 0)
+                fields.TimeOutTimeTimePicker.Value = New TimeSpan(16, 45, 0)
+                fields.TravelHoursTimeTimePicker.Value = New TimeSpan(1, 30, 0)
+                ' The times count when the user leaves their boxes: the editor works the work time out on validating them
+                ' (set alone, the work time stayed empty, Save stayed disabled and the dialog came back Cancel).
+                CType(fields.TimeInTimeTimePicker, Control).FindForm().ValidateChildren()
+                Assert.Equal(New TimeSpan(8, 45, 0), fields.WorkHoursTimeTimePicker.Value)
+                fields.MainSaveButton.ButtonControl.PerformClick()
+            End Sub)
+
+        Assert.Equal(DialogResult.OK, result.Result)
+        Dim entry = APSV.DataLayer.TimesheetList.Get(Date.Today, Date.Today, fixture.ClientID).Data.Rows(0)
+        Assert.Equal("8:45", entry.Field(Of String)(TimesheetList.Fields.WORKHOURSTEXT))
+        Assert.Equal("1:30", entry.Field(Of String)(TimesheetList.Fields.TRAVELHOURSTEXT))
+    End Sub
+
+    <Fact>
     Public Sub ServiceReports_FillEachOfTheFourTemplatesWithTheCallsValues()
         Dim fixture = ServiceFixture()
         Dim templates = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_MIRELIAMainScreens", "src", "Main", "Custom", "ReportTemplates")
