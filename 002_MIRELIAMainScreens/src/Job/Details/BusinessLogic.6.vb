@@ -31,7 +31,7 @@ Namespace Job.Details
         ''' here. Menus, tabs and grid or entry controls change only when this tab's modal state
         ''' flips; Save and Cancel are recomputed on every call.
         ''' </summary>
-        Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.Both, Optional ByVal gridName As String = Nothing)
             ' The tab counts as modal while the binder or the timesheet grid holds unsaved edits.
             ' Either one is enough to lock the rest of the screen.
             Dim isModal As Boolean = _cfg.DataBinder.IsDirty
@@ -94,8 +94,8 @@ Namespace Job.Details
 
                 ' A grid edit locks the entry controls but leaves TimesheetSummaryGrid usable. An
                 ' entry edit locks the grid. Both locks everything. Any other value changes
-                ' neither group. Controls set here are reset only by a later flip that passes a
-                ' type reaching the same controls.
+                ' neither group. The tab's refresh after a save or cancel passes no type, which
+                ' is Both, so its flip back unlocks whatever an edit locked.
                 If userInteractionType = UserInteractionType.Grid Then
                     ' Entry controls which should be disabled when modal
                     _cfg.Fields.ClientNameTextBox.ControlPermissions.ModalPermissionType = allowNonModalPermissionType
@@ -184,7 +184,7 @@ Namespace Job.Details
         ''' Machine tab refresh. It has no grid, so only the binder's dirty state makes it modal.
         ''' userInteractionType and gridName are not read.
         ''' </summary>
-        Public Sub Machine_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
+        Public Sub Machine_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.Both, Optional ByVal gridName As String = Nothing)
             Dim isModal As Boolean = _cfg.DataBinder.IsDirty
 
 
@@ -254,7 +254,7 @@ Namespace Job.Details
         ''' JobPmService tab refresh. The tab is modal when the binder or JobPmServiceGrid is dirty.
         ''' userInteractionType and gridName are not read.
         ''' </summary>
-        Public Sub JobPmService_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
+        Public Sub JobPmService_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.Both, Optional ByVal gridName As String = Nothing)
             Dim isModal As Boolean = _cfg.DataBinder.IsDirty
 
             If _cfg.Fields.JobPmServiceGrid.IsDirty Then
@@ -334,7 +334,7 @@ Namespace Job.Details
         ''' Installation tab refresh. Any one of its three grids being dirty, or the binder, makes
         ''' the tab modal.
         ''' </summary>
-        Public Sub Installation_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
+        Public Sub Installation_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.Both, Optional ByVal gridName As String = Nothing)
             Dim isModal As Boolean = _cfg.DataBinder.IsDirty
 
             If _cfg.Fields.JobCheckList_ItemsCheckedGrid.IsDirty Then
@@ -452,7 +452,7 @@ Namespace Job.Details
         ''' Demonstration tab refresh. It follows the same pattern as Installation, using
         ''' AdditionalDemoItemGrid, JobCheckList_ItemsDemonstratedGrid and JobOperatorGrid.
         ''' </summary>
-        Public Sub Demonstration_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
+        Public Sub Demonstration_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.Both, Optional ByVal gridName As String = Nothing)
             Dim isModal As Boolean = _cfg.DataBinder.IsDirty
 
             If _cfg.Fields.AdditionalDemoItemGrid.IsDirty Then
@@ -566,7 +566,7 @@ Namespace Job.Details
         ''' Service tab refresh. Only the binder makes it modal. userInteractionType and gridName
         ''' are not read.
         ''' </summary>
-        Public Sub Service_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.None, Optional ByVal gridName As String = Nothing)
+        Public Sub Service_RefreshControlPermissions(Optional ByVal userInteractionType As UserInteractionType = UserInteractionType.Both, Optional ByVal gridName As String = Nothing)
             Dim isModal As Boolean = _cfg.DataBinder.IsDirty
 
 
