@@ -547,6 +547,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
         Private Sub AddHandlers()
             AddHandler _view.CellContentClick, Sub(s, e)
+                                                   ' Mono ticks a check box cell without marking it dirty: commit the tick at once.
+                                                   If TypeOf _view.CurrentCell Is DataGridViewCheckBoxCell AndAlso _view.IsCurrentCellInEditMode AndAlso
+                                                      _view.CurrentCell.RowIndex = e.RowIndex AndAlso _view.CurrentCell.ColumnIndex = e.ColumnIndex Then
+                                                       _view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                                                   End If
                                                    Dim column = ColumnOf(e.ColumnIndex)
                                                    If column Is Nothing OrElse Not column.IsButton OrElse e.RowIndex < 0 Then Return
                                                    If column.ColumnType = ColumnType.DropDownButton Then
