@@ -173,7 +173,7 @@ Namespace Config.Editor
             QuoteResponsibilityTextTextBox.ControlPermissions.SecurityGroup = "Admin"
             QuoteResponsibilityTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.Enabled
             QuoteResponsibilityTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label() With {
-                .Caption = "Quote Reponsibility Text:"
+                .Caption = "Quote Responsibility Text:"
                 }
             QuoteResponsibilityTextTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 

@@ -73,7 +73,7 @@ Public Class MenuManager
 
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddSubSection(New CloudStreet.WinForms.Menu.MenuSubSection With {.Name = "Cache", .TopCaption = "&Cache", .LeftCaption = "Cache", .IsExcludeLeftMenu = True})
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddSubSection(New CloudStreet.WinForms.Menu.MenuSubSection With {.Name = "DataProcessing", .TopCaption = "&Data Processing", .LeftCaption = "Data Processing", .IsExcludeLeftMenu = True})
-        If IsMenuItemVisible(New List(Of String) From {"Admin"}) Then topMenus.Item("Tools").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "Config_Editor", .TopCaption = "SC&OTMAZ Options", .LeftCaption = "MIRELIA Options"})
+        If IsMenuItemVisible(New List(Of String) From {"Admin"}) Then topMenus.Item("Tools").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "Config_Editor", .TopCaption = "MIRELIA &Options", .LeftCaption = "MIRELIA Options"})
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "DBUser_Options_Editor", .TopCaption = "Use&r Options", .LeftCaption = "User Options"})
         ' F5 is set with no modifier key, unlike the Alt+letter keys on the sections.
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").MenuSubSections.Item("Cache").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "RefreshCache", .TopCaption = "Refresh Cache", .ShortCutKeyMapping = Keys.F5, .IsExcludeLeftMenu = True})
