@@ -27,6 +27,8 @@ bash hosts/start.sh
 bash stubs/Outlook/start.sh
 mariadb -e 'USE MIRELIA' 2>/dev/null || bash 001_MIRELIACommonDAL/Database/load.sh
 export MONO_IOMAP=all
+# The program is written for a UK business (postcodes, counties, VAT numbers): pounds and UK dates.
+export LANG=en_GB.UTF-8
 if [ -n "${DISPLAY:-}" ]; then
   mono 002_MIRELIAMainScreens/src/bin/Debug/net48/MIRELIA.exe
 else
