@@ -11,15 +11,6 @@ Public Class AdminTests
         TestDatabase.Open()
     End Sub
 
-    ''' <summary>Runs SQL as the local MariaDB administrator: the scheduled jobs have no save procedure (their rows are deployed).</summary>
-    Private Shared Sub RunAsAdministrator(sql As String)
-        Dim database = System.Configuration.ConfigurationManager.AppSettings("Database")
-        Using process = System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mariadb", $"{database} -e ""{sql}""") With {.UseShellExecute = False})
-            process.WaitForExit()
-            Assert.Equal(0, process.ExitCode)
-        End Using
-    End Sub
-
     <Fact>
     Public Sub Config_SavedOptions_ReadBack_AndTheTestAddressReachesTheEmailServer()
         Dim config = APSV.DataLayer.Config.Get(1)
@@ -78,7 +69,7 @@ Public Class AdminTests
     <Fact>
     Public Sub EventLog_NotesSaved_BlockedJobClearedAndReset()
         Dim jobID = 90000 + CInt(Date.Now.Ticks Mod 9999)
-        RunAsAdministrator($"INSERT INTO DBScheduleJob (JobID, JobName, OperationSubTypeID, IsImmediate, BlockedUntilDateTime) VALUES ({jobID}, 'Test job {jobID}', 54, TRUE, DATE_ADD(NOW(), INTERVAL 1 DAY))")
+        TestDatabase.RunAsAdministrator($"INSERT INTO DBScheduleJob (JobID, JobName, OperationSubTypeID, IsImmediate, BlockedUntilDateTime) VALUES ({jobID}, 'Test job {jobID}', 54, TRUE, DATE_ADD(NOW(), INTERVAL 1 DAY))")
 
         ' A run as JobExecution starts it: in progress.
         Dim started = APSV.DataLayer.EventLog.Save(Nothing, E.EventStatus.InProgress, E.EventType.Immediate, jobID, Nothing, 1, Nothing, Nothing, Nothing, "Tests", Nothing)

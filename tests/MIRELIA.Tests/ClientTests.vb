@@ -110,11 +110,7 @@ Partial Public Class ScreenTests
         APSV.DataLayer.Client.Save(Nothing, Nothing, Nothing, "Report Test Ltd", Nothing, Nothing, False, Nothing, Nothing, "Gear cutting", Nothing, Nothing, Nothing, Nothing)
 
         Dim pdf As New CloudStreet.Reporting.EmailReportAttachment(New MIRELIA.Common.Reports.Client.Custom.Report(Nothing, Nothing, "Report Test"), CloudStreet.Reporting.EmailReportAttachment.FileTypeOption.PDF)
-        Dim pdfPath = IO.Path.Combine(IO.Path.GetTempPath(), pdf.FileName)
-        IO.File.WriteAllBytes(pdfPath, pdf.ByteData)
-        Dim pdftotext = Process.Start(New ProcessStartInfo("pdftotext", $"-layout ""{pdfPath}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim text = pdftotext.StandardOutput.ReadToEnd()
-        pdftotext.WaitForExit()
+        Dim text = SalesTests.PdfText(pdf.ByteData)
         Assert.Contains("Report Test Ltd", text)
         Assert.Contains("Gear cutting", text)
 

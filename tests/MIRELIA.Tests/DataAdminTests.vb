@@ -78,15 +78,6 @@ Partial Public Class ScreenTests
         GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {New DataGridViewCellEventArgs(view.Columns("GRID_DELETEBUTTON").Index, view.CurrentRow.Index)})
     End Sub
 
-    Private Shared Function Sql(text As String) As String
-        Dim database = System.Configuration.ConfigurationManager.AppSettings("Database")
-        Using process = System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mariadb", $"-N -B {database} -e ""{text}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim output = process.StandardOutput.ReadToEnd()
-            process.WaitForExit()
-            Return output.Trim()
-        End Using
-    End Function
-
     <Fact>
     Public Sub DataAdminGrids_SaveAddedChangedAndDeletedRows()
         TestDatabase.Open()
@@ -113,7 +104,7 @@ Partial Public Class ScreenTests
             TypeInto(view.Rows.Cast(Of DataGridViewRow)().Single(Function(r) Equals(r.Cells(column).Value, "One " & tag)).Cells(column), "One " & tag & " changed")
             ClickDelete(view, column, "Two " & tag)
             SaveList(fields)
-            Assert.Equal("One " & tag & " changed", Sql($"SELECT GROUP_CONCAT({editor.Item3}) FROM {editor.Item2} WHERE {editor.Item3} LIKE '% {tag}%'"))
+            Assert.Equal("One " & tag & " changed", TestDatabase.RunAsAdministrator($"SELECT GROUP_CONCAT({editor.Item3}) FROM {editor.Item2} WHERE {editor.Item3} LIKE '% {tag}%'"))
             Assert.False(CBool(fields.Grid.IsDirty))
         Next
         Assert.Empty(_messages)
@@ -129,14 +120,14 @@ Partial Public Class ScreenTests
         Dim oldModel As Integer? = APSV.DataLayer.MachineModel.Save(True, Nothing, DataAdminTests.NewName("Old model"), newRange).ReturnValue
         Dim newModel As Integer? = APSV.DataLayer.MachineModel.Save(True, Nothing, DataAdminTests.NewName("New model"), newRange).ReturnValue
         Dim movedModel As Integer? = APSV.DataLayer.MachineModel.Save(True, Nothing, DataAdminTests.NewName("Moved model"), oldRange).ReturnValue
-        Dim machine = Sql($"INSERT INTO Machine (MachineModelID, MachineControlSystemID) VALUES ({oldModel}, {oldControl}); SELECT LAST_INSERT_ID()")
+        Dim machine = TestDatabase.RunAsAdministrator($"INSERT INTO Machine (MachineModelID, MachineControlSystemID) VALUES ({oldModel}, {oldControl}); SELECT LAST_INSERT_ID()")
 
         ' A control system machines use cannot be deleted from the list.
         Dim fields = OpenList("MachineControlSystem_List")
         ClickDelete(GridView(fields), "MACHINECONTROLSYSTEMID", oldControl)
         SaveList(fields)
         Assert.Contains(_messages, Function(message) message.Contains("1 record(s) could not be saved"))
-        Assert.Equal("1", Sql($"SELECT COUNT(*) FROM MachineControlSystem WHERE MachineControlSystemID = {oldControl}"))
+        Assert.Equal("1", TestDatabase.RunAsAdministrator($"SELECT COUNT(*) FROM MachineControlSystem WHERE MachineControlSystemID = {oldControl}"))
 
         RunDialog(GetType(MIRELIA.Main.Screens.MachineControlSystem_Merge.Editor.Configuration), New MIRELIA.Main.Screens.MachineControlSystem_Merge.Editor.SpawnParameters With {.MachineControlSystemID = oldControl},
             Sub(f)
@@ -154,9 +145,9 @@ Partial Public Class ScreenTests
                 f.MainSaveButton.ButtonControl.PerformClick()
             End Sub)
 
-        Assert.Equal($"{newModel}{vbTab}{newControl}", Sql($"SELECT MachineModelID, MachineControlSystemID FROM Machine WHERE MachineID = {machine}"))
-        Assert.Equal($"{newRange}", Sql($"SELECT MachineRangeID FROM MachineModel WHERE MachineModelID = {movedModel}"))
-        Assert.Equal("0", Sql($"SELECT (SELECT COUNT(*) FROM MachineControlSystem WHERE MachineControlSystemID = {oldControl}) + (SELECT COUNT(*) FROM MachineModel WHERE MachineModelID = {oldModel}) + (SELECT COUNT(*) FROM MachineRange WHERE MachineRangeID = {oldRange})"))
+        Assert.Equal($"{newModel}{vbTab}{newControl}", TestDatabase.RunAsAdministrator($"SELECT MachineModelID, MachineControlSystemID FROM Machine WHERE MachineID = {machine}"))
+        Assert.Equal($"{newRange}", TestDatabase.RunAsAdministrator($"SELECT MachineRangeID FROM MachineModel WHERE MachineModelID = {movedModel}"))
+        Assert.Equal("0", TestDatabase.RunAsAdministrator($"SELECT (SELECT COUNT(*) FROM MachineControlSystem WHERE MachineControlSystemID = {oldControl}) + (SELECT COUNT(*) FROM MachineModel WHERE MachineModelID = {oldModel}) + (SELECT COUNT(*) FROM MachineRange WHERE MachineRangeID = {oldRange})"))
     End Sub
 
 End Class

@@ -19,15 +19,8 @@ Partial Public Class ScreenTests
                     INSERT INTO SalesOrder (ClientID, OrderTypeID, OrderStatusID) VALUES (@c, 1, 3);
                     INSERT INTO Machine (SalesOrderID, SerialNo) VALUES (LAST_INSERT_ID(), 'SN-{name}');
                     SELECT CONCAT(@c, ' ', LAST_INSERT_ID());"
-        Dim info As New ProcessStartInfo("mariadb", $"-N -B {System.Configuration.ConfigurationManager.AppSettings("Database")}") With {
-            .RedirectStandardInput = True, .RedirectStandardOutput = True, .UseShellExecute = False}
-        Using mariadb = Process.Start(info)
-            mariadb.StandardInput.Write(sql)
-            mariadb.StandardInput.Close()
-            Dim ids = mariadb.StandardOutput.ReadToEnd().Trim().Split(" "c)
-            mariadb.WaitForExit()
-            Return (CInt(ids(0)), CInt(ids(1)))
-        End Using
+        Dim ids = TestDatabase.RunAsAdministrator(sql).Split(" "c)
+        Return (CInt(ids(0)), CInt(ids(1)))
     End Function
 
     Private Shared Function IssueRow(issueID As Integer?) As DataRow

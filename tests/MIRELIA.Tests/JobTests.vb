@@ -26,16 +26,6 @@ Public Class JobTests
         APSV.DataLayer.ExpireAllCache()
     End Sub
 
-    ''' <summary>Test data the data layer has no call for, written as MariaDB's administrator.</summary>
-    Private Sub Sql(text As String)
-        Dim mariadb As New ProcessStartInfo("mariadb", $"-D {_database} -e ""{text.Replace("""", "\""")}""") With {.UseShellExecute = False, .RedirectStandardError = True}
-        Using p = Process.Start(mariadb)
-            Dim errors = p.StandardError.ReadToEnd()
-            p.WaitForExit()
-            Assert.True(p.ExitCode = 0, errors)
-        End Using
-    End Sub
-
     Private Function Run(jobID As Integer, Optional scheduleID As Integer? = Nothing, Optional scheduleDateTime As Date? = Nothing) As JobExecutionResult
         Dim result = JobManager.Execute(jobID:=jobID, scheduleID:=scheduleID, scheduleDateTime:=scheduleDateTime)
         Assert.True(result.Result = EventStatus.Completed OrElse result.Result = EventStatus.CompletedWithWarnings, $"Job {jobID}: {result.Result} {result.JobErrorMessage}")
@@ -58,7 +48,7 @@ Public Class JobTests
     Public Sub SecurityRefresh_CreatesPendingAccountsMailsTheirPasswordAndDropsInactiveUsers()
         Dim suffix = (Date.Now.Ticks Mod 100000000).ToString
         Dim pending = "jbp" & suffix, leaver = "jbl" & suffix
-        Sql($"INSERT INTO DBUser (UserName, DisplayName, EmailAddress, UserRoleID, UserStatusID, TemporaryPassword) VALUES " &
+        TestDatabase.RunAsAdministrator($"INSERT INTO DBUser (UserName, DisplayName, EmailAddress, UserRoleID, UserStatusID, TemporaryPassword) VALUES " &
             $"('{pending}', 'Pat Pending', 'pat@client.test', 1, 5, 'Tp{suffix}!'), ('{leaver}', 'Lee Leaver', 'lee@client.test', 1, 5, 'Tl{suffix}!')")
         Dim start = Date.Now
         Try
@@ -67,20 +57,20 @@ Public Class JobTests
             Assert.True(CanLogIn(leaver, $"Tl{suffix}!"))
             Assert.Contains(MailSince(start), Function(m) m.Contains("Your MIRELIA login details") AndAlso m.Contains($"Username: {pending}") AndAlso m.Contains($"Password: Tp{suffix}!"))
 
-            Sql($"UPDATE DBUser SET IsActive = FALSE WHERE UserName = '{leaver}'")
+            TestDatabase.RunAsAdministrator($"UPDATE DBUser SET IsActive = FALSE WHERE UserName = '{leaver}'")
             APSV.DataLayer.ExpireAllCache()
             Run(750)
             Assert.False(CanLogIn(leaver, $"Tl{suffix}!"))
             Assert.True(CanLogIn(pending, $"Tp{suffix}!"))
         Finally
-            Sql($"DROP USER IF EXISTS '{_namespace}_{pending}'@'%', '{_namespace}_{leaver}'@'%'")
+            TestDatabase.RunAsAdministrator($"DROP USER IF EXISTS '{_namespace}_{pending}'@'%', '{_namespace}_{leaver}'@'%'")
         End Try
     End Sub
 
     <Fact>
     Public Sub ExecProcJobs_CleanTheDatabasesOwnRows()
         Dim mark = "jb" & (Date.Now.Ticks Mod 100000000).ToString
-        Sql($"INSERT INTO Address (Address1) VALUES ('{mark}');" &
+        TestDatabase.RunAsAdministrator($"INSERT INTO Address (Address1) VALUES ('{mark}');" &
             $"INSERT INTO ErrorLog (ErrorDateTime, EventName, ErrorTypeID) VALUES (NOW() - INTERVAL 100 DAY, '{mark}old', 1), (NOW(), '{mark}new', 1), (NOW() - INTERVAL 2 DAY, '{mark}retry', 12);" &
             $"INSERT INTO DBUser (UserName, DisplayName, UserRoleID, UserStatusID) VALUES ('{mark}', 'Never Verified', 1, 2);" &
             $"INSERT INTO LoginSession (DBUserID, AddedDateTime) VALUES (1, NOW() - INTERVAL 40 DAY);" &
@@ -141,7 +131,7 @@ Public Class JobTests
     <Fact>
     Public Sub SQLTimeoutAlert_MailsTheTimeoutsToTheAlertRecipients()
         Dim mark = "jb" & (Date.Now.Ticks Mod 100000000).ToString
-        Sql($"INSERT INTO ErrorLog (EventName, ErrorTypeID) VALUES ('{mark}', 15), ('{mark}', 15)")
+        TestDatabase.RunAsAdministrator($"INSERT INTO ErrorLog (EventName, ErrorTypeID) VALUES ('{mark}', 15), ('{mark}', 15)")
         Dim start = Date.Now
         Run(2309)
         Assert.Contains(MailSince(start), Function(m) m.Contains($"SQL Timeout Alert for {_namespace}") AndAlso m.Contains($"{mark}: 2"))
@@ -165,14 +155,14 @@ Public Class JobTests
         Assert.Equal(EventStatus.AbortedWithCriticalError, unknown.Result)
         Assert.Contains("The DBScheduleJob record for JobID = 999999 could not be found", unknown.JobErrorMessage)
 
-        Sql("UPDATE RemoteServer SET RemoteServerID = 99 WHERE RemoteServerID = 1")
+        TestDatabase.RunAsAdministrator("UPDATE RemoteServer SET RemoteServerID = 99 WHERE RemoteServerID = 1")
         Try
             APSV.DataLayer.ExpireAllCache()
             Dim noServer = JobManager.Execute(jobID:=441)
             Assert.Equal(EventStatus.AbortedWithCriticalError, noServer.Result)
             Assert.Equal("The Email Remote Server record could not be found", noServer.JobErrorMessage)
         Finally
-            Sql("UPDATE RemoteServer SET RemoteServerID = 1 WHERE RemoteServerID = 99")
+            TestDatabase.RunAsAdministrator("UPDATE RemoteServer SET RemoteServerID = 1 WHERE RemoteServerID = 99")
             APSV.DataLayer.ExpireAllCache()
         End Try
     End Sub

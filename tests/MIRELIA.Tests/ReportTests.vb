@@ -13,12 +13,7 @@ Public Class ReportTests
         Dim report As New MIRELIA.Common.Reports.DBUser.Excel.Report(Nothing, False, Nothing, False)
 
         Dim pdf As New EmailReportAttachment(report, EmailReportAttachment.FileTypeOption.PDF)
-        Dim pdfPath = IO.Path.Combine(IO.Path.GetTempPath(), pdf.FileName)
-        IO.File.WriteAllBytes(pdfPath, pdf.ByteData)
-        Dim pdftotext = Process.Start(New ProcessStartInfo("pdftotext", $"-layout ""{pdfPath}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim text = pdftotext.StandardOutput.ReadToEnd()
-        pdftotext.WaitForExit()
-        Assert.Equal(0, pdftotext.ExitCode)
+        Dim text = SalesTests.PdfText(pdf.ByteData)
         Assert.Contains("Admin", text)
         Assert.Contains("Administrator", text)
 

@@ -122,6 +122,7 @@ Public Class SalesTests
         Dim pdftotext = Process.Start(New ProcessStartInfo("pdftotext", $"-layout ""{pdfPath}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim text = pdftotext.StandardOutput.ReadToEnd()
         pdftotext.WaitForExit()
+        Assert.Equal(0, pdftotext.ExitCode)
         Return text
     End Function
 

@@ -21,15 +21,8 @@ Partial Public Class ScreenTests
                     INSERT INTO Machine (SalesOrderID, SerialNo) VALUES (LAST_INSERT_ID(), 'SN-{name}'); SET @m = LAST_INSERT_ID();
                     INSERT INTO DBUser (UserName, DisplayName, EmailAddress, UserRoleID, IsEngineer) VALUES ('E{Date.Now.Ticks}', 'Engineer {name}', 'engineer@mirelia.test', 1, TRUE);
                     SELECT CONCAT(@c, ' ', @m, ' ', LAST_INSERT_ID());"
-        Dim info As New ProcessStartInfo("mariadb", $"-N -B {System.Configuration.ConfigurationManager.AppSettings("Database")}") With {
-            .RedirectStandardInput = True, .RedirectStandardOutput = True, .UseShellExecute = False}
-        Using mariadb = Process.Start(info)
-            mariadb.StandardInput.Write(sql)
-            mariadb.StandardInput.Close()
-            Dim ids = mariadb.StandardOutput.ReadToEnd().Trim().Split(" "c)
-            mariadb.WaitForExit()
-            Return (CInt(ids(0)), CInt(ids(1)), CInt(ids(2)))
-        End Using
+        Dim ids = TestDatabase.RunAsAdministrator(sql).Split(" "c)
+        Return (CInt(ids(0)), CInt(ids(1)), CInt(ids(2)))
     End Function
 
     Private Shared Function NewJob(fixture As (ClientID As Integer, MachineID As Integer, EngineerUID As Integer), jobTypeID As Integer) As Integer

@@ -18,6 +18,24 @@ Public Module TestDatabase
                                           .UserName = settings("AppNamespace") & "_" & ADMIN_USERNAME, .Password = password}
     End Function
 
+    ''' <summary>
+    ''' Runs SQL as the local MariaDB administrator on the tests' database, for test data the data layer
+    ''' has no call for, and returns what it selects (tab-separated, without column names).
+    ''' </summary>
+    Public Function RunAsAdministrator(sql As String) As String
+        Dim info As New ProcessStartInfo("mariadb", $"-N -B {System.Configuration.ConfigurationManager.AppSettings("Database")}") With {
+            .RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False}
+        Using mariadb = Process.Start(info)
+            mariadb.StandardInput.Write(sql)
+            mariadb.StandardInput.Close()
+            Dim output = mariadb.StandardOutput.ReadToEnd()
+            Dim errors = mariadb.StandardError.ReadToEnd()
+            mariadb.WaitForExit()
+            Assert.True(mariadb.ExitCode = 0, errors)
+            Return output.Trim()
+        End Using
+    End Function
+
     Public Sub Open()
         If APSV.DataLayer IsNot Nothing Then Return
         Dim credentials = TestDatabase.Credentials()
