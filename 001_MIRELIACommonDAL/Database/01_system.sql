@@ -5,6 +5,10 @@
 -- function returning BOOLEAN; a bare comparison would come back as INT.
 CREATE FUNCTION fn_Bit(Value INT) RETURNS BOOLEAN DETERMINISTIC RETURN Value <> 0;
 
+-- A count comes back as BIGINT (a bigint to the SQL Server stand-in); the counts the silos read as
+-- Integer? come back as INT through a function returning INT, as fn_Bit does for flags.
+CREATE FUNCTION fn_Int(Value BIGINT) RETURNS INT DETERMINISTIC RETURN Value;
+
 -- Tables --------------------------------------------------------------------------------------
 
 CREATE TABLE DBProcData (

@@ -34,10 +34,6 @@ INSERT INTO ActionFilter (ActionFilterID, ActionFilterName) VALUES
 -- Procedures ----------------------------------------------------------------------------------
 DELIMITER $$
 
--- A count comes back as BIGINT (a bigint to the SQL Server stand-in); the counts the silos read as
--- Integer? come back as INT through a function returning INT, as fn_Bit does for flags.
-CREATE FUNCTION fn_Int(Value BIGINT) RETURNS INT DETERMINISTIC RETURN Value$$
-
 CREATE PROCEDURE usp_GetSupplier(IN SupplierID INT)
 BEGIN
   SELECT s.SupplierID AS SUPPLIERID, s.SupplierName AS SUPPLIERNAME, s.SupplierNotes AS SUPPLIERNOTES,
