@@ -389,3 +389,169 @@ BEGIN
 END$$
 
 DELIMITER ;
+
+-- =============================================================================================
+-- Security refresh (SecurityHelper.ProcessAllSecurity, run by the SecurityRefresh job): which
+-- accounts, database users and roles are missing or invalid, and role memberships and grants.
+-- A SQL login is the MariaDB account {AppNamespace}_{UserName}@'%', its database user the
+-- account's rights on this database, a database role a MariaDB role. Only accounts of this
+-- database's namespace, and roles that no other database uses, are ever touched.
+-- =============================================================================================
+
+DELIMITER $$
+
+-- The namespace's accounts: {AppNamespace}_ followed by the user name.
+CREATE FUNCTION fn_AccountPrefix() RETURNS VARCHAR(60) READS SQL DATA
+BEGIN
+  RETURN (SELECT CONCAT(c.AppNamespace, '_') FROM Config c ORDER BY c.ConfigID LIMIT 1);
+END$$
+
+-- The users that should have an account: all but those whose e-mail is not verified yet
+-- (IsActive True: the active ones only).
+CREATE PROCEDURE usp_Permissions_GetDBUser_SQLServerList(IN IsActive BOOLEAN)
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS USERNAME, fn_Bit(u.UserStatusID IN (3, 5, 9)) AS ISALLPASSWORDRESETEMAILPENDING
+  FROM DBUser u
+  WHERE (NOT IFNULL(IsActive, FALSE) OR u.IsActive) AND u.UserStatusID NOT IN (1, 2)
+  ORDER BY u.UserName;
+END$$
+
+-- Database users of the namespace whose user is gone or inactive.
+CREATE PROCEDURE usp_Permissions_GetSQLUser_Invalid()
+BEGIN
+  SELECT DISTINCT SUBSTRING(d.User, CHAR_LENGTH(fn_AccountPrefix()) + 1) AS USERNAME
+  FROM mysql.db d
+  WHERE d.Db = DATABASE() AND LEFT(d.User, CHAR_LENGTH(fn_AccountPrefix())) = fn_AccountPrefix()
+    AND NOT EXISTS (SELECT 1 FROM DBUser u WHERE u.IsActive AND CONCAT(fn_AccountPrefix(), u.UserName) = d.User)
+  ORDER BY USERNAME;
+END$$
+
+-- Active users whose account exists but has no database user here.
+CREATE PROCEDURE usp_Permissions_GetSQLUser_Missing()
+BEGIN
+  SELECT u.UserName AS USERNAME
+  FROM DBUser u
+  JOIN mysql.global_priv g ON g.User = CONCAT(fn_AccountPrefix(), u.UserName) AND g.Host = '%'
+  WHERE u.IsActive AND NOT EXISTS (SELECT 1 FROM mysql.db d WHERE d.Db = DATABASE() AND d.User = g.User)
+  ORDER BY u.UserName;
+END$$
+
+-- Roles granted on this database (and no other) that no user role names any more.
+CREATE PROCEDURE usp_Permissions_GetSQLRole_Invalid()
+BEGIN
+  SELECT DISTINCT d.User AS SQLROLENAME
+  FROM mysql.db d
+  JOIN mysql.user m ON m.User = d.User AND m.is_role = 'Y'
+  WHERE d.Db = DATABASE()
+    AND NOT EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = d.User)
+    AND NOT EXISTS (SELECT 1 FROM mysql.db o WHERE o.User = d.User AND o.Db <> DATABASE());
+END$$
+
+-- Runs one statement built from names (GRANT, REVOKE), as the procedures' definer.
+CREATE PROCEDURE usp_Permissions_RunStatement(IN Statement TEXT)
+BEGIN
+  SET @permissionsStatement = Statement;
+  PREPARE stmt FROM @permissionsStatement;
+  EXECUTE stmt;
+  DEALLOCATE PREPARE stmt;
+END$$
+
+-- The procedures' definer is given the admin option on every user role's SQL role, so that it
+-- may grant and revoke the role whoever created it.
+CREATE PROCEDURE usp_Permissions_AdministerRoles()
+BEGIN
+  INSERT IGNORE INTO mysql.roles_mapping (Host, User, Role, Admin_option)
+  SELECT SUBSTRING_INDEX(CURRENT_USER(), '@', -1), SUBSTRING_INDEX(CURRENT_USER(), '@', 1), m.User, 'Y'
+  FROM mysql.user m
+  WHERE m.is_role = 'Y' AND EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = m.User);
+  IF ROW_COUNT() > 0 THEN
+    FLUSH PRIVILEGES;
+  END IF;
+END$$
+
+-- Every role membership of the namespace's accounts is revoked.
+CREATE PROCEDURE usp_Permissions_ProcessSQLRoleMember_DropAll()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE memberName, roleName VARCHAR(128);
+  DECLARE members CURSOR FOR
+    SELECT m.User, m.Role FROM mysql.roles_mapping m
+    WHERE m.Host = '%' AND LEFT(m.User, CHAR_LENGTH(fn_AccountPrefix())) = fn_AccountPrefix();
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  CALL usp_Permissions_AdministerRoles();
+  OPEN members;
+  drop_members: LOOP
+    FETCH members INTO memberName, roleName;
+    IF done THEN LEAVE drop_members; END IF;
+    CALL usp_Permissions_RunStatement(CONCAT('REVOKE ', QUOTE(roleName), ' FROM ', QUOTE(memberName), '@''%'''));
+  END LOOP;
+  CLOSE members;
+END$$
+
+-- Each active user's account becomes a member of its role's SQL role, its default role.
+CREATE PROCEDURE usp_Permissions_ProcessSQLRoleMember_AddAll()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE accountName, roleName VARCHAR(128);
+  DECLARE members CURSOR FOR
+    SELECT g.User, r.SQLRoleName
+    FROM DBUser u
+    JOIN UserRole r ON r.UserRoleID = u.UserRoleID
+    JOIN mysql.global_priv g ON g.User = CONCAT(fn_AccountPrefix(), u.UserName) AND g.Host = '%'
+    JOIN mysql.user m ON m.User = r.SQLRoleName AND m.is_role = 'Y'
+    WHERE u.IsActive;
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  CALL usp_Permissions_AdministerRoles();
+  OPEN members;
+  add_members: LOOP
+    FETCH members INTO accountName, roleName;
+    IF done THEN LEAVE add_members; END IF;
+    CALL usp_Permissions_RunStatement(CONCAT('GRANT ', QUOTE(roleName), ' TO ', QUOTE(accountName), '@''%'''));
+    CALL usp_Permissions_RunStatement(CONCAT('SET DEFAULT ROLE ', QUOTE(roleName), ' FOR ', QUOTE(accountName), '@''%'''));
+  END LOOP;
+  CLOSE members;
+END$$
+
+-- Each user role's SQL role may run this database's procedures; a role no user role names any
+-- more loses them.
+CREATE PROCEDURE usp_Permissions_ProcessRevokeAndGrant()
+BEGIN
+  DECLARE done BOOLEAN DEFAULT FALSE;
+  DECLARE roleName VARCHAR(128);
+  DECLARE isCurrent BOOLEAN;
+  DECLARE roles CURSOR FOR
+    SELECT m.User, EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = m.User)
+    FROM mysql.user m
+    WHERE m.is_role = 'Y'
+      AND (EXISTS (SELECT 1 FROM UserRole r WHERE r.SQLRoleName = m.User)
+           OR EXISTS (SELECT 1 FROM mysql.db d WHERE d.User = m.User AND d.Db = DATABASE()));
+  DECLARE CONTINUE HANDLER FOR NOT FOUND SET done = TRUE;
+  OPEN roles;
+  grant_roles: LOOP
+    FETCH roles INTO roleName, isCurrent;
+    IF done THEN LEAVE grant_roles; END IF;
+    CALL usp_Permissions_RunStatement(CONCAT(IF(isCurrent, 'GRANT EXECUTE ON ', 'REVOKE EXECUTE ON '),
+                                             '`', REPLACE(DATABASE(), '`', '``'), '`.* ', IF(isCurrent, 'TO ', 'FROM '), QUOTE(roleName)));
+  END LOOP;
+  CLOSE roles;
+END$$
+
+-- The users whose temporary password waits to be set on their account and e-mailed.
+CREATE PROCEDURE usp_Permissions_GetDBUser_IsAllPasswordResetEmailPending()
+BEGIN
+  SELECT u.DBUserID AS DBUSERID, u.UserName AS COMPOSITEUSERNAME, u.DisplayName AS DISPLAYNAME,
+         u.EmailAddress AS EMAILADDRESS, u.TemporaryPassword AS TEMPORARYPASSWORD
+  FROM DBUser u
+  WHERE u.IsActive AND u.UserStatusID IN (3, 5, 9) AND u.TemporaryPassword IS NOT NULL
+  ORDER BY u.UserName;
+END$$
+
+-- The temporary password has gone out: the pending e-mail is done (3 Valid, 5 Valid without a
+-- password of its own, 9 Locked until the password is changed).
+CREATE PROCEDURE usp_Permissions_ProcessDBUser_PasswordResetEmailSent(IN DBUserID INT)
+BEGIN
+  UPDATE DBUser u SET u.UserStatusID = CASE u.UserStatusID WHEN 3 THEN 7 WHEN 5 THEN 6 WHEN 9 THEN 10 ELSE u.UserStatusID END
+  WHERE u.DBUserID = DBUserID;
+END$$
+
+DELIMITER ;
