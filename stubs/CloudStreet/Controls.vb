@@ -641,7 +641,8 @@ Namespace CloudStreet.WinForms.Controls.TimePickers
         Public Property Value As TimeSpan?
             Get
                 If Not _picker.Checked Then Return Nothing
-                Return _picker.Value.TimeOfDay
+                ' The time it shows (hours and minutes), not the seconds of the moment the box was ticked.
+                Return New TimeSpan(_picker.Value.Hour, _picker.Value.Minute, 0)
             End Get
             Set(value As TimeSpan?)
                 ' Ticked first, so that ValueChanged finds the new value; ticking or clearing alone is a change too.

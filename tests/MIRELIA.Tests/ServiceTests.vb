@@ -111,8 +111,14 @@ Partial Public Class ScreenTests
                                New MIRELIA.Main.Screens.Timesheet.Editor.SpawnParameters With {.ClientID = fixture.ClientID, .MachineID = fixture.MachineID,
                                                                                                .JobID = jobID, .EngineerUID = fixture.EngineerUID},
             Sub(fields)
-                fields.TimeInTimeTimePicker.Value = New TimeSpan(8, 0, 0)
-                fields.TimeOutTimeTimePicker.Value = New TimeSpan(16, 45, 0)
+                ' Ticked as a user ticks them, at different moments: each box keeps the seconds of its moment but shows 08:00 and 16:45.
+                Dim tick = Sub(box As Control, moment As TimeSpan)
+                               Dim picker = box.Controls.OfType(Of DateTimePicker)().Single()
+                               picker.Checked = True
+                               picker.Value = Date.Today.Add(moment)
+                           End Sub
+                tick(fields.TimeInTimeTimePicker, New TimeSpan(8, 0, 40))
+                tick(fields.TimeOutTimeTimePicker, New TimeSpan(16, 45, 10))
                 fields.TravelHoursTimeTimePicker.Value = New TimeSpan(1, 30, 0)
                 ' The times count when the user leaves their boxes: the editor works the work time out on validating them
                 ' (set alone, the work time stayed empty, Save stayed disabled and the dialog came back Cancel).
