@@ -154,23 +154,26 @@ INSERT INTO CheckListItem (CheckListItemID, CheckListItemName, JobTypeID) VALUES
 (22, 'Coolant System', 2), (23, 'Alarm Procedure', 2), (24, 'Diagnostic Procedure', 2),
 (25, 'Relative Parameters', 2), (26, 'Probing System', 2);
 
--- The PM service check sheet; the PM service report places each line by its ID and section.
+-- The PM service check sheet, as Enums.PMLine names it (no lines 2, 34 and 35); the PM service
+-- report places each line by its ID and section.
 INSERT INTO PMLine (PMLineID, PMLineName, PMSectionID) VALUES
-(1, 'Hydraulic oil level and condition', 1), (2, 'Hydraulic pressure', 1), (3, 'Hydraulic filters', 1),
-(4, 'Lubrication unit and lines', 1), (5, 'Coolant tank and pump', 1), (6, 'Coolant filters and chip conveyor', 1),
-(7, 'Oil cooler / chiller', 1),
-(8, 'Air pressure and regulator', 2), (9, 'Air filters and water trap', 2), (10, 'Solenoid valves and cylinders', 2),
-(11, 'Electrical cabinet, fans and filters', 3), (12, 'Cables, connections and earths', 3),
-(13, 'Guards, doors and interlocks', 4), (14, 'Emergency stops', 4), (15, 'Machine levels', 4),
-(16, 'Way covers and wipers', 4), (17, 'Work lights and warning lamps', 4),
-(18, 'Spindle run-out', 5), (19, 'Spindle bearings and noise', 5), (20, 'Spindle drive belts', 5),
-(21, 'Chuck / tool clamping', 5),
-(22, 'Turret / table indexing', 6), (23, 'ATC arm and tool changer', 6), (24, 'Tool magazine', 6),
-(25, 'Axis backlash', 7), (26, 'Ballscrews and slideways', 7), (27, 'Reference / home positions', 7),
-(28, 'Axis limit switches', 7),
-(29, 'Tailstock alignment', 8), (30, 'Tailstock quill and pressure', 8), (31, 'Tailstock slideways', 8),
-(32, 'Bar feeder', 9), (33, 'Probing system', 9),
-(34, 'Chuck cylinder', 5), (35, 'Steady rest', 8), (36, 'Spindle orientation', 5);
+(1, 'Hydraulic / slideway oil', 1), (3, 'Spindle lube / chiller fluid', 1), (4, 'Spindle lube / chiller filters', 1),
+(5, 'Hyd / slide / spindle lube test: leaks, pumps, flow units, gauges, hoses, c/balance', 1),
+(6, 'Coolant filters', 1), (7, 'Coolant operation: leaks, pumps, hoses', 1),
+(8, 'Operation / leaks', 2), (9, 'Air pressure: gauges, pipes, hoses', 2), (10, 'Air filters', 2),
+(11, 'Cabinet: control, motor, M/C fans, heat exchangers', 3), (12, 'Work / operation condition lights', 3),
+(13, 'External guards, covers, windows', 4), (14, 'Safety interlock operations', 4), (15, 'Tool measure operation', 4),
+(16, 'Tool measure calibration', 4), (17, 'Maintenance check reset', 4),
+(18, 'Operation / noise / vibration', 5), (19, 'Alignment / C axis repeat / spindle orient', 5),
+(20, 'Belts, motors, encoders, switches, sensors, cables, connectors', 5), (21, 'Chuck operation / tool clamping', 5),
+(36, 'Grease chuck', 5),
+(22, 'Operation / noise / vibration', 6), (23, 'Alignment / turret centreline', 6),
+(24, 'Assembly, motor, encoder, switches, sensors, cables, connectors', 6),
+(25, 'Operation / noise / vibration', 7), (26, 'Positioning / repeatability / backlash', 7),
+(27, 'Belts, motors, encoders, switches, sensors, cables, connectors', 7), (28, 'Covers / wipers', 7),
+(29, 'Operation / noise / vibration', 8), (30, 'Alignment', 8),
+(31, 'Assembly, drive, switches, sensors, cables, connectors', 8),
+(32, 'Operation / noise / vibration', 9), (33, 'Assembly, motor, encoder, switches, sensors, cables, connectors', 9);
 
 -- The service reports are written into Config's Report File Folder: one every machine has.
 UPDATE Config SET ReportFileFolder = '/tmp' WHERE ReportFileFolder IS NULL;

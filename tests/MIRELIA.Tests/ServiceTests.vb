@@ -58,7 +58,7 @@ Partial Public Class ScreenTests
         Assert.Contains("Please select a Machine", refused.UserErrorMessage(Nothing, Nothing))
         Dim jobID = CType(result.Fields, MIRELIA.Main.Screens.Job.Editor.Fields).JobID
         Assert.Equal("Unassigned", JobRow(jobID).Field(Of String)(Job.Fields.JOBSTATUSNAME))
-        Assert.Equal(36, APSV.DataLayer.JobPMService_Details.Get(jobID, Nothing, Nothing).Data.Rows.Count)
+        Assert.Equal([Enum].GetValues(GetType(MIRELIA.Common.DAL.Constants.Enums.PMLine)).Length, APSV.DataLayer.JobPMService_Details.Get(jobID, Nothing, Nothing).Data.Rows.Count)
     End Sub
 
     <Fact>
@@ -141,6 +141,12 @@ Partial Public Class ScreenTests
                             (4, "MireLia PM Service Report.xltx", 0, 0), (5, "Mirelia Service Report.xltx", 9, 12)}
             Dim jobID = NewJob(fixture, report.Item1)
             Assert.True(APSV.DataLayer.JobEngineer.Save(Nothing, Nothing, "All well", fixture.EngineerUID, True, True, Nothing, jobID, Date.Today).Success)
+            If report.Item1 = 4 Then
+                ' The PM lines copied onto the call; the right block's turret Operation / noise / vibration line (22, at K24) checked and cleaned.
+                Assert.True(APSV.DataLayer.PMAction_Update.Execute(JobID:=jobID).Success)
+                Dim pmActionID = APSV.DataLayer.JobPMService_Details.Get(jobID, 22, 6).Data.Rows(0).Field(Of Integer)(JobPMService_Details.Fields.PMACTIONID)
+                Assert.True(APSV.DataLayer.PMAction_Update.Execute(IsCheckAdjust:=True, IsClean:=True, JobID:=jobID, PMActionID:=pmActionID).Success)
+            End If
             Assert.True(APSV.DataLayer.Job_IssueReport.Execute(fixture.EngineerUID, jobID).Success)
             Dim row = APSV.DataLayer.Job_FullDetails.Get(fixture.EngineerUID, jobID).Data.Rows(0)
             Dim output = IO.Path.Combine(IO.Path.GetTempPath(), $"service-report-{jobID}.xlsx")
@@ -160,6 +166,10 @@ Partial Public Class ScreenTests
                 If report.Item1 = 4 Then
                     Assert.StartsWith("Customer: Service client", CStr(sheet.Cells("A9").Value))
                     Assert.Equal("Engineer: Engineer Service client", CStr(sheet.Cells("J12").Value).Substring(0, 33))
+                    ' Each mark beside its line's name and under its column's heading.
+                    Assert.Equal({"Turret / Table / ATC / Mag", "Operation / noise / vibration", "X", "X", Nothing},
+                                 {sheet.Cells("J23").Value, sheet.Cells("J24").Value, sheet.Cells("K24").Value, sheet.Cells("M24").Value, sheet.Cells("O24").Value})
+                    Assert.Equal({"Check / adjust", "Clean", "Replace"}, {sheet.Cells("K14").Value, sheet.Cells("M14").Value, sheet.Cells("O14").Value})
                 Else
                     Assert.StartsWith("Service client", CStr(sheet.Cells(report.Item3, If(report.Item1 = 5, 3, 5)).Value))
                     Assert.Equal(fullJobNumber, CStr(sheet.Cells(report.Item3, report.Item4).Value))

@@ -615,8 +615,8 @@ Public Module CustomJobHelper
       End If
 
       ' A start cell in column 2 selects the left-block columns D, F and H; any other start column
-      ' selects K, M and Q.
-      rng = wks.Cells((If(startCol = 2, "D", "K")) & CStr(row))
+      ' selects M, O and Q.
+      rng = wks.Cells((If(startCol = 2, "D", "M")) & CStr(row))
       If isNewPms Then
         If dr.Field(Of Boolean)(DAL.Silos.JobPMService_Details.Fields.ISCLEAN) Then
           rng.Value = "X"
@@ -625,7 +625,7 @@ Public Module CustomJobHelper
         If dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CLEANACTIONTYPEID) <> DAL.Constants.Enums.PMActionType.None Then rng.Value = dr.Field(Of Int32?)(DAL.Silos.JobPMService_Details.Fields.CLEANACTIONVALUE)
       End If
 
-      rng = wks.Cells((If(startCol = 2, "F", "M")) & CStr(row))
+      rng = wks.Cells((If(startCol = 2, "F", "O")) & CStr(row))
       If isNewPms Then
         If dr.Field(Of Boolean)(DAL.Silos.JobPMService_Details.Fields.ISREPLACE) Then
           rng.Value = "X"
