@@ -29,14 +29,14 @@ Partial Public Class AppDBService
         End If
 
         Try
-            Dim separator As String = "GO" & vbCrLf
+            Dim separator As String = "(?m)^GO" & vbCrLf
             ' Lets a final "GO" with no line break after it still count as a separator.
             sql &= vbCrLf
-            ' Batches split on "GO" followed by CRLF, case-sensitive. All batches share one
+            ' Batches split on "GO" at the start of a line followed by CRLF, case-sensitive. All batches share one
             ' transaction, so any failure undoes the earlier ones too.
             For Each s As String In Regex.Split(sql, separator)
-                ' Empty pieces are skipped; for example, "A GO B GO" yields a trailing "" after
-                ' the last separator.
+                ' Empty pieces are skipped; for example, a script whose last line is "GO" yields a
+                ' trailing "" after the last separator.
                 If Not s = "" Then
                     ' SqlClient rejects a command with no Transaction set while the connection has
                     ' a pending one.
