@@ -30,14 +30,15 @@ Namespace Framework
 
         ''' <summary>
         ''' MemberwiseClone is shallow, and CType to the same type does not copy. The clone
-        ''' therefore shares Audit, CacheItem and the Parameters list with the original, so
-        ''' disposing either one disposes the shared CacheItem.
+        ''' shares Audit with the original but gets its own Parameters list and a new CacheItem,
+        ''' so disposing one does not affect the other.
         ''' </summary>
         Public Function Clone() As Object Implements System.ICloneable.Clone
             Dim o As Proc = CType(Me.MemberwiseClone(), Proc)
 
             o.Audit = CType(Audit, Audit)
-            o.CacheItem = CType(CacheItem, CacheItem)
+            o.CacheItem = New CacheItem()
+            If Parameters IsNot Nothing Then o.Parameters = New List(Of SqlClient.SqlParameter)(Parameters)
 
             Return o
         End Function
