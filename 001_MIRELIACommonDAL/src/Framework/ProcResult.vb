@@ -27,14 +27,11 @@ Namespace Framework
 #Region " Methods "
 
         Public Shadows Function Clone() As Object Implements System.ICloneable.Clone
-            Dim o As ProcResult = CType(Me.MemberwiseClone(), ProcResult)
-
             ' Clone the members that should be copies.
             'Clone the base class
-            Dim t As Type = MyBase.GetType()
-            Dim mi As Reflection.MethodInfo = t.GetMethod("Clone", Reflection.BindingFlags.FlattenHierarchy Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
+            Dim o As ProcResult = CType(MyBase.Clone(), ProcResult)
 
-            Return mi.Invoke(Me, New Object(-1) {})
+            Return o
         End Function
 
         ''' <summary>
