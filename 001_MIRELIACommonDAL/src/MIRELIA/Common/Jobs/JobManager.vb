@@ -12,12 +12,6 @@ Namespace Global.MIRELIA.Common.Jobs
 ''' so an outcome is always reported.
 ''' </summary>
 Public Class JobManager
-   ''' <summary>
-   ''' Shared and overwritten on every Execute call; the value read here is the one passed to
-   ''' CompleteJob at the end.
-   ''' </summary>
-   Private Shared _remoteServerCacheItem As CacheItem
-
    Public Shared Function Execute(Optional jobID As Integer? = Nothing,
                                   Optional jobDefID As Integer? = Nothing,
                                   Optional scheduleID As Integer? = Nothing,
@@ -43,15 +37,15 @@ Public Class JobManager
       End If
 
       'Get the related RemoteServer record (for email config)
-      _remoteServerCacheItem = APSV.DataLayer.RemoteServer.Get(1, Nothing)
+      Dim remoteServerCacheItem As CacheItem = APSV.DataLayer.RemoteServer.Get(1, Nothing)
 
       ' The remote server checks run first, so a missing email record is reported even when the
       ' job record is also missing.
-      If _remoteServerCacheItem.Success = False Then
+      If remoteServerCacheItem.Success = False Then
          jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-         jobExecution.JobExecutionResult.JobErrorMessage = _remoteServerCacheItem.ExtendedErrorMessage
+         jobExecution.JobExecutionResult.JobErrorMessage = remoteServerCacheItem.ExtendedErrorMessage
 
-      ElseIf _remoteServerCacheItem.IsSingleRow = False Then
+      ElseIf remoteServerCacheItem.IsSingleRow = False Then
          jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
          jobExecution.JobExecutionResult.JobErrorMessage = "The Email Remote Server record could not be found"
 
@@ -62,7 +56,7 @@ Public Class JobManager
       ElseIf cacheItem.IsSingleRow = False Then
          jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
          jobExecution.JobExecutionResult.JobErrorMessage =
-            $"The DBScheduleJob record for {If(jobDefID IsNot Nothing, $"JobDefID = {jobDefID}", $"JobID = {jobID}")} could not be found, please deploy {APSV.DataLayer.DBConnection.AppDbCredentials.Database.ToUpper()} Schedules"
+            $"The DBScheduleJob record for {If(jobID IsNot Nothing, $"JobID = {jobID}", $"JobDefID = {jobDefID}")} could not be found, please deploy {APSV.DataLayer.DBConnection.AppDbCredentials.Database.ToUpper()} Schedules"
 
       Else
          Dim dr = cacheItem.Data.Rows(0)
@@ -209,7 +203,7 @@ Public Class JobManager
       End If
 
       ' CustomJobName is passed only when a job object was built.
-      jobExecution.CompleteJob(_remoteServerCacheItem, If(job Is Nothing, Nothing, job.CustomJobName))
+      jobExecution.CompleteJob(remoteServerCacheItem, If(job Is Nothing, Nothing, job.CustomJobName))
       job = Nothing
       Return jobExecution.JobExecutionResult
    End Function
