@@ -58,13 +58,13 @@ Public Class ManageBlobBackups
               result = fs.DeleteFile(fileName, AddressOf AddInfo)
               If result.IsCriticalError Then Return JobCompletionResult(result)
 
-              ' tooOld is tested first, so a blob that is both is logged as info and counts as a
-              ' deletion.
-              If tooOld Then
+              ' noDateMetaData is tested first, so a blob that is both is logged as an error and
+              ' does not count as a deletion.
+              If noDateMetaData Then
+                  AddError($"Deleted blob with missing metadata: {fileName}")
+              ElseIf tooOld Then
                   AddInfo($"Deleted Blob: {fileName}")
                   deletedAtLeastOneBlob = True
-              ElseIf noDateMetaData Then
-                  AddError($"Deleted blob with missing metadata: {fileName}")
               End If
 
           End If
