@@ -38,8 +38,9 @@ Public Class API
     Try  ' Show the hourglass
 
       ' Remove all the items which are out of date
-      For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(expiredItem)
+      For index As Integer = 1 To CacheItemList.Count
+        Dim headItem As CacheItem = Nothing
+        If CacheItemList.TryTake(headItem) AndAlso headItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(headItem)
       Next
 
       ' Get the most recent item
@@ -110,7 +111,7 @@ Public Class API
             cacheItem.IsMaxRows = True
             ' Keeps the first MaxRows rows; e.g. MaxRows 500 and 750 rows fetched keeps 500, with
             ' IsMaxRows True.
-            table = table.AsEnumerable.Take(CInt(cacheItem.MaxRows)).CopyToDataTable
+            table = If(CInt(cacheItem.MaxRows) <= 0, table.Clone(), table.AsEnumerable.Take(CInt(cacheItem.MaxRows)).CopyToDataTable)
           End If
 
           ' Populate the cacheItem with the MasterData and the Parameters, as well as add the cacheItem to the CacheItemList
