@@ -57,11 +57,9 @@ Namespace Silos.Address
             Try
 
                 ' Get rid of the stale records from the blocking collection
-                For Each item In (From n In CacheItemList
-                                  Where n.ExpiryDateTime <= Date.Now)
-
-                    CacheItemList.TryTake(item)
-
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
 
                 ' Search through the remaining items in the cache for the item you are after
@@ -157,8 +155,8 @@ Namespace Silos.Address
                             ' With MaxRows 500 and 520 rows returned, the first 500 are kept and
                             ' the item is flagged. Exactly 500 rows is not flagged.
                             cacheitem.IsMaxRows = True
-                            dt = (From n In dt
-                                  Take cacheitem.MaxRows).CopyToDataTable
+                            dt = If(cacheitem.MaxRows <= 0, dt.Clone(), (From n In dt
+                                  Take cacheitem.MaxRows).CopyToDataTable)
                         End If
 
                         ' Add the cache item successfully
