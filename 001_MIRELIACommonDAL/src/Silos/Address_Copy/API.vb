@@ -68,6 +68,7 @@ Namespace Silos.Address_Copy
 
                 Try
 
+                    _infoMessage = New StringBuilder
                     ' Open the connection
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                         Throw New Exception(conn.ConnectionError)
@@ -81,7 +82,6 @@ Namespace Silos.Address_Copy
                     objCmd.Parameters.AddRange(params.ToArray)
 
                     ' Run the Command
-                    _infoMessage = New StringBuilder
                     ' The handler goes on before ExecuteNonQuery so messages raised during the run
                     ' are captured. _infoMessage is an instance field, so calls on the same
                     ' instance share it.
