@@ -75,6 +75,9 @@ Public Class API
 
         Try
 
+          ' A new builder on each call stops messages from an earlier run appearing in this one.
+          _infoMessage = New Text.StringBuilder()
+
           ' A failed open is turned into an exception so the catch below records it in the result.
           If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
@@ -83,9 +86,6 @@ Public Class API
           command.CommandTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(10446)
           command.CommandText = procResult.ProcName
           command.Parameters.AddRange(sqlParameters.ToArray)
-
-          ' A new builder on each call stops messages from an earlier run appearing in this one.
-          _infoMessage = New Text.StringBuilder()
 
           ' The handler must be attached before execution, or server messages raised during the
           ' run are lost.
