@@ -28,6 +28,7 @@ Namespace Silos
                 APSV.DataLayer.MachineIssue.CacheItemList.Clear()
                 APSV.DataLayer.Timesheet.CacheItemList.Clear()
                 APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
+                APSV.DataLayer.TimesheetList.CacheItemList.Clear()
 
             End Sub
 
@@ -51,6 +52,7 @@ Namespace Silos
                 APSV.DataLayer.MachineIssue.CacheItemList.Clear()
                 APSV.DataLayer.Timesheet.CacheItemList.Clear()
                 APSV.DataLayer.TimesheetSummary.CacheItemList.Clear()
+                APSV.DataLayer.TimesheetList.CacheItemList.Clear()
 
             End Sub
 
