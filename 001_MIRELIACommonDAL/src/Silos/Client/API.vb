@@ -55,8 +55,9 @@ Public Class API
       '#############################################################################################################
       '## Expiry of CacheItems:
       '#############################################################################################################
-      For Each ItemToExpire As CacheItem In CacheItemList.Where(Function(ExpireItem) ExpireItem.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(ItemToExpire)
+      For iCheck As Integer = 1 To CacheItemList.Count
+        Dim ItemToCheck As CacheItem = Nothing
+        If CacheItemList.TryTake(ItemToCheck) AndAlso ItemToCheck.ExpiryDateTime > Date.Now Then CacheItemList.Add(ItemToCheck)
       Next
 
       '#############################################################################################################
@@ -156,14 +157,13 @@ Public Class API
           iNumberReturnedRows = dt.Rows.Count
           ' Only a count above MaxRows is flagged. With MaxRows 500, 620 rows keep the first 500
           ' and set IsMaxRows, while exactly 500 rows stay unflagged. If MaxRows is 0 and any row
-          ' comes back, Take yields nothing and CopyToDataTable throws, which the general catch
-          ' records as a failure.
+          ' comes back, an empty table with the same columns is kept.
           If iNumberReturnedRows > item.MaxRows Then
             '--------------------------
             ' Rows Exceeded.
             '--------------------------
             item.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+            dt = If(item.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable)
           End If
           '--------------------------
           ' Assign fetched data to cache item object.
