@@ -38,8 +38,9 @@ Public Class API
         APSV.LastActivityDateTime = DateTime.Now
     
     Try
-        For Each item1 As CacheItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(item1)
+        For i As Integer = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' Newest expiry comes first, so the most recently fetched matching item wins.
@@ -95,7 +96,7 @@ Public Class API
                     ' rows returned, the first 200 are kept and IsMaxRows is set.
                     If rowcount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(CInt(cacheItem.MaxRows)).CopyToDataTable
+                        dt = If(CInt(cacheItem.MaxRows) <= 0, dt.Clone(), dt.AsEnumerable.Take(CInt(cacheItem.MaxRows)).CopyToDataTable)
                     End If
                     cacheItem.MasterData = dt
                     ' Only successful fetches enter the cache. A failed fetch returns below
