@@ -55,9 +55,9 @@ Namespace Silos.Client_SimpleList
    Try
 
     ' Remove expired items first
-    For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-     Dim removeitem As CacheItem
-     CacheItemList.TryTake(removeitem)
+    For index As Integer = 1 To CacheItemList.Count
+     Dim removeitem As CacheItem = Nothing
+     If CacheItemList.TryTake(removeitem) AndAlso removeitem.ExpiryDateTime > Date.Now Then CacheItemList.Add(removeitem)
     Next
 
     ' Get the latest item
@@ -102,7 +102,7 @@ Namespace Silos.Client_SimpleList
       ' and MaxRows 1000, the first 1000 are kept and IsMaxRows is set.
       If (count > retItem.MaxRows) Then
        retItem.IsMaxRows = True
-       dt = dt.AsEnumerable().Take(retItem.MaxRows.Value).CopyToDataTable()
+       dt = If(retItem.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable().Take(retItem.MaxRows.Value).CopyToDataTable())
       End If
       retItem.MasterData = dt
       ' The item is cached only after a successful fill, so failed loads are never cached.
