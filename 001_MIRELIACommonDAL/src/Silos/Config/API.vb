@@ -55,9 +55,9 @@ Namespace Silos.Config
    Try
 
     ' Remove expired items first
-    For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-     Dim removeitem As CacheItem
-     CacheItemList.TryTake(removeitem)
+    Dim removeitem As CacheItem = Nothing
+    For pass As Integer = 1 To CacheItemList.Count
+     If CacheItemList.TryTake(removeitem) AndAlso removeitem.ExpiryDateTime > Date.Now Then CacheItemList.Add(removeitem)
     Next
 
     ' Get the latest item
@@ -100,7 +100,7 @@ Namespace Silos.Config
       ' example 1000 of 1200, and IsMaxRows is set.
       If (count > retItem.MaxRows) Then
        retItem.IsMaxRows = True
-       dt = dt.AsEnumerable().Take(retItem.MaxRows.Value).CopyToDataTable()
+       dt = If(retItem.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable().Take(retItem.MaxRows.Value).CopyToDataTable())
       End If
       retItem.MasterData = dt
       ' Only successful loads are cached.
