@@ -48,8 +48,9 @@ Namespace Silos.ContactLog
 
       Try
         ' Remove Expired Items
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now())
-          CacheItemList.TryTake(expiredItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim candidateItem As CacheItem = Nothing
+          If CacheItemList.TryTake(candidateItem) AndAlso candidateItem.ExpiryDateTime > Date.Now() Then CacheItemList.Add(candidateItem)
         Next
 
         ' Search for MasterData according to parameters (first CachedItem found)
@@ -136,7 +137,7 @@ Namespace Silos.ContactLog
               ' Check for MaxRows
               If DataTable.Rows.Count > .MaxRows Then
                 .IsMaxRows = True
-                DataTable = DataTable.AsEnumerable.Take(.MaxRows.Value).CopyToDataTable
+                DataTable = If(.MaxRows.Value <= 0, DataTable.Clone(), DataTable.AsEnumerable.Take(.MaxRows.Value).CopyToDataTable)
               End If
 
               .MasterData = DataTable
