@@ -40,14 +40,14 @@ Public Class API
       Dim cmd As New SqlClient.SqlCommand
       Dim startTicks As Long = Date.Now.Ticks
       Try
+        ' A fresh builder on each call keeps messages from an earlier run out of this result.
+        _infoMessage = New Text.StringBuilder
         If Not dbc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbc.ConnectionError)
         cmd.Connection = dbc.Conn
         cmd.CommandType = CommandType.StoredProcedure
         cmd.CommandTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(21365)
         cmd.CommandText = result.ProcName
         cmd.Parameters.AddRange(parameters.ToArray)
-        ' A fresh builder on each call keeps messages from an earlier run out of this result.
-        _infoMessage = New Text.StringBuilder
         ' Attached before execution so that informational messages raised while the procedure runs
         ' are collected.
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
