@@ -49,8 +49,9 @@ Namespace Silos.DBUserRoleSecurity_IsFullAccess
       Try
 
         'Cache Expiration
-        For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        Dim taken As CacheItem = Nothing
+        For i As Integer = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         'Cache Match
         For Each item As CacheItem In CacheItemList.OrderByDescending(Function(x) x.ExpiryDateTime)
@@ -114,9 +115,8 @@ Namespace Silos.DBUserRoleSecurity_IsFullAccess
               ' gives Nothing, If treats that as False, and no rows are cut.
               ci.IsMaxRows = True
               ' For example, with MaxRows 500 and 620 rows, the first 500 are kept. With MaxRows
-              ' 0, no rows remain, CopyToDataTable throws on the empty sequence, and the general
-              ' Catch handles it.
-              dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable
+              ' 0, an empty table with the same columns is kept.
+              dt = If(ci.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable)
             End If
             '-----------------------------------------------------------------
 
