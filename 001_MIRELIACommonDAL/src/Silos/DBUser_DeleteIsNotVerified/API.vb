@@ -51,6 +51,9 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                 Dim dbConn As New Connection
                 Dim cmd As New SqlCommand
                 Dim startTimeInTicks As Long = DateTime.Now.Ticks
+                ' A fresh buffer for each call collects the server's informational messages
+                ' raised while the procedure runs.
+                _infoMessage = New StringBuilder
 
                 Try
                     If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -63,9 +66,6 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray())
 
-                    ' A fresh buffer for each call collects the server's informational messages
-                    ' raised while the procedure runs.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
