@@ -75,6 +75,8 @@ Namespace Silos.DBUser_ForcedLogOutDateTime
                 Dim sc As New SqlClient.SqlCommand
                 Dim startDateTime As Long = DateTime.Now.Ticks
 
+                ' A new buffer for each call keeps earlier messages out.
+                _infoMessage = New Text.StringBuilder
                 Try
 
                     ' Attempt to open connection
@@ -93,10 +95,8 @@ Namespace Silos.DBUser_ForcedLogOutDateTime
                         .CommandText = spResult.ProcName
                         .Parameters.AddRange(spParams.ToArray)
 
-                        ' A new buffer for each call keeps earlier messages out. The handler is
-                        ' attached before execution so server messages raised during the procedure
-                        ' are captured.
-                        _infoMessage = New Text.StringBuilder
+                        ' The handler is attached before execution so server messages raised during
+                        ' the procedure are captured.
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                         ' Execute the process
@@ -131,6 +131,7 @@ Namespace Silos.DBUser_ForcedLogOutDateTime
 
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()
+                    sc.Dispose()
 
                 End Try
 
