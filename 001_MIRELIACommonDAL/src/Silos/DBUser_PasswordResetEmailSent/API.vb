@@ -55,6 +55,7 @@ Public Class API
 
 			' Taken before the connection opens, so the timing includes connect time.
 			Dim ticks As Long = Date.Now.Ticks
+			_infoMessage = New StringBuilder
 			Try
 				'Open Connection
 				If connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -66,7 +67,6 @@ Public Class API
 				cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(18202)
 				cmd.CommandText = procResult.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
-				_infoMessage = New StringBuilder
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 				cmd.ExecuteNonQuery()
