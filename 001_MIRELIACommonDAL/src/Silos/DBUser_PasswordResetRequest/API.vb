@@ -46,6 +46,8 @@ Namespace Silos.DBUser_PasswordResetRequest
         ' Ticks are taken before the connection opens, so connect time counts toward the recorded
         ' duration.
         Dim startTime As Long = DateTime.Now.Ticks
+        ' A fresh builder is made for each call, so earlier messages are not reported again.
+        _infoMessage = New StringBuilder
         Try
           If newConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             cmd.Connection = newConn.Conn
@@ -58,8 +60,6 @@ Namespace Silos.DBUser_PasswordResetRequest
           cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(21143)
           cmd.CommandText = procResult.ProcName
           cmd.Parameters.AddRange(pList.ToArray)
-          ' A fresh builder is made for each call, so earlier messages are not reported again.
-          _infoMessage = New StringBuilder
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
           ' Finalise without an exception is reached only when the procedure completed.
