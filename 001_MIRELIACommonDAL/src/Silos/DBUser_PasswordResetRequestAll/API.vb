@@ -41,6 +41,8 @@ Namespace Silos.DBUser_PasswordResetRequestAll
         ' Timing starts before the connection opens, so the duration recorded includes connect
         ' time.
         Dim startTime As Long = DateTime.Now.Ticks
+        ' A new builder for each call, so messages from an earlier call are not carried over.
+        _infoMessage = New StringBuilder
         Try
           If newConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             cmd.Connection = newConn.Conn
@@ -53,8 +55,6 @@ Namespace Silos.DBUser_PasswordResetRequestAll
           cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(21144)
           cmd.CommandText = procResult.ProcName
           cmd.Parameters.AddRange(pList.ToArray)
-          ' A new builder for each call, so messages from an earlier call are not carried over.
-          _infoMessage = New StringBuilder
           ' Attached before execution so server messages raised while the procedure runs are
           ' collected.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
