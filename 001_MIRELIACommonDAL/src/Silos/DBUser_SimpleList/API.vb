@@ -42,9 +42,9 @@ Namespace Silos.DBUser_SimpleList
 
 			Try
 				'Dec 2020 - Version 2.1.45 - Remove Expired Cache Items
-				For Each item In (From expitem In CacheItemList Where expitem.ExpiryDateTime <= Date.Now)
-					Dim x As CacheItem = item
-					CacheItemList.TryTake(x)
+				For index As Integer = 1 To CacheItemList.Count
+					Dim x As CacheItem = Nothing
+					If CacheItemList.TryTake(x) AndAlso x.ExpiryDateTime > Date.Now Then CacheItemList.Add(x)
 				Next
 
 				'Sort the cache list in Desc order of ExpiryDateTime in order to read latest cached
@@ -118,7 +118,7 @@ Namespace Silos.DBUser_SimpleList
 						' item is flagged as capped.
 						If intRows > acheitm.MaxRows Then
 							acheitm.IsMaxRows = True
-							dtbl = dtbl.AsEnumerable.Take(acheitm.MaxRows).CopyToDataTable
+							dtbl = If(acheitm.MaxRows <= 0, dtbl.Clone(), dtbl.AsEnumerable.Take(acheitm.MaxRows).CopyToDataTable)
 						End If
 
 						acheitm.MasterData = dtbl
