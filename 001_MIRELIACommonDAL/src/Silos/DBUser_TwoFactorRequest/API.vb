@@ -73,6 +73,8 @@ Namespace Silos.DBUser_TwoFactorRequest
                 'use this to time how long the execution takes
                 Dim startTime = DateTime.Now.Ticks
 
+                _infoMessage = New Text.StringBuilder
+
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' OpenConn reports failure by its return value. Throwing here sends it
@@ -94,7 +96,6 @@ Namespace Silos.DBUser_TwoFactorRequest
                     'whenever there is any output. There is no guarantee we will need this data, but as we may do, it is better (unlike RaiseError in SQL 2000)
                     'to capture all available information for any calling procedure.  It probably will not manifest itself in a friendly manner for system
                     'users, but the code calling this procedure may wish to use EXTERNAL logging to track these issues and fix them.
-                    _infoMessage = New Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     'run this as a non query to pick up the scalar value, it may not always be set, so using normal methods
@@ -113,9 +114,8 @@ Namespace Silos.DBUser_TwoFactorRequest
 
                 Finally
 
-                    ' This Finally runs on success and failure alike. If the open failed,
-                    ' _infoMessage was never renewed, so it still holds the previous call's
-                    ' builder, or Nothing on the first call.
+                    ' This Finally runs on success and failure alike. _infoMessage is renewed
+                    ' before the open, so it holds only this call's messages.
                     result.Information = _infoMessage
 
                     ' Skipped when the open failed, because the handler was never attached.
