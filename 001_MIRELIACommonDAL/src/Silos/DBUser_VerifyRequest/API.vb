@@ -73,6 +73,8 @@ Namespace Silos.DBUser_VerifyRequest
                 ' Taken before the connection opens, so the recorded duration includes connect
                 ' time.
                 startedOn = Date.Now.Ticks
+                ' Retrieve PRINT statements from the Stored Procedure.
+                _infoMessage = New Text.StringBuilder()
 
                 Try
 
@@ -85,9 +87,6 @@ Namespace Silos.DBUser_VerifyRequest
                     cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(21151)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
-
-                    ' Retrieve PRINT statements from the Stored Procedure.
-                    _infoMessage = New Text.StringBuilder()
 
                     ' Attached before ExecuteNonQuery so that every PRINT message raised during
                     ' the call is collected.
