@@ -27,8 +27,9 @@ Public Class API
         LastActivityDateTime = Date.Now
         Try
             'purge expired cache items
-            For Each oResult As CacheItem In CacheItemList.Where(Function(l) l.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(oResult)
+            For intPurge As Integer = 1 To CacheItemList.Count
+                Dim oResult As CacheItem = Nothing
+                If CacheItemList.TryTake(oResult) AndAlso oResult.ExpiryDateTime > Date.Now Then CacheItemList.Add(oResult)
             Next
 
             ' Both branches reuse a cached item only when GeneralHelpers.ExactMatch accepts its
@@ -74,11 +75,10 @@ Public Class API
                     DT.EndLoadData()
                     Dim intRows As Integer = DT.Rows.Count
                     ' Same limit as above: with MaxRows 500 and 620 rows, 500 are kept and
-                    ' IsMaxRows is set. A MaxRows of 0 makes CopyToDataTable throw, which the
-                    ' general catch records.
+                    ' IsMaxRows is set. A MaxRows of 0 keeps an empty table with the same columns.
                     If intRows > item.MaxRows Then
                         item.IsMaxRows = True
-                        DT = DT.AsEnumerable().Take(item.MaxRows).CopyToDataTable
+                        DT = If(item.MaxRows <= 0, DT.Clone(), DT.AsEnumerable().Take(item.MaxRows).CopyToDataTable)
                     End If
                     item.MasterData = DT
                     ' Cached only after a successful fill, so a failed read leaves no entry
