@@ -44,9 +44,9 @@ Public Class API
 
         Try
 
-            For Each item In (From item1 In CacheItemList Where item1.ExpiryDateTime <= DateTime.Now)
+            For i As Integer = 1 To CacheItemList.Count
                 Dim result As CacheItem = Nothing
-                CacheItemList.TryTake(result)
+                If CacheItemList.TryTake(result) AndAlso result.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(result)
             Next
 
             ' Entries are tried newest expiry first. Both branches require the same ActionID
@@ -100,9 +100,8 @@ Public Class API
                     'Add meta data to cacheitem
                     If rowcount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        ' With MaxRows 0, Take yields no rows and CopyToDataTable throws, which
-                        ' lands in the general Catch.
-                        data = (From datarow As DataRow In data Take cacheItem.MaxRows.Value).CopyToDataTable()
+                        ' With MaxRows 0, an empty table with the same columns is kept.
+                        data = If(cacheItem.MaxRows.Value <= 0, data.Clone(), (From datarow As DataRow In data Take cacheItem.MaxRows.Value).CopyToDataTable())
                     End If
                     'Load the master data
                     cacheItem.MasterData = data
