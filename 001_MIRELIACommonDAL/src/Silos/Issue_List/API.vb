@@ -55,9 +55,9 @@ Optional ByVal FilterIssueStatusID As Integer? = Nothing) As CacheItem
             Try
 
                 '** remove any expired cache items
-                Dim expiredCache = CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                For Each expiredCacheItem In expiredCache
-                    CacheItemList.TryTake(expiredCacheItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 '** look for a matching cache item 
@@ -146,7 +146,7 @@ Optional ByVal FilterIssueStatusID As Integer? = Nothing) As CacheItem
                             '** and will probably be too large to be practical for an Android client to display
                             cacheItem.IsMaxRows = True
                             '** crop the DataTable down to row number equal to max rows
-                            dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                            dt = If(cacheItem.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable)
                         End If
 
                         ' Only a fully successful load reaches the cache. A failed load is never
