@@ -48,9 +48,9 @@ Namespace Silos.JobIssueAction_Details
             Try
 
                 'check expired cache and remove any found
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-
-                    CacheItemList.TryTake(item)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'determine cache availability - if DataTable is not nothing
@@ -131,7 +131,7 @@ Namespace Silos.JobIssueAction_Details
                             If fullCount > cache.MaxRows Then
 
                                 cache.IsMaxRows = True
-                                dTable = dTable.AsEnumerable.Take(cache.MaxRows).CopyToDataTable
+                                dTable = If(cache.MaxRows <= 0, dTable.Clone(), dTable.AsEnumerable.Take(cache.MaxRows).CopyToDataTable)
 
                             End If
 
