@@ -48,9 +48,9 @@ As CacheItem
     Try
 
         ' clean up
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-            Dim obsolete As CacheItem = Nothing
-            CacheItemList.TryTake(obsolete)
+        For i As Integer = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' now search whats left
@@ -123,7 +123,7 @@ As CacheItem
 
                     If dt.Rows.Count > result.MaxRows Then
                         result.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                        dt = If(result.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable)
                     End If
 
                     result.MasterData = dt
