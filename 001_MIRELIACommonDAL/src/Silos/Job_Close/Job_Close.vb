@@ -61,6 +61,9 @@ Namespace Silos.Job_Close
 				Dim dBConn As New Framework.Connection
 				Dim dbCmd As New SqlCommand
 				Dim localStartingTicks As Long = Date.Now.Ticks
+				' A fresh builder each run means Information holds only this call's server
+				' messages.
+				_infoMessage = New System.Text.StringBuilder
 				Try
 					If dBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						dbCmd.Connection = dBConn.Conn
@@ -69,9 +72,6 @@ Namespace Silos.Job_Close
 						dbCmd.CommandText = result.ProcName
 						dbCmd.Parameters.AddRange(parameters.ToArray)
 
-						' A fresh builder each run means Information holds only this call's server
-						' messages.
-						_infoMessage = New System.Text.StringBuilder
 						' Attached before ExecuteNonQuery so that messages raised while the
 						' procedure runs are captured.
 						AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
