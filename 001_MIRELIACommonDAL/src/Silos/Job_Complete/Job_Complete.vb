@@ -67,6 +67,9 @@ Namespace Silos.Job_Complete
 				Dim dBConn As New Framework.Connection
 				Dim dbCmd As New SqlCommand
 				Dim localStartingTicks As Long = Date.Now.Ticks
+				' A fresh builder each run means Information holds only this call's server
+				' messages.
+				_infoMessage = New System.Text.StringBuilder
 				Try
 					If dBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						dbCmd.Connection = dBConn.Conn
@@ -75,9 +78,6 @@ Namespace Silos.Job_Complete
 						dbCmd.CommandText = result.ProcName
 						dbCmd.Parameters.AddRange(parameters.ToArray)
 
-						' A fresh builder each run means Information holds only this call's server
-						' messages.
-						_infoMessage = New System.Text.StringBuilder
 						AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 						dbCmd.ExecuteNonQuery()
 
