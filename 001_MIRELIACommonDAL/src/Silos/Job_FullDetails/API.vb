@@ -45,8 +45,9 @@ Namespace Silos.Job_FullDetails
 
 			Try
 				'' purge cacheitems that have expired
-				For Each cacheitem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Now)
-					CacheItemList.TryTake(cacheitem)
+				For n As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
 				Next
 
 				'' look for existing item in cache
@@ -126,10 +127,10 @@ Namespace Silos.Job_FullDetails
 						If dt.Rows.Count > item.MaxRows Then
 							' With MaxRows 500 and 620 rows returned, the first 500 are kept and
 							' the item is flagged. If MaxRows is Nothing the comparison is not
-							' True, so nothing is cut. A cap of 0 with any rows leaves Take an
-							' empty sequence, and CopyToDataTable throws on that.
+							' True, so nothing is cut. A cap of 0 with any rows keeps an empty
+							' table with the same columns.
 							item.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+							dt = If(item.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable)
 						End If
 
 						item.MasterData = dt
