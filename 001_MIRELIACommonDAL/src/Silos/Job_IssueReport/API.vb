@@ -13,8 +13,8 @@ Namespace Silos.Job_IssueReport
 	Public Class API
 		Private ReadOnly _appDbCredentials As AppDBCredentials
 		''' <summary>
-		''' This is reset on each Execute and shared by the instance, so concurrent calls on one
-		''' instance write to the same builder.
+		''' Execute collects server messages in a builder of its own for each call, so concurrent
+		''' calls on one instance do not write to this builder.
 		''' </summary>
 		Private _infoMessage As System.Text.StringBuilder
 
@@ -61,6 +61,8 @@ Namespace Silos.Job_IssueReport
 				Dim cmd As New SqlClient.SqlCommand
 
 				Dim AccessDateTime = Now.Ticks
+				Dim infoMessage As New System.Text.StringBuilder
+				Dim infoHandler As SqlClient.SqlInfoMessageEventHandler = Sub(s, e) infoMessage.AppendLine(e.Message)
 
 				Try
 					'' connect to db
@@ -76,10 +78,9 @@ Namespace Silos.Job_IssueReport
 					cmd.Parameters.AddRange(Params.ToArray)
 
 					'' subscribe to messages and execute
-					_infoMessage = New System.Text.StringBuilder
 					' Attached before ExecuteNonQuery so low-severity and PRINT messages raised
 					' during the call are collected.
-					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+					AddHandler cmd.Connection.InfoMessage, infoHandler
 					cmd.ExecuteNonQuery()
 
 					'' assign outputs
@@ -98,12 +99,12 @@ Namespace Silos.Job_IssueReport
 					result.Finalise(ErrorMessage, AccessDateTime, Nothing, ex, Nothing, False)
 				Finally
 					'' persist messages
-					result.Information = _infoMessage
+					result.Information = infoMessage
 					' This Finally runs on success and on failure. The handler is removed only
 					' when a connection was assigned, and the related caches are cleared however
 					' the call ended.
 					If cmd.Connection IsNot Nothing Then
-						RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+						RemoveHandler cmd.Connection.InfoMessage, infoHandler
 					End If
 
 					'' expire related cache
