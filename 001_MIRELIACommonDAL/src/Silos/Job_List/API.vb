@@ -43,8 +43,9 @@ Public Class API
         Dim errorMsg As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
         Try
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Now Then CacheItemList.Add(item)
             Next
             'Loop through newest to oldest and take first (100) match being mindful of IsMaxRows and dates AND different filter values
             ' ...last match below will be the oldest
@@ -132,7 +133,7 @@ Public Class API
                         ' keeps the first 1000.
                         If RowCount > cacheItemFound.MaxRows Then
                             cacheItemFound.IsMaxRows = True
-                            DAT = DAT.AsEnumerable.Take(CType(cacheItemFound.MaxRows, Integer)).CopyToDataTable
+                            DAT = If(CType(cacheItemFound.MaxRows, Integer) = 0, DAT.Clone(), DAT.AsEnumerable.Take(CType(cacheItemFound.MaxRows, Integer)).CopyToDataTable)
                         End If
                         cacheItemFound.MasterData = DAT
                         ' Only a load that reaches this point is cached; a failed query is never
