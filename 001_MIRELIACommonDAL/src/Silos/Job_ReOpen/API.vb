@@ -72,6 +72,10 @@ Namespace Silos.Job_ReOpen
                 ' must inspect it. SqlException and other exceptions go to different Finalise
                 ' arguments, which keeps the two kinds apart.
                 Try
+                    ' A new builder on each call, so messages from an earlier reopen are not
+                    ' carried into this result.
+                    _infoMessage = New Text.StringBuilder
+
                     Dim openConn As Boolean
                     openConn = conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     If Not openConn Then
@@ -83,10 +87,6 @@ Namespace Silos.Job_ReOpen
                     sqlCMD.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2191)
                     sqlCMD.CommandText = item.ProcName
                     sqlCMD.Parameters.AddRange(parms.ToArray)
-
-                    ' A new builder on each call, so messages from an earlier reopen are not
-                    ' carried into this result.
-                    _infoMessage = New Text.StringBuilder
 
                     ' InfoMessage carries PRINT output and low-severity messages from the
                     ' procedure, so the handler must be attached before ExecuteNonQuery to capture
