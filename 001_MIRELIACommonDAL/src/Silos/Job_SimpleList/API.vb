@@ -52,9 +52,9 @@ Namespace Silos.Job_SimpleList
 
             Try
                 'Clear down expired cache
-                For Each cacheItemToRemove In CacheItemList.Where(Function(ByVal ci As CacheItem) ci.ExpiryDateTime <= Date.Now)
+                For cacheItemIndex As Integer = 1 To CacheItemList.Count
                     Dim temp As CacheItem = Nothing
-                    CacheItemList.TryTake(temp)
+                    If CacheItemList.TryTake(temp) AndAlso temp.ExpiryDateTime > Date.Now Then CacheItemList.Add(temp)
                 Next
 
                 ' Sorted by latest expiry first, so among several usable items the one expiring
@@ -135,11 +135,10 @@ Namespace Silos.Job_SimpleList
 
                         ' Example: with MaxRows 500 and 620 rows returned, the first 500 are kept
                         ' and IsMaxRows is set, so later lookups with other filters reload rather
-                        ' than reuse this item. A MaxRows of 0 leaves no rows, and CopyToDataTable
-                        ' then throws, which lands in the general catch below.
+                        ' than reuse this item. A MaxRows of 0 keeps an empty table with the same columns.
                         If item.MaxRows.HasValue AndAlso dataTable.Rows.Count > item.MaxRows Then
                             item.IsMaxRows = True
-                            dataTable = dataTable.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+                            dataTable = If(item.MaxRows.Value <= 0, dataTable.Clone(), dataTable.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable)
                         End If
 
                         item.MasterData = dataTable
