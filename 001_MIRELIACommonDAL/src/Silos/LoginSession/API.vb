@@ -47,9 +47,10 @@ Namespace Silos.LoginSession
       Try
         '-------------------------------------------------------------------------------------------'
         '...remove & dispose of expired cache items
-        For Each item In Me.CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
+        For i As Integer = 1 To Me.CacheItemList.Count
           ' An item whose ExpiryDateTime equals now already counts as expired.
-          Me.CacheItemList.TryTake(item)
+          Dim taken As CacheItem = Nothing
+          If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
         Next
         '-------------------------------------------------------------------------------------------'
         '...get any cache item after removing expired items
@@ -122,12 +123,11 @@ Namespace Silos.LoginSession
             '-------------------------------------------------------------------------------------------'
             If rowCount > result.MaxRows Then
               ' E.g. MaxRows 500 and 750 rows: the first 500 are kept and IsMaxRows is set.
-              ' Take(0) is empty and CopyToDataTable throws on that, so MaxRows must be at least
-              ' 1.
+              ' With MaxRows 0, an empty table with the same columns is kept.
               result.IsMaxRows = True
               '...apply the max row filter to the data
-              dt = (From row In dt
-                    Select row).Take(result.MaxRows).CopyToDataTable
+              dt = If(result.MaxRows <= 0, dt.Clone(), (From row In dt
+                    Select row).Take(result.MaxRows).CopyToDataTable)
             End If
             result.MasterData = dt
             ' Cached before Finalise runs, so a concurrent Get can already return this item.
