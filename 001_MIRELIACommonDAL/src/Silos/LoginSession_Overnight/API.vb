@@ -45,6 +45,8 @@ Namespace Silos.LoginSession_Overnight
                 Dim conn As New Connection
                 Dim cmd As New SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
+                Dim infoMessage As New Text.StringBuilder
+                Dim infoHandler As SqlInfoMessageEventHandler = Sub(sender As Object, e As SqlInfoMessageEventArgs) infoMessage.AppendLine(e.Message)
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
@@ -54,10 +56,9 @@ Namespace Silos.LoginSession_Overnight
                     cmd.CommandTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(20117)
                     cmd.CommandText = proc.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
-                    _infoMessage = New Text.StringBuilder
                     ' SqlClient raises InfoMessage for PRINT output and low-severity server
                     ' messages; they are collected here and handed back in proc.Information.
-                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, infoHandler
 
                     cmd.ExecuteNonQuery()
 
@@ -68,10 +69,10 @@ Namespace Silos.LoginSession_Overnight
                 Catch e As Exception
                     proc.Finalise(item, startTicks, Nothing, e, Nothing, False)
                 Finally
-                    proc.Information = _infoMessage
+                    proc.Information = infoMessage
                     ' cmd.Connection is still Nothing when OpenConn fails, so the handler is only
                     ' removed once it could have been added.
-                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, infoHandler
                     ' Runs on success and failure alike.
                     CacheExpiry.ExpireProcessRelatedCache()
                     If conn IsNot Nothing Then conn.CloseConn()
