@@ -48,8 +48,9 @@ Partial Public Class API
         APSV.LastActivityDateTime = DateTime.Now
         Try
             ' An entry counts as expired once its expiry time is equal to or earlier than now.
-            For Each expiredItem As CacheItem In (From item In CacheItemList Where DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                CacheItemList.TryTake(expiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
             Next
 
             ' The latest expiry is checked first, so when several entries match, the most recently
@@ -101,11 +102,10 @@ Partial Public Class API
                     table.EndLoadData()
                     ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows
                     ' is set. If MaxRows is Nothing, the comparison is not True, so nothing is
-                    ' cut. If MaxRows is 0, Take leaves no rows, CopyToDataTable throws, and the
-                    ' general Exception branch handles it.
+                    ' cut. If MaxRows is 0, an empty table with the same columns is kept.
                     If table.Rows.Count > result.MaxRows Then
                         result.IsMaxRows = True
-                        table = table.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                        table = If(result.MaxRows.Value <= 0, table.Clone(), table.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable())
                     End If
                     result.MasterData = table
                     ' The entry is cached only after its table is in place, so a load that throws
