@@ -66,8 +66,9 @@ Public Class API
     Try
 
       'Purge any expired items 
-      For Each expired In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(expired)
+      For n As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       'Find the most recent matching and active cache item.
@@ -135,9 +136,8 @@ Public Class API
           'Is MaxRows?
           If dt.Rows.Count > item.MaxRows Then
             item.IsMaxRows = True
-            ' With MaxRows 0 the taken sequence is empty and CopyToDataTable throws. That lands in
-            ' the general catch.
-            dt = (From row In dt Take item.MaxRows.Value).CopyToDataTable
+            ' With MaxRows 0 an empty table with the same columns is kept.
+            dt = If(item.MaxRows.Value <= 0, dt.Clone(), (From row In dt Take item.MaxRows.Value).CopyToDataTable)
           End If
 
           item.MasterData = dt
