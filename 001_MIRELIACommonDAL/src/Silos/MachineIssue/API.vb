@@ -44,9 +44,9 @@ Namespace Silos.MachineIssue
 
 			Try
 
-				For Each item In CacheItemList.Where(Function(expiredItem) expiredItem.ExpiryDateTime <= Date.Now)
-					Dim resultItem As CacheItem
-					CacheItemList.TryTake(resultItem)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim resultItem As CacheItem = Nothing
+					If CacheItemList.TryTake(resultItem) AndAlso resultItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(resultItem)
 				Next
 
 				' ********************************************************
@@ -119,11 +119,11 @@ Namespace Silos.MachineIssue
 
 						Dim rowCount As Integer = dataTable.Rows.Count
 						' Example: MaxRows 500 and 620 rows returned keeps the first 500 and sets
-						' IsMaxRows. With MaxRows 0 and any rows, CopyToDataTable throws on the
-						' empty sequence and the query is reported as failed.
+						' IsMaxRows. With MaxRows 0 and any rows, an empty table with the same columns
+						' is kept.
 						If rowCount > result.MaxRows Then
 							result.IsMaxRows = True
-							dataTable = dataTable.AsEnumerable().Take(result.MaxRows).CopyToDataTable()
+							dataTable = If(result.MaxRows <= 0, dataTable.Clone(), dataTable.AsEnumerable().Take(result.MaxRows).CopyToDataTable())
 						End If
 
 						result.MasterData = dataTable
