@@ -52,8 +52,9 @@ Namespace Silos.MachineModel
 
 			Try
 				'first expire any expired cache items...
-				For Each item In (From expiredItem In CacheItemList Where expiredItem.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For takeIndex As Integer = 1 To CacheItemList.Count
+					Dim takenItem As CacheItem = Nothing
+					If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
 				Next
 
 				' Latest-expiring items are checked first, so the most recently loaded match is
@@ -139,7 +140,7 @@ Namespace Silos.MachineModel
 						' the result is flagged.
 						If Rows > Results.MaxRows Then
 							Results.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(Results.MaxRows.Value).CopyToDataTable
+							dt = If(Results.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(Results.MaxRows.Value).CopyToDataTable)
 						End If
 
 						Results.MasterData = dt
