@@ -82,8 +82,9 @@ Public Class API
 
 
       ' Purge all Cache Items that come to pass the AbsoluteSlidingExpiry.
-      For Each it As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(it)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim it As CacheItem = Nothing
+        If CacheItemList.TryTake(it) AndAlso it.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(it)
       Next
 
 
@@ -183,11 +184,10 @@ Public Class API
 #Region " MaxRows "
 
           ' With MaxRows 500 and 620 rows returned, IsMaxRows is set and rows 1 to 500 are kept.
-          ' With MaxRows 0 and any rows returned, CopyToDataTable throws on the empty result, so
-          ' the load ends as a failure.
+          ' With MaxRows 0 and any rows returned, an empty table with the same columns is kept.
           If dt.Rows.Count > resultItem.MaxRows Then
             resultItem.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable
+            dt = If(resultItem.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable)
           End If
 
 #End Region
