@@ -55,8 +55,8 @@ Namespace Silos.Machine_List
                 Dim expiredItems As CacheItem
                 ' An entry counts as expired once ExpiryDateTime is now or earlier, so it can no
                 ' longer be matched below.
-                For Each expiredItems In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItems)
+                For remaining As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(expiredItems) AndAlso expiredItems.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItems)
                 Next
                 '
                 'reset the higher level item if a cache exists
@@ -178,7 +178,7 @@ Namespace Silos.Machine_List
                             item.IsMaxRows = True
                             ' For example, with MaxRows 500 and 620 rows returned, the first 500
                             ' rows are kept and the entry is marked IsMaxRows.
-                            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+                            dt = If(item.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable)
                             '
                         Else
                             '
