@@ -59,8 +59,9 @@ Namespace Silos.Machine_SimpleList
 
 			Try
 				'Expires any reference items that have exceeded their predefined period of elapsed time.
-				For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For itemIndex As Integer = 1 To CacheItemList.Count
+					Dim takenItem As CacheItem = Nothing
+					If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
 				Next
 
 				'Determines whether we can simply return an existing item in the cache that already has the corresponding item ID.
@@ -145,7 +146,7 @@ Namespace Silos.Machine_SimpleList
 						' first 500 rows in procedure order. Exactly 500 rows is not flagged.
 						If resultTable.Rows.Count > returnCacheItem.MaxRows Then
 							returnCacheItem.IsMaxRows = True
-							resultTable = resultTable.AsEnumerable.Take(returnCacheItem.MaxRows).CopyToDataTable
+							resultTable = If(returnCacheItem.MaxRows <= 0, resultTable.Clone(), resultTable.AsEnumerable.Take(returnCacheItem.MaxRows).CopyToDataTable)
 						End If
 
 						'Binds each table of data to a broader, aggregated data set.
