@@ -75,6 +75,8 @@ Public Class API
                 Dim callTime As Long = DateTime.Now.Ticks
                 Try
 
+                    _infoMessage = New StringBuilder
+
                     'open
                     If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' A failed open is caught below and recorded on proc, like a SQL error.
@@ -89,7 +91,6 @@ Public Class API
                     dbComm.Parameters.AddRange(params.ToArray)
 
                     'run command
-                    _infoMessage = New StringBuilder
                     AddHandler dbComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     dbComm.ExecuteNonQuery()
 
