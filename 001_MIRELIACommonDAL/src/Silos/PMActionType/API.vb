@@ -46,8 +46,9 @@ Namespace Silos.PMActionType
       APSV.LastActivityDateTime = DateTime.Now
 
       Try
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim takenItem As CacheItem = Nothing
+          If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
         Next
         ' Takes the item with the latest expiry; with none cached, DataItem keeps no MasterData
         ' and the load below runs.
@@ -101,12 +102,11 @@ Namespace Silos.PMActionType
               'Check max row limit (if set) for any excesses
               Dim recCount As Integer = tbl.Rows.Count
               ' With MaxRows 500 and 620 rows returned, 500 are kept and IsMaxRows is set. A
-              ' MaxRows of 0 with any rows makes CopyToDataTable throw on the empty sequence,
-              ' which lands in the general catch.
+              ' MaxRows of 0 with any rows keeps an empty table with the same columns.
               If recCount > DataItem.MaxRows Then
                 DataItem.IsMaxRows = True
                 '... and trim if necessary
-                tbl = tbl.AsEnumerable.Take(DataItem.MaxRows).CopyToDataTable
+                tbl = If(DataItem.MaxRows <= 0, tbl.Clone(), tbl.AsEnumerable.Take(DataItem.MaxRows).CopyToDataTable)
                 'Actual handling of the database max row flag is done at the end of this function
               End If
 
