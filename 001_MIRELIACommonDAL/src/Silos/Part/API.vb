@@ -41,15 +41,11 @@ Namespace Silos.Part
 
             Try
                 ' Remove expired cache entries
-                Dim expiredItem As CacheItem
                 ' Expired entries are dropped before the search so they can never be returned; an
                 ' entry expiring exactly now counts as expired.
-                For Each expiredItem In (From entry In CacheItemList
-                                         Where entry.ExpiryDateTime <= Date.Now)
-
-                    ' The query is evaluated lazily, so it may read the collection while entries
-                    ' are being taken from it.
-                    CacheItemList.TryTake(expiredItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 ' Search cache
@@ -123,11 +119,10 @@ Namespace Silos.Part
 
                         Dim numberOfRows As Integer = dataTable.Rows.Count
                         ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and sets
-                        ' IsMaxRows. With MaxRows 0, any row makes CopyToDataTable throw on the
-                        ' empty sequence.
+                        ' IsMaxRows. With MaxRows 0, an empty table with the same columns is kept.
                         If numberOfRows > item.MaxRows Then
                             item.IsMaxRows = True
-                            dataTable = dataTable.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+                            dataTable = If(item.MaxRows <= 0, dataTable.Clone(), dataTable.AsEnumerable.Take(item.MaxRows).CopyToDataTable)
                         End If
 
                         item.MasterData = dataTable
