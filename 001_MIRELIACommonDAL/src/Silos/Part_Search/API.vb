@@ -63,8 +63,9 @@ Public Class API
         ' never shown.
         Try
             'Remove expired cache items
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Now Then CacheItemList.Add(takenItem)
             Next
 
             'Check for existing, cached data
@@ -143,11 +144,11 @@ Public Class API
                     datatable.EndLoadData()
                     Dim MasterDataRowCount = datatable.Rows.Count
                     ' Example: with MaxRows 500 and 620 rows returned, IsMaxRows is set and the
-                    ' first 500 rows are kept. With MaxRows of zero or less, Take yields no rows,
-                    ' CopyToDataTable throws, and the Catch below handles it.
+                    ' first 500 rows are kept. With MaxRows of zero or less, an empty table with the
+                    ' same columns is kept.
                     If MasterDataRowCount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        datatable = datatable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                        datatable = If(cacheItem.MaxRows <= 0, datatable.Clone(), datatable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable)
                     End If
                     cacheItem.MasterData = datatable
 
