@@ -49,9 +49,9 @@ Namespace Silos.Permissions
           '***************************************************************
           '1. Runs on every cache request. Removes any expired cache items to
           '   protect against the cache becoming too large.
-          For Each expiredItem In (From item In CacheItemList
-                        Where item.ExpiryDateTime <= Date.Now)
-            CacheItemList.TryTake(expiredItem)
+          For i As Integer = 1 To CacheItemList.Count
+            Dim takenItem As CacheItem = Nothing
+            If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
           Next
 
           '2. Get the cache item from the list and verify it.
@@ -117,7 +117,7 @@ Namespace Silos.Permissions
               ' IsMaxRows is set.
               If totalRows > .MaxRows Then
                 .IsMaxRows = True
-                loadedData = (From row In loadedData.AsEnumerable Take .MaxRows).CopyToDataTable
+                loadedData = If(.MaxRows <= 0, loadedData.Clone(), (From row In loadedData.AsEnumerable Take .MaxRows).CopyToDataTable)
               End If
               .MasterData = loadedData
               ' The item is cached only when the load gets this far. If an exception occurs,
