@@ -57,8 +57,9 @@ Public Class API
 
     Try
       'Expire the cache for this user
-      For Each item In CacheItemList.Where(Function(ci) (ci.ExpiryDateTime <= DateTime.Now)) 'NB NO CacheItemID before Expiry
-        CacheItemList.TryTake(item)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim Taken As CacheItem = Nothing
+        If CacheItemList.TryTake(Taken) AndAlso Taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(Taken) 'NB NO CacheItemID before Expiry
       Next
 
       'Overwrite with the most recent instance of the Cache for this user
@@ -103,7 +104,7 @@ Public Class API
           ' comparison yields Nothing and no cap applies.
           If MaxRows > Rtn.MaxRows Then
             Rtn.IsMaxRows = True
-            Tbl = Tbl.AsEnumerable.Take(Rtn.MaxRows.Value).CopyToDataTable
+            Tbl = If(Rtn.MaxRows.Value <= 0, Tbl.Clone(), Tbl.AsEnumerable.Take(Rtn.MaxRows.Value).CopyToDataTable)
           End If
           Rtn.MasterData = Tbl
           ' Only a fill that completes is cached. Failures go to Finalise with their exception and
