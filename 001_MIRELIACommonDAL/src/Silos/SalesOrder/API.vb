@@ -35,9 +35,9 @@ Namespace Silos.SalesOrder
             ' Activity time is recorded on every call, including calls answered from cache.
             APSV.LastActivityDateTime = Date.Now
             Try
-                For Each expiredItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    Dim cacheItemToRemove As CacheItem = Nothing
-                    Me.CacheItemList.TryTake(cacheItemToRemove)
+                For i As Integer = 1 To Me.CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(takenItem)
                 Next
                 ' Entries are scanned by latest expiry first. When several cached entries match
                 ' the same SalesOrderID, the one cached most recently is returned.
@@ -93,11 +93,11 @@ Namespace Silos.SalesOrder
                             dt.EndLoadData()
                             ' Results are capped at MaxRows. For example, with MaxRows 500 and 620
                             ' rows returned, the first 500 rows are kept and IsMaxRows is set. If
-                            ' MaxRows is 0 and any row comes back, CopyToDataTable gets no rows
-                            ' and throws, and the catch below records that as a failure.
+                            ' MaxRows is 0 and any row comes back, an empty table with the same columns
+                            ' is kept.
                             If dt.Rows.Count > response.MaxRows Then
                                 response.IsMaxRows = True
-                                dt = dt.AsEnumerable.Take(response.MaxRows).CopyToDataTable
+                                dt = If(response.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(response.MaxRows).CopyToDataTable)
                             End If
                             response.MasterData = dt
                             ' Only a successful fill reaches this line, so a failed query is never
