@@ -57,8 +57,8 @@ Namespace Silos.SalesOrderLine
 
             Try
 
-                For Each cacheEntry In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Now)
-                    CacheItemList.TryTake(cacheEntry)
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(cacheEntry) AndAlso cacheEntry.ExpiryDateTime > Now Then CacheItemList.Add(cacheEntry)
                 Next
 
                 ' Latest expiry first, so when several entries match, the newest one is returned.
@@ -117,12 +117,11 @@ Namespace Silos.SalesOrderLine
                         dt.EndLoadData()
                         Dim nRows = dt.Rows.Count
                         ' Example: with MaxRows 500 and 650 rows returned, the first 500 are kept
-                        ' and IsMaxRows is set. If MaxRows is zero or less, Take yields no rows
-                        ' and CopyToDataTable throws, which the general catch turns into a failed
-                        ' result.
+                        ' and IsMaxRows is set. If MaxRows is zero or less, an empty table with the
+                        ' same columns is kept.
                         If nRows > result.MaxRows Then
                             result.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+                            dt = If(result.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable)
                         End If
 
                         result.MasterData = dt
