@@ -48,8 +48,9 @@ Public Class API
 
         Try
             '### clear-out all expired cache items on this cache thread
-            For Each cache As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(cache)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim cache As CacheItem = Nothing
+                If CacheItemList.TryTake(cache) AndAlso cache.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(cache)
             Next
 
             '### attempt to find this cache item and if found use it for the rest of this procedure
@@ -131,9 +132,8 @@ Public Class API
                     ' 1,200 rows with MaxRows 1,000 keeps the first 1,000 and sets IsMaxRows.
                     If currentRows > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        ' A MaxRows of 0 or less leaves no rows, and CopyToDataTable then throws,
-                        ' which is logged as a failure.
-                        sqlDT = sqlDT.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable
+                        ' A MaxRows of 0 or less keeps an empty table with the same columns.
+                        sqlDT = If(cacheItem.MaxRows.Value <= 0, sqlDT.Clone(), sqlDT.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable)
                     End If
                     ' Set, and the item listed, only after a full load, so a failed fill is never
                     ' reused.
