@@ -33,9 +33,9 @@ Public Class API
         Dim errMsg As String = Nothing
         APSV.LastActivityDateTime = Date.Now
         Try
-            For Each expired As CacheItem In (From item As CacheItem In CacheItemList
-                                                    Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expired)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
             Next
             ' Newest expiry first, so the most recently stored candidate wins. Both branches need
             ' an exact SalesOrderID match, and the cached instance itself is returned.
@@ -92,7 +92,7 @@ Public Class API
                     ' and sets IsMaxRows.
                     If rowCount > result.MaxRows Then
                         result.IsMaxRows = True
-                        dTbl = dTbl.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                        dTbl = If(result.MaxRows.Value <= 0, dTbl.Clone(), dTbl.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable())
                     End If
                     result.MasterData = dTbl
                     ' Only a successful fetch is cached; a failure goes to Finalise from a Catch
