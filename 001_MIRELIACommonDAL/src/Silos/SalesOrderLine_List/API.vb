@@ -34,9 +34,9 @@ Public Class API
         Dim errMsg As String = Nothing
         APSV.LastActivityDateTime = Date.Now
         Try
-            For Each expired As CacheItem In (From item As CacheItem In CacheItemList
-                                                    Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expired)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
             Next
             ' Newest expiry first; the first acceptable entry wins.
             For Each cached As CacheItem In (From item As CacheItem In CacheItemList
@@ -98,7 +98,7 @@ Public Class API
                     ' otherwise only the first MaxRows rows are kept and IsMaxRows is set.
                     If rowCount > result.MaxRows Then
                         result.IsMaxRows = True
-                        dTbl = dTbl.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                        dTbl = If(result.MaxRows.Value <= 0, dTbl.Clone(), dTbl.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable())
                     End If
                     result.MasterData = dTbl
                     ' Only a successful fetch is cached; a failure leaves through a Catch before
