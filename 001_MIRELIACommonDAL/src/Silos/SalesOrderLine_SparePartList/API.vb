@@ -70,8 +70,9 @@ Public Class API
         Try
 
             'remove expired cached items
-            For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                Me.CacheItemList.TryTake(expiredItem)
+            Dim takenItem As CacheItem = Nothing
+            For itemIndex As Integer = 1 To Me.CacheItemList.Count
+                If Me.CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(takenItem)
             Next
 
             'see if a cached version exists
@@ -155,7 +156,7 @@ Public Class API
                     ' rows back, the first 500 are kept and IsMaxRows is set.
                     If totalActualRows > newCacheItem.MaxRows Then
                         newCacheItem.IsMaxRows = True
-                        dbDataTable = dbDataTable.AsEnumerable.Take(CInt(newCacheItem.MaxRows)).CopyToDataTable
+                        dbDataTable = If(CInt(newCacheItem.MaxRows) <= 0, dbDataTable.Clone(), dbDataTable.AsEnumerable.Take(CInt(newCacheItem.MaxRows)).CopyToDataTable)
                     End If
 
                     ' Only reached after a successful fill, so failed queries are never cached.
