@@ -44,6 +44,7 @@ Public Class API
         ' Ticks are taken before the connection opens, so the duration passed to Finalise includes
         ' the time spent connecting.
         Dim start As Long = Date.Now.Ticks
+        _infoMessage = New Text.StringBuilder
         Try
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(conn.ConnectionError)
@@ -53,7 +54,6 @@ Public Class API
           cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2313)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
-          _infoMessage = New Text.StringBuilder
           ' The handler is attached just before execution, so messages the procedure raises while
           ' running are collected into the new builder.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
