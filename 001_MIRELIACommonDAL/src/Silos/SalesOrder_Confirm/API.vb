@@ -54,6 +54,7 @@ Public Class API
         Dim conn As New Connection
         Dim cmd As New SqlClient.SqlCommand
         Dim start As Long = Date.Now.Ticks
+        _infoMessage = New Text.StringBuilder
         Try
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(conn.ConnectionError)
@@ -63,7 +64,6 @@ Public Class API
           cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2313)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
-          _infoMessage = New Text.StringBuilder
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
           result.Finalise(JSONData, start, Nothing, Nothing, Nothing, False)
