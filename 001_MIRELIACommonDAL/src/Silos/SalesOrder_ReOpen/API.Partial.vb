@@ -70,6 +70,10 @@ Namespace Silos.SalesOrder_ReOpen
                 ' connection.
                 startTicks = Date.Now.Ticks
 
+                ' A fresh builder on each call keeps messages from earlier calls out of this
+                ' result.
+                _infoMessage = New StringBuilder
+
                 Try
                     'Open the connection to the user's DB
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -88,9 +92,6 @@ Namespace Silos.SalesOrder_ReOpen
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
 
-                    ' A fresh builder on each call keeps messages from earlier calls out of this
-                    ' result.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery                  'Execute the command
@@ -121,6 +122,7 @@ Namespace Silos.SalesOrder_ReOpen
                     If conn IsNot Nothing Then conn.CloseConn()
 
                     conn.Dispose()
+                    cmd.Dispose()
                 End Try
 
                 ' The outer Finally still runs after this Return.
