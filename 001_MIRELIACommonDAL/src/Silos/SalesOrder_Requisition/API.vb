@@ -59,6 +59,9 @@ Public Class API
             Dim conn As New MIRELIA.Common.DAL.Framework.Connection
             Dim cmd As New SqlCommand
             Dim start = Date.Now.Ticks
+            ' The buffer is created before the handler is attached, so every message from this
+            ' run lands in a fresh buffer.
+            _infoMessage = New StringBuilder
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
@@ -67,9 +70,6 @@ Public Class API
                 cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2316)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(SQLParameters.ToArray)
-                ' The buffer is created before the handler is attached, so every message from this
-                ' run lands in a fresh buffer.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
