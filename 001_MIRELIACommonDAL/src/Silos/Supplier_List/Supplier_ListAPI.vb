@@ -37,8 +37,9 @@ Public Class API
 
         Try
             'Clear expired items first
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
             Next
 
             ' Items with the latest expiry are tried first, so the newest matching entry wins.
@@ -105,11 +106,10 @@ Public Class API
                     Dim itemCount = dt.Rows.Count
 
                     ' Example: MaxRows 500 with 620 rows returned keeps the first 500 rows and
-                    ' sets IsMaxRows. With MaxRows 0, Take yields nothing and CopyToDataTable
-                    ' throws, which lands in the general Catch.
+                    ' sets IsMaxRows. With MaxRows 0, an empty table with the same columns is kept.
                     If itemCount > result.MaxRows Then
                         result.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+                        dt = If(result.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable)
                     End If
 
                     result.MasterData = dt
