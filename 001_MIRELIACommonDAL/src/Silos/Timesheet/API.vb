@@ -34,8 +34,9 @@ Public Class API
     APSV.LastActivityDateTime = Date.Now
     Try
 
-      For Each singleCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now) ' out of date data
-        CacheItemList.TryTake(singleCacheItem)
+      For i As Integer = 1 To CacheItemList.Count ' out of date data
+        Dim singleCacheItem As Silos.Timesheet.CacheItem = Nothing
+        If CacheItemList.TryTake(singleCacheItem) AndAlso singleCacheItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(singleCacheItem)
       Next
       ' A truncated (IsMaxRows) item is reused only when all three filters match exactly, since it
       ' may lack rows for other filters. A complete item is reused when each filter it was loaded
@@ -85,7 +86,7 @@ Public Class API
           ' nothing is cut.
           If dataLen > sCacheItem.MaxRows Then
             sCacheItem.IsMaxRows = True
-            sTable = sTable.AsEnumerable.Take(sCacheItem.MaxRows.Value).CopyToDataTable
+            sTable = If(sCacheItem.MaxRows.Value <= 0, sTable.Clone(), sTable.AsEnumerable.Take(sCacheItem.MaxRows.Value).CopyToDataTable)
           End If
 
           sCacheItem.MasterData = sTable
