@@ -62,8 +62,8 @@ Public Class API
             'Free memory - Remove anything that has expired from the cache
             'Do this irrespective of whether the you have a cache hit or have to go back to the DB
             '=====================================================================
-            For Each olditem In Me.CacheItemList.Where(Function(item As CacheItem) (item.ExpiryDateTime <= Date.Now))
-                CacheItemList.TryTake(olditem)
+            For i As Integer = 1 To Me.CacheItemList.Count
+                If CacheItemList.TryTake(olditem) AndAlso olditem.ExpiryDateTime > Date.Now Then CacheItemList.Add(olditem)
             Next
 
 
@@ -171,8 +171,8 @@ Public Class API
                     '=====================================================================
                     If dt.Rows.Count > myCacheEntry.MaxRows Then
                         myCacheEntry.IsMaxRows = True
-                        dt = (From row As DataRow In dt
-                                              Take myCacheEntry.MaxRows).CopyToDataTable
+                        dt = If(myCacheEntry.MaxRows <= 0, dt.Clone(), (From row As DataRow In dt
+                                              Take myCacheEntry.MaxRows).CopyToDataTable)
                     End If
                     myCacheEntry.MasterData = dt
 
