@@ -55,8 +55,8 @@ Partial Public Class CacheItem
         '---------------------------------------------------------------------------
         If ClientID.HasValue Then
             ' A row with a null or empty CLIENTID never passes once a ClientID is given.
-            If Not String.IsNullOrEmpty(Item.Field(Of String)("CLIENTID")) Then
-                retVal = Item.Field(Of String)("CLIENTID") = ClientID
+            If Not Item.IsNull("CLIENTID") AndAlso Not String.IsNullOrEmpty(Item("CLIENTID").ToString) Then
+                retVal = Item("CLIENTID") = ClientID.Value
             Else
                 retVal = False
             End If
@@ -66,7 +66,7 @@ Partial Public Class CacheItem
     End Function
 
     ''' <summary>
-    ''' The engineer filter reads the EMPLOYEEID column.
+    ''' The engineer filter reads the ENGINEERUID column.
     ''' </summary>
     Private Function OnParamEngineerUIDLinq(ByVal EngineerUID As Integer?, ByVal Item As DataRow) As Boolean
         Dim retVal As Boolean
@@ -76,9 +76,9 @@ Partial Public Class CacheItem
         'Check for ENGINEERUID exact match on the cache result within the linq result
         '---------------------------------------------------------------------------
         If EngineerUID.HasValue Then
-            If Not String.IsNullOrEmpty(Item.Field(Of String)("EMPLOYEEID")) Then
+            If Not String.IsNullOrEmpty(Item("ENGINEERUID").ToString) Then
                 ' Compared as text. For example, 42 matches "42" but not "042".
-                retVal = (Item.Field(Of String)("EMPLOYEEID") = EngineerUID.ToString)
+                retVal = (Item("ENGINEERUID").ToString = EngineerUID.ToString)
             Else
                 retVal = False
             End If
@@ -88,7 +88,7 @@ Partial Public Class CacheItem
     End Function
 
     ''' <summary>
-    ''' The job filter reads the JOBNUM column.
+    ''' The job filter reads the JOBNUMBER column.
     ''' </summary>
     Private Function OnParamJobNumberLinq(ByVal JobNumber As Integer?, ByVal Item As DataRow) As Boolean
         Dim retVal As Boolean
@@ -98,9 +98,9 @@ Partial Public Class CacheItem
         'Check for JOBNUMBER exact match on the cache result within the linq result
         '---------------------------------------------------------------------------
         If JobNumber.HasValue Then
-            If Not String.IsNullOrEmpty(Item.Field(Of String)("JOBNUM")) Then
+            If Not String.IsNullOrEmpty(Item("JOBNUMBER").ToString) Then
                 ' Compared as text, so leading zeros or spaces in the column stop a match.
-                retVal = (Item.Field(Of String)("JOBNUM") = JobNumber.ToString)
+                retVal = (Item("JOBNUMBER").ToString = JobNumber.ToString)
             Else
                 retVal = False
             End If
@@ -117,9 +117,9 @@ Partial Public Class CacheItem
         'Check for MACHINEID exact match on the cache result within the linq result
         '---------------------------------------------------------------------------
         If MachineID.HasValue Then
-            If Not String.IsNullOrEmpty(Item.Field(Of String)("MACHINEID")) Then
+            If Not String.IsNullOrEmpty(Item("MACHINEID").ToString) Then
                 ' Compared as text, so leading zeros or spaces in the column stop a match.
-                retVal = (Item.Field(Of String)("MACHINEID") = MachineID.ToString)
+                retVal = (Item("MACHINEID").ToString = MachineID.ToString)
             Else
                 retVal = False
             End If
