@@ -66,12 +66,10 @@ Public Class API
         Try
 
             'cache expire: Remove cache items that have expired
-            For Each item In (From expiredItem In CacheItemList
-                              Where expiredItem.ExpiryDateTime <= DateTime.Now)
-
-                CacheItemList.TryTake(item)
-
-            Next item
+            For takeIndex As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
+            Next
 
             'cache expire: Get newest cache item first before attempting to locate cache
 
@@ -148,12 +146,12 @@ Public Class API
                     myDataTable.EndLoadData()
 
                     ' For example, with MaxRows 500 and 750 rows returned, the first 500 rows are
-                    ' kept and IsMaxRows is set. MaxRows must be at least 1 here, because Take(0)
-                    ' gives no rows and CopyToDataTable throws on an empty sequence.
+                    ' kept and IsMaxRows is set. With MaxRows 0, an empty table with the same columns
+                    ' is kept.
                     If (myDataTable.Rows.Count > myCacheItem.MaxRows) Then
 
                         myCacheItem.IsMaxRows = True
-                        myDataTable = (From row In myDataTable Take myCacheItem.MaxRows).CopyToDataTable
+                        myDataTable = If(myCacheItem.MaxRows <= 0, myDataTable.Clone(), (From row In myDataTable Take myCacheItem.MaxRows).CopyToDataTable)
 
                     End If
 
