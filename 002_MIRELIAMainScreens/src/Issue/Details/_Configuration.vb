@@ -198,12 +198,12 @@ Partial Public Class Configuration
 
       'Refresh the Main form
       If APSV.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
-      Me.Fields.Tabs.ResumeDrawing()
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
+      Me.Fields.Tabs.ResumeDrawing()
       ' On abort the dirty flag is cleared and Main permissions are reapplied before the critical
       ' error is reported.
       If Me.IsAbortAndClose Then Me.DataBinder.IsDirty = False : Me.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Both, Nothing) : My.Forms.MainForm.ScreenCriticalError(Me, Nothing)
