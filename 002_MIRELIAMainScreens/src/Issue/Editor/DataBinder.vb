@@ -48,6 +48,7 @@ Public Class DataBinder
             ' SelectedValueChanged handlers do not react to loading; every exit path must switch
             ' suppression back off.
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             'Set field values.
 
@@ -173,7 +174,9 @@ Public Class DataBinder
 
             End If
 
-            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            Finally
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' Values set above are not user edits, so the screen starts clean.
             IsDirty = False
@@ -203,7 +206,9 @@ Public Class DataBinder
             ' An ID with no matching client row clears the displayed name.
             If .ClientID.HasValue Then
 
-                Dim dt As DataTable = Common.Helpers.APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
+                Dim clientResult = Common.Helpers.APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+                If Not clientResult.Success Then Throw New Common.Structures.ScreenDataException(clientResult, False, False)
+                Dim dt As DataTable = clientResult.Data
 
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
 
