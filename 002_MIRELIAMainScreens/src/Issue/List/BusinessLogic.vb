@@ -124,7 +124,7 @@ Namespace Issue.List
               App.MainForm.OpenScreen(GetType(Job.Details.Configuration), New Job.Details.SpawnParameters With {
                 .JobID = CType(editJobResult.Fields, Job.Editor.Fields).JobID})
           Case "GRID_EDITJOBBUTTON"
-            If IsNothing(row.Value(Fields.Grid_Columns.IssueID)) Then Return
+            If IsNothing(row.Value(Fields.Grid_Columns.IssueID)) OrElse IsNothing(row.Value(Fields.Grid_Columns.JobID)) Then Return
             App.MainForm.OpenScreen(GetType(Job.Details.Configuration), New Job.Details.SpawnParameters With {.JobID = row.Value(Fields.Grid_Columns.JobID)})
         End Select
       End With
