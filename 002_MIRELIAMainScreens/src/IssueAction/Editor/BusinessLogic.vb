@@ -369,6 +369,7 @@ Public Class BusinessLogic
             If _cfg.DataBinder.Main_PreSave = False Then Exit Sub
             allProcsSuccessful = _cfg.DataBinder.Main_Save()
             If allProcsSuccessful Then isPostSaveActivitiesExecuted = True
+            If isPostSaveActivitiesExecuted Then _cfg.BusinessLogic.Main_PostSave()
 
             '------------------------------------------------------------------------------------------
             If allProcsSuccessful And isCloseOnSave Then
@@ -380,9 +381,6 @@ Public Class BusinessLogic
                     _cfg.Refresh()
                 End If
             End If
-
-            '------------------------------------------------------------------------------------------
-            If isPostSaveActivitiesExecuted Then _cfg.BusinessLogic.Main_PostSave()
 
             '------------------------------------------------------------------------------------------
             If allProcsSuccessful And isCloseOnSave AndAlso _cfg.IsResetOnSave Then
