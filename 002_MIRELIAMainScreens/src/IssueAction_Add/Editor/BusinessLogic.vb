@@ -425,11 +425,6 @@ Public Class BusinessLogic
         ' so the PostSave step below still runs.
         If _cfg.IsCloseOnSave Then
           _cfg.DialogForm.DialogResult = Windows.Forms.DialogResult.OK
-        Else
-          If Not _cfg.IsResetOnSave Then
-            _cfg.IsInitialised = False
-            _cfg.Refresh()
-          End If
         End If
       End If
 
@@ -444,7 +439,7 @@ Public Class BusinessLogic
       If mainSaveSuccess And preSaveSuccess Then
         ' The reset comes after PostSave because PostSave still reads Close_IssueCheckBox and
         ' IssueID from the current fields.
-        If _cfg.IsResetOnSave Then
+        If _cfg.IsResetOnSave OrElse Not _cfg.IsCloseOnSave Then
           _cfg.IsInitialised = False
           _cfg.Refresh()
         End If
