@@ -20,11 +20,11 @@ Namespace Job.Details
                 ' never block validation.
                 If Not .JobPmServiceGrid.ControlPermissions.HasWritePermission OrElse .JobPmServiceGrid.Data Is Nothing Then Return True
 
-                ' A row whose IsValid is null makes the comparison yield Nothing, which CBool
-                ' turns into False. So only rows explicitly marked False count as invalid, and
-                ' unvalidated rows are ignored.
+                ' A row whose IsValid is null makes the comparison yield Nothing, which
+                ' GetValueOrDefault turns into False. So only rows explicitly marked False count as
+                ' invalid, and unvalidated rows are ignored.
                 Dim invalidExists = (From row In .JobPmServiceGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.JobPmServiceGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.JobPmServiceGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 ' The current row is checked only when the grid is dirty. A dirty grid with no
                 ' current row fails, because the row check returns False for Nothing.
@@ -52,7 +52,7 @@ Namespace Job.Details
                 If Not .JobCheckList_ItemsCheckedGrid.ControlPermissions.HasWritePermission OrElse .JobCheckList_ItemsCheckedGrid.Data Is Nothing Then Return True
 
                 Dim invalidExists = (From row In .JobCheckList_ItemsCheckedGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 Return Not invalidExists AndAlso (If(Not invalidExists AndAlso .JobCheckList_ItemsCheckedGrid.IsDirty,
                                                      JobCheckList_ItemsCheckedGrid_RowIsValid(.JobCheckList_ItemsCheckedGrid.CurrentRow),
@@ -78,7 +78,7 @@ Namespace Job.Details
                 If Not .MachineInstallation_LatheGrid.ControlPermissions.HasWritePermission OrElse .MachineInstallation_LatheGrid.Data Is Nothing Then Return True
 
                 Dim invalidExists = (From row In .MachineInstallation_LatheGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 Return Not invalidExists AndAlso (If(Not invalidExists AndAlso .MachineInstallation_LatheGrid.IsDirty,
                                                      MachineInstallation_LatheGrid_RowIsValid(.MachineInstallation_LatheGrid.CurrentRow),
@@ -104,7 +104,7 @@ Namespace Job.Details
                 If Not .MachineInstallation_MachiningCentreGrid.ControlPermissions.HasWritePermission OrElse .MachineInstallation_MachiningCentreGrid.Data Is Nothing Then Return True
 
                 Dim invalidExists = (From row In .MachineInstallation_MachiningCentreGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 Return Not invalidExists AndAlso (If(Not invalidExists AndAlso .MachineInstallation_MachiningCentreGrid.IsDirty,
                                                      MachineInstallation_MachiningCentreGrid_RowIsValid(.MachineInstallation_MachiningCentreGrid.CurrentRow),
@@ -130,7 +130,7 @@ Namespace Job.Details
                 If Not .AdditionalDemoItemGrid.ControlPermissions.HasWritePermission OrElse .AdditionalDemoItemGrid.Data Is Nothing Then Return True
 
                 Dim invalidExists = (From row In .AdditionalDemoItemGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.AdditionalDemoItemGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.AdditionalDemoItemGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 Return Not invalidExists AndAlso (If(Not invalidExists AndAlso .AdditionalDemoItemGrid.IsDirty,
                                                      AdditionalDemoItemGrid_RowIsValid(.AdditionalDemoItemGrid.CurrentRow),
@@ -159,7 +159,7 @@ Namespace Job.Details
                 If Not .JobCheckList_ItemsDemonstratedGrid.ControlPermissions.HasWritePermission OrElse .JobCheckList_ItemsDemonstratedGrid.Data Is Nothing Then Return True
 
                 Dim invalidExists = (From row In .JobCheckList_ItemsDemonstratedGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 Return Not invalidExists AndAlso (If(Not invalidExists AndAlso .JobCheckList_ItemsDemonstratedGrid.IsDirty,
                                                      JobCheckList_ItemsDemonstratedGrid_RowIsValid(.JobCheckList_ItemsDemonstratedGrid.CurrentRow),
@@ -186,7 +186,7 @@ Namespace Job.Details
                 If Not .JobOperatorGrid.ControlPermissions.HasWritePermission OrElse .JobOperatorGrid.Data Is Nothing Then Return True
 
                 Dim invalidExists = (From row In .JobOperatorGrid.Data
-                                     Where CBool(row.Field(Of Boolean?)(Fields.JobOperatorGrid_Columns.COLUMN_ISVALID.ColumnName) = False)).Any()
+                                     Where (row.Field(Of Boolean?)(Fields.JobOperatorGrid_Columns.COLUMN_ISVALID.ColumnName) = False).GetValueOrDefault()).Any()
 
                 Return Not invalidExists AndAlso (If(Not invalidExists AndAlso .JobOperatorGrid.IsDirty,
                                                      JobOperatorGrid_RowIsValid(.JobOperatorGrid.CurrentRow),
