@@ -393,7 +393,6 @@ Namespace Job.Details
 
                 ' Menu counts are refreshed only when the application setting asks for it.
                 If APSV.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
-                Me.Fields.Tabs.ResumeDrawing()
 
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -401,6 +400,7 @@ Namespace Job.Details
                 SetAbortAndClose(19, , ex)
 
             Finally
+                Me.Fields.Tabs.ResumeDrawing()
                 ' On abort the dirty flag is cleared and main-tab permissions are reapplied before
                 ' the error is reported and the screen closes.
                 If IsAbortAndClose Then
