@@ -76,6 +76,7 @@ Namespace Job.Details
                 ' while they are applied. Every early Return has to clear this flag first, as the
                 ' abort path does.
                 Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' First pass only: every field and control is cleared so nothing from an earlier
                 ' job or a default survives. Later refreshes skip this, keeping JobID and any
@@ -449,7 +450,9 @@ Namespace Job.Details
                 End If
 
 
-                Settings.WFSV.IsSuppressEvents = False
+                Finally
+                    Settings.WFSV.IsSuppressEvents = False
+                End Try
                 ' Everything set above came from the database or from defaults, so the screen
                 ' starts clean.
                 IsDirty = False
@@ -534,7 +537,7 @@ Namespace Job.Details
                                     ' instead of being dropped silently.
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.TimesheetSummaryGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.TimesheetSummaryGrid_Columns.JobEngineerID.ColumnName, jobEngineerID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.TimesheetSummaryGrid_Columns.JobEngineerID.ColumnName, jobEngineerID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         ' Only the first loaded row with the same key takes the
                                         ' error row's values. The failed edit and its error flag
@@ -649,19 +652,19 @@ Namespace Job.Details
 
                         If .JobPmServiceGrid.ErrorData IsNot Nothing Then
                             deleteErrorText = New List(Of String)
-                            ' Error rows are matched to loaded rows by JobID.
+                            ' Error rows are matched to loaded rows by PMActionID.
                             For Each errorRow As DataRow In .JobPmServiceGrid.ErrorData.Rows
-                                Dim jobID As Integer? = errorRow.Field(Of Integer?)(Fields.JobPmServiceGrid_Columns.JobID.ColumnName)
-                                If jobID IsNot Nothing Then
+                                Dim pmActionID As Integer? = errorRow.Field(Of Integer?)(Silos.JobPMService_Details.Fields.PMACTIONID)
+                                If pmActionID IsNot Nothing Then
                                     Dim affectedRows = gridData.
                                         AsEnumerable.
                                         Select(Function(row) DirectCast(row, DataRow)).
-                                        Where(Function(row) row.Field(Of Integer?)(Fields.JobPmServiceGrid_Columns.JobID.ColumnName) = jobID).
+                                        Where(Function(row) row.Field(Of Integer?)(Silos.JobPMService_Details.Fields.PMACTIONID) = pmActionID).
                                         Select(Function(row) row)
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.JobPmServiceGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobPmServiceGrid_Columns.JobID.ColumnName, jobID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Silos.JobPMService_Details.Fields.PMACTIONID, pmActionID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -760,7 +763,7 @@ Namespace Job.Details
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.JobCheckList_ItemsCheckedGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobCheckList_ItemsCheckedGrid_Columns.JobChecklistID.ColumnName, jobChecklistID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobCheckList_ItemsCheckedGrid_Columns.JobChecklistID.ColumnName, jobChecklistID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -851,17 +854,17 @@ Namespace Job.Details
                         If .MachineInstallation_LatheGrid.ErrorData IsNot Nothing Then
                             deleteErrorText = New List(Of String)
                             For Each errorRow As DataRow In .MachineInstallation_LatheGrid.ErrorData.Rows
-                                Dim machineID As Integer? = errorRow.Field(Of Integer?)(Fields.MachineInstallation_LatheGrid_Columns.MachineID.ColumnName)
-                                If machineID IsNot Nothing Then
+                                Dim machineInstallationKeyID As Integer? = errorRow.Field(Of Integer?)(Fields.MachineInstallation_LatheGrid_Columns.MachineInstallationKeyID.ColumnName)
+                                If machineInstallationKeyID IsNot Nothing Then
                                     Dim affectedRows = gridData.
                                         AsEnumerable.
                                         Select(Function(row) DirectCast(row, DataRow)).
-                                        Where(Function(row) row.Field(Of Integer?)(Fields.MachineInstallation_LatheGrid_Columns.MachineID.ColumnName) = machineID).
+                                        Where(Function(row) row.Field(Of Integer?)(Fields.MachineInstallation_LatheGrid_Columns.MachineInstallationKeyID.ColumnName) = machineInstallationKeyID).
                                         Select(Function(row) row)
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.MachineInstallation_LatheGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.MachineInstallation_LatheGrid_Columns.MachineID.ColumnName, machineID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.MachineInstallation_LatheGrid_Columns.MachineInstallationKeyID.ColumnName, machineInstallationKeyID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -949,17 +952,17 @@ Namespace Job.Details
                         If .MachineInstallation_MachiningCentreGrid.ErrorData IsNot Nothing Then
                             deleteErrorText = New List(Of String)
                             For Each errorRow As DataRow In .MachineInstallation_MachiningCentreGrid.ErrorData.Rows
-                                Dim machineID As Integer? = errorRow.Field(Of Integer?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.MachineID.ColumnName)
-                                If machineID IsNot Nothing Then
+                                Dim machineInstallationKeyID As Integer? = errorRow.Field(Of Integer?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.MachineInstallationKeyID.ColumnName)
+                                If machineInstallationKeyID IsNot Nothing Then
                                     Dim affectedRows = gridData.
                                         AsEnumerable.
                                         Select(Function(row) DirectCast(row, DataRow)).
-                                        Where(Function(row) row.Field(Of Integer?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.MachineID.ColumnName) = machineID).
+                                        Where(Function(row) row.Field(Of Integer?)(Fields.MachineInstallation_MachiningCentreGrid_Columns.MachineInstallationKeyID.ColumnName) = machineInstallationKeyID).
                                         Select(Function(row) row)
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.MachineInstallation_MachiningCentreGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.MachineInstallation_MachiningCentreGrid_Columns.MachineID.ColumnName, machineID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.MachineInstallation_MachiningCentreGrid_Columns.MachineInstallationKeyID.ColumnName, machineInstallationKeyID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -1057,7 +1060,7 @@ Namespace Job.Details
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.AdditionalDemoItemGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.AdditionalDemoItemGrid_Columns.AdditionalDemoItemID.ColumnName, additionalDemoItemID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.AdditionalDemoItemGrid_Columns.AdditionalDemoItemID.ColumnName, additionalDemoItemID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -1160,7 +1163,7 @@ Namespace Job.Details
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.JobCheckList_ItemsDemonstratedGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobCheckList_ItemsDemonstratedGrid_Columns.JobChecklistID.ColumnName, jobChecklistID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobCheckList_ItemsDemonstratedGrid_Columns.JobChecklistID.ColumnName, jobChecklistID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -1259,7 +1262,7 @@ Namespace Job.Details
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.JobOperatorGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobOperatorGrid_Columns.OperatorID.ColumnName, operatorID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.JobOperatorGrid_Columns.OperatorID.ColumnName, operatorID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -1359,7 +1362,7 @@ Namespace Job.Details
 
                                     If affectedRows.Any() = False Then
                                         Dim msg As String = errorRow.Field(Of String)(Fields.MachineIssueGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.MachineIssueGrid_Columns.IssueID.ColumnName, issueID, vbCrLf, If(msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
+                                        deleteErrorText.Add(String.Format("{0}: {1}{2}{3}", Fields.MachineIssueGrid_Columns.IssueID.ColumnName, issueID, vbCrLf, If(msg?.Contains("*"), msg.Substring(msg.IndexOf("*")) & vbCrLf, "")))
                                     Else
                                         gridData.Rows(gridData.Rows.IndexOf(affectedRows(0))).ItemArray = errorRow.ItemArray
                                     End If
@@ -1521,6 +1524,7 @@ Namespace Job.Details
             With _cfg.Fields
 
                 Settings.WFSV.IsSuppressEvents = True
+                Try
                 ' Each field makes its own JobEngineer.Get call with the selected ID, so one
                 ' selection change makes eight lookups.
                 If .Service_JobEngineerIDFilterComboBox.SelectedValue IsNot Nothing Then
@@ -1555,10 +1559,10 @@ Namespace Job.Details
                     .AcceptanceCustomerContactIDComboBox.SelectedValue = APSV.DataLayer.JobEngineer.Get(.Service_JobEngineerIDFilterComboBox.SelectedValue, Nothing).GetSingleValue(Of Integer?)(Silos.JobEngineer.Fields.ACCEPTANCECUSTOMERCONTACTID, True)
                 End If
 
+                Finally
+                    Settings.WFSV.IsSuppressEvents = False
+                End Try
             End With
-            ' Cleared outside the With block, after the combo selection, so the contact change is
-            ' also applied without firing handlers.
-            Settings.WFSV.IsSuppressEvents = False
         End Sub
 
         Public Function JobPmServiceTabFilters_IsValid() As Boolean
