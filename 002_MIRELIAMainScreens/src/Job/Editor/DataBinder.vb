@@ -62,6 +62,7 @@ Public Class DataBinder
 			' Stops programmatic value changes from firing change handlers. It must be switched
 			' back before every return, as both exits below do.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' -- Clear all controls if initialising the form --
 			If (_cfg.IsInitialised = False) Then
@@ -147,7 +148,7 @@ Public Class DataBinder
 
             ' ---- ComboBox JobTypeID: Initialize & Set Value ----
             SCREENDATA.JobTypeIDComboBox_CACHEITEM = APSV.DataLayer.JobType.Get
-			' A failed lookup load throws and ends the fill without restoring events.
+			' A failed lookup load throws and ends the fill.
 			If Not SCREENDATA.JobTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.JobTypeIDComboBox_CACHEITEM)
 			.JobTypeIDComboBox.Initialize(SCREENDATA.JobTypeIDComboBox_CACHEITEM.Data, Common.DAL.Silos.JobType.Fields.JOBTYPEID, Common.DAL.Silos.JobType.Fields.JOBTYPENAME)
 			If .JobID.HasValue Then .JobTypeIDComboBox.SelectedValue = CacheItem.GetSingleValue(Of System.Int32?)(Common.DAL.Silos.Job.Fields.JOBTYPEID, True)
@@ -177,7 +178,9 @@ Public Class DataBinder
 				If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
 			End If
 
-			WFSV.IsSuppressEvents = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 			' Filling the screen is not a user edit, so the screen starts out clean.
 			IsDirty = False
 
@@ -210,6 +213,7 @@ Public Class DataBinder
 			' ----If the field has a value set, get the *display value* from the back-end and set the selector's display value ----
 			If (.ClientID IsNot Nothing) Then
 				Dim retVal = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+				If Not retVal.Success Then Throw New ScreenDataException(retVal)
 				If (GeneralHelpers.IsNotEmpty(retVal.Data)) Then
 					' Only the first matching row supplies the name. An empty result clears the
 					' display.
