@@ -66,9 +66,9 @@ Namespace Job.List
                             ' the loop has finished.
                             If Not rows.Any Then
                                 Dim ssss = erow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                ' The error text must contain '*'. The message keeps only the text
-                                ' from the first '*' onward.
-                                Dim sddd = ssss.Substring(ssss.IndexOf("*"))
+                                ' The message keeps only the text from the first '*' onward
+                                ' (nothing where there is none).
+                                Dim sddd = If(ssss?.Contains("*"), ssss.Substring(ssss.IndexOf("*")), "")
                                 error_rows_not_updated.Add($"{Fields.Grid_Columns.JobID.ColumnName}: {jm}{vbCrLf}{sddd + vbCrLf}")
                             Else
                                 ' Overwrites the fetched row in place with the error row, so the
@@ -128,6 +128,7 @@ Namespace Job.List
                 ' Events are held off while filter values are set, so their change handlers don't
                 ' fire part way through.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first run clears every filter. Later refreshes keep what the user has
                 ' chosen.
@@ -196,7 +197,9 @@ Namespace Job.List
 
                 '-- Filter Selector dispay names
                 Me.ClientIDFilterSelector_SetDisplayValue()
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
 
                 '-- Set filter button state to indicate whether options are selected (expanded) i.e. not the default
                 If _cfg.DataBinder.Filters_IsValid Then
@@ -236,7 +239,9 @@ Namespace Job.List
                 If .ClientID IsNot Nothing Then
                     ' Looks the client up by ID only. If nothing is found, the selector is left
                     ' blank.
-                    Dim dt As DataTable = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
+                    Dim clientResult = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+                    If Not clientResult.Success Then Throw New ScreenDataException(clientResult, False, False)
+                    Dim dt As DataTable = clientResult.Data
 
                     If IsNotEmpty(dt) Then
                         .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
