@@ -39,6 +39,7 @@ Namespace JobEngineer.Editor
         ' Events stay off while values are assigned below, so change handlers do not fire during
         ' loading. Every return path must turn them back on.
         Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' Values are cleared only on first load. Once initialised, a refresh keeps what the user
         ' entered for a new entry.
@@ -97,7 +98,9 @@ Namespace JobEngineer.Editor
         ' A new entry defaults to its job's default engineer. With no JobID, nothing is selected.
         If .JobEngineerID Is Nothing Then If .JobID IsNot Nothing Then .EngineerUIDComboBox.SelectedValue = CType(APSV.DataLayer.Job.Get(.JobID), Common.DAL.Framework.CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.Job.Fields.DEFAULTENGINEERUID, True)
 
-        Settings.WFSV.IsSuppressEvents = False
+        Finally
+          Settings.WFSV.IsSuppressEvents = False
+        End Try
         ' The assignments above are loading, not edits, so the screen starts clean.
         Me.IsDirty = False
 
