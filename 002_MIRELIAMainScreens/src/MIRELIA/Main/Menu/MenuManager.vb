@@ -67,11 +67,11 @@ Public Class MenuManager
 
         ' Tools and Help set IsExcludeLeftMenu and give no LeftCaption on the section, so they are
         ' flagged for the top menu only.
-        If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Add(New CloudStreet.WinForms.Menu.MenuSection With {.Name = "Tools", .TopCaption = "Tools", .IsExcludeLeftMenu = True, .ShortCutKeyMapping = Keys.T, .ShortCutKeyModifier = Keys.Alt})
+        If IsMenuItemVisible(New List(Of String) From {"Universal Full Access", "Admin", "System"}) Then topMenus.Add(New CloudStreet.WinForms.Menu.MenuSection With {.Name = "Tools", .TopCaption = "Tools", .IsExcludeLeftMenu = True, .ShortCutKeyMapping = Keys.T, .ShortCutKeyModifier = Keys.Alt})
         ' This option hangs directly on the section, with no subsection in between.
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "ChangePassword", .TopCaption = "Change &Password", .IsExcludeLeftMenu = True})
 
-        If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddSubSection(New CloudStreet.WinForms.Menu.MenuSubSection With {.Name = "Cache", .TopCaption = "&Cache", .LeftCaption = "Cache", .IsExcludeLeftMenu = True})
+        If IsMenuItemVisible(New List(Of String) From {"Universal Full Access", "System"}) Then topMenus.Item("Tools").AddSubSection(New CloudStreet.WinForms.Menu.MenuSubSection With {.Name = "Cache", .TopCaption = "&Cache", .LeftCaption = "Cache", .IsExcludeLeftMenu = True})
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddSubSection(New CloudStreet.WinForms.Menu.MenuSubSection With {.Name = "DataProcessing", .TopCaption = "&Data Processing", .LeftCaption = "Data Processing", .IsExcludeLeftMenu = True})
         If IsMenuItemVisible(New List(Of String) From {"Admin"}) Then topMenus.Item("Tools").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "Config_Editor", .TopCaption = "MIRELIA &Options", .LeftCaption = "MIRELIA Options"})
         If IsMenuItemVisible(New List(Of String) From {"Universal Full Access"}) Then topMenus.Item("Tools").AddMenuOption(New CloudStreet.WinForms.Menu.MenuOption With {.Name = "DBUser_Options_Editor", .TopCaption = "Use&r Options", .LeftCaption = "User Options"})
