@@ -58,6 +58,7 @@ Public Class DataBinder
             ' SUPPRESS EVENTS DURING INITIALISATION
             ' ***************************************************************************
             WFSV.IsSuppressEvents = True
+            Try
             ' *********************************************************************
             ' RESET THE KEY CONTROLS 
             ' *********************************************************************
@@ -104,7 +105,9 @@ Public Class DataBinder
             .NewMachineControlSystemIDComboBox.Initialize(SCREENDATA.NewMachineControlSystemIDComboBox_CACHEITEM.Data, Common.DAL.Silos.MachineControlSystem.Fields.MACHINECONTROLSYSTEMID, Common.DAL.Silos.MachineControlSystem.Fields.MACHINECONTROLSYSTEMNAME)
 
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
             ' Controls now match the database, so there are no unsaved changes.
             Me.IsDirty = False
 
