@@ -66,7 +66,7 @@ Public Class DataBinder
                             ' shown in the message.
                             Dim tmp = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                             rowsNoLongerExists.Add(String.Format("{0}: {1}{2}{3}", Fields.Grid_Columns.MachineModelID.ColumnName, grid_PKEY,
-                                                                                    vbCrLf, tmp.Substring(tmp.IndexOf("*")) & vbCrLf & ""))
+                                                                                    vbCrLf, If(tmp?.Contains("*"), tmp.Substring(tmp.IndexOf("*")) & vbCrLf, "")))
                         Else
                             '... otherwise alter the row
                             refreshData.Rows(refreshData.Rows.IndexOf(gridRow(0))).ItemArray = errorRow.ItemArray
@@ -133,6 +133,7 @@ Public Class DataBinder
             ' Events are suppressed while filter values are set here, so these changes do not fire
             ' the filter handlers.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Defaults are set only on first load. Later refreshes keep the user's filter choices.
             If Not _cfg.IsInitialised Then
@@ -153,7 +154,9 @@ Public Class DataBinder
                 End If
             End If
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             If _cfg.DataBinder.Filters_IsValid Then
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
