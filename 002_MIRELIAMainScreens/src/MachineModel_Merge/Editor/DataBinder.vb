@@ -63,6 +63,7 @@ Namespace MachineModel_Merge.Editor
                 ' Events are suppressed while the code fills the controls, so those changes do not
                 ' fire change handlers. The early exit below must also set this back to False.
                 Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load, all fields are cleared before the model ID is taken from the
                 ' spawn parameters.
@@ -104,7 +105,9 @@ Namespace MachineModel_Merge.Editor
 
                 End If
 
-                Settings.WFSV.IsSuppressEvents = False
+                Finally
+                    Settings.WFSV.IsSuppressEvents = False
+                End Try
                 ' Filling the controls is not a user edit, so the screen starts with no unsaved
                 ' changes.
                 Me.IsDirty = False
