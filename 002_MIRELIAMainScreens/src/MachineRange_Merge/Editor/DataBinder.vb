@@ -47,6 +47,7 @@ Public Class DataBinder
             ' Suppressed while values are set so the combo's SelectedValueChanged handler does not
             ' fire during loading; each exit path must switch it back off.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Only the first refresh takes the ID from the spawn parameters; later refreshes keep
             ' the current ID, including one set by a save.
@@ -81,7 +82,9 @@ Public Class DataBinder
             ' is what Main_Save passes as the replacement range.
             .NewMachineRangeIDComboBox.Initialize(NewMachineRangeIDComboBox_CACHEITEM.Data, DAL.Silos.MachineRange.Fields.MACHINERANGEID, DAL.Silos.MachineRange.Fields.MACHINERANGENAME)
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
 
             IsDirty = False
