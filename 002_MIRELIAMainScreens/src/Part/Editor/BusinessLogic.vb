@@ -370,7 +370,7 @@ Namespace Part.Editor
                 End If
 
                 If mainSuccess And stateSuccess AndAlso
-                Me._cfg.IsResetOnSave Then
+                Not Me._cfg.IsCloseOnSave AndAlso Me._cfg.IsResetOnSave Then
                     ' Reset-on-save reinitialises without passing the PartID. IsInitialised must
                     ' be cleared before Refresh so the screen reloads.
                     Me._cfg.IsInitialised = False
