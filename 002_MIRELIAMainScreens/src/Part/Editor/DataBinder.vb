@@ -40,9 +40,10 @@ Namespace Part.Editor
 
         Public Sub RefreshControls()
             With _cfg.Fields
-                ' Events stay suppressed while controls are filled from data. Every normal exit
-                ' below turns them back on.
+                ' Events stay suppressed while controls are filled from data. Every exit, thrown or
+                ' not, turns them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are cleared and PartID is taken from the spawn parameters only on first
                 ' load. Later refreshes keep the PartID set by a save.
@@ -85,7 +86,9 @@ Namespace Part.Editor
                     .OrderTypeNameTextBox.Value = CType(APSV.DataLayer.OrderType.Get(False, .OrderTypeID), CacheItem).GetSingleValue(Of String)(Silos.OrderType.Fields.ORDERTYPENAME)
                 End If
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Values just loaded count as unchanged.
                 Me.IsDirty = False
             End With
