@@ -71,7 +71,7 @@ Namespace Part.List
               '... only if present in main grid datasource; otherwise store the error info to display to the user later.
               If rows.Any = False Then
                 Dim colErrorText As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                Dim rowErrorDisplay As String = If(colErrorText.Substring(colErrorText.IndexOf("*")) & vbCrLf, "")
+                Dim rowErrorDisplay As String = If(colErrorText?.Contains("*"), colErrorText.Substring(colErrorText.IndexOf("*")) & vbCrLf, "")
                 ' For example, PartID 42 with error text "Save failed *Name required" produces
                 ' "PartID: 42", a line break, then "*Name required".
                 rowErrors.Add(String.Format("{0}: {1}{2}{3}",
@@ -132,6 +132,7 @@ Namespace Part.List
         ' Events are suppressed while combos and values are set, so the change handlers don't
         ' fire.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filter values are reset only on first load. Later reloads keep the user's choices.
         If _cfg.IsInitialised = False Then
@@ -171,7 +172,9 @@ Namespace Part.List
 
         ClientIDFilterSelector_SetDisplayValue()
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         If _cfg.DataBinder.Filters_IsValid Then
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
@@ -194,7 +197,9 @@ Namespace Part.List
     Public Sub ClientIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .ClientID.HasValue Then
-          Dim dt As Data.DataTable = CType(APSV.DataLayer.Client_Search.Get(, .ClientID), CacheItem).Data
+          Dim clientResult As CacheItem = APSV.DataLayer.Client_Search.Get(, .ClientID)
+          If clientResult.Success = False Then Throw New ScreenDataException(clientResult)
+          Dim dt As Data.DataTable = clientResult.Data
           ' The client name is looked up by ID for display. If no row is found, the selector is
           ' left empty.
           If IsNotEmpty(dt) Then
