@@ -55,8 +55,8 @@ Public Class DataBinder
           ' the search box. With no current row, the text is cleared and the search re-run. That
           ' handler clears PartID, so this branch is not re-entered.
           If .PartID.HasValue AndAlso Not _cfg.IsInitialised Then
+            .Grid.SelectRow(.PartID.Value)
             If .Grid.CurrentRow IsNot Nothing Then
-              .Grid.SelectRow(.PartID.Value)
               .SearchTextBox.Value = .Grid.CurrentRow.Value(Fields.Grid_Columns.PartNameAndCode)
             Else
               .SearchTextBox.Value = Nothing
