@@ -55,8 +55,9 @@ Public Class DataBinder
   Public Sub RefreshControls()
     With _cfg.Fields
       ' Control events are suppressed while values are pushed in, so handlers and dirty tracking
-      ' do not fire for loaded data. Both normal exits below turn suppression back off.
+      ' do not fire for loaded data. Every exit, thrown or not, turns suppression back off.
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+      Try
       ' Runs only on the first pass. On later refreshes the current SalesOrderID is kept, which
       ' after a successful Main_Save is the newly returned ID.
       If Not _cfg.IsInitialised Then
@@ -271,7 +272,9 @@ Public Class DataBinder
       End If
       If (.SalesOrderID IsNot Nothing) Then .SaleTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.SalesOrder.Fields.SALETYPEID)
 
-      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+      Finally
+        CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
       ' Values loaded by a refresh are not user edits, so the screen starts clean.
       Me.IsDirty = False
     End With 'cfg.Fields
@@ -347,7 +350,7 @@ Public Class DataBinder
                   ' The error row's line no longer exists in the reloaded data, so it is collected
                   ' for a message. The message shows the error text from its first "*" onward, for
                   ' example "Row: * Quantity required" becomes "* Quantity required".
-                  listNoDataRow.Add($"{Fields.SalesOrderLineGrid_Columns.SalesOrderLineID.ColumnName}: {SalesOrderLineID.ToString}{vbCrLf}{ErrorText.Substring(ErrorText.IndexOf("*")) & vbCrLf}" & "")
+                  listNoDataRow.Add($"{Fields.SalesOrderLineGrid_Columns.SalesOrderLineID.ColumnName}: {SalesOrderLineID.ToString}{vbCrLf}{If(ErrorText?.Contains("*"), ErrorText.Substring(ErrorText.IndexOf("*")) & vbCrLf, "")}" & "")
                 Else
                   ' The whole row is overwritten, including the status columns added above. This
                   ' works only because the error row carries the same column layout as this table.
