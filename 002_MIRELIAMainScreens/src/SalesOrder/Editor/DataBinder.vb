@@ -42,6 +42,7 @@ Namespace SalesOrder.Editor
             ' Events stay suppressed while fields are filled, so setting values does not fire
             ' change handlers. Both exits below turn suppression off again.
             Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Fields are cleared only on first show, so no values carry over from a previous
             ' order. On later refreshes, such as after a save, fields keep their current values.
@@ -139,7 +140,9 @@ Namespace SalesOrder.Editor
             ' show.
             If FIELDS.SalesOrderID.HasValue = False Then If Me._cfg.IsInitialised = False Then FIELDS.OrderTypeIDComboBox.SelectedValue = Me._cfg.SpawnParameters.OrderTypeID
 
-            Settings.WFSV.IsSuppressEvents = False
+            Finally
+                Settings.WFSV.IsSuppressEvents = False
+            End Try
             ' Cleared last, so the values filled in above do not count as user edits.
             Me.IsDirty = False
 
@@ -160,7 +163,9 @@ Namespace SalesOrder.Editor
             If FIELDS.ClientID.HasValue Then
                 ' Looks up the client by ID and shows the ClientName from the first row only. An
                 ' empty result or a missing ClientID leaves the selector blank.
-                Dim DT As DataTable = CType(Helpers.APSV.DataLayer.Client_Search.Get(Nothing, FIELDS.ClientID), Framework.CacheItem).Data
+                Dim clientResult As Framework.CacheItem = Helpers.APSV.DataLayer.Client_Search.Get(Nothing, FIELDS.ClientID)
+                If clientResult.Success = False Then Throw New ScreenDataException(clientResult)
+                Dim DT As DataTable = clientResult.Data
                 If GeneralHelpers.IsNotEmpty(DT) Then
                     FIELDS.ClientIDSelector.Value = DT.Rows(0).Field(Of String)(SilosNS.Client_Search.Fields.ClientName).ToString
                 Else
