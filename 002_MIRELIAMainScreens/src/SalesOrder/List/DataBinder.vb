@@ -91,7 +91,7 @@ Public Class DataBinder
                             ' Only the error text from the first "*" onward goes into the message.
                             rowStrings.Add(String.Format("{0}: {1}{2}{3}",
                                                          Fields.Grid_Columns.SalesOrderID.ColumnName, intIDX, vbCrLf,
-                                                         errText.Substring(errText.IndexOf("*")) & vbCrLf))
+                                                         If(errText?.Contains("*"), errText.Substring(errText.IndexOf("*")) & vbCrLf, "")))
 
                         Else:
                             ' A failed update replaces every value of the first loaded row with
@@ -148,6 +148,7 @@ Public Class DataBinder
 
             'Suppress events to avoid recursive triggers
             WFSV.IsSuppressEvents = True
+            Try
 
             'Reset the MainFiltersPanel only if the screen has fully loaded
             If Not _cfg.IsInitialised Then
@@ -224,8 +225,10 @@ Public Class DataBinder
 
             SupplierIDFilterSelector_SetDisplayValue()
 
-            'Un-suppress events now that updates to the controls have finished
-            WFSV.IsSuppressEvents = False
+            Finally
+                'Un-suppress events now that updates to the controls have finished
+                WFSV.IsSuppressEvents = False
+            End Try
 
             'Enable/disable the Filter Button based on whether the filter values are valid
             If _cfg.DataBinder.Filters_IsValid() Then
@@ -267,7 +270,9 @@ Public Class DataBinder
             If .ClientID IsNot Nothing Then
 
                 'Get the current display value as it's not ideal to store an item's name in the DB unless totally necessary
-                Dim dt As DataTable = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
+                Dim clientResult = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+                If Not clientResult.Success Then Throw New ScreenDataException(clientResult)
+                Dim dt As DataTable = clientResult.Data
 
                 ' An ID with no matching client leaves the selector empty rather than showing a
                 ' stale name.
