@@ -47,6 +47,7 @@ Public Class DataBinder
       ' Events stay suppressed while controls are filled, so programmatic value changes are not
       ' handled as user edits. Every exit from this method must set the flag back to False.
       Settings.WFSV.IsSuppressEvents = True
+      Try
 
       If Not _cfg.IsInitialised Then
         .IsConfirmedOrder = False
@@ -276,7 +277,9 @@ Public Class DataBinder
       PartIDSelector_SetDisplayValue()
       'END Part.PartID
 
-      Settings.WFSV.IsSuppressEvents = False
+      Finally
+        Settings.WFSV.IsSuppressEvents = False
+      End Try
       ' Values loaded above do not count as unsaved changes.
       IsDirty = False
 
