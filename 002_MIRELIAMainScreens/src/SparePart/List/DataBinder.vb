@@ -106,7 +106,7 @@ Namespace SparePart.List
                 'Append the Error to the string list to display to the user
                 Dim row_error_string As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                 ' Each entry shows the line ID, then the error text from the first "*" onward.
-                invalidRowsList.Add($"{Fields.Grid_Columns.SalesOrderLineID.ColumnName}: {currentErrorGridRecordID}{vbCrLf}{If(row_error_string.Substring(row_error_string.IndexOf("*")) + vbCrLf, "")}")
+                invalidRowsList.Add($"{Fields.Grid_Columns.SalesOrderLineID.ColumnName}: {currentErrorGridRecordID}{vbCrLf}{If(row_error_string?.Contains("*"), row_error_string.Substring(row_error_string.IndexOf("*")) + vbCrLf, "")}")
               Else
                 ' ItemArray is copied by position, so the error table must have the same columns
                 ' in the same order as this table after the five state columns above are added.
@@ -175,6 +175,7 @@ Namespace SparePart.List
         ' From here on, values are set in code. Events are suppressed so change handlers do not
         ' react to each one. They are turned back on before the filter check below.
         WFSV.IsSuppressEvents = True
+        Try
 
         '/******************************************************************************************
         'If the screen has not yet been initialized - load default values into all mandatory fields.
@@ -257,7 +258,9 @@ Namespace SparePart.List
         ClientIDFilterSelector_SetDisplayValue()
 
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         ' Runs after events are resumed. Filters_IsValid also sets the validation label through
         ' Filters_IsSelected.
@@ -330,7 +333,9 @@ Namespace SparePart.List
         If .ClientID.HasValue Then
           ' The client name is looked up from the ID. When no row comes back, the display is
           ' cleared.
-          Dim dt As DataTable = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
+          Dim clientResult = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+          If Not clientResult.Success Then Throw New Structures.ScreenDataException(clientResult)
+          Dim dt As DataTable = clientResult.Data
           If GeneralHelpers.IsNotEmpty(dt) Then
             .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
           Else
