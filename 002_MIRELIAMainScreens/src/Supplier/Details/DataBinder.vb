@@ -58,6 +58,7 @@ Namespace Supplier.Details
       With _cfg.Fields
 
         SETTINGS.IsSuppressEvents = True
+        Try
 
         ' Defaults are applied only before the screen is initialised. After that, a refresh keeps
         ' the current IDs and reloads the values over them.
@@ -218,7 +219,9 @@ Namespace Supplier.Details
 
         ' IsDirty is cleared after loading so that filling the controls does not count as a user
         ' edit.
-        SETTINGS.IsSuppressEvents = False
+        Finally
+          SETTINGS.IsSuppressEvents = False
+        End Try
 
         Me.IsDirty = False
 
@@ -276,10 +279,10 @@ Namespace Supplier.Details
                 If matchedRows.Any = False Then
                   'No match found (the grid row has been deleted by another user while the Form was active, and hence removed from the grid)
                   Dim errorText As String = dr.Field(Of String)(Fields.ContactGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                  ' Only the text from the first '*' onward is listed, so stored error text is
-                  ' expected to contain a '*'. Rows that fail to match are counted here and so
+                  ' Only the text from the first '*' onward is listed (nothing where it has
+                  ' none). Rows that fail to match are counted here and so
                   ' never reach the grid.
-                  unlinkedErrorRows.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactGrid_Columns.ContactID.ColumnName, errorRowContactID, vbNewLine, errorText.Substring(errorText.IndexOf("*")) & vbNewLine))
+                  unlinkedErrorRows.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactGrid_Columns.ContactID.ColumnName, errorRowContactID, vbNewLine, If(errorText?.Contains("*"), errorText.Substring(errorText.IndexOf("*")) & vbNewLine, "")))
                 Else
                   ' The whole ItemArray is copied by position, so the error row (a clone of the
                   ' grid data, extra columns included) must have the same column order as the
@@ -387,7 +390,7 @@ Namespace Supplier.Details
                 If matchedRows.Any = False Then
                   'No match found (the grid row has been deleted by another user while the Form was active, and hence removed from the grid)
                   Dim errorText As String = dr.Field(Of String)(Fields.ContactLogGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                  unlinkedErrorRows.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactLogGrid_Columns.ContactLogID.ColumnName, errorRowContactLogID, vbNewLine, errorText.Substring(errorText.IndexOf("*")) & vbNewLine))
+                  unlinkedErrorRows.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactLogGrid_Columns.ContactLogID.ColumnName, errorRowContactLogID, vbNewLine, If(errorText?.Contains("*"), errorText.Substring(errorText.IndexOf("*")) & vbNewLine, "")))
                 Else
                   gridData.Rows(gridData.Rows.IndexOf(matchedRows(0))).ItemArray = dr.ItemArray
                 End If
