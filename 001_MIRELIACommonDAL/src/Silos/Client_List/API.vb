@@ -39,8 +39,9 @@ Public Class API
         APSV.LastActivityDateTime = DateTime.Now
     
     Try
-        For Each item1 As CacheItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(item1)
+        For i As Integer = 1 To CacheItemList.Count
+            Dim item1 As CacheItem = Nothing
+            If CacheItemList.TryTake(item1) AndAlso item1.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item1)
         Next
 
         ' Newest expiry comes first, so the most recently fetched matching item wins.
@@ -102,7 +103,7 @@ Public Class API
                     ' rows returned, the first 500 are kept and IsMaxRows is set.
                     If rowcount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(CInt(cacheItem.MaxRows)).CopyToDataTable
+                        dt = If(CInt(cacheItem.MaxRows) <= 0, dt.Clone(), dt.AsEnumerable.Take(CInt(cacheItem.MaxRows)).CopyToDataTable)
                     End If
                     cacheItem.MasterData = dt
                     ' Only successful fetches enter the cache. A failed fetch returns below,
