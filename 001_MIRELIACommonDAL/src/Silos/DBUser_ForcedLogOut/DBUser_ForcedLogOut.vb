@@ -43,8 +43,9 @@ Namespace Silos.DBUser_ForcedLogOut
 
             Try
 
-                For Each item As CacheItem In From item1 In CacheItemList Where item1.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(item)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
 
                 ' Latest expiry first, so the most recently fetched match is used. A match is
@@ -117,11 +118,11 @@ Namespace Silos.DBUser_ForcedLogOut
                         dataTable.EndLoadData()
 
                         ' With MaxRows 500 and 620 rows returned, IsMaxRows is set and the first
-                        ' 500 rows are kept. With MaxRows 0, nothing is left to copy,
-                        ' CopyToDataTable throws, and the general handler records the error.
+                        ' 500 rows are kept. With MaxRows 0, an empty table with the same columns
+                        ' is kept.
                         If dataTable.Rows.Count > newCacheItem.MaxRows Then
                             newCacheItem.IsMaxRows = True
-                            dataTable = dataTable.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable()
+                            dataTable = If(newCacheItem.MaxRows <= 0, dataTable.Clone(), dataTable.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable())
                         End If
 
                         newCacheItem.MasterData = dataTable
