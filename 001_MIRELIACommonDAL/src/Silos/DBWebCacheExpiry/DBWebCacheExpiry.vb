@@ -55,8 +55,9 @@ Namespace Silos.DBWebCacheExpiry
 
       Try
         'remove expired cache items
-        For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(expiredItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim takenItem As CacheItem = Nothing
+          If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
         Next
 
         'get latest cache
@@ -110,7 +111,7 @@ Namespace Silos.DBWebCacheExpiry
             ' IsMaxRows.
             If rowCount > dbo.MaxRows Then
               dbo.IsMaxRows = True
-              dt = dt.AsEnumerable().Take(dbo.MaxRows.Value).CopyToDataTable()
+              dt = If(dbo.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable().Take(dbo.MaxRows.Value).CopyToDataTable())
             End If
             dbo.MasterData = dt
 
