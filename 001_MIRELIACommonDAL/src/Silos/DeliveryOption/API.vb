@@ -61,11 +61,9 @@ Public Class API
 
             ' Populate item from cached masterData
             ' If there are 2 items, masterData from the latest one will be used
-            Dim outdatedItems = CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-            For Each outdatedItem In outdatedItems
-                ' https://stackoverflow.com/questions/22949028/blockingcollection-trytake-and-timeout
-                Dim r As CacheItem
-                CacheItemList.TryTake(r)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
             Next
             ' Newest expiry first, so when two items qualify the most recently fetched one wins.
             For Each cachedItem In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
@@ -127,7 +125,7 @@ Public Class API
                     ' 500 are kept and IsMaxRows is set.
                     If dt.Rows.Count > item.MaxRows Then
                         item.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+                        dt = If(item.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable)
                     End If
 
                     item.MasterData = dt
