@@ -60,8 +60,9 @@ Namespace Silos.IssueAction_List
 			Try
 
 				'Remove Expired
-				For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(item)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim item As CacheItem = Nothing
+					If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
 				Next
 
 				'Get Match
@@ -152,7 +153,7 @@ Namespace Silos.IssueAction_List
 						' cut.
 						If RetRows > MasterItem.MaxRows Then
 							MasterItem.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(MasterItem.MaxRows.Value).CopyToDataTable
+							dt = If(MasterItem.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(MasterItem.MaxRows.Value).CopyToDataTable)
 						End If
 						MasterItem.MasterData = dt
 
