@@ -29,8 +29,9 @@ Public Class API
         LastActivityDateTime = Date.Now
         Try
             'purge expired cache items
-            For Each oResult As CacheItem In CacheItemList.Where(Function(l) l.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(oResult)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim oResult As CacheItem = Nothing
+                If CacheItemList.TryTake(oResult) AndAlso oResult.ExpiryDateTime > Date.Now Then CacheItemList.Add(oResult)
             Next
 
             ' Takes the item that expires last; the loop exits on the first element.
@@ -68,11 +69,11 @@ Public Class API
                     DT.EndLoadData()
                     Dim intRows As Integer = DT.Rows.Count
                     ' Rows past MaxRows are dropped and the item is flagged: with MaxRows 500 and
-                    ' 620 rows, the first 500 are kept. If MaxRows is 0, CopyToDataTable gets no
-                    ' rows and throws, and the general catch records it.
+                    ' 620 rows, the first 500 are kept. If MaxRows is 0, an empty table with the
+                    ' same columns is kept.
                     If intRows > item.MaxRows Then
                         item.IsMaxRows = True
-                        DT = DT.AsEnumerable().Take(item.MaxRows).CopyToDataTable
+                        DT = If(item.MaxRows <= 0, DT.Clone(), DT.AsEnumerable().Take(item.MaxRows).CopyToDataTable)
                     End If
                     item.MasterData = DT
                     ' Added only after a successful fill, so failed reads are never cached.
