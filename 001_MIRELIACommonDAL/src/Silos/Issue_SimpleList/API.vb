@@ -32,9 +32,9 @@ Public Class API
 		Try
 
 			'get rid of expired cache items
-			For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+			For i As Integer = 1 To Me.CacheItemList.Count
 				Dim itemOut As CacheItem = Nothing
-				Me.CacheItemList.TryTake(itemOut)
+				If Me.CacheItemList.TryTake(itemOut) AndAlso itemOut.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(itemOut)
 			Next
 
 			'look in the cache
@@ -108,7 +108,7 @@ Public Class API
 					If rowCount > cachedItem.MaxRows Then
 						cachedItem.IsMaxRows = True
 						Dim rows = returnDataTable.AsEnumerable().Take(cachedItem.MaxRows.Value)
-						returnDataTable = rows.CopyToDataTable()
+						returnDataTable = If(cachedItem.MaxRows.Value <= 0, returnDataTable.Clone(), rows.CopyToDataTable())
 					End If
 					cachedItem.MasterData = returnDataTable
 					' The cache keeps the unfiltered result; callers get filtered copies from
