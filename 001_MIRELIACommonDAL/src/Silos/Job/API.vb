@@ -52,8 +52,9 @@ Namespace Silos.Job
       Try
 
         'Remove all expired items from the cache list
-        For Each item As CacheItem In (From item_loopVariable As CacheItem In CacheItemList Where item_loopVariable.ExpiryDateTime <= System.DateTime.Now)
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim item As CacheItem = Nothing
+          If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(item)
         Next
 
         'Now find if the ProcName with the same parameters has not expired.
@@ -120,12 +121,12 @@ Namespace Silos.Job
             dataTable.EndLoadData()
 
             ' For example, with MaxRows 100 and 250 rows returned, the first 100 are kept and
-            ' IsMaxRows is set. If MaxRows is 0 or less, Take yields no rows and CopyToDataTable
-            ' throws, so the call ends as a failure.
+            ' IsMaxRows is set. If MaxRows is 0 or less, an empty table with the same columns is
+            ' kept.
             If dataTable.Rows.Count > cacheItem.MaxRows Then
               'In this case dataTable has more rows than needed.
               cacheItem.IsMaxRows = True
-              dataTable = dataTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable()
+              dataTable = If(cacheItem.MaxRows <= 0, dataTable.Clone(), dataTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable())
             End If
 
             cacheItem.MasterData = dataTable
