@@ -44,8 +44,9 @@ Public Class API
         Try
 
             'clear out any cache entries that have expired
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
             Next
 
             'return the first matching cache entry
@@ -115,11 +116,11 @@ Public Class API
                     dt.EndLoadData()
 
                     ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept
-                    ' and IsMaxRows is set. If MaxRows is 0, Take yields nothing and
-                    ' CopyToDataTable throws, which the general catch records as a failure.
+                    ' and IsMaxRows is set. If MaxRows is 0, an empty table with the same columns
+                    ' is kept.
                     If dt.Rows.Count > result.MaxRows Then
                         result.IsMaxRows = True
-                        dt = dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable()
+                        dt = If(result.MaxRows <= 0, dt.Clone(), dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable())
                     End If
 
                     result.MasterData = dt
