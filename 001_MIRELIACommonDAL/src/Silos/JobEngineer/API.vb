@@ -83,9 +83,10 @@ Public Class API
             '                     case this request may be filtered so MaxRows will not be an issue
 
             'Expire cache
-            For Each item In (From cacheItem In CacheItemList Where cacheItem.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
-            Next item
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
+            Next
 
             'Find latest cache data to match request:
             For Each item In (From cacheItem In CacheItemList Order By cacheItem.ExpiryDateTime Descending)
@@ -193,8 +194,7 @@ Public Class API
 
                     ' For example, with MaxRows 500 and 620 rows returned, IsMaxRows is set and
                     ' the first 500 rows are kept in the order the procedure sent them. With
-                    ' MaxRows 0 and any rows, CopyToDataTable throws on the empty sequence, and
-                    ' that lands in the general Catch before the item is cached.
+                    ' MaxRows 0 and any rows, an empty table with the same columns is cached.
                     Dim dtRowCount As Integer = dt.Rows.Count
 
                     'MaxRows testing:
@@ -205,7 +205,7 @@ Public Class API
 
                         'Take top number of rows only
                         cacheResult.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(cacheResult.MaxRows).CopyToDataTable
+                        dt = If(cacheResult.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(cacheResult.MaxRows).CopyToDataTable)
 
                     End If
 
