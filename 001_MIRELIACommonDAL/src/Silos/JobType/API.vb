@@ -38,8 +38,9 @@ Public Class API
         Common.Helpers.APSV.LastActivityDateTime = Date.Now
         Try
             'Flush Cache if entries have expired
-            For Each item As CacheItem In (From i In CacheItemList WHERE i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
             Next
 
             ' If the cache is empty, cacheItem stays the new item built above. Its MasterData is
@@ -100,9 +101,8 @@ Public Class API
                     ' sets IsMaxRows.
                     If rowCount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        ' If MaxRows is 0, Take yields no rows and CopyToDataTable throws. The
-                        ' general catch below records that as a failed load.
-                        dtbData = (From row In dtbData Take cacheItem.MaxRows.Value).CopyToDataTable
+                        ' If MaxRows is 0, an empty table with the same columns is kept.
+                        dtbData = If(cacheItem.MaxRows.Value <= 0, dtbData.Clone(), (From row In dtbData Take cacheItem.MaxRows.Value).CopyToDataTable)
                     End If
                     cacheItem.MasterData = dtbData
 
