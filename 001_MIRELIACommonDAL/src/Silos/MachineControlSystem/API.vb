@@ -49,9 +49,9 @@ Namespace Silos.MachineControlSystem
 
 				'Clear out old Cache Items'
 
-				For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-					Dim removedItem As CacheItem
-					CacheItemList.TryTake(removedItem)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim takenItem As CacheItem = Nothing
+					If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
 				Next
 
 				'Check CacheItems for a matching item'
@@ -132,10 +132,9 @@ Namespace Silos.MachineControlSystem
 						If finalCount > currentCacheItem.MaxRows Then
 							currentCacheItem.IsMaxRows = True
 							' For example, with MaxRows 500 and 620 rows returned, the first 500
-							' are kept and IsMaxRows is set. If MaxRows is 0, Take yields nothing,
-							' CopyToDataTable throws, and the general handler below records the
-							' failure.
-							dt = dt.AsEnumerable.Take(CInt(currentCacheItem.MaxRows)).CopyToDataTable
+							' are kept and IsMaxRows is set. If MaxRows is 0, an empty table with the
+							' same columns is kept.
+							dt = If(CInt(currentCacheItem.MaxRows) <= 0, dt.Clone(), dt.AsEnumerable.Take(CInt(currentCacheItem.MaxRows)).CopyToDataTable)
 						End If
 
 						currentCacheItem.MasterData = dt
