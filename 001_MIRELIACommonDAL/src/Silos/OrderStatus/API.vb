@@ -49,13 +49,9 @@ Public Class API
 
             ' EXPIRE ITEMS FROM CACHE WHERE APPLICABLE
 
-            For Each item As CacheItem In CacheItemList _
-                                              .Where(Function(x) x.ExpiryDateTime <= DateTime.Now).ToList
-
-                ' The loop walks the snapshot made by ToList, so taking from CacheItemList here
-                ' does not disturb the enumeration.
-                CacheItemList.TryTake(item)
-
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
 
             '' GET CACHED ITEM
@@ -118,11 +114,11 @@ Public Class API
                     Dim recordCount = table.Rows.Count
 
                     ' Example: with MaxRows 500 and 620 rows returned, the first 500 are kept and
-                    ' IsMaxRows is set. With MaxRows 0 and any rows returned, CopyToDataTable
-                    ' receives an empty sequence and throws, and the general Catch handles it.
+                    ' IsMaxRows is set. With MaxRows 0 and any rows returned, an empty table with the
+                    ' same columns is kept.
                     If recordCount > CacheItem.MaxRows Then
                         CacheItem.IsMaxRows = True
-                        table = table.AsEnumerable.Take(CacheItem.MaxRows).CopyToDataTable
+                        table = If(CacheItem.MaxRows <= 0, table.Clone(), table.AsEnumerable.Take(CacheItem.MaxRows).CopyToDataTable)
                     End If
 
                     CacheItem.MasterData = table
