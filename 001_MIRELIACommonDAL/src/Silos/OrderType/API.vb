@@ -48,13 +48,9 @@ Public Class API
 
             ' EXPIRE ITEMS FROM CACHE WHERE APPLICABLE
 
-            For Each item As CacheItem In CacheItemList _
-                                              .Where(Function(x) x.ExpiryDateTime <= DateTime.Now).ToList
-
-                ' The loop walks the snapshot made by ToList, so taking from CacheItemList does
-                ' not disturb the enumeration.
-                CacheItemList.TryTake(item)
-
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
 
             '' GET CACHED ITEM
@@ -139,7 +135,7 @@ Public Class API
                     ' IsMaxRows is set.
                     If recordCount > CacheItem.MaxRows Then
                         CacheItem.IsMaxRows = True
-                        table = table.AsEnumerable.Take(CacheItem.MaxRows).CopyToDataTable
+                        table = If(CacheItem.MaxRows <= 0, table.Clone(), table.AsEnumerable.Take(CacheItem.MaxRows).CopyToDataTable)
                     End If
 
                     CacheItem.MasterData = table
