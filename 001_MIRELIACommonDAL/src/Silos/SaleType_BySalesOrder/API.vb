@@ -48,8 +48,9 @@ Public Class API
         APSV.LastActivityDateTime = DateTime.Now
         Try
             'Remove all expired cached queries
-            For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
             'Get the latest matching value
             For Each item As CacheItem In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
@@ -96,7 +97,7 @@ Public Class API
                     'Only retain MaxRows
                     If dt.Rows.Count > result.MaxRows Then
                         result.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                        dt = If(result.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable)
                     End If
                     result.MasterData = dt
                     ' Only a successful fill reaches this line, so failed loads are never cached
