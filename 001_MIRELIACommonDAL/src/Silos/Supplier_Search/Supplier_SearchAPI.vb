@@ -34,8 +34,9 @@ Public Class API
 
         Try
             'Clear expired items first
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
 
             ' Items with the latest expiry are tried first, so the newest match wins.
@@ -96,10 +97,10 @@ Public Class API
                     Dim itemCount = dt.Rows.Count
 
                     ' Example: MaxRows 200 with 350 rows keeps the first 200 and sets IsMaxRows.
-                    ' With MaxRows 0, CopyToDataTable throws on the empty sequence.
+                    ' With MaxRows 0, an empty table with the same columns is kept.
                     If itemCount > result.MaxRows Then
                         result.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+                        dt = If(result.MaxRows <= 0, dt.Clone(), dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable)
                     End If
 
                     result.MasterData = dt
