@@ -46,8 +46,8 @@ Public Class API
             '=====================================================================
             'Free memory - Remove anything that has expired from the cache
             '=====================================================================
-            For Each olditem In Me.CacheItemList.Where(Function(item As CacheItem) (item.ExpiryDateTime <= Date.Now))
-                CacheItemList.TryTake(olditem)
+            For i As Integer = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(olditem) AndAlso olditem.ExpiryDateTime > Date.Now Then CacheItemList.Add(olditem)
             Next
 
             '=====================================================================
@@ -109,8 +109,8 @@ Public Class API
                     '=====================================================================
                     If dt.Rows.Count > myCacheEntry.MaxRows Then
                         myCacheEntry.IsMaxRows = True
-                        dt = (From row As DataRow In dt
-                                              Take myCacheEntry.MaxRows).CopyToDataTable
+                        dt = If(myCacheEntry.MaxRows <= 0, dt.Clone(), (From row As DataRow In dt
+                                              Take myCacheEntry.MaxRows).CopyToDataTable)
                     End If
                     myCacheEntry.MasterData = dt
 
