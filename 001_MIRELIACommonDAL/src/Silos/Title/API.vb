@@ -46,9 +46,9 @@ Namespace Silos.Title
             Try
 
                 ' Get rid of the stale records from the blocking collection
-                For Each item In (From n In CacheItemList
-                                  Where n.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
 
                 For Each item In CacheItemList.OrderByDescending(Function(n) n.ExpiryDateTime)
@@ -100,8 +100,8 @@ Namespace Silos.Title
                         ' Was the query truncated?
                         If dt.Rows.Count > cacheitem.MaxRows Then
                             cacheitem.IsMaxRows = True
-                            dt = (From n In dt
-                                  Take cacheitem.MaxRows).CopyToDataTable
+                            dt = If(cacheitem.MaxRows <= 0, dt.Clone(), (From n In dt
+                                  Take cacheitem.MaxRows).CopyToDataTable)
                         End If
 
                         ' Add the cache item successfully
