@@ -43,6 +43,9 @@ Public Class API
       Dim command As New SqlClient.SqlCommand
       Dim start As Long = Date.Now().Ticks
 
+      ' init InfoText
+      _infoMessage = New StringBuilder
+
       ' The Finally below always stores messages, detaches the handler, clears caches and closes
       ' the connection, so caches are emptied even when the procedure fails.
       Try
@@ -57,9 +60,6 @@ Public Class API
 
         ' The list is empty, so the procedure receives no parameters.
         command.Parameters.AddRange(commandParameters.ToArray())
-
-        ' init InfoText
-        _infoMessage = New StringBuilder
 
         ' create the SqlInfoMessageEventHandler
         AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
