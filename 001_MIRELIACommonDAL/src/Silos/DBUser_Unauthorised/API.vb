@@ -48,6 +48,9 @@ Public Class API
             Dim sc As New Data.SqlClient.SqlCommand
             Dim msTicks As Long = Date.Now.Ticks
 
+            ' A new buffer is made on each call, before the handler is attached, so server
+            ' messages from an earlier run never reach this result.
+            _infoMessage = New Text.StringBuilder
             Try
 
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -61,9 +64,6 @@ Public Class API
 
                 sc.Parameters.AddRange(Params.ToArray)
 
-                ' A new buffer is made on each call, before the handler is attached, so server
-                ' messages from an earlier run never reach this result.
-                _infoMessage = New Text.StringBuilder
                 AddHandler sc.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sc.ExecuteNonQuery()
 
