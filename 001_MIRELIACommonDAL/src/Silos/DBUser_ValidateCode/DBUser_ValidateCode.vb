@@ -56,6 +56,9 @@ Namespace Silos.DBUser_ValidateCode
                 ' Taken before the connection opens, so the elapsed time passed to Finalise
                 ' includes connecting.
                 Dim startTime As Long = Now.Ticks
+                ' Recreated on each call before the handler is attached. Every call on the
+                ' same API instance shares this field.
+                _infoMessage = New StringBuilder
                 Try
                     If Not dbconn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbconn.ConnectionError)
@@ -65,9 +68,6 @@ Namespace Silos.DBUser_ValidateCode
                     cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(21148)
                     cmd.CommandText = returnValue.ProcName
                     cmd.Parameters.AddRange(procParams.ToArray)
-                    ' Recreated on each call before the handler is attached. Every call on the
-                    ' same API instance shares this field.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
                     ' A NULL left in DBUserID becomes Nothing rather than failing the cast.
