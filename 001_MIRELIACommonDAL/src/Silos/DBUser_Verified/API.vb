@@ -47,6 +47,9 @@ Namespace Silos.DBUser_Verified
                 Dim cmd As New SqlCommand
                 ' Started before the connection opens, so the measured time includes connecting.
                 Dim startTime As Long = Now.Ticks
+                ' Reset on each call before subscribing. The field is shared by every call on
+                ' this instance.
+                _infoMessage = New StringBuilder
                 Try
                     If Not dbconn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbconn.ConnectionError)
@@ -56,9 +59,6 @@ Namespace Silos.DBUser_Verified
                     cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(21149)
                     cmd.CommandText = returnValue.ProcName
                     cmd.Parameters.AddRange(procParams.ToArray)
-                    ' Reset on each call before subscribing. The field is shared by every call on
-                    ' this instance.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
                     If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then
