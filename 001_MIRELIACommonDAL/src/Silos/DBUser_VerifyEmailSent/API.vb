@@ -90,6 +90,7 @@ Public Class API
          ' Taken before the connection opens, so the elapsed time given to Finalise includes
          ' connecting.
          Dim processTicks As Long = DateTime.Now.Ticks
+         _infoMessage = New StringBuilder
          Try
 
             If (Not processConnection.OpenConn(
@@ -109,7 +110,6 @@ Public Class API
             processCommand.CommandText = processResult.ProcName
             processCommand.Parameters.AddRange(csParams.ToArray)
             '-------------------------------------------------------------------------------------------------------------------------------------------------------------------------'
-            _infoMessage = New StringBuilder
             AddHandler processCommand.Connection.InfoMessage,
                        AddressOf Proc_InfoMessage
             ' SqlClient raises InfoMessage for PRINT output and low-severity messages while this
@@ -128,8 +128,7 @@ Public Class API
             Return processResult
 
          Finally
-            ' If the call fails before a new builder is created, this holds the builder from an
-            ' earlier call, or Nothing on the first call.
+            ' The builder is renewed before the open, so this holds only this call's messages.
             processResult.Information = _infoMessage
 
             If (processCommand.Connection IsNot Nothing) Then
