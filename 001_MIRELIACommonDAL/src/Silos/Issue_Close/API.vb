@@ -52,6 +52,9 @@ Optional ByVal IssueID As Integer? = Nothing) As DAL.Framework.ProcResult
                 ' Start time handed to Finalise so it can measure the elapsed time.
                 Dim ticks As Long = DateTime.Now.Ticks
 
+                ' This is an instance field, so concurrent calls on one API object share and
+                ' overwrite the same builder.
+                _infoMessage = New System.Text.StringBuilder
                 Try
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                             _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
@@ -61,10 +64,6 @@ Optional ByVal IssueID As Integer? = Nothing) As DAL.Framework.ProcResult
                     cmd.CommandText = procResult.ProcName
 
                     cmd.Parameters.AddRange(params.ToArray)
-
-                    ' This is an instance field, so concurrent calls on one API object share and
-                    ' overwrite the same builder.
-                    _infoMessage = New System.Text.StringBuilder
 
                     ' Attached before execution so that server info messages raised by the
                     ' procedure are captured.
