@@ -48,6 +48,9 @@ Public Class API
             Dim cmd As New SqlCommand
             Dim start As Long = Date.Now.Ticks
 
+            ' A fresh buffer for each call, so server messages from an earlier run do not
+            ' carry over.
+            _infoMessage = New StringBuilder      '// used to write the proc info into
             Try
 
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -61,9 +64,6 @@ Public Class API
                     .CommandText = result.ProcName
                     .Parameters.AddRange(params.ToArray)
 
-                    ' A fresh buffer for each call, so server messages from an earlier run do not
-                    ' carry over.
-                    _infoMessage = New StringBuilder      '// used to write the proc info into
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     .ExecuteNonQuery()
