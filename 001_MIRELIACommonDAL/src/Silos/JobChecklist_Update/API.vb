@@ -60,6 +60,9 @@ Public Class API
             Dim sqlCmd As New SqlClient.SqlCommand
             Dim ProcessRecordTimer As Long = DateTime.Now.Ticks
 
+            ' A fresh builder is used so that messages from an earlier call are not carried
+            ' over.
+            _infoMessage = New StringBuilder
             Try
 
                 If Not _conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -74,10 +77,6 @@ Public Class API
 
                 sqlCmd.Parameters.AddRange(params.ToArray)
 
-                ' A fresh builder is used so that messages from an earlier call are not carried
-                ' over.
-                _infoMessage = New StringBuilder
-
                 ' The handler is attached before execution so that PRINT output and low-severity
                 ' messages are collected.
                 AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -91,8 +90,7 @@ Public Class API
             Catch ex As Exception
                 result.Finalise(Identity, ProcessRecordTimer, Nothing, ex, Nothing, False)
             Finally
-                ' This is set on every path. If the open fails, it holds the previous call's
-                ' builder, or Nothing on the first call.
+                ' This is set on every path, and holds only this call's messages.
                 result.Information = _infoMessage
                 ' The handler is detached so the connection no longer refers to this instance
                 ' after Execute.
