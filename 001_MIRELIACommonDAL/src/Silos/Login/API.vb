@@ -50,6 +50,7 @@ Namespace Silos.Login
                 Dim conn As New Connection
                 Dim cmd As New SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
+                _infoMessage = New Text.StringBuilder
                 ' SqlException is caught before Exception so it reaches Finalise in its own
                 ' argument slot. With the Catch blocks swapped, it would go through the general
                 ' one.
@@ -62,7 +63,6 @@ Namespace Silos.Login
                     cmd.CommandTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(21152)
                     cmd.CommandText = proc.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
-                    _infoMessage = New Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
