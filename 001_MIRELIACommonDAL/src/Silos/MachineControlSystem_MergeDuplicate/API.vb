@@ -78,6 +78,9 @@ Public Class API
       Dim cmd As New SqlClient.SqlCommand
       Dim started As Long = DateTime.Now.Ticks
 
+      ' Reset on every call, so the result only carries server messages raised during this
+      ' execution.
+      _infoMessage = New Text.StringBuilder
       Try
 
         ' A failed open is rethrown so the general catch records ConnectionError in the result.
@@ -90,9 +93,6 @@ Public Class API
         cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(10758)
         cmd.CommandText = r.ProcName
         cmd.Parameters.AddRange(params.ToArray)
-        ' Reset on every call, so the result only carries server messages raised during this
-        ' execution.
-        _infoMessage = New Text.StringBuilder
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
 
