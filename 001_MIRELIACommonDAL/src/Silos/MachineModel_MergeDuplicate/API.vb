@@ -81,6 +81,8 @@ Namespace Silos.MachineModel_MergeDuplicate
         Dim cmd As New SqlClient.SqlCommand()
         ' Taken before the connection opens, so the measured time includes connecting.
         Dim executionStartTicks As Long = DateTime.Now.Ticks
+        ' A fresh buffer per call.
+        Me._infoMessage = New StringBuilder()
         Try
           ' A failed open is caught by the general handler below and reported through the
           ' ProcResult, not thrown to the caller.
@@ -92,9 +94,7 @@ Namespace Silos.MachineModel_MergeDuplicate
           cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(10759)
           cmd.CommandText = procResult.ProcName
           cmd.Parameters.AddRange(paramList.ToArray())
-          ' A fresh buffer per call. The handler collects the server's informational messages into
-          ' procResult.Information.
-          Me._infoMessage = New StringBuilder()
+          ' The handler collects the server's informational messages into procResult.Information.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
 
