@@ -44,6 +44,7 @@ Namespace Silos.MachineRange_MergeDuplicate
 				Dim cmd = New SqlCommand
 				Dim startTime As Long = DateTime.Now.Ticks
 
+				_infoMessage = New StringBuilder
 				Try
 					If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						Throw New Exception(cn.ConnectionError)
@@ -54,7 +55,6 @@ Namespace Silos.MachineRange_MergeDuplicate
 					cmd.CommandText = result.ProcName
 					cmd.Parameters.AddRange(pms.ToArray)
 
-					_infoMessage = New StringBuilder
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					cmd.ExecuteNonQuery()
 
