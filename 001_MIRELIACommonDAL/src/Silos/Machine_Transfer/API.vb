@@ -79,6 +79,7 @@ Namespace Silos.Machine_Transfer
 				Dim command As New SqlClient.SqlCommand
 				Dim dalTimer As Long = Date.Now.Ticks
 
+				_infoMessage = New Text.StringBuilder
 				Try
 					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						'Throws an exception error if a database connection could not be established.
@@ -93,7 +94,6 @@ Namespace Silos.Machine_Transfer
 					command.Parameters.AddRange(parameters.ToArray())
 
 					'Executes the query with the associated parameters that have been defined by the cache item.
-					_infoMessage = New Text.StringBuilder
 					' Attached before execution so every info message raised during the procedure
 					' is captured.
 					AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
