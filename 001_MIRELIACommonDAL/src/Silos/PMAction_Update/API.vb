@@ -86,6 +86,7 @@ Namespace Silos.PMAction_Update
         Dim cmd As New SqlCommand
         Dim tsql = DateTime.Now.Ticks
 
+        _infoMessage = New Text.StringBuilder
         Try
           If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(cn.ConnectionError)
@@ -96,7 +97,6 @@ Namespace Silos.PMAction_Update
             cmd.CommandText = res.ProcName
             cmd.Parameters.AddRange(params.ToArray)
 
-            _infoMessage = New Text.StringBuilder
             ' Must be attached before ExecuteNonQuery, or messages raised during the proc are
             ' lost.
             AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
