@@ -54,6 +54,8 @@ Namespace Silos.RevokeAndGrant
                 Dim objCmd As SqlCommand = Nothing
                 Dim start As Long = Date.Now.Ticks
 
+                ' Collect the messages the procedure prints
+                _infoMessage = New StringBuilder
                 Try
 
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -68,8 +70,6 @@ Namespace Silos.RevokeAndGrant
                     }
                     objCmd.Parameters.AddRange(params.ToArray)
 
-                    ' Collect the messages the procedure prints
-                    _infoMessage = New StringBuilder
                     AddHandler objCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     objCmd.ExecuteNonQuery()
