@@ -53,6 +53,8 @@ Namespace Silos.SQLRoleMember_DropAll
                 Dim objCmd As SqlCommand = Nothing
                 Dim start As Long = Date.Now.Ticks
 
+                ' Collect the messages the procedure prints
+                _infoMessage = New StringBuilder
                 Try
 
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -67,8 +69,6 @@ Namespace Silos.SQLRoleMember_DropAll
                     }
                     objCmd.Parameters.AddRange(params.ToArray)
 
-                    ' Collect the messages the procedure prints
-                    _infoMessage = New StringBuilder
                     AddHandler objCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     objCmd.ExecuteNonQuery()
