@@ -80,6 +80,9 @@ Namespace Silos.SalesOrder_CalcTotals
                 ' time.
                 Dim start As Long = DateTime.Now.Ticks
 
+                ' A fresh buffer is made before the open, so this call's messages don't mix
+                ' with an earlier call's.
+                _infoMessage = New StringBuilder()
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -95,10 +98,6 @@ Namespace Silos.SalesOrder_CalcTotals
                     cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2221)
                     cmd.CommandText = fn_return_value.ProcName
                     cmd.Parameters.AddRange(sqlParameterList.ToArray())
-
-                    ' A fresh buffer is made before the handler is attached, so this call's
-                    ' messages don't mix with an earlier call's.
-                    _infoMessage = New StringBuilder()
 
                     ' Server print and low-severity messages arrive through this event rather than
                     ' as exceptions. This handler is the only place they are collected.
@@ -118,8 +117,6 @@ Namespace Silos.SalesOrder_CalcTotals
 
                 Finally
 
-                    ' If the open failed, no buffer was created for this call. This then holds the
-                    ' previous call's messages, or Nothing on the instance's first call.
                     fn_return_value.Information = _infoMessage
 
                     ' Connection is only assigned after a successful open, so this skips removing
