@@ -76,6 +76,9 @@ Namespace Silos.SalesOrder_Cancel
                 ' Timing starts before connecting, so connect time is included.
                 Dim start As Long = DateTime.Now.Ticks
 
+                ' New per call and created before the open, so a failed open does not report an
+                ' earlier call's messages.
+                _infoMessage = New StringBuilder()
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -91,10 +94,6 @@ Namespace Silos.SalesOrder_Cancel
                     cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(2318)
                     cmd.CommandText = fn_return_value.ProcName
                     cmd.Parameters.AddRange(sqlParameterList.ToArray())
-
-                    ' New per call and created before the handler is attached. It is not created
-                    ' when the open fails.
-                    _infoMessage = New StringBuilder()
 
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -112,8 +111,6 @@ Namespace Silos.SalesOrder_Cancel
 
                 Finally
 
-                    ' After a failed open this is the previous call's buffer, or Nothing on the
-                    ' first call.
                     fn_return_value.Information = _infoMessage
 
                     ' Connection is set only after a successful open. No handler exists otherwise.
