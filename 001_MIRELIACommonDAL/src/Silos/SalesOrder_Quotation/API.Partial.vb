@@ -72,6 +72,9 @@ Namespace Silos.SalesOrder_Quotation
                 ' connecting. Ticks are 100 ns each, so 10,000,000 ticks is one second.
                 startTicks = Date.Now.Ticks
 
+                ' A fresh builder on each call keeps messages from an earlier call out of this
+                ' result.
+                _infoMessage = New StringBuilder
                 Try
                     'Open the connection to the user's DB
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -90,9 +93,7 @@ Namespace Silos.SalesOrder_Quotation
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
 
-                    ' A fresh builder on each call keeps messages from an earlier call out of this
-                    ' result. The handler is attached just before execution.
-                    _infoMessage = New StringBuilder
+                    ' The handler is attached just before execution.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery                  'Execute the command
