@@ -451,7 +451,7 @@ Namespace MachineModel.List
 
         ' Scans the validity flag that Grid_GridChanged stores on each row. Any row stored as
         ' False makes the grid invalid.
-        result = Not CBool(.Grid.Data.AsEnumerable().Any(Function(row) Not row.Field(Of Boolean?)(Grid_Columns.COLUMN_ISVALID.ColumnName)))
+        result = Not CBool(.Grid.Data.AsEnumerable().Any(Function(row) (Not row.Field(Of Boolean?)(Grid_Columns.COLUMN_ISVALID.ColumnName)).GetValueOrDefault()))
         ' A dirty grid also checks the current row. With the current Grid_RowIsValid, this fails
         ' only when there is no current row.
         If result AndAlso .Grid.IsDirty Then Return Grid_RowIsValid(.Grid.CurrentRow(True))
