@@ -770,7 +770,7 @@ Namespace Job.Details
             ' Verify all rows in grid data are valid.
             Dim invalidRows As Boolean
             ' True if any row has IsValid set to False. An empty table yields False here.
-            invalidRows = _cfg.Fields.TimesheetSummaryGrid.Data.AsEnumerable.Any(Function(row) Not row.Field(Of Boolean?)(Fields.TimesheetSummaryGrid_Columns.COLUMN_ISVALID.ColumnName))
+            invalidRows = _cfg.Fields.TimesheetSummaryGrid.Data.AsEnumerable.Any(Function(row) (Not row.Field(Of Boolean?)(Fields.TimesheetSummaryGrid_Columns.COLUMN_ISVALID.ColumnName)).GetValueOrDefault())
             ' Verify the current row is valid, if grid is dirty and no invalid rows exist.
             If invalidRows = False AndAlso _cfg.Fields.TimesheetSummaryGrid.IsDirty Then
                 ' Only when no stored row is invalid and the grid is dirty does the current row
