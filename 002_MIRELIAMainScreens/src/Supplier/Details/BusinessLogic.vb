@@ -857,9 +857,9 @@ Namespace Supplier.Details
 					Return True
 				End If	
 			
-		        ' A row whose ISVALID cell is null gives Not Nothing. That converts to False here,
+		        ' A row whose ISVALID cell is null gives Not Nothing, which GetValueOrDefault turns into False,
 		        ' so such a row does not count as invalid.
-		        Dim hasInvalidRow As Boolean = .ContactGrid.Data.AsEnumerable.Any(Function(row) Not row.Field(Of Boolean?)(Fields.ContactGrid_Columns.COLUMN_ISVALID.ColumnName))
+		        Dim hasInvalidRow As Boolean = .ContactGrid.Data.AsEnumerable.Any(Function(row) (Not row.Field(Of Boolean?)(Fields.ContactGrid_Columns.COLUMN_ISVALID.ColumnName)).GetValueOrDefault())
 				' With no row flagged invalid, a dirty grid is judged by its current row, so an
 				' edit still in progress is checked too.
 				If Not hasInvalidRow AndAlso .ContactGrid.IsDirty Then
