@@ -63,7 +63,7 @@ Namespace Issue.List
                             If r.Any = False Then
                                 Dim errtext As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 errorList.Add(
-                                    $"{Fields.Grid_Columns.IssueID.ColumnName}: {rowID}{vbCr & vbLf}{If(errtext.Substring(errtext.IndexOf("*")) & vbCr & vbLf, "")}")
+                                    $"{Fields.Grid_Columns.IssueID.ColumnName}: {rowID}{vbCr & vbLf}{If(errtext?.Contains("*"), errtext.Substring(errtext.IndexOf("*")) & vbCr & vbLf, "")}")
                             Else
                                 ' The fetched row takes the error row's values, so the unsaved
                                 ' edits and error text appear again in place of the server copy.
@@ -115,6 +115,7 @@ Namespace Issue.List
                 ' Events stay suppressed while filter values and lists are reset. They must be
                 ' turned back on before the filter button state is worked out below.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Filters are cleared only on the first load. Later refreshes keep what the user
                 ' picked.
@@ -194,7 +195,9 @@ Namespace Issue.List
                 ' ClientID Filter Selector
                 ClientIDFilterSelector_SetDisplayValue()
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button stays unusable while the issue number is out of range.
                 If _cfg.DataBinder.Filters_IsValid Then
@@ -220,7 +223,9 @@ Namespace Issue.List
         Public Sub ClientIDFilterSelector_SetDisplayValue()
             With _cfg.Fields
                 If .ClientID.HasValue Then
-                    Dim qClient As Data.DataTable = CType(APSV.DataLayer.Client_Search.Get(Nothing, .ClientID), CacheItem).Data
+                    Dim clientResult As CacheItem = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+                    If clientResult.Success = False Then Throw New ScreenDataException(clientResult, False, False)
+                    Dim qClient As Data.DataTable = clientResult.Data
 
                     ' If the client lookup finds no row, the selector shows nothing instead of
                     ' failing.
