@@ -67,7 +67,7 @@ Public Class DataBinder
                   ' Shows only the error text from the first "*" onward. Example: "MachineID: 12",
                   ' a line break, then that text.
                   errorText.Add(String.Format("{0}: {1}{2}{3}",
-                                                  Fields.Grid_Columns.MachineID.ColumnName, rowMachineId, vbCrLf, errorMessage.Substring(errorMessage.IndexOf("*")) + vbCrLf))
+                                                  Fields.Grid_Columns.MachineID.ColumnName, rowMachineId, vbCrLf, If(errorMessage?.Contains("*"), errorMessage.Substring(errorMessage.IndexOf("*")) + vbCrLf, "")))
                Else
                   ' Updates grid row using index
                   data.Rows.Item(data.Rows.IndexOf(gridRows.ElementAtOrDefault(0))).ItemArray = errorRow.ItemArray
@@ -120,6 +120,7 @@ Public Class DataBinder
       ' Events are suppressed so filter TextChanged handlers do not fire while values are set from
       ' code.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Reset the values so that content is NOT showing
       If Not _cfg.IsInitialised Then
@@ -155,7 +156,9 @@ Public Class DataBinder
       ' Setup CLIENT filter
       ClientIDFilterSelector_SetDisplayValue()
 
-      WFSV.IsSuppressEvents = False
+      Finally
+         WFSV.IsSuppressEvents = False
+      End Try
 
 
       ' Enables or hides the filter button depending if at least one filter has been selected by the user
@@ -197,7 +200,9 @@ Public Class DataBinder
       If Fields.ClientID IsNot Nothing Then
          ' Looks up the client only to show its name, taking the first row. With no match the
          ' display is cleared, but ClientID keeps its value.
-         Dim machine As DataTable = CType(APSV.DataLayer.Client_Search.Get(Nothing, Fields.ClientID), MIRELIA.Common.DAL.Framework.CacheItem).Data
+         Dim clientResult As MIRELIA.Common.DAL.Framework.CacheItem = APSV.DataLayer.Client_Search.Get(Nothing, Fields.ClientID)
+         If Not clientResult.Success Then Throw New MIRELIA.Common.Structures.ScreenDataException(clientResult, False, False)
+         Dim machine As DataTable = clientResult.Data
          If MIRELIA.Common.Helpers.GeneralHelpers.IsNotEmpty(machine) Then
             Fields.ClientIDFilterSelector.Value = machine.Rows.Item(0).Field(Of String)(MIRELIA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
          Else
