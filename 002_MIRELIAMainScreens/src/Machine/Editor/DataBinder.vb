@@ -53,6 +53,7 @@ Public Class DataBinder
 			' Events stay suppressed while fields are set so TextChanged does not mark the screen
 			' dirty. IsDirty is cleared at the end.
 			Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			' Fields are cleared and MachineID is taken from the spawn parameters only on first
 			' load.
@@ -79,7 +80,9 @@ Public Class DataBinder
 
 			ToClientIDSelector_SetDisplayValue()
 
-			Settings.WFSV.IsSuppressEvents = False
+			Finally
+				Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			IsDirty = False
 
@@ -98,7 +101,9 @@ Public Class DataBinder
 	Public Sub ToClientIDSelector_SetDisplayValue()
 		With _cfg.Fields
 			If .ToClientID.HasValue Then
-				Dim dtClient As DataTable = CType(Common.Helpers.APSV.DataLayer.Client_Search.Get(Nothing, .ToClientID), Common.DAL.Framework.CacheItem).Data
+				Dim clientResult As Common.DAL.Framework.CacheItem = Common.Helpers.APSV.DataLayer.Client_Search.Get(Nothing, .ToClientID)
+				If Not clientResult.Success Then Throw New Structures.ScreenDataException(clientResult, isNoRowError:=False)
+				Dim dtClient As DataTable = clientResult.Data
 
 				If Common.Helpers.GeneralHelpers.IsNotEmpty(dtClient) Then
 					.ToClientIDSelector.Value = dtClient.Rows(0).Field(Of String)(Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
