@@ -83,9 +83,8 @@ Public Class DataBinder
                             If Not LoadedGridRow.Any Then
                                 Dim errorColumnBuffer = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 ' Only the error text from its first "*" onward goes into the
-                                ' message. If the text has no "*", IndexOf returns -1 and
-                                ' Substring throws.
-                                BadRows.Add($"{Fields.Grid_Columns.SalesOrderLineID.ColumnName}: {salesOrderLineID}{vbCrLf}{errorColumnBuffer.Substring(errorColumnBuffer.IndexOf("*")) & vbCrLf}")
+                                ' message; a text with no "*" adds nothing.
+                                BadRows.Add($"{Fields.Grid_Columns.SalesOrderLineID.ColumnName}: {salesOrderLineID}{vbCrLf}{If(errorColumnBuffer?.Contains("*"), errorColumnBuffer.Substring(errorColumnBuffer.IndexOf("*")) & vbCrLf, "")}")
 
                                 Continue For
                             End If
@@ -141,6 +140,7 @@ Public Class DataBinder
             ' Events are suppressed while the filters are set in code and turned back on before
             ' the filter check below.
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Filters are reset and then filled from spawn parameters only on the first call.
             ' Later calls keep what the user chose.
@@ -210,7 +210,9 @@ Public Class DataBinder
 
             ClientIDFilterSelector_SetDisplayValue()
 
-            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            Finally
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
             'IF THE USER HAS ENTERED FILTERS DATA - ENABLE SEARCHING
             If _cfg.DataBinder.Filters_IsValid Then
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
@@ -260,7 +262,9 @@ Public Class DataBinder
     Public Sub ClientIDFilterSelector_SetDisplayValue()
         With _cfg.Fields
             If .ClientID IsNot Nothing Then
-                Dim bf = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
+                Dim clientResult = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+                If Not clientResult.Success Then Throw New ScreenDataException(clientResult, False, False)
+                Dim bf = clientResult.Data
                 If GeneralHelpers.IsNotEmpty(bf) Then
                     ' Only the first matching row is used for the client name.
                     .ClientIDFilterSelector.Value = bf.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
