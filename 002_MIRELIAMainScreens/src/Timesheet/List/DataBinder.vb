@@ -67,7 +67,7 @@ Public Class DataBinder
                                 Dim error_text = errRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 ' The message lists the key and the error text from its first "*"
                                 ' onwards, e.g. "TimesheetID: 42" followed by that text.
-                                orphanedRowsInErrorData.Add($"{Fields.Grid_Columns.TimesheetID.ColumnName}: {PrimaryKeyValue}{vbCrLf}{error_text.Substring(error_text.IndexOf("*")) & vbCrLf}")
+                                orphanedRowsInErrorData.Add($"{Fields.Grid_Columns.TimesheetID.ColumnName}: {PrimaryKeyValue}{vbCrLf}{If(error_text?.Contains("*"), error_text.Substring(error_text.IndexOf("*")) & vbCrLf, "")}")
                             Else
                                 Dim row = DirectCast(rows(0), DataRow)
                                 ' The refreshed row is overwritten with the error row's values, so
@@ -119,6 +119,7 @@ Public Class DataBinder
             ' Filter values are set in code below, so change events are held off until every
             ' filter is populated.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Reset filter value pool for each screen since this screen is re-usable
             If Not _cfg.IsInitialised Then
@@ -165,7 +166,9 @@ Public Class DataBinder
             End If
 
             ClientIDFilterSelector_SetDisplayValue()
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button's state is set from validity after events are turned back on.
             If _cfg.DataBinder.Filters_IsValid() Then
@@ -209,7 +212,9 @@ Public Class DataBinder
             ' Check if a valid client has been selcted (not null & exists on database) and return display value
             If .ClientID IsNot Nothing Then
                 ' The client's name is looked up by ID, and only the first matching row is used.
-                Dim data = DirectCast(APSV.DataLayer.Client_Search.Get(Nothing, .ClientID), Common.DAL.Framework.CacheItem).Data
+                Dim clientResult = DirectCast(APSV.DataLayer.Client_Search.Get(Nothing, .ClientID), Common.DAL.Framework.CacheItem)
+                If Not clientResult.Success Then Throw New ScreenDataException(clientResult, False, False)
+                Dim data = clientResult.Data
                 If GeneralHelpers.IsNotEmpty(data) Then
                     .ClientIDFilterSelector.Value = data.Rows(0).Field(Of String)(Client_Search.Fields.ClientName).ToString()
                 Else
