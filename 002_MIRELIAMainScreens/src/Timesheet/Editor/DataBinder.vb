@@ -51,8 +51,9 @@ Namespace Timesheet.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 ' Handlers stay silent while values are loaded, so loading does not run user-edit
-                ' logic. Each normal exit below turns this back on.
+                ' logic. Every exit, thrown or not, turns this back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' We clear the controls
                 If Not _cfg.IsInitialised Then
@@ -204,7 +205,9 @@ Namespace Timesheet.Editor
                 End If
 
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Values set by this refresh are not user edits, so the editor starts clean.
                 IsDirty = False
             End With
@@ -231,7 +234,9 @@ Namespace Timesheet.Editor
                 If .ClientID Is Nothing Then
                     .ClientIDSelector.Value = Nothing
                 Else
-                    Dim Dt As DataTable = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID).Data
+                    Dim clientResult = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
+                    If Not clientResult.Success Then Throw New Common.Structures.ScreenDataException(clientResult)
+                    Dim Dt As DataTable = clientResult.Data
                     If GeneralHelpers.IsNotEmpty(Dt) Then
                         .ClientIDSelector.Value = Dt.Rows(0).Field(Of String)(Silos.Client_Search.Fields.CLIENTNAME).ToString()
                     Else
