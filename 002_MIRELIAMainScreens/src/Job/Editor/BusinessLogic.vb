@@ -304,13 +304,10 @@ Public Class BusinessLogic
             End If
             ' Close the screen.  This kicks in if the screen is changed to set "IsCloseOnSave"
             If isValid And gridIsValid Then
-                ' Close-on-save takes precedence. Otherwise, when not resetting, the screen
-                ' refreshes now, before post-save runs.
+                ' Close-on-save takes precedence. Otherwise the screen refreshes only after
+                ' post-save has run, because post-save reads JobID and the job type.
                 If _cfg.IsCloseOnSave Then
                     _cfg.DialogForm.DialogResult = DialogResult.OK
-                ElseIf Not _cfg.IsResetOnSave Then
-                    _cfg.IsInitialised = False
-                    _cfg.Refresh()
                 End If
             End If
             Try
@@ -319,14 +316,13 @@ Public Class BusinessLogic
                 If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
             Catch ex As Exception
                 MainForm.LogCustomMethodException(ex)
-                ' If post-save throws, the exception is logged and the reset-on-save refresh below
-                ' is skipped.
+                ' If post-save throws, the exception is logged and the refresh below is skipped.
                 Exit Sub
             End Try
             ' Reset the screen after a successful save and the main screen is set to "IsResetOnSave"
             If isValid And gridIsValid Then
-                ' Reset-on-save refreshes only after post-save has finished.
-                If _cfg.IsResetOnSave Then
+                ' The refresh (reset-on-save or not closing) comes only after post-save has finished.
+                If _cfg.IsResetOnSave OrElse Not _cfg.IsCloseOnSave Then
                     _cfg.IsInitialised = False
                     _cfg.Refresh()
                 End If
