@@ -216,9 +216,10 @@ Public Class BusinessLogic
             Dim valid = Not (From row In .Grid.Data
                                 Where row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName) = False).Any()
 
-            If Not valid AndAlso .Grid.IsDirty Then
-                ' While the grid is dirty, the result comes from re-checking the current row.
-                Return Grid_RowIsValid(.Grid.CurrentRow(True))
+            If valid AndAlso .Grid.IsDirty AndAlso .Grid.CurrentRow(False) IsNot Nothing Then
+                ' While the grid is dirty and no row is flagged invalid, the result comes from
+                ' re-checking the current row (not the empty new-row line).
+                Return Grid_RowIsValid(.Grid.CurrentRow(False))
             End If
             Return valid
         End With
