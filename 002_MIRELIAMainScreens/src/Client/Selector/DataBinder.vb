@@ -54,8 +54,8 @@ Namespace Client.Selector
 						' text is cleared and the search handler runs again, which drops ClientID
 						' if the text counts as changed.
 						If .ClientID.HasValue AndAlso Not _cfg.IsInitialised Then
+							.Grid.SelectRow(.ClientID)
 							If .Grid.CurrentRow IsNot Nothing Then
-								.Grid.SelectRow(.ClientID)
 								.SearchTextBox.Value = .Grid.CurrentRow.Value(Fields.Grid_Columns.ClientName)
 							Else
 								.SearchTextBox.Value = Nothing
