@@ -54,8 +54,8 @@ Namespace Supplier.Selector
 						' text is cleared and the search handler runs again, which drops SupplierID
 						' if the text counts as changed.
 						If .SupplierID.HasValue AndAlso Not _cfg.IsInitialised Then
+							.Grid.SelectRow(.SupplierID)
 							If .Grid.CurrentRow IsNot Nothing Then
-								.Grid.SelectRow(.SupplierID)
 								.SearchTextBox.Value = .Grid.CurrentRow.Value(Fields.Grid_Columns.SupplierName)
 							Else
 								.SearchTextBox.Value = Nothing
