@@ -284,13 +284,12 @@ Public Class Configuration
 
             End If
 
-            Me.Fields.Tabs.ResumeDrawing()
-
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
             SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
+            Me.Fields.Tabs.ResumeDrawing()
             ' On abort, IsDirty is cleared and Main tab permissions are reapplied, whatever tab is
             ' showing, before the critical error is raised.
             If MyBase.IsAbortAndClose Then
