@@ -267,7 +267,6 @@ Namespace Client.List
 
 
         '=====================================  END EDITABLE SECTION ==========================================================
-        Me.Fields.Tabs.ResumeDrawing()
 
       Catch sDEx As ScreenDataException 'Quite a raw error has occurred getting screen data
 
@@ -278,6 +277,7 @@ Namespace Client.List
         SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
+        Me.Fields.Tabs.ResumeDrawing()
 
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
 
