@@ -175,7 +175,6 @@ Public Class Configuration
                 App.MainForm.ExpandFilterPanel(IsContentShowing)
             End If
 
-            Fields.Tabs.ResumeDrawing()
         Catch dataException As ScreenDataException
             SetAbortAndClose(dataException.ErrorType, dataException.Message, Nothing, dataException.ParameterText, dataException.UserErrorMessage, Nothing)
 
@@ -183,6 +182,7 @@ Public Class Configuration
             SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
+            Fields.Tabs.ResumeDrawing()
             If IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me, Nothing)
             End If
