@@ -197,8 +197,6 @@ Public Class Configuration
         App.MainForm.ExpandFilterPanel(IsContentShowing)
       End If
 
-      Fields.Tabs.ResumeDrawing()
-
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
@@ -206,6 +204,7 @@ Public Class Configuration
       SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 
     Finally
+      Fields.Tabs.ResumeDrawing()
       If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
     End Try
   End Sub
