@@ -302,8 +302,6 @@ Namespace Machine.Details
                     MainForm.RefreshMenuItems()
                 End If
 
-                Fields.Tabs.ResumeDrawing()
-
             Catch ex As ScreenDataException
 
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -313,6 +311,7 @@ Namespace Machine.Details
                 SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, ex:=ex)
 
             Finally
+                Fields.Tabs.ResumeDrawing()
 
                 ' Whatever the selected tab, an abort clears the dirty flag and reapplies the Main
                 ' tab permissions before the critical error is raised.
