@@ -227,13 +227,12 @@ Public Class Configuration
             CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(IsContentShowing)
          End If
 
-         Fields.Tabs.ResumeDrawing()
-
       Catch ex As MIRELIA.Common.Structures.ScreenDataException
          SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
          SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
+         Fields.Tabs.ResumeDrawing()
          If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
       End Try
    End Sub
