@@ -456,10 +456,6 @@ Public Class Configuration
 
             ' Menu item counts are refreshed only when the APSV flag asks for it.
             If APSV.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
-            '===============================================================================
-            '=  Resume drawing
-            '===============================================================================
-            Fields.Tabs.ResumeDrawing()
 
         Catch ex As Common.Structures.ScreenDataException
             ' A ScreenDataException keeps its own error type, parameter text and user message.
@@ -469,6 +465,10 @@ Public Class Configuration
             ' on.
             SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
+            '===============================================================================
+            '=  Resume drawing
+            '===============================================================================
+            Fields.Tabs.ResumeDrawing()
 
             ' On abort, IsDirty is cleared first so that no later save attempt sees pending
             ' changes. Main tab permissions are then reapplied with the Initial interaction type,
