@@ -224,12 +224,12 @@ Namespace SalesOrder.List
                     App.MainForm.ExpandFilterPanel(IsContentShowing)
                 End If
 
-                Fields.Tabs.ResumeDrawing()
             Catch ex As Structures.ScreenDataException
                 SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 SetAbortAndClose(19, , ex)
             Finally
+                Fields.Tabs.ResumeDrawing()
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
 
