@@ -155,12 +155,12 @@ Namespace SparePart.List
           CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(IsContentShowing)
         End If
 
-        Fields.Tabs.ResumeDrawing()
       Catch ex As Common.Structures.ScreenDataException
         SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
       Finally
+        Fields.Tabs.ResumeDrawing()
         If IsAbortAndClose() Then MainForm.ScreenCriticalError(Me)
       End Try
     End Sub
