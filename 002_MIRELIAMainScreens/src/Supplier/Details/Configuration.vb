@@ -217,12 +217,12 @@ Namespace Supplier.Details
         SelectInitialControl()
         _businessLogic.ApplyTabCount
         If APSV.IsRefreshMenuCount = True Then MainForm.RefreshMenuItems()
-        Fields.Tabs.ResumeDrawing
       Catch ex As ScreenDataException
         SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As Exception
         SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
+        Fields.Tabs.ResumeDrawing
         ' Runs for an abort from either catch. The dirty flag is cleared and Main permissions
         ' refreshed before the main form handles the critical error.
         If IsAbortAndClose Then
