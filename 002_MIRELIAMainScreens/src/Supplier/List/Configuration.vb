@@ -263,7 +263,6 @@ Namespace Supplier.List
 
 
         '=====================================  END EDITABLE SECTION ==========================================================
-        Me.Fields.Tabs.ResumeDrawing()
 
       Catch sDEx As ScreenDataException 'Quite a raw error has occurred getting screen data
 
@@ -274,6 +273,7 @@ Namespace Supplier.List
         SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
 
       Finally
+        Me.Fields.Tabs.ResumeDrawing()
 
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
 
