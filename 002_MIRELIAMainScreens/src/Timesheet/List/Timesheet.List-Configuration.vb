@@ -172,8 +172,6 @@ Public Class Configuration
                 CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(MyBase.IsContentShowing)
             End If
 
-            Me.Fields.Tabs.ResumeDrawing()
-
         Catch scrnDataException As Common.Structures.ScreenDataException
             MyBase.SetAbortAndClose(scrnDataException.ErrorType,
                                 scrnDataException.Message,
@@ -183,6 +181,7 @@ Public Class Configuration
         Catch ex As Exception
             MyBase.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, , ex)
         Finally
+            Me.Fields.Tabs.ResumeDrawing()
             If (MyBase.IsAbortAndClose) Then
                 My.Forms.MainForm.ScreenCriticalError(Me, , "C:\ProjectsSVN\MIRELIA\MIRELIA.Main\Screens\Gen\Timesheet\Timesheet.List\Configuration.vb", "Refresh")
             End If
