@@ -125,12 +125,12 @@ Public Class Configuration
 
             SelectInitialControl()
             If APSV.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
-            Fields.Tabs.ResumeDrawing()
         Catch ex As ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
             SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
+            Fields.Tabs.ResumeDrawing()
             If IsAbortAndClose Then
                 ' Clearing the binder's dirty flag before recomputing permissions lets the main
                 ' form be unlocked before the screen closes, unless the grid itself is still
