@@ -38,6 +38,7 @@ Namespace About.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .ApplicationNameTextBox.Value = Nothing
@@ -58,7 +59,9 @@ Namespace About.Editor
                     .DatabaseVersionTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.CurrentVersion.Fields.VERSIONNUMBER, True)
                 End If
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
             End With
         End Sub
