@@ -67,7 +67,7 @@ Namespace Action.List
               Dim ErrorText As String = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
               ' Rows missing from the fresh data are listed for the user, with the error text from
               ' the first "*" onward.
-              failedCheckContactLogIDList.Add($"{Fields.Grid_Columns.ContactLogID.ColumnName}: {CheckContactLogID}{vbNewLine}{ErrorText.Substring(ErrorText.IndexOf("*")) & vbNewLine & ""}")
+              failedCheckContactLogIDList.Add($"{Fields.Grid_Columns.ContactLogID.ColumnName}: {CheckContactLogID}{vbNewLine}{If(ErrorText?.Contains("*"), ErrorText.Substring(ErrorText.IndexOf("*")) & vbNewLine, "")}")
             Else
               gridTable.Rows(gridTable.Rows.IndexOf(matchingRows(0))).ItemArray = errorRow.ItemArray
             End If
@@ -105,6 +105,7 @@ Namespace Action.List
         ' Events are suppressed so that setting values and reloading lists does not fire the
         ' filter change handlers.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filter values are reset only before the screen is initialised. Later refreshes keep the
         ' user's choices.
@@ -121,7 +122,9 @@ Namespace Action.List
         ' The list opens on every open action.
         If Not _cfg.IsInitialised Then .ActionFilterIDFilterComboBox.SelectedValue = CInt(Common.DAL.Constants.Enums.ActionFilter.All)
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         ' The Filter button is hidden while the filters are invalid.
         If Not _cfg.DataBinder.Filters_IsValid() Then
