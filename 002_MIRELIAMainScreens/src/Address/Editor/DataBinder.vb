@@ -41,6 +41,7 @@ Namespace Address.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are cleared and AddressID taken from the spawn parameters only on first
                 ' load. Later refreshes keep the AddressID set by a save.
@@ -72,7 +73,9 @@ Namespace Address.Editor
                 If .AddressID.HasValue Then .PostcodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.Address.Fields.POSTCODE)
                 If .AddressID.HasValue Then .CountryTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.Address.Fields.COUNTRY)
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Values just loaded count as unchanged.
                 Me.IsDirty = False
             End With
