@@ -78,6 +78,7 @@ Public Class DataBinder
         With _cfg.Fields
             'Disable Events while Populating Screen Controls
             WFSV.IsSuppressEvents = True
+            Try
 
             ' On a later refresh this block is skipped. User-entered values on a new record then
             ' stay in place, because the ClientID-guarded reads below do not overwrite them.
@@ -218,6 +219,9 @@ Public Class DataBinder
                 Me.IsDirty = False
 
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
         End With
 
@@ -289,7 +293,7 @@ Public Class DataBinder
                                 ' This reports the ContactID and the stored error text from its
                                 ' first "*" onward. The row itself cannot be shown because it is
                                 ' no longer in the reloaded data.
-                                errorList.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactGrid_Columns.ContactID.ColumnName, columnValue, vbCrLf, If(rowError.Substring(rowError.IndexOf("*")) & vbCrLf, "")))
+                                errorList.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactGrid_Columns.ContactID.ColumnName, columnValue, vbCrLf, If(rowError?.Contains("*"), rowError.Substring(rowError.IndexOf("*")) & vbCrLf, "")))
                             Else
                                 'row still exists - overwrite it in the clitent table
                                 DT.Rows(DT.Rows.IndexOf(foundRows(0))).ItemArray = changedRow.ItemArray
@@ -419,7 +423,7 @@ Public Class DataBinder
                                 rowError = changedRow.Field(Of String)(Fields.ContactLogGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 ' This reports the ContactLogID and the stored error text from its
                                 ' first "*" onward.
-                                errorList.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactLogGrid_Columns.ContactLogID.ColumnName, columnValue, vbCrLf, If(rowError.Substring(rowError.IndexOf("*")) & vbCrLf, "")))
+                                errorList.Add(String.Format("{0}: {1}{2}{3}", Fields.ContactLogGrid_Columns.ContactLogID.ColumnName, columnValue, vbCrLf, If(rowError?.Contains("*"), rowError.Substring(rowError.IndexOf("*")) & vbCrLf, "")))
                             Else
                                 'row still exists - overwrite it in the clitent table
                                 DT.Rows(DT.Rows.IndexOf(foundRows(0))).ItemArray = changedRow.ItemArray
