@@ -35,8 +35,9 @@ Namespace Config.Editor
             With _cfg.Fields
 
                 ' Events are suppressed while values are assigned so the change handlers stay
-                ' silent. Both normal exits below turn them back on.
+                ' silent. Every exit, thrown or not, turns them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Clears the controls and reads ConfigID from SpawnParameters only on the first
                 ' load. Later refreshes keep the ConfigID, which Main_Save may have replaced.
@@ -78,7 +79,9 @@ Namespace Config.Editor
                 If .ConfigID.HasValue Then .ReportFileFolderTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.Config.Fields.REPORTFILEFOLDER, True)
                 If .ConfigID.HasValue Then .TestEmailAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.Config.Fields.TESTEMAILADDRESS, True)
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Freshly loaded values do not count as edits.
                 IsDirty = False
             End With
