@@ -41,6 +41,7 @@ Namespace Contact.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are cleared and the IDs taken from the spawn parameters only on first load.
                 ' Later refreshes keep the ContactID set by a save.
@@ -104,7 +105,9 @@ Namespace Contact.Editor
                 ' A new contact defaults to active.
                 If Not .ContactID.HasValue AndAlso Not _cfg.IsInitialised Then .IsActiveCheckBox.IsChecked = True
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Values just loaded count as unchanged.
                 Me.IsDirty = False
             End With
