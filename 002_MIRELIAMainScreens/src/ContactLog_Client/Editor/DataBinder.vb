@@ -41,6 +41,7 @@ Namespace ContactLog_Client.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are cleared and the IDs taken from the spawn parameters only on first load.
                 ' Later refreshes keep the ContactLogID set by a save.
@@ -101,7 +102,9 @@ Namespace ContactLog_Client.Editor
                 .ActionDateDatePicker.InitialValue = .ActionDateDatePicker.Value
                 .CompletedDateTimeDateTimePicker.InitialValue = .CompletedDateTimeDateTimePicker.Value
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Values just loaded count as unchanged.
                 Me.IsDirty = False
             End With
