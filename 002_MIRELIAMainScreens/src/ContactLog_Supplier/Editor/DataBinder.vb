@@ -50,9 +50,10 @@ Namespace ContactLog_Supplier.Editor
 
         Public Sub RefreshControls()
             With _cfg.Fields
-                ' Events stay suppressed while controls are filled from data. Every normal exit
-                ' below turns them back on.
+                ' Events stay suppressed while controls are filled from data. Every exit, thrown or
+                ' not, turns them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Fields are cleared and the IDs are taken from the spawn parameters only on first
                 ' load. Later refreshes keep the ContactLogID set by a save.
@@ -108,7 +109,9 @@ Namespace ContactLog_Supplier.Editor
                 .ActionDateDatePicker.ResetPrevText()
                 .CompletedDateTimeDateTimePicker.ResetPrevText()
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 ' Values just loaded count as unchanged.
                 Me.IsDirty = False
             End With
