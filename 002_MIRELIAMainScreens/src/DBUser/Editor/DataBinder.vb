@@ -59,6 +59,7 @@ Namespace DBUser.Editor
             With _cfg.Fields
                 'Suppress DataBindings, Events and Validations.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load only: clear every field, then take the id from the spawn
                 ' parameters. A Nothing id means a new user.
@@ -133,7 +134,9 @@ Namespace DBUser.Editor
                 If .DBUserID Is Nothing AndAlso .UserRoleIDComboBox.SelectedValue IsNot Nothing Then .IsWebUser = APSV.DataLayer.DBUserRole.Get(False, False, False, .UserRoleIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(Silos.DBUserRole.Fields.ISWEBUSER)
 
                 'Resume DataBindings, Events and Validations.
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Controls now match the loaded data, so Refresh will not reload them until
                 ' something marks the binder dirty.
