@@ -45,6 +45,7 @@ Namespace DBUser.List
       With _cfg.Fields
 
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filter values are reset only on first load; a role handed over by the caller (View
         ' Users) is taken then.
@@ -65,7 +66,9 @@ Namespace DBUser.List
 
         If _cfg.IsInitialised = False Then .UserRoleIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.UserRoleID
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
       End With
