@@ -22,6 +22,7 @@ Namespace DBUserRoleSecurity.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then .UserRoleSecurityID = _cfg.SpawnParameters.UserRoleSecurityID
 
@@ -37,7 +38,9 @@ Namespace DBUserRoleSecurity.Editor
                 .PermissionTypeIDComboBox.Initialize(SCREENDATA.PermissionTypeIDComboBox_CACHEITEM.Data, MIRELIA.Common.DAL.Silos.PermissionType.Fields.PERMISSIONTYPEID, MIRELIA.Common.DAL.Silos.PermissionType.Fields.PERMISSIONTYPENAME)
                 .PermissionTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(MIRELIA.Common.DAL.Silos.DBUserRoleSecurity.Fields.PERMISSIONTYPEID)
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 IsDirty = False
             End With
         End Sub
