@@ -45,6 +45,7 @@ Namespace DBUserRoleSecurity.List
       With _cfg.Fields
 
         WFSV.IsSuppressEvents = True
+        Try
 
         ' The filter is reset only on first load, to the role handed over by the caller.
         If _cfg.IsInitialised = False Then .UserRoleIDFilterComboBox.SelectedValue = Nothing
@@ -60,7 +61,9 @@ Namespace DBUserRoleSecurity.List
 
         If _cfg.IsInitialised = False Then .UserRoleIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.UserRoleID
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
       End With
