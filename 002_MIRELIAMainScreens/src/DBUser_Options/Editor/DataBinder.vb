@@ -20,6 +20,7 @@ Namespace DBUser_Options.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 SCREENDATA.CacheItem = APSV.DataLayer.DBUser.Get(WFSV.CurrentUser.UserID)
                 If Not SCREENDATA.CacheItem.Success Then Throw New ScreenDataException(SCREENDATA.CacheItem)
@@ -27,7 +28,9 @@ Namespace DBUser_Options.Editor
 
                 .IsAutoCollapseFilterPanelCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(MIRELIA.Common.DAL.Silos.DBUser.Fields.ISAUTOCOLLAPSEFILTERPANEL)
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 IsDirty = False
             End With
         End Sub
