@@ -38,6 +38,7 @@ Namespace ErrorLog.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .ErrorLogID = Nothing
@@ -77,7 +78,9 @@ Namespace ErrorLog.Editor
                     .ExceptionTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.ErrorLog.Fields.EXCEPTIONTEXT, True)
                 End If
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
             End With
         End Sub
