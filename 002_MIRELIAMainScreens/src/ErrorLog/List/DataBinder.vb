@@ -46,6 +46,7 @@ Namespace ErrorLog.List
       With _cfg.Fields
 
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filter values are reset only on first load. Later reloads keep the user's choices.
         If _cfg.IsInitialised = False Then
@@ -62,7 +63,9 @@ Namespace ErrorLog.List
 
         .ErrorTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ErrorTypeID_CACHEITEM.Data, ErrorType.Fields.ERRORTYPEID, ErrorType.Fields.ERRORTYPENAME)
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         If _cfg.DataBinder.Filters_IsValid Then
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
