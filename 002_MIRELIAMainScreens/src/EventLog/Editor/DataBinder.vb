@@ -38,6 +38,7 @@ Namespace EventLog.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .EventLogID = Nothing
@@ -77,7 +78,9 @@ Namespace EventLog.Editor
                     .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.EventLog.Fields.NOTES, True)
                 End If
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
             End With
         End Sub
