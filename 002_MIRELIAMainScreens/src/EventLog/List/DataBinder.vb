@@ -46,6 +46,7 @@ Namespace EventLog.List
       With _cfg.Fields
 
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filter values are reset only on first load. Later reloads keep the user's choices.
         If _cfg.IsInitialised = False Then
@@ -62,7 +63,9 @@ Namespace EventLog.List
 
         .EventStatusIDFilterComboBox.Initialize(FILTER_PANEL_DATA.EventStatusID_CACHEITEM.Data, EventStatus.Fields.EVENTSTATUSID, EventStatus.Fields.EVENTSTATUSNAME)
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         If _cfg.DataBinder.Filters_IsValid Then
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
