@@ -67,6 +67,7 @@ Namespace Issue.Details
                 ' This suppresses change events while values are set in code, so loading does not
                 ' count as a user edit.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' First time only - crucial as used for loading screen data
                 If Not _cfg.IsInitialised Then
@@ -211,7 +212,9 @@ Namespace Issue.Details
                     .MachineFullNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.Issue.Fields.MACHINEFULLNAME)
                 End If
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Values just loaded are not user changes.
                 IsDirty = False
@@ -304,7 +307,7 @@ Namespace Issue.Details
                                         ' Only the error text from its first asterisk onward is
                                         ' listed, after the action id, e.g. "ActionID: 12"
                                         ' followed by that text.
-                                        errorList.Add($"{Fields.IssueActionGrid_Columns.ActionID.ColumnName}: {ActionID}{vbCrLf}{errortext.Substring(errortext.IndexOf("*")) & vbCrLf}")
+                                        errorList.Add($"{Fields.IssueActionGrid_Columns.ActionID.ColumnName}: {ActionID}{vbCrLf}{If(errortext?.Contains("*"), errortext.Substring(errortext.IndexOf("*")) & vbCrLf, "")}")
                                     Else
                                         ' Replace values
                                         IssueActionGrid_DATA.CacheItem.Data.Rows(IssueActionGrid_DATA.CacheItem.Data.Rows.IndexOf(row(0))).ItemArray = errorRecord.ItemArray
