@@ -61,6 +61,7 @@ Namespace IssueAction.Editor
 					' Events stay suppressed while controls are filled, and the early return below
 					' re-enables them.
 					WFSV.IsSuppressEvents = True
+					Try
 
 
 					' First load only: clear every field and take ActionID from the spawn
@@ -180,7 +181,9 @@ Namespace IssueAction.Editor
 						.AddedByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.IssueAction.Fields.ADDEDBYUID, True)
 					End If
 
-					WFSV.IsSuppressEvents = False
+					Finally
+						WFSV.IsSuppressEvents = False
+					End Try
 
 					' The loaded values become the clean baseline.
 					Me.IsDirty = False
