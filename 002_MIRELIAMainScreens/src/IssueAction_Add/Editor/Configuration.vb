@@ -525,6 +525,7 @@ Namespace IssueAction_Add.Editor
 
             'Suppress Events
             WFSV.IsSuppressEvents = True
+            Try
 
             ' The first refresh, before ShowScreen sets IsInitialised, clears every dynamic field
             ' and input control. ActionID is cleared too, and LoadScreenData sets nothing, so the
@@ -685,7 +686,9 @@ Namespace IssueAction_Add.Editor
 #End Region
 
             'Un-Suppress Events
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             'Screen is Clean
             Me.IsDirty = False
