@@ -136,6 +136,7 @@ Namespace Job.Details
          Catch ex As Exception
             Me._cfg.SetAbortAndClose(MIRELIA.Common.DAL.Constants.ErrorType.ScreenUnhandledException, Nothing, ex)
          Finally
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
             ' Checked in Finally, so the screen is closed whenever the abort flag is set,
             ' whichever path set it.
             If Me._cfg.IsAbortAndClose Then
