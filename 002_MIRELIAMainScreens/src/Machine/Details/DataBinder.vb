@@ -53,6 +53,7 @@ Public Class DataBinder
             ' Change events are held off while values are loaded, so filling the form does not run
             ' edit handlers. Both branches below switch them back on.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Fields are cleared and the ID is taken from the spawn parameters only before
             ' initialisation. Later refreshes keep the current values, including a MachineID
@@ -181,6 +182,9 @@ Public Class DataBinder
                 IsDirty = False
 
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
 
     End Sub
