@@ -47,7 +47,7 @@ Namespace MachineRange.List
                             ' message instead of being shown on the grid.
                             If Not NewRows.Any Then
                                 Dim e As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                                missingRows.Add($"{Fields.Grid_Columns.MachineRangeID.ColumnName}: {id}{vbNewLine}{e.Substring(e.IndexOf("*"))}{vbNewLine}")
+                                missingRows.Add($"{Fields.Grid_Columns.MachineRangeID.ColumnName}: {id}{vbNewLine}{If(e?.Contains("*"), e.Substring(e.IndexOf("*")), "")}{vbNewLine}")
                             Else
                                 'update the values to add back to the grid
                                 Dim idx As Integer = data.Rows.IndexOf(NewRows(0))
