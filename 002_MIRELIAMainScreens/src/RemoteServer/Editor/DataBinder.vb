@@ -40,6 +40,7 @@ Namespace RemoteServer.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Cleared, and the ID taken from the spawn parameters, only on the first load.
                 If Not _cfg.IsInitialised Then
@@ -85,7 +86,9 @@ Namespace RemoteServer.Editor
                     .EmailSignatureTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.RemoteServer.Fields.EMAILSIGNATURE, True)
                 End If
 
-                WFSV.IsSuppressEvents = False
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
             End With
         End Sub
