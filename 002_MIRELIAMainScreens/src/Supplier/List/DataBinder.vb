@@ -67,7 +67,7 @@ Namespace Supplier.List
               Dim ErrorText As String = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
               ' Rows missing from the fresh data are listed for the user, with the error text from
               ' the first "*" onward.
-              failedCheckSupplierIDList.Add($"{Fields.Grid_Columns.SupplierID.ColumnName}: {CheckSupplierID}{vbNewLine}{ErrorText.Substring(ErrorText.IndexOf("*")) & vbNewLine & ""}")
+              failedCheckSupplierIDList.Add($"{Fields.Grid_Columns.SupplierID.ColumnName}: {CheckSupplierID}{vbNewLine}{If(ErrorText?.Contains("*"), ErrorText.Substring(ErrorText.IndexOf("*")) & vbNewLine, "")}")
             Else
               gridTable.Rows(gridTable.Rows.IndexOf(matchingRows(0))).ItemArray = errorRow.ItemArray
             End If
@@ -105,6 +105,7 @@ Namespace Supplier.List
         ' Events are suppressed so that setting values and reloading lists does not fire the
         ' filter change handlers.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filter values are reset only before the screen is initialised. Later refreshes keep the
         ' user's choices.
@@ -121,7 +122,9 @@ Namespace Supplier.List
         If Not Filter_Panel_DATA.MainRegionID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(Filter_Panel_DATA.MainRegionID_CACHEITEM, False, False)
         .MainRegionIDFilterComboBox.Initialize(Filter_Panel_DATA.MainRegionID_CACHEITEM.Data, Common.DAL.Silos.Region.Fields.REGIONID, Common.DAL.Silos.Region.Fields.REGIONNAME)
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
         ' The Filter button is hidden while the filters are invalid.
         If Not _cfg.DataBinder.Filters_IsValid() Then
