@@ -71,7 +71,7 @@ Namespace Title.List
                             data.Rows(data.Rows.IndexOf(keyQuery(0))).ItemArray = row.ItemArray
                         Else
                             Dim ek As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                            keysNotFound.Add($"{Fields.Grid_Columns.TitleID.ColumnName}: {recNo}{vbNewLine}{If(ek.Substring(ek.IndexOf("*")) + vbNewLine, "")}")
+                            keysNotFound.Add($"{Fields.Grid_Columns.TitleID.ColumnName}: {recNo}{vbNewLine}{If(ek?.Contains("*"), ek.Substring(ek.IndexOf("*")) + vbNewLine, "")}")
                         End If
                     End If
                 Next
