@@ -100,6 +100,11 @@ Partial Public Class ScreenTests
             Assert.Equal("Tailstock quill " & code, .Data.Rows(0).Field(Of String)(MIRELIA.Common.DAL.Silos.Part.Fields.PARTNAME))
             APSV.DataLayer.Part.Delete(.Data.Rows(0).Field(Of Integer?)(MIRELIA.Common.DAL.Silos.Part.Fields.PARTID))
         End With
+
+        ' A part that is no longer there: the editor reports it and closes, and leaves the other
+        ' screens' events running.
+        RunDialog(GetType(MIRELIA.Main.Screens.Part.Editor.Configuration), New MIRELIA.Main.Screens.Part.Editor.SpawnParameters With {.PartID = 999999, .OrderTypeID = 1})
+        Assert.False(WFSV.IsSuppressEvents)
     End Sub
 
 End Class

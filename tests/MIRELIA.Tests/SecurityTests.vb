@@ -109,6 +109,29 @@ Partial Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub Menus_ARoleDeniedUniversalFullAccess_StillGetsItsAdminAndSystemOptions()
+        TestDatabase.Open()
+        Dim universal = APSV.DataLayer.DBUserRoleSecurity_List.Get(1).Data.AsEnumerable().Single(Function(row) row.Field(Of String)(DBUserRoleSecurity_List.Fields.SECURITYGROUPNAME) = "Universal Full Access")
+        Dim userRoleSecurityID = universal.Field(Of Integer)(DBUserRoleSecurity_List.Fields.USERROLESECURITYID)
+        Assert.True(APSV.DataLayer.DBUserRoleSecurity.Save(userRoleSecurityID, CInt(MIRELIA.Common.DAL.Constants.DBPermissionType.AccessDenied)).Success)
+
+        Try
+            APSV.DataLayer.ExpireAllCache()
+            APSV.AppNamespace = System.Configuration.ConfigurationManager.AppSettings("AppNamespace")
+            Assert.Null(MIRELIA.Main.Program.LogIn(TestDatabase.ADMIN_USERNAME, TestDatabase.ADMIN_PASSWORD))
+            Dim topMenu As New CloudStreet.WinForms.Menu.TopMenu
+            MIRELIA.Main.Menu.MenuManager.CreateMenus(New CloudStreet.WinForms.Menu.LeftMenu, topMenu)
+            Dim names = topMenu.MenuOptions.Select(Function(menuOption) menuOption.Name).ToList()
+            Assert.Contains("Config_Editor", names)
+            Assert.Contains("DBUser_List", names)
+            Assert.DoesNotContain("ChangePassword", names)
+        Finally
+            APSV.DataLayer.DBUserRoleSecurity.Save(userRoleSecurityID, CInt(MIRELIA.Common.DAL.Constants.DBPermissionType.FullAccess))
+            LogInAsAdministrator()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UserOptions_AutoCollapseIsSavedAndLoadedAtLogin()
         TestDatabase.Open()
         Dim userName = "opt" & Suffix
