@@ -26,6 +26,7 @@ Partial Public Class ScreenTests
                 Sub()
                     Dim messageBox = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(form) form.GetType().Name = "MessageBoxForm")
                     If messageBox Is Nothing Then Return
+                    If _isAnsweringYes Then messageBox.DialogResult = DialogResult.Yes : Return
                     _messages.Add(CStr(messageBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(messageBox)))
                     messageBox.Close()
                 End Sub

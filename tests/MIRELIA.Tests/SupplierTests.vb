@@ -29,23 +29,17 @@ Partial Public Class ScreenTests
         Return CInt(result.ReturnValue)
     End Function
 
-    ''' <summary>
-    ''' Runs ask half-way between two ticks of the dialogs' message timer (which closes a question
-    ''' unanswered) and answers Yes to the question it asks.
-    ''' </summary>
+    ''' <summary>While set, the dialogs' message timer answers Yes to a question instead of closing it unanswered.</summary>
+    Private Shared _isAnsweringYes As Boolean
+
+    ''' <summary>Runs ask from the message loop, as a click does, and answers Yes to the question it asks.</summary>
     Private Shared Sub AnswerYes(ask As Action)
-        Dim answer As EventHandler = Nothing
-        answer = Sub()
-                     Dim question = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(form) form.GetType().Name = "MessageBoxForm")
-                     If question Is Nothing Then Return
-                     RemoveHandler Application.Idle, answer
-                     question.DialogResult = DialogResult.Yes
-                 End Sub
         Dim delay As New Timer With {.Interval = 50}
         AddHandler delay.Tick, Sub()
                                    delay.Stop()
-                                   AddHandler Application.Idle, answer
+                                   _isAnsweringYes = True
                                    ask()
+                                   _isAnsweringYes = False
                                    delay.Dispose()
                                End Sub
         delay.Start()
