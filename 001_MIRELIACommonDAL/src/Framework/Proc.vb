@@ -29,14 +29,14 @@ Namespace Framework
 #Region " Methods "
 
         ''' <summary>
-        ''' MemberwiseClone is shallow, and CType to the same type does not copy. The clone
+        ''' MemberwiseClone is shallow. The clone
         ''' shares Audit with the original but gets its own Parameters list and a new CacheItem,
         ''' so disposing one does not affect the other.
         ''' </summary>
         Public Function Clone() As Object Implements System.ICloneable.Clone
             Dim o As Proc = CType(Me.MemberwiseClone(), Proc)
 
-            o.Audit = CType(Audit, Audit)
+            o.Audit = Audit
             o.CacheItem = New CacheItem()
             If Parameters IsNot Nothing Then o.Parameters = New List(Of SqlClient.SqlParameter)(Parameters)
 

@@ -17,7 +17,7 @@ Public Class CustomMethods : Inherits CloudStreet.WinForms.Base.CustomMethods
                 ' fields keep their earlier values.
                 If Not result.IsSingleRow Then Return New Common.Structures.CustomMethodSingleRowDataError(result)
                 .IssueID = result.Data.Rows(0).Field(Of Integer?)(DAL.Silos.Issue_SimpleList.Fields.ISSUEID)
-                .ActionPriorityIDComboBox.SelectedValue = CType(result.Data.Rows(0).Field(Of Integer?)(DAL.Silos.Issue_SimpleList.Fields.ACTIONPRIORITYID), Integer?)
+                .ActionPriorityIDComboBox.SelectedValue = result.Data.Rows(0).Field(Of Integer?)(DAL.Silos.Issue_SimpleList.Fields.ACTIONPRIORITYID)
                 .IssueDetailsTextBox.Value = result.Data.Rows(0).Field(Of String)(DAL.Silos.Issue_SimpleList.Fields.ISSUEDETAILS)
                 .IssueTitleTextBox.Value = result.Data.Rows(0).Field(Of String)(DAL.Silos.Issue_SimpleList.Fields.ISSUETITLE)
             Else

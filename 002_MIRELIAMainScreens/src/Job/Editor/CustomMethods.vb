@@ -21,7 +21,7 @@ Namespace Job.Editor
     ''' </summary>
     Friend Function Main_PostSave(sender As Object, e As EventArgs, _
                                   isTabSuccess As Boolean) As ICustomMethodResult
-      Dim fields As Fields = DirectCast(_cfg.Fields, Fields)
+      Dim fields As Fields = _cfg.Fields
 
       ''Exit if the tab failed to save
       If Not isTabSuccess Then Return New MIRELIA.Common.Structures.CustomMethodCancel
@@ -51,7 +51,7 @@ Namespace Job.Editor
     End Function
 
     Friend Function UpdateDependantFields(sender As Object, Optional e As EventArgs = Nothing) As ICustomMethodResult
-      Dim fields As Fields = DirectCast(_cfg.Fields, Fields)
+      Dim fields As Fields = _cfg.Fields
 
       ' Warranty dates reload only when the machine changes. A job date change reuses the dates
       ' already held.

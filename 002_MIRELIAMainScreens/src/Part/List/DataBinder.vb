@@ -203,7 +203,7 @@ Namespace Part.List
           ' The client name is looked up by ID for display. If no row is found, the selector is
           ' left empty.
           If IsNotEmpty(dt) Then
-            .ClientIDFilterSelector.Value = CType(dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString, String)
+            .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
           Else
             .ClientIDFilterSelector.Value = Nothing
           End If

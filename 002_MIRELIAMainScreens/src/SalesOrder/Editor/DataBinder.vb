@@ -76,7 +76,7 @@ Namespace SalesOrder.Editor
                 FIELDS.SpecialInstructions = Nothing
                 FIELDS.SupplierPriceTotal = Nothing
                 FIELDS.ClientID = Nothing
-                FIELDS.OrderTypeIDComboBox.SelectedValue = CType(Nothing, Integer?)
+                FIELDS.OrderTypeIDComboBox.SelectedValue = Nothing
             End If
 
             '...Control processing that always needs to be redone when screen is shown (including after a save):

@@ -352,7 +352,7 @@ Public Class BlobStorageHelper
             End If
 
             'Define the default protocol
-            Dim isSecure As Boolean = CBool(_remoteServerRow.Field(Of Boolean)(RemoteServer.Fields.ISSECURE))
+            Dim isSecure As Boolean = _remoteServerRow.Field(Of Boolean)(RemoteServer.Fields.ISSECURE)
             Dim defaultEndpointsProtocol As String = $"http{If(isSecure, "s", "")}"
 
             'Get the connection Credentials 
