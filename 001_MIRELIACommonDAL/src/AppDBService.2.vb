@@ -98,7 +98,7 @@ Partial Public Class AppDBService
         Dim ret As Integer = 30 '30 seconds
 
         ' This ProcID skips the lookup and always gets the default.
-        If ProcID = 18562 Then
+        If ProcID = Constants.DBProcData.usp_System_GetDBProcData Then
             Return ret
         End If
 
@@ -112,7 +112,7 @@ Partial Public Class AppDBService
         ' 900 minutes is 15 hours.
         Dim ret As Integer = 900
 
-        If ProcID = 18562 Then
+        If ProcID = Constants.DBProcData.usp_System_GetDBProcData Then
             Return ret
         End If
 
@@ -122,10 +122,10 @@ Partial Public Class AppDBService
     End Function
 
     Friend Function GetMaxRows(ProcID As Integer) As Integer?
-        ' Nothing is returned for ProcID 18562, when no row matches, or when MAXROWS is null.
+        ' Nothing is returned for usp_System_GetDBProcData, when no row matches, or when MAXROWS is null.
         Dim ret As Integer? = Nothing
 
-        If ProcID = 18562 Then
+        If ProcID = Constants.DBProcData.usp_System_GetDBProcData Then
             Return ret
         End If
 
