@@ -467,7 +467,7 @@ Namespace Framework
                 Global.MIRELIA.Common.Helpers.GeneralHelpers.LogError(EventName, CInt(ErrorType), Nothing, ErrorMessageText, Nothing, Nothing, ErrorNumber, Nothing,
                                  ExecutionTime, ParameterText, webUserName, Nothing, Nothing, Nothing)
             ElseIf SelectCommand Is Nothing AndAlso ProcName <> "usp_Permissions_GetDBUser_ForcedLogOut" Then
-                Global.MIRELIA.Common.Helpers.GeneralHelpers.LogError(ProcName, 2, Nothing, Nothing, Nothing, Nothing, Nothing, RowCount, ExecutionTime, ParameterText, webUserName, Nothing, Nothing, Nothing)
+                Global.MIRELIA.Common.Helpers.GeneralHelpers.LogError(ProcName, Constants.Enums.ErrorType.SQLPerformance, Nothing, Nothing, Nothing, Nothing, Nothing, RowCount, ExecutionTime, ParameterText, webUserName, Nothing, Nothing, Nothing)
             End If
         End Sub
 

@@ -82,7 +82,7 @@ Namespace Framework
                 Global.MIRELIA.Common.Helpers.GeneralHelpers.LogError(EventName, CInt(ErrorType), Nothing, ErrorMessageText, Nothing, Nothing, ErrorNumber, Nothing,
                                  ExecutionTime, ParameterText, webUserName, Nothing, Nothing, Nothing)
             ElseIf CommandText Is Nothing Then
-                Global.MIRELIA.Common.Helpers.GeneralHelpers.LogError(ProcName, 2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, ExecutionTime, ParameterText, webUserName, Nothing, Nothing, Nothing)
+                Global.MIRELIA.Common.Helpers.GeneralHelpers.LogError(ProcName, Enums.ErrorType.SQLPerformance, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, ExecutionTime, ParameterText, webUserName, Nothing, Nothing, Nothing)
             End If
         End Sub
 

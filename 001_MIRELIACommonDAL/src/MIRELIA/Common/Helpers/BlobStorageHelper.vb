@@ -114,7 +114,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while uploading the file '{Path.GetFileName(sourceFilePath)}'"
-            GeneralHelpers.LogError("Blob File Upload Error", 30, userErrorMessage, Nothing, $"Source File: '{sourceFilePath}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
+            GeneralHelpers.LogError("Blob File Upload Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Source File: '{sourceFilePath}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
             Return New JobHelperResult(userErrorMessage)
         Finally
             APSV.HideProcessHourGlass?.Invoke()
@@ -153,12 +153,12 @@ Public Class BlobStorageHelper
 
         Catch ex As IOException
             Dim userErrorMessage = $"An error occurred while downloading the file: Please ensure the file and its viewing application are closed."
-            GeneralHelpers.LogError("Blob File Download Error", 30, userErrorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
+            GeneralHelpers.LogError("Blob File Download Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
             Return New JobHelperResult(userErrorMessage)
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while downloading the file"
-            GeneralHelpers.LogError("Blob File Download Error", 30, userErrorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
+            GeneralHelpers.LogError("Blob File Download Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
             Return New JobHelperResult(userErrorMessage)
 
         Finally
@@ -187,7 +187,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while downloading the file"
-            GeneralHelpers.LogError("Blob File Download Error", 30, userErrorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
+            GeneralHelpers.LogError("Blob File Download Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
             Return (New JobHelperResult(userErrorMessage), Nothing)
         Finally
             APSV.HideProcessHourGlass?.Invoke()
@@ -219,7 +219,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while deleting the file"
-            GeneralHelpers.LogError("Blob File Delete Error", 30, userErrorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
+            GeneralHelpers.LogError("Blob File Delete Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
             Return New JobHelperResult(userErrorMessage)
         Finally
             APSV.HideProcessHourGlass?.Invoke()
@@ -253,7 +253,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while getting file info"
-            GeneralHelpers.LogError("Blob File Metadata Error", 30, userErrorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}Key Name: '{keyName}'", ex)
+            GeneralHelpers.LogError("Blob File Metadata Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}Key Name: '{keyName}'", ex)
             Return (New JobHelperResult(userErrorMessage), Nothing)
         Finally
             APSV.HideProcessHourGlass?.Invoke()
@@ -293,7 +293,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while getting the file list"
-            GeneralHelpers.LogError("Blob File List Error", 30, userErrorMessage, Nothing, Nothing, ex)
+            GeneralHelpers.LogError("Blob File List Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, Nothing, ex)
             Return (New JobHelperResult(userErrorMessage), Nothing)
         Finally
             APSV.HideProcessHourGlass?.Invoke()
@@ -319,7 +319,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while copying the file"
-            GeneralHelpers.LogError("Blob File Copy Error", 30, userErrorMessage, Nothing, $"Source Blob: '{sourceBlobName}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
+            GeneralHelpers.LogError("Blob File Copy Error", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, Nothing, $"Source Blob: '{sourceBlobName}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
             Return New JobHelperResult(userErrorMessage)
         Finally
             APSV.HideProcessHourGlass?.Invoke()
@@ -337,14 +337,14 @@ Public Class BlobStorageHelper
 
             If Not _remoteServerID.HasValue AndAlso _remoteServerRow Is Nothing Then
                 Dim errorMessage = "The Blob Storage Remote Server has not been defined"
-                GeneralHelpers.LogError("Blob Storage Remote Server not configured", 30, errorMessage)
+                GeneralHelpers.LogError("Blob Storage Remote Server not configured", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage)
                 Return New JobHelperResult(errorMessage)
             ElseIf _remoteServerID.HasValue Then
                 Dim result = APSV.DataLayer.RemoteServer.Get(_remoteServerID, Nothing)
                 If Not result.Success Then Return New JobHelperResult(result.UserErrorMessage(Nothing))
                 If Not GeneralHelpers.IsSingleRow(result.Data) Then
                     Dim errorMessage = $"The Blob Storage Remote Server record could not be found"
-                    GeneralHelpers.LogError("Blob Storage Remote Server record not found", 30, errorMessage, , , , , , , result.ParameterText)
+                    GeneralHelpers.LogError("Blob Storage Remote Server record not found", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, , , , , , , result.ParameterText)
                     Return New JobHelperResult(errorMessage)
                 Else
                     _remoteServerRow = result.Data.Rows(0)
@@ -385,7 +385,7 @@ Public Class BlobStorageHelper
 
         Catch ex As Exception
             Dim userErrorMessage = $"An error occurred while connecting to the Blob Storage Server"
-            GeneralHelpers.LogError("Blob Storage Server connection failure", 30, userErrorMessage, , Nothing, ex)
+            GeneralHelpers.LogError("Blob Storage Server connection failure", DAL.Constants.Enums.ErrorType.FileManagementError, userErrorMessage, , Nothing, ex)
             Return New JobHelperResult(userErrorMessage)
         End Try
 
@@ -408,7 +408,7 @@ Public Class BlobStorageHelper
 
         If Not cloudBlockBlob.Exists.Value Then
             Dim errorMessage = $"An error occurred while getting the file: The file does not exist"
-            GeneralHelpers.LogError("Blob File could not be found", 30, errorMessage, , $"Blob Name: '{blobName}'")
+            GeneralHelpers.LogError("Blob File could not be found", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, , $"Blob Name: '{blobName}'")
             Return (New JobHelperResult(errorMessage), Nothing)
         End If
 
@@ -429,14 +429,14 @@ Public Class BlobStorageHelper
                         End If
 
                         'Notify the user that the file has an error, and log it as such:
-                        GeneralHelpers.LogError("Blob File malware scan failed", 30, message, , $"Blob Name: '{blobName}'")
+                        GeneralHelpers.LogError("Blob File malware scan failed", DAL.Constants.Enums.ErrorType.FileManagementError, message, , $"Blob Name: '{blobName}'")
                         Return (New JobHelperResult(message), Nothing)
 
                     ElseIf tag.Value <> "No threats found" Then
                         'Malware has been detected!
                         'Notify the user that the file is a nasty bit of malware and log it as such:
                         message = "This file has been identified as malware or spam and cannot be opened"
-                        GeneralHelpers.LogError("Malware Identified", 25, message, , $"Blob Name: '{blobName}'")
+                        GeneralHelpers.LogError("Malware Identified", DAL.Constants.Enums.ErrorType.MalwareIdentified, message, , $"Blob Name: '{blobName}'")
                         Return (New JobHelperResult(message), Nothing)
                     End If
 
@@ -447,7 +447,7 @@ Public Class BlobStorageHelper
             If Not blobIsScanned Then
                 'Notify the user that the file hasn't been scanned (yet) for malware and log it as such:
                 Dim message = "This file has not yet been scanned for malware, please try again later."
-                GeneralHelpers.LogError("Blob File not malware scanned", 30, message, , $"Blob Name: '{blobName}'")
+                GeneralHelpers.LogError("Blob File not malware scanned", DAL.Constants.Enums.ErrorType.FileManagementError, message, , $"Blob Name: '{blobName}'")
                 Return (New JobHelperResult(message), Nothing)
             End If
         End If
