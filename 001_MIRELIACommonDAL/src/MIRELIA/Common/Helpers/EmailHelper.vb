@@ -77,8 +77,8 @@ Namespace Global.MIRELIA.Common.Helpers
 #Region " Constructor "
 
         Public Sub New(Optional remoteServerID As Integer? = Nothing, Optional remoteServerCacheItem As DAL.Framework.CacheItem = Nothing)
-            ' Server ID 1 is used when no ID is given.
-            _emailRemoteServerID = If(remoteServerID, 1)
+            ' The main email server is used when no ID is given.
+            _emailRemoteServerID = If(remoteServerID, DAL.Constants.Enums.RemoteServer.MainEmail)
             _emailRemoteServerCacheItem = remoteServerCacheItem
         End Sub
 

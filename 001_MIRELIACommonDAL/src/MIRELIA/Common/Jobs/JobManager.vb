@@ -37,7 +37,7 @@ Public Class JobManager
       End If
 
       'Get the related RemoteServer record (for email config)
-      Dim remoteServerCacheItem As CacheItem = APSV.DataLayer.RemoteServer.Get(1, Nothing)
+      Dim remoteServerCacheItem As CacheItem = APSV.DataLayer.RemoteServer.Get(Enums.RemoteServer.MainEmail, Nothing)
 
       ' The remote server checks run first, so a missing email record is reported even when the
       ' job record is also missing.
