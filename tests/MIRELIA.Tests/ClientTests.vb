@@ -3,7 +3,7 @@ Imports MIRELIA.Common.Helpers
 Imports Silos = MIRELIA.Common.DAL.Silos
 
 ''' <summary>
-''' The clients slice: the address, contact and contact log editors driven as a user drives them,
+''' The clients' screens: the address, contact and contact log editors driven as a user drives them,
 ''' and the client data rules through the silos.
 ''' </summary>
 Partial Public Class ScreenTests

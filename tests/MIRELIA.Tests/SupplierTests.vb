@@ -4,7 +4,7 @@ Imports MIRELIA.Common.DAL.Silos
 Imports MIRELIA.Common.Helpers
 
 ''' <summary>
-''' The suppliers slice: the supplier selector, list and details, the supplier contact log editor
+''' The suppliers' screens: the supplier selector, list and details, the supplier contact log editor
 ''' and the Internal Tasks list, driven as a user drives them.
 ''' </summary>
 Partial Public Class ScreenTests
