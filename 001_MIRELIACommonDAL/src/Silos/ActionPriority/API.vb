@@ -33,7 +33,7 @@ Public Class API
     cacheItem.ProcName = "usp_GetActionPriority"
     cacheItem.RootName = "ActionPriority"
     cacheItem.RootDisplayName = "ActionPriority"
-    Dim procName As String = Nothing
+    Dim webUserName As String = Nothing
     ' Recorded on every call, including ones served from the cache.
     APSV.LastActivityDateTime = Date.Now
 
@@ -111,13 +111,13 @@ Public Class API
           ' and the next call queries again.
           CacheItemList.Add(cacheItem)
 
-          cacheItem.Finalise(procName, startTicks)
+          cacheItem.Finalise(webUserName, startTicks)
         Catch ex As SqlClient.SqlException
           ' Finalise the Item
-          cacheItem.Finalise(procName, startTicks, Nothing, Nothing, ex)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
           ' Finalise the Item
-          cacheItem.Finalise(procName, startTicks, Nothing, ex, Nothing)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()

@@ -32,7 +32,7 @@ Public Class API
     cacheItem.ProcName = "usp_GetAdditionalDemoItem"
     cacheItem.RootName = "AdditionalDemoItem"
     cacheItem.RootDisplayName = "AdditionalDemoItem"
-    Dim procName As String = Nothing
+    Dim webUserName As String = Nothing
     APSV.LastActivityDateTime = Date.Now
 
     Try  ' Show the hourglass
@@ -120,13 +120,13 @@ Public Class API
           ' again on the next call.
           CacheItemList.Add(cacheItem)
 
-          cacheItem.Finalise(procName, startTicks)
+          cacheItem.Finalise(webUserName, startTicks)
         Catch ex As SqlClient.SqlException
           ' Finalise the Item
-          cacheItem.Finalise(procName, startTicks, Nothing, Nothing, ex)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
           ' Finalise the Item
-          cacheItem.Finalise(procName, startTicks, Nothing, ex, Nothing)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
@@ -156,7 +156,7 @@ Public Class API
   ''' </summary>
   Public Function Save(ByVal AdditionalDemoItemID As Integer?, ByVal AdditionalDemoItemName As String, ByVal JobID As Integer?) As Framework.ProcResult
     Dim parameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
-    Dim procName As String = Nothing
+    Dim webUserName As String = Nothing
     APSV.LastActivityDateTime = Date.Now
 
     Try  ' Show the hourglass
@@ -202,13 +202,13 @@ Public Class API
         procResult.ReturnValue = DirectCast(command.Parameters("@AdditionalDemoItemID").Value, Integer?)
 
         ' Finalise the Save
-        procResult.Finalise(procName, startTicks)
+        procResult.Finalise(webUserName, startTicks)
       Catch ex As SqlClient.SqlException
         ' Finalise the Item
-        procResult.Finalise(procName, startTicks, Nothing, Nothing, ex)
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
       Catch ex As Exception
         ' Finalise the Item
-        procResult.Finalise(procName, startTicks, Nothing, ex, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
       Finally
         ' In Finally, so the cache is cleared even when the save fails, and the next Get reads
         ' from the database.
@@ -229,7 +229,7 @@ Public Class API
   ''' </summary>
   Public Function Delete(ByVal AdditionalDemoItemID As Integer?) As Framework.ProcResult
     Dim parameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
-    Dim procName As String = Nothing
+    Dim webUserName As String = Nothing
     APSV.LastActivityDateTime = Date.Now
 
     Try  ' Show the hourglass
@@ -267,13 +267,13 @@ Public Class API
         command.ExecuteNonQuery()
 
         ' Finalise the Delete
-        procResult.Finalise(procName, startTicks)
+        procResult.Finalise(webUserName, startTicks)
       Catch ex As SqlClient.SqlException
         ' Finalise the Item
-        procResult.Finalise(procName, startTicks, Nothing, Nothing, ex)
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
       Catch ex As Exception
         ' Finalise the Item
-        procResult.Finalise(procName, startTicks, Nothing, ex, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
       Finally
         ' In Finally, so the cache is cleared even when the delete fails.
         CacheExpiry.ExpireDeleteRelatedCache()

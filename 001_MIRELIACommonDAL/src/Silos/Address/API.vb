@@ -50,7 +50,7 @@ Namespace Silos.Address
             cacheitem.RootDisplayName = "Address"
 
             ' Set the datetime when this process was last used
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             ' This is stamped before the cache lookup, so cache hits count as activity too.
             APSV.LastActivityDateTime = Date.Now
 
@@ -164,14 +164,14 @@ Namespace Silos.Address
                         ' The item is added only after MasterData is set and only on success,
                         ' which keeps the MasterData check above reliable.
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
                         ' A SqlException goes in its own Finalise argument, separate from other
                         ' exceptions.
-                        cacheitem.Finalise(errorMessages, start, ,, ex)
+                        cacheitem.Finalise(webUserName, start, ,, ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start,, ex)
+                        cacheitem.Finalise(webUserName, start,, ex)
                     Finally
                         ' Close the connection
                         conn?.CloseConn()
@@ -215,7 +215,7 @@ Namespace Silos.Address
 
             ' Define the Parameters for the Process
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set the datetime when this process was last used
             APSV.LastActivityDateTime = Date.Now
@@ -275,12 +275,12 @@ Namespace Silos.Address
                     End If
 
                     ' No ERROR - so return a new updated value (if we were using one) or mark as complete
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, ,, ex)
+                    procResult.Finalise(webUserName, start, ,, ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start,, ex)
+                    procResult.Finalise(webUserName, start,, ex)
                 Finally
                     ' Dependent caches are cleared in Finally, so they are dropped even when the
                     ' save fails.

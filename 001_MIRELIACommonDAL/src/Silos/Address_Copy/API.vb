@@ -43,7 +43,7 @@ Namespace Silos.Address_Copy
 
             ' Define the Parameters for the Process
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set the datetime when this process was last used
             APSV.LastActivityDateTime = Date.Now
@@ -89,12 +89,12 @@ Namespace Silos.Address_Copy
                     objCmd.ExecuteNonQuery()
 
                     ' No ERROR - so return a new updated value (if we were using one) or mark as complete
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, ,, ex)
+                    procResult.Finalise(webUserName, start, ,, ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start,, ex)
+                    procResult.Finalise(webUserName, start,, ex)
                 Finally
                     ' On an error raised by the procedure, this holds the messages captured up to
                     ' that point.

@@ -52,7 +52,7 @@ Public Class API
   Public Function Execute() As ProcResult
 
     Dim sqlParameters As New List(Of SqlParameter)
-    Dim userNotes As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' Activity is recorded before connecting, so a failed attempt still counts.
     Common.Helpers.APSV.LastActivityDateTime = Date.Now
@@ -93,12 +93,12 @@ Public Class API
 
           command.ExecuteNonQuery()
 
-          procResult.Finalise(userNotes, startTime, Nothing, Nothing, Nothing, False)
+          procResult.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
         Catch sqlEx As SqlException
-          procResult.Finalise(userNotes, startTime, Nothing, Nothing, sqlEx, False)
+          procResult.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          procResult.Finalise(userNotes, startTime, Nothing, ex, Nothing, False)
+          procResult.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
         Finally
           procResult.Information = Me._infoMessage
           ' Connection is only set after a successful open, hence the null check.

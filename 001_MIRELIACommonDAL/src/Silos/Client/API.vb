@@ -48,7 +48,7 @@ Public Class API
     item.RootName = "Client"
     item.RootDisplayName = "Client"
 
-    Dim oex As String = Nothing : APSV.LastActivityDateTime = Date.Now
+    Dim webUserName As String = Nothing : APSV.LastActivityDateTime = Date.Now
 
     Try
 
@@ -172,15 +172,15 @@ Public Class API
           '--------------------------
           CacheItemList.Add(item)
           '----------------------------------------------
-          item.Finalise(oex, iel, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, iel, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
           ' On either failure path the item was never added to the cache, so the next call with
           ' the same criteria queries again. The failed item is returned before the max-rows
           ' handler and ApplyLinq run.
-          item.Finalise(oex, iel, Nothing, Nothing, ex, False)
+          item.Finalise(webUserName, iel, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          item.Finalise(oex, iel, Nothing, ex, Nothing, False)
+          item.Finalise(webUserName, iel, Nothing, ex, Nothing, False)
         Finally
           If cnn IsNot Nothing Then cnn.CloseConn()
           cnn.Dispose()
@@ -213,7 +213,7 @@ Public Class API
   Public Function Save (ByVal ApplicationCode As String, ByVal BusinessCode As String, ByVal ClientID As Integer?, ByVal ClientName As String, ByVal ClientNotes As String, ByVal InvoiceAddressID As Integer?, ByVal IsRepeatCustomer As Boolean, ByVal MainAddressID As Integer?, ByVal MaterialCode As String, ByVal NatureOfBusiness As String, ByVal NumberOfEmployees As Integer?, ByVal RelationshipContactUID As Integer?, ByVal TelephoneNumber As String, ByVal VATNumber As String) As ProcResult
 
     Dim sqlParameters As List(Of SqlParameter) = New List(Of SqlParameter)
-    Dim oex As String = Nothing : APSV.LastActivityDateTime = Date.Now
+    Dim webUserName As String = Nothing : APSV.LastActivityDateTime = Date.Now
 
     Try
 
@@ -272,12 +272,12 @@ Public Class API
 
 
         '-----------------------------------------------------------------------------
-        retResultObject.Finalise(oex, iel, Nothing, Nothing, Nothing, False)
+        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        retResultObject.Finalise(oex, iel, Nothing, Nothing, ex, False)
+        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        retResultObject.Finalise(oex, iel, Nothing, ex, Nothing, False)
+        retResultObject.Finalise(webUserName, iel, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether the save succeeded or failed, and before the connection is closed.
         CacheExpiry.ExpireSaveRelatedCache()
@@ -302,7 +302,7 @@ Public Class API
   Public Function Delete (ByVal ClientID As Integer?) As ProcResult
 
     Dim sqlParameters As List(Of SqlParameter) = New List(Of SqlParameter)
-    Dim oex As String = Nothing : APSV.LastActivityDateTime = Date.Now
+    Dim webUserName As String = Nothing : APSV.LastActivityDateTime = Date.Now
 
     Try
 
@@ -340,12 +340,12 @@ Public Class API
 
 
         '-----------------------------------------------------------------------------
-        retResultObject.Finalise(oex, iel, Nothing, Nothing, Nothing, False)
+        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        retResultObject.Finalise(oex, iel, Nothing, Nothing, ex, False)
+        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        retResultObject.Finalise(oex, iel, Nothing, ex, Nothing, False)
+        retResultObject.Finalise(webUserName, iel, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether the delete succeeded or failed, and before the connection is closed.
         CacheExpiry.ExpireDeleteRelatedCache()

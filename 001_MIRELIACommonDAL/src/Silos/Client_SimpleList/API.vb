@@ -48,7 +48,7 @@ Namespace Silos.Client_SimpleList
    retItem.ProcName = "usp_GetClient_SimpleList"
    retItem.RootName = "Client_SimpleList"
    retItem.RootDisplayName = "Client_SimpleList"
-   Dim except As String = Nothing
+   Dim webUserName As String = Nothing
 
    LastActivityDateTime = Date.Now
 
@@ -109,12 +109,12 @@ Namespace Silos.Client_SimpleList
       CacheItemList.Add(retItem)
 
       'SQL, Ok
-      retItem.Finalise(except, startTicks, Nothing, Nothing, Nothing, False)
+      retItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
      Catch ex As SqlClient.SqlException
-      retItem.Finalise(except, startTicks, Nothing, Nothing, ex, False)
+      retItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
      Catch ex As Exception
-      retItem.Finalise(except, startTicks, Nothing, ex, Nothing, False)
+      retItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
      Finally
       If Not conn Is Nothing Then conn.CloseConn()
       conn.Dispose()

@@ -48,7 +48,7 @@ Namespace Silos.Config
    retItem.ProcName = "usp_System_GetConfig"
    retItem.RootName = "Config"
    retItem.RootDisplayName = "Config"
-   Dim except As String = Nothing
+   Dim webUserName As String = Nothing
 
    LastActivityDateTime = Date.Now
 
@@ -107,12 +107,12 @@ Namespace Silos.Config
       CacheItemList.Add(retItem)
 
       'SQL, Ok
-      retItem.Finalise(except, startTicks, Nothing, Nothing, Nothing, False)
+      retItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
      Catch ex As SqlClient.SqlException
-      retItem.Finalise(except, startTicks, Nothing, Nothing, ex, False)
+      retItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
      Catch ex As Exception
-      retItem.Finalise(except, startTicks, Nothing, ex, Nothing, False)
+      retItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
      Finally
       If Not conn Is Nothing Then conn.CloseConn()
       conn.Dispose()
@@ -145,7 +145,7 @@ Namespace Silos.Config
    QuotePriceDetailsText As String, QuoteResponsibilityText As String, QuoteServiceExchangeText As String, _
    ReportFileFolder As String, TestEmailAddress As String, ReportAddressText As String, ReportContactText As String) As Framework.ProcResult
    Dim parameters As New List(Of SqlClient.SqlParameter)
-   Dim except As String = Nothing
+   Dim webUserName As String = Nothing
 
    LastActivityDateTime = Date.Now
 
@@ -192,12 +192,12 @@ Namespace Silos.Config
      End If
 
      'SQL, Ok
-     retProc.Finalise(except, startTicks, Nothing, Nothing, Nothing, False)
+     retProc.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
     Catch ex As SqlClient.SqlException
-     retProc.Finalise(except, startTicks, Nothing, Nothing, ex, False)
+     retProc.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
     Catch ex As Exception
-     retProc.Finalise(except, startTicks, Nothing, ex, Nothing, False)
+     retProc.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
     Finally
      ' Runs in Finally, so related caches are expired after failed saves as well as successful
      ' ones.

@@ -40,7 +40,7 @@ Namespace Silos.Contact
             cacheitem.RootName = "Contact"
             cacheitem.RootDisplayName = "Contact"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -107,12 +107,12 @@ Namespace Silos.Contact
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -140,7 +140,7 @@ Namespace Silos.Contact
         Public Function Save(ClientID As Integer?, ContactID As Integer?, Department As String, EmailAddress As String, FaxNo As String, FirstName As String, HomePhone As String, IsActive As Boolean, IsInstallationContact As Boolean, IsInvoiceContact As Boolean, IsKeyContact As Boolean, IsSalesContact As Boolean, IsTechnicalContact As Boolean, LastName As String, MobilePhone As String, Notes As String, OfficePhone As String, Position As String, SupplierID As Integer?, TitleID As Integer?) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -199,12 +199,12 @@ Namespace Silos.Contact
                         procResult.ReturnValue = DirectCast(objCmd.Parameters("@ContactID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()
@@ -225,7 +225,7 @@ Namespace Silos.Contact
         Public Function Delete(ContactID As Integer?) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -258,12 +258,12 @@ Namespace Silos.Contact
 
                     objCmd.ExecuteNonQuery()
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireDeleteRelatedCache()
                     conn?.CloseConn()

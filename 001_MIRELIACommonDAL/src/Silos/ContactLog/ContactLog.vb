@@ -42,7 +42,7 @@ Namespace Silos.ContactLog
         .RootDisplayName = "ContactLog"
       End With
 
-      Dim logResultMessage As String = Nothing
+      Dim webUserName As String = Nothing
 
       LastActivityDateTime = Date.Now
 
@@ -145,13 +145,13 @@ Namespace Silos.ContactLog
               ' failures are never cached.
               CacheItemList.Add(RefItem)
 
-              .Finalise(logResultMessage, StartDateTime, Nothing, Nothing, Nothing, False)
+              .Finalise(webUserName, StartDateTime, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
-              .Finalise(logResultMessage, StartDateTime, Nothing, Nothing, ex, False)
+              .Finalise(webUserName, StartDateTime, Nothing, Nothing, ex, False)
 
             Catch ex2 As Exception
-              .Finalise(logResultMessage, StartDateTime, Nothing, ex2, Nothing, False)
+              .Finalise(webUserName, StartDateTime, Nothing, ex2, Nothing, False)
 
             Finally
               If ADOConn IsNot Nothing Then
@@ -185,7 +185,7 @@ Namespace Silos.ContactLog
     Public Function Delete(ContactLogID As Integer?) As ProcResult
         Dim ParamList As New List(Of SqlClient.SqlParameter)
         Dim ProcResult As ProcResult
-        Dim logResultMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         LastActivityDateTime = Date.Now
 
@@ -227,13 +227,13 @@ Namespace Silos.ContactLog
                 ' thrown.
                 SQLCommand.ExecuteNonQuery()
 
-                ProcResult.Finalise(logResultMessage, StartDateTime, Nothing, Nothing, Nothing, False)
+                ProcResult.Finalise(webUserName, StartDateTime, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
-                ProcResult.Finalise(logResultMessage, StartDateTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, StartDateTime, Nothing, Nothing, ex, False)
 
             Catch ex As Exception
-                ProcResult.Finalise(logResultMessage, StartDateTime, Nothing, ex, Nothing, False)
+                ProcResult.Finalise(webUserName, StartDateTime, Nothing, ex, Nothing, False)
 
             Finally
                 ' Runs whether or not the delete succeeded, so the caches below are cleared even

@@ -31,7 +31,7 @@ Public Class API
 	Function Save(ByVal ActionByUID As Integer?, ByVal ActionDate As Date?, ByVal ActionPriorityID As Integer?, ByVal ClientID As Integer?, ByVal CompletedByUID As Integer?, ByVal CompletedDateTime As Date?, ByVal ContactID As Integer?, ByVal ContactLogID As Integer?, ByVal Notes As String, ByVal Subject As String) As ProcResult
 
 		Dim ParameterList As List(Of SqlParameter) = New List(Of SqlParameter)
-		Dim LineData As String = Nothing
+		Dim webUserName As String = Nothing
 
 		LastActivityDateTime = DateTime.Now
 
@@ -80,12 +80,12 @@ Public Class API
 					If cmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
 					l.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
 
-					l.Finalise(LineData, newT, Nothing, Nothing, Nothing, False)
+					l.Finalise(webUserName, newT, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					l.Finalise(LineData, newT, Nothing, Nothing, ex, False)
+					l.Finalise(webUserName, newT, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					l.Finalise(LineData, newT, Nothing, ex, Nothing, False)
+					l.Finalise(webUserName, newT, Nothing, ex, Nothing, False)
 				Finally
 					CacheExpiry.ExpireSaveRelatedCache()
 					If c IsNot Nothing Then

@@ -41,7 +41,7 @@ Public Class API
 	Function Save(ByVal ActionByUID As Integer?, ByVal ActionDate As Date?, ByVal ActionPriorityID As Integer?, ByVal CompletedByUID As Integer?, ByVal CompletedDateTime As Date?, ByVal ContactID As Integer?, ByVal ContactLogID As Integer?, ByVal Notes As String, ByVal Subject As String, ByVal SupplierID As Integer?) As ProcResult
 
 		Dim ParameterList As List(Of SqlParameter) = New List(Of SqlParameter)
-		Dim LineData As String = Nothing
+		Dim webUserName As String = Nothing
 
 		LastActivityDateTime = DateTime.Now
 
@@ -99,15 +99,15 @@ Public Class API
 					' ReturnValue is set only when the procedure supplied an ID.
 					l.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
 
-					l.Finalise(LineData, newT, Nothing, Nothing, Nothing, False)
+					l.Finalise(webUserName, newT, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
 					'' DB error
 					''	 Do not log to the Error table because a DB error will only repeat itself........
-					l.Finalise(LineData, newT, Nothing, Nothing, ex, False)
+					l.Finalise(webUserName, newT, Nothing, Nothing, ex, False)
 				Catch ex As Exception
 					'' General error
-					l.Finalise(LineData, newT, Nothing, ex, Nothing, False)
+					l.Finalise(webUserName, newT, Nothing, ex, Nothing, False)
 				Finally
 					'' *********************************************************************************
 					CacheExpiry.ExpireSaveRelatedCache()

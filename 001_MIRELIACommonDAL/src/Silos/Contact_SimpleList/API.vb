@@ -41,7 +41,7 @@ Namespace Silos.Contact_SimpleList
             cacheitem.RootName = "Contact_SimpleList"
             cacheitem.RootDisplayName = "Contact_SimpleList"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -108,12 +108,12 @@ Namespace Silos.Contact_SimpleList
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()

@@ -33,7 +33,7 @@ Namespace Silos.DBScheduleJob_ClearBlockedUntilDateTime
         Public Function Execute(JobID As Integer?) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -66,12 +66,12 @@ Namespace Silos.DBScheduleJob_ClearBlockedUntilDateTime
 
                     objCmd.ExecuteNonQuery()
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()

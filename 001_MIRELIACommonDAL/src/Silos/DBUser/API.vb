@@ -40,7 +40,7 @@ Namespace Silos.DBUser
             cacheitem.RootName = "DBUser"
             cacheitem.RootDisplayName = "DBUser"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -107,12 +107,12 @@ Namespace Silos.DBUser
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -140,7 +140,7 @@ Namespace Silos.DBUser
         Public Function Save(DBUserID As Integer?, DisplayName As String, EmailAddress As String, IsActive As Boolean, IsEngineer As Boolean, IsRelationshipContact As Boolean, OfficePhone As String, RegionID As Integer?, UserInitials As String, UserName As String, UserRoleID As Integer?, HasTwoFactor As Boolean) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -191,12 +191,12 @@ Namespace Silos.DBUser
                         procResult.ReturnValue = DirectCast(objCmd.Parameters("@DBUserID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()
@@ -218,7 +218,7 @@ Namespace Silos.DBUser
         Public Function Delete(DBUserID As Integer?) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -251,12 +251,12 @@ Namespace Silos.DBUser
 
                     objCmd.ExecuteNonQuery()
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireDeleteRelatedCache()
                     conn?.CloseConn()

@@ -27,7 +27,7 @@ Public Class API
  ''' </summary>
  Public Function Save(DBUserID? As Integer, UserPassword As String, WebUID? As Integer) As ProcResult
    Dim parameters As New List(Of SqlClient.SqlParameter)
-   Dim cacheKey As String = Nothing
+   Dim webUserName As String = Nothing
    Common.Helpers.APSV.LastActivityDateTime = Date.Now
    Try
      parameters.Add(ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
@@ -60,13 +60,13 @@ Public Class API
      ' carries an id.
      If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
      result.ReturnValue = DirectCast(cmd.Parameters("@DBUserID").Value, Integer?)
-     result.Finalise(cacheKey, startTicks, Nothing, Nothing, Nothing, False)
+     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
    Catch ex As SqlClient.SqlException
      ' Errors are recorded in the result and not thrown. SQL errors and other exceptions go to
      ' separate arguments, so callers must inspect the result.
-     result.Finalise(cacheKey, startTicks, Nothing, Nothing, ex, False)
+     result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
    Catch ex As Exception
-     result.Finalise(cacheKey, startTicks, Nothing, ex, Nothing, False)
+     result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
    Finally
      ' Runs in Finally, so dependent caches are cleared even when the save fails.
      CacheExpiry.ExpireSaveRelatedCache()

@@ -27,7 +27,7 @@ Public Class API
   ''' </summary>
   Public Function Execute() As ProcResult
     Dim parameters As New List(Of Data.SqlClient.SqlParameter)
-    Dim cacheKey As String = Nothing
+    Dim webUserName As String = Nothing
     Common.Helpers.APSV.LastActivityDateTime = Date.Now
     Try
       Dim result = New ProcResult() With {.ProcName = "usp_Permissions_ProcessDBUserPassword_IsCurrent",
@@ -52,11 +52,11 @@ Public Class API
         ' are collected.
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
-        result.Finalise(cacheKey, startTicks, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
       Catch ex As SqlClient.SqlException
-        result.Finalise(cacheKey, startTicks, Nothing, Nothing, ex, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        result.Finalise(cacheKey, startTicks, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Set in Finally so that messages gathered before a failure are still returned.
         result.Information = _infoMessage

@@ -40,7 +40,7 @@ Namespace Silos.DBUserRole
             cacheitem.RootName = "DBUserRole"
             cacheitem.RootDisplayName = "DBUserRole"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -107,12 +107,12 @@ Namespace Silos.DBUserRole
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -137,7 +137,7 @@ Namespace Silos.DBUserRole
         Public Function Delete(UserRoleID As Integer?) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -170,12 +170,12 @@ Namespace Silos.DBUserRole
 
                     objCmd.ExecuteNonQuery()
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     DBUser.CacheExpiry.ExpireSaveRelatedCache()
                     CacheItemList.Clear()

@@ -39,7 +39,7 @@ Namespace Silos.DBUserRoleSecurity
             cacheitem.RootName = "DBUserRoleSecurity"
             cacheitem.RootDisplayName = "DBUserRoleSecurity"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -106,12 +106,12 @@ Namespace Silos.DBUserRoleSecurity
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -142,7 +142,7 @@ Namespace Silos.DBUserRoleSecurity
         Public Function Save(UserRoleSecurityID As Integer?, PermissionTypeID As Integer?) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -183,12 +183,12 @@ Namespace Silos.DBUserRoleSecurity
                         procResult.ReturnValue = DirectCast(objCmd.Parameters("@UserRoleSecurityID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()

@@ -42,7 +42,7 @@ Namespace Silos.DBUserRoleSecurity_IsFullAccess
       ci.RootName = "DBUserRoleSecurity_IsFullAccess"
       ci.RootDisplayName = "DBUserRoleSecurity_IsFullAccess"
 
-      Dim args As String = Nothing
+      Dim webUserName As String = Nothing
 
       APSV.LastActivityDateTime = Date.Now
 
@@ -126,14 +126,14 @@ Namespace Silos.DBUserRoleSecurity_IsFullAccess
             ' and the next call queries again.
             CacheItemList.Add(ci)
 
-            ci.Finalise(args, queryStarted, Nothing, Nothing, Nothing, False)
+            ci.Finalise(webUserName, queryStarted, Nothing, Nothing, Nothing, False)
 
           Catch sx As SqlClient.SqlException
             ' This Catch comes before the general one, so SQL errors reach Finalise in their own
             ' argument.
-            ci.Finalise(args, queryStarted, Nothing, Nothing, sx, False)
+            ci.Finalise(webUserName, queryStarted, Nothing, Nothing, sx, False)
           Catch ex As Exception
-            ci.Finalise(args, queryStarted, Nothing, ex, Nothing, False)
+            ci.Finalise(webUserName, queryStarted, Nothing, ex, Nothing, False)
           Finally
             conn?.CloseConn()
             conn.Dispose()

@@ -27,7 +27,7 @@ Public Class API
 
   Public Function Execute() As ProcResult
     Dim commandParameters As New List(Of SqlClient.SqlParameter)
-    Dim transaction As String = Nothing
+    Dim webUserName As String = Nothing
     Dim procResult As ProcResult
 
     APSV.LastActivityDateTime = Date.Now()
@@ -67,13 +67,13 @@ Public Class API
         ' The handler is attached first so that messages sent during execution are captured.
         command.ExecuteNonQuery()
 
-        procResult.Finalise(transaction, start)
+        procResult.Finalise(webUserName, start)
 
       Catch ex As SqlClient.SqlException
-        procResult.Finalise(transaction, start, sqlException:=ex)
+        procResult.Finalise(webUserName, start, sqlException:=ex)
 
       Catch ex As Exception
-        procResult.Finalise(transaction, start, exception:=ex)
+        procResult.Finalise(webUserName, start, exception:=ex)
 
       Finally
 

@@ -33,7 +33,7 @@ Namespace Silos.DBUser_DeleteIsNotVerified
 
         Public Function Execute() As ProcResult
             Dim parameters As New List(Of SqlParameter)
-            Dim eGuid As String = Nothing
+            Dim webUserName As String = Nothing
             ' Stamped before any database work, so activity is recorded even when the call fails.
             APSV.LastActivityDateTime = DateTime.Now
             Try
@@ -69,14 +69,14 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
-                    procResult.Finalise(eGuid, startTimeInTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTimeInTicks, Nothing, Nothing, Nothing, False)
 
                 Catch exSql As SqlException
                     ' SqlException goes in the SQL-error slot of Finalise, and any other exception
                     ' goes in the general slot before it.
-                    procResult.Finalise(eGuid, startTimeInTicks, Nothing, Nothing, exSql, False)
+                    procResult.Finalise(webUserName, startTimeInTicks, Nothing, Nothing, exSql, False)
                 Catch ex As Exception
-                    procResult.Finalise(eGuid, startTimeInTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTimeInTicks, Nothing, ex, Nothing, False)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then

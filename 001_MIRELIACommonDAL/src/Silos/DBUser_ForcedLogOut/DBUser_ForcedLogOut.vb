@@ -39,7 +39,7 @@ Namespace Silos.DBUser_ForcedLogOut
                         .RootDisplayName = "DBUser_ForcedLogOut"
                     }
 
-            Dim AppRequestPrevious As String = Nothing
+            Dim webUserName As String = Nothing
 
             Try
 
@@ -130,12 +130,12 @@ Namespace Silos.DBUser_ForcedLogOut
                         ' Get.
                         CacheItemList.Add(newCacheItem)
 
-                        newCacheItem.Finalise(AppRequestPrevious, stopwatchStart, Nothing, Nothing, Nothing, False)
+                        newCacheItem.Finalise(webUserName, stopwatchStart, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SQL errors and other errors go to different Finalise arguments.
-                        newCacheItem.Finalise(AppRequestPrevious, stopwatchStart, Nothing, Nothing, ex, False)
+                        newCacheItem.Finalise(webUserName, stopwatchStart, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        newCacheItem.Finalise(AppRequestPrevious, stopwatchStart, Nothing, ex, Nothing, False)
+                        newCacheItem.Finalise(webUserName, stopwatchStart, Nothing, ex, Nothing, False)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()

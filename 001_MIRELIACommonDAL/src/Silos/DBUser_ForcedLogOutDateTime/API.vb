@@ -47,7 +47,7 @@ Namespace Silos.DBUser_ForcedLogOutDateTime
             ' --- PREPARE FOR PROCESS EXECUTION ---
 
             Dim spParams As New List(Of SqlClient.SqlParameter)
-            Dim executeMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' The activity time is stamped before any work starts, so even a call that fails
             ' counts as activity.
@@ -105,17 +105,17 @@ Namespace Silos.DBUser_ForcedLogOutDateTime
                     End With
 
                     ' Capture stats of calling the Stored Procedure
-                    spResult.Finalise(executeMsg, startDateTime)
+                    spResult.Finalise(webUserName, startDateTime)
 
                 Catch ex As SqlClient.SqlException
 
                     ' SqlException must stay above the general catch, or that catch would take it
                     ' and it would reach Finalise in the wrong argument.
-                    spResult.Finalise(executeMsg, startDateTime, Nothing, Nothing, ex)
+                    spResult.Finalise(webUserName, startDateTime, Nothing, Nothing, ex)
 
                 Catch ex As Exception
 
-                    spResult.Finalise(executeMsg, startDateTime, Nothing, ex)
+                    spResult.Finalise(webUserName, startDateTime, Nothing, ex)
 
                 Finally
 

@@ -33,7 +33,7 @@ Namespace Silos.DBUser_Options
         Public Function Save(DBUserID As Integer?, IsAutoCollapseFilterPanel As Boolean) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -74,12 +74,12 @@ Namespace Silos.DBUser_Options
                         procResult.ReturnValue = DirectCast(objCmd.Parameters("@DBUserID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()

@@ -34,7 +34,7 @@ Public Class API
 	''' </summary>
 	Public Function Execute(Optional ByVal DBUserID As Integer? = Nothing) As ProcResult
 		Dim parameters As New List(Of SqlParameter)
-		Dim userName As String = Nothing
+		Dim webUserName As String = Nothing
 
 		APSV.LastActivityDateTime = Date.Now
 		Try
@@ -70,13 +70,13 @@ Public Class API
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 				cmd.ExecuteNonQuery()
-				procResult.Finalise(userName, ticks, Nothing, Nothing, Nothing, False)
+				procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
 			Catch sqlEx As SqlException
 				' Must stay before the general catch, or SqlException would be caught as
 				' Exception.
-				procResult.Finalise(userName, ticks, Nothing, Nothing, sqlEx, False)
+				procResult.Finalise(webUserName, ticks, Nothing, Nothing, sqlEx, False)
 			Catch ex As Exception
-				procResult.Finalise(userName, ticks, Nothing, ex, Nothing, False)
+				procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
 			Finally
 				procResult.Information = _infoMessage
 				' cmd.Connection is set only after a successful open.

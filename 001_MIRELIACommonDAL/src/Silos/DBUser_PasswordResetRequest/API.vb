@@ -33,7 +33,7 @@ Namespace Silos.DBUser_PasswordResetRequest
     ''' </summary>
     Public Function Execute(Optional DBUserID? As Integer = Nothing, Optional WebUID? As Integer = Nothing, Optional IsMissingLogin As Boolean = False) As ProcResult
       Dim pList As New List(Of SqlParameter)
-      Dim auditAuth As String = Nothing
+      Dim webUserName As String = Nothing
       APSV.LastActivityDateTime = DateTime.Now
       Try
         pList.Add(ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
@@ -63,13 +63,13 @@ Namespace Silos.DBUser_PasswordResetRequest
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
           ' Finalise without an exception is reached only when the procedure completed.
-          procResult.Finalise(auditAuth, startTime)
+          procResult.Finalise(webUserName, startTime)
         Catch ex As SqlException
           ' A SqlException goes in a different argument position from other exceptions, so the
           ' result can tell the two kinds apart.
-          procResult.Finalise(auditAuth, startTime, , , ex)
+          procResult.Finalise(webUserName, startTime, , , ex)
         Catch ex As Exception
-          procResult.Finalise(auditAuth, startTime, , ex)
+          procResult.Finalise(webUserName, startTime, , ex)
         Finally
           procResult.Information = _infoMessage
           If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

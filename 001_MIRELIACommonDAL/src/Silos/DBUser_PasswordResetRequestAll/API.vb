@@ -29,7 +29,7 @@ Namespace Silos.DBUser_PasswordResetRequestAll
     End Sub
     Public Function Execute(Optional IsSQLServer As Boolean = False) As ProcResult
       Dim pList As New List(Of SqlParameter)
-      Dim auditAuth As String = Nothing
+      Dim webUserName As String = Nothing
       ' Stamped before anything else, so a call that fails still counts as activity.
       APSV.LastActivityDateTime = DateTime.Now
       Try
@@ -59,11 +59,11 @@ Namespace Silos.DBUser_PasswordResetRequestAll
           ' collected.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          procResult.Finalise(auditAuth, startTime)
+          procResult.Finalise(webUserName, startTime)
         Catch ex As SqlException
-          procResult.Finalise(auditAuth, startTime, , , ex)
+          procResult.Finalise(webUserName, startTime, , , ex)
         Catch ex As Exception
-          procResult.Finalise(auditAuth, startTime, , ex)
+          procResult.Finalise(webUserName, startTime, , ex)
         Finally
           procResult.Information = _infoMessage
           ' Detached so the connection no longer calls back into this instance.

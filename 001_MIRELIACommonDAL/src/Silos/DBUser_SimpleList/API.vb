@@ -36,7 +36,7 @@ Namespace Silos.DBUser_SimpleList
 			acheitm.RootName = "DBUser_SimpleList"
 			acheitm.RootDisplayName = "DBUser_SimpleList"
 
-			Dim err As String = Nothing
+			Dim webUserName As String = Nothing
 
 			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -127,7 +127,7 @@ Namespace Silos.DBUser_SimpleList
 						CacheItemList.Add(acheitm)
 
 						acheitm.Finalise(
-							err,
+							webUserName,
 							startdatetimeticks,
 							Nothing,
 							Nothing,
@@ -137,7 +137,7 @@ Namespace Silos.DBUser_SimpleList
 
 					Catch sqlexp As SqlClient.SqlException
 						acheitm.Finalise(
-							err,
+							webUserName,
 							startdatetimeticks,
 							Nothing,
 							Nothing,
@@ -146,7 +146,7 @@ Namespace Silos.DBUser_SimpleList
 						)
 					Catch exp As Exception
 						acheitm.Finalise(
-							err,
+							webUserName,
 							startdatetimeticks,
 							Nothing,
 							exp,

@@ -43,7 +43,7 @@ Namespace Silos.DBUser_TwoFactorEmailSent
 
             'define any parameters
             Dim parameters As New List(Of SqlParameter)
-            Dim sql As String = Nothing
+            Dim webUserName As String = Nothing
 
             'ensure the time of the last activity is recorded
             APSV.LastActivityDateTime = DateTime.Now
@@ -102,15 +102,15 @@ Namespace Silos.DBUser_TwoFactorEmailSent
                     'will cause a cast error when the scalar is not an INT
                     cmd.ExecuteNonQuery()
 
-                    result.Finalise(sql, startTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception. Otherwise the general catch
                     ' would take it and pass it to Finalise in the wrong argument.
-                    result.Finalise(sql, startTime, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
-                    result.Finalise(sql, startTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
 
                 Finally
 

@@ -31,7 +31,7 @@ Public Class API
     Public Function Execute(Optional DBUserID As Integer? = Nothing) As ProcResult
 
         Dim Params As New List(Of Data.SqlClient.SqlParameter)
-        Dim Info As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -75,14 +75,14 @@ Public Class API
                     pr.ReturnValue = CType(sc.Parameters("@DBUserID").Value, Integer?)
                 End If
 
-                pr.Finalise(Info, msTicks)
+                pr.Finalise(webUserName, msTicks)
 
             Catch ex As Data.SqlClient.SqlException
                 ' Failures, including a failed open, are stored in the result rather than raised,
                 ' and pr is still returned.
-                pr.Finalise(Info, msTicks, Nothing, Nothing, ex)
+                pr.Finalise(webUserName, msTicks, Nothing, Nothing, ex)
             Catch ex As Exception
-                pr.Finalise(Info, msTicks, Nothing, ex)
+                pr.Finalise(webUserName, msTicks, Nothing, ex)
             Finally
                 pr.Information = _infoMessage
                 If sc.Connection IsNot Nothing Then

@@ -39,7 +39,7 @@ Namespace Silos.DBUser_ValidateCode
        Optional ValidationCode As String = Nothing,
        Optional WebUID As Integer? = Nothing) As ProcResult
             Dim procParams As New List(Of SqlParameter)
-            Dim procInfo As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Now
             Try
                 ' InputOutput: the procedure may overwrite DBUserID, and the value it leaves is
@@ -76,11 +76,11 @@ Namespace Silos.DBUser_ValidateCode
                     Else
                         returnValue.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
                     End If
-                    returnValue.Finalise(procInfo, startTime, writeToErrorLog:=False)
+                    returnValue.Finalise(webUserName, startTime, writeToErrorLog:=False)
                 Catch exSql As SqlException
-                    returnValue.Finalise(procInfo, startTime, sqlException:=exSql, writeToErrorLog:=False)
+                    returnValue.Finalise(webUserName, startTime, sqlException:=exSql, writeToErrorLog:=False)
                 Catch ex As Exception
-                    returnValue.Finalise(procInfo, startTime, Nothing, ex, writeToErrorLog:=False)
+                    returnValue.Finalise(webUserName, startTime, Nothing, ex, writeToErrorLog:=False)
                 Finally
                     returnValue.Information = _infoMessage
                     ' Connection is set only after OpenConn succeeds. When opening failed, no

@@ -34,7 +34,7 @@ Namespace Silos.DBUser_Verified
         Public Function Execute(Optional DBUserID As Integer? = Nothing,
        Optional WebUID As Integer? = Nothing) As ProcResult
             Dim procParams As New List(Of SqlParameter)
-            Dim procInfo As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Now
             Try
                 ' InputOutput, so ReturnValue carries the DBUserID the procedure leaves, or
@@ -66,11 +66,11 @@ Namespace Silos.DBUser_Verified
                     Else
                         returnValue.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
                     End If
-                    returnValue.Finalise(procInfo, startTime, writeToErrorLog:=False)
+                    returnValue.Finalise(webUserName, startTime, writeToErrorLog:=False)
                 Catch exSql As SqlException
-                    returnValue.Finalise(procInfo, startTime, sqlException:=exSql, writeToErrorLog:=False)
+                    returnValue.Finalise(webUserName, startTime, sqlException:=exSql, writeToErrorLog:=False)
                 Catch ex As Exception
-                    returnValue.Finalise(procInfo, startTime, Nothing, ex, writeToErrorLog:=False)
+                    returnValue.Finalise(webUserName, startTime, Nothing, ex, writeToErrorLog:=False)
                 Finally
                     returnValue.Information = _infoMessage
                     ' Nothing when OpenConn failed, because Connection is assigned only after it

@@ -54,7 +54,7 @@ Public Class API
    Public Function Execute(Optional DBUserID As Integer? = Nothing) As ProcResult
 
       Dim csParams As New List(Of SqlParameter)
-      Dim processSuccess As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Set before anything else, so a call that fails to connect still counts as activity.
       APSV.LastActivityDateTime = DateTime.Now
@@ -115,16 +115,16 @@ Public Class API
             ' SqlClient raises InfoMessage for PRINT output and low-severity messages while this
             ' runs.
             processCommand.ExecuteNonQuery()
-            processResult.Finalise(processSuccess, processTicks)
+            processResult.Finalise(webUserName, processTicks)
             '-------------------------------------------------------------------------------------------------------------------------------------------------------------------------'
          Catch ex_sql As System.Data.SqlClient.SqlException
 
-            processResult.Finalise(processSuccess, processTicks, Nothing, Nothing, ex_sql)
+            processResult.Finalise(webUserName, processTicks, Nothing, Nothing, ex_sql)
             Return processResult
 
          Catch ex As System.Exception
 
-            processResult.Finalise(processSuccess, processTicks, Nothing, ex)
+            processResult.Finalise(webUserName, processTicks, Nothing, ex)
             Return processResult
 
          Finally

@@ -49,7 +49,7 @@ Namespace Silos.DBUser_VerifyRequest
 
             Dim params As New List(Of SqlClient.SqlParameter)
             Dim startedOn As Long?
-            Dim message As String = Nothing
+            Dim webUserName As String = Nothing
 
             APSV.LastActivityDateTime = Date.Now
 
@@ -94,16 +94,16 @@ Namespace Silos.DBUser_VerifyRequest
 
                     cmd.ExecuteNonQuery()
 
-                    procResult.Finalise(message, startedOn, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startedOn, Nothing, Nothing, Nothing, False)
 
                 Catch errSqlExcept As SqlClient.SqlException
 
                     ' Must stay ahead of the general Catch. SqlException derives from Exception
                     ' and would otherwise never reach this branch.
-                    procResult.Finalise(message, startedOn, Nothing, Nothing, errSqlExcept, False)
+                    procResult.Finalise(webUserName, startedOn, Nothing, Nothing, errSqlExcept, False)
                 Catch ex As Exception
 
-                    procResult.Finalise(message, startedOn, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startedOn, Nothing, ex, Nothing, False)
 
                 Finally
 

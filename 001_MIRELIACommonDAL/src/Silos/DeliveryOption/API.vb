@@ -54,7 +54,7 @@ Public Class API
         item.RootName = "DeliveryOption"
         item.RootDisplayName = "DeliveryOption"
 
-        Dim keyUsed As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -133,12 +133,12 @@ Public Class API
                     ' cache.
                     CacheItemList.Add(item)
 
-                    item.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+                    item.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    item.Finalise(keyUsed, startTime, Nothing, Nothing, ex, False)
+                    item.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    item.Finalise(keyUsed, startTime, Nothing, ex, Nothing, False)
+                    item.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
                 Finally
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()
@@ -178,7 +178,7 @@ Public Class API
 
         Dim params As New List(Of SqlParameter)
         Dim ret As ProcResult
-        Dim keyUsed As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -216,12 +216,12 @@ Public Class API
                     ret.ReturnValue = CType(cmd.Parameters("@DeliveryOptionID").Value, Integer?)
                 End If
 
-                ret.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+                ret.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
             Catch e As SqlException
-                ret.Finalise(keyUsed, startTime, Nothing, Nothing, e, False)
+                ret.Finalise(webUserName, startTime, Nothing, Nothing, e, False)
             Catch e As Exception
-                ret.Finalise(keyUsed, startTime, Nothing, e, Nothing, False)
+                ret.Finalise(webUserName, startTime, Nothing, e, Nothing, False)
             Finally
                 ' In Finally, so related caches are cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -241,7 +241,7 @@ Public Class API
 
         Dim params As New List(Of SqlParameter)
         Dim ret As ProcResult
-        Dim keyUsed As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -266,12 +266,12 @@ Public Class API
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
 
-                ret.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+                ret.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
             Catch e As SqlException
-                ret.Finalise(keyUsed, startTime, Nothing, Nothing, e, False)
+                ret.Finalise(webUserName, startTime, Nothing, Nothing, e, False)
             Catch e As Exception
-                ret.Finalise(keyUsed, startTime, Nothing, e, Nothing, False)
+                ret.Finalise(webUserName, startTime, Nothing, e, Nothing, False)
             Finally
                 ' In Finally, so related caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
