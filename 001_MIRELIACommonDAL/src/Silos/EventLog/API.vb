@@ -40,7 +40,7 @@ Namespace Silos.EventLog
             cacheitem.RootName = "EventLog"
             cacheitem.RootDisplayName = "EventLog"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -107,12 +107,12 @@ Namespace Silos.EventLog
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -140,7 +140,7 @@ Namespace Silos.EventLog
         Public Function Save(EventLogID As Integer?, EventStatusID As Integer?, EventTypeID As Integer?, JobID As Integer?, ParameterText As String, RequestedByUID As Integer?, ScheduleDateTime As Date?, ScheduleID As Integer?, SchedulerID As Integer?, SchedulerName As String, ScheduleName As String) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -190,12 +190,12 @@ Namespace Silos.EventLog
                         procResult.ReturnValue = DirectCast(objCmd.Parameters("@EventLogID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()

@@ -39,7 +39,7 @@ Public Class API
         cacheItem.ProcName = "usp_System_GetHourOfDay"
         cacheItem.RootName = "HourOfDay"
         cacheItem.RootDisplayName = "HourOfDay"
-        Dim Err_p As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -98,11 +98,11 @@ Public Class API
                     cacheItem.MasterData = data
                     'Add the masterdataset to the cacheitemlist
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(Err_p, start_p)
+                    cacheItem.Finalise(webUserName, start_p)
                 Catch sqlex As SqlException
-                    cacheItem.Finalise(Err_p, start_p, Nothing, Nothing, sqlex)
+                    cacheItem.Finalise(webUserName, start_p, Nothing, Nothing, sqlex)
                 Catch ex As Exception
-                    cacheItem.Finalise(Err_p, start_p, Nothing, ex)
+                    cacheItem.Finalise(webUserName, start_p, Nothing, ex)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()

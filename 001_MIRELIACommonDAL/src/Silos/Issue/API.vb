@@ -23,7 +23,7 @@ Public Class API
         item.ProcName = "usp_GetIssue"
         item.RootName = "Issue"
         item.RootDisplayName = "Issue"
-        Dim strLastError As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             'purge expired cache items
@@ -85,11 +85,11 @@ Public Class API
                     ' behind.
                     CacheItemList.Add(item)
 
-                    item.Finalise(strLastError, lngStartTicks)
+                    item.Finalise(webUserName, lngStartTicks)
                 Catch sqlEx As SqlClient.SqlException
-                    item.Finalise(strLastError, lngStartTicks, , , sqlEx)
+                    item.Finalise(webUserName, lngStartTicks, , , sqlEx)
                 Catch ex As Exception
-                    item.Finalise(strLastError, lngStartTicks, , ex)
+                    item.Finalise(webUserName, lngStartTicks, , ex)
                 Finally
                     conn.CloseConn()
                     conn.Dispose()
@@ -109,7 +109,7 @@ Public Class API
     End Function
     Public Function Save(ByVal ActionPriorityID As Integer?, ByVal DueDate As Date?, ByVal IssueDetails As String, ByVal IssueID As Integer?, ByVal IssueTitle As String, ByVal MachineID As Integer?) As ProcResult
         Dim Parameters As New List(Of SqlClient.SqlParameter)
-        Dim strLastError As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             ' These run before the indicator is shown. A failure building them is not caught here;
@@ -142,11 +142,11 @@ Public Class API
                 Else
                     procResult.ReturnValue = DirectCast(SQLCmd.Parameters("@IssueID").Value, Integer?)
                 End If
-                procResult.Finalise(strLastError, lngStartTicks)
+                procResult.Finalise(webUserName, lngStartTicks)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(strLastError, lngStartTicks, , , sqlEx)
+                procResult.Finalise(webUserName, lngStartTicks, , , sqlEx)
             Catch ex As Exception
-                procResult.Finalise(strLastError, lngStartTicks, , ex)
+                procResult.Finalise(webUserName, lngStartTicks, , ex)
             Finally
                 ' Runs after success and failure alike, so related cache is expired even when the
                 ' save failed. It comes before the connection is closed.
@@ -162,7 +162,7 @@ Public Class API
     End Function
     Public Function Delete(ByVal IssueID As Integer?) As ProcResult
         Dim Parameters As New List(Of SqlClient.SqlParameter)
-        Dim strLastError As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             ' Input only; nothing is read back after the delete.
@@ -181,11 +181,11 @@ Public Class API
                 ' The affected-row count is ignored. Success means the procedure ran without
                 ' error, not that a row was removed.
                 SQLCmd.ExecuteNonQuery()
-                procResult.Finalise(strLastError, lngStartTicks)
+                procResult.Finalise(webUserName, lngStartTicks)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(strLastError, lngStartTicks, , , sqlEx)
+                procResult.Finalise(webUserName, lngStartTicks, , , sqlEx)
             Catch ex As Exception
-                procResult.Finalise(strLastError, lngStartTicks, , ex)
+                procResult.Finalise(webUserName, lngStartTicks, , ex)
             Finally
                 ' As in Save, related cache is expired on every outcome.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -39,7 +39,7 @@ Public Class API
         cacheItem.ProcName = "usp_GetIssueAction"
         cacheItem.RootName = "IssueAction"
         cacheItem.RootDisplayName = "IssueAction"
-        Dim Err_p As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -107,11 +107,11 @@ Public Class API
                     cacheItem.MasterData = data
                     'Add the masterdataset to the cacheitemlist
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(Err_p, start_p)
+                    cacheItem.Finalise(webUserName, start_p)
                 Catch sqlex As SqlException
-                    cacheItem.Finalise(Err_p, start_p, Nothing, Nothing, sqlex)
+                    cacheItem.Finalise(webUserName, start_p, Nothing, Nothing, sqlex)
                 Catch ex As Exception
-                    cacheItem.Finalise(Err_p, start_p, Nothing, ex)
+                    cacheItem.Finalise(webUserName, start_p, Nothing, ex)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()
@@ -139,7 +139,7 @@ Public Class API
     ''' </summary>
     Function Save(ActionDetails As String, ActionID As Integer?, AddedByUID As Integer?, IssueID As Integer?, JobID As Integer?) As ProcResult
         Dim SQLParams As List(Of SqlParameter) = New List(Of SqlParameter)
-        Dim Err_p As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -174,11 +174,11 @@ Public Class API
                 ' A DBNull output was already turned into an exception, so ReturnValue only
                 ' receives a non-null value.
                 procResult.ReturnValue = sqlCMD1.Parameters("@ActionID").Value
-                procResult.Finalise(Err_p, start_p)
+                procResult.Finalise(webUserName, start_p)
             Catch sqlex As SqlException
-                procResult.Finalise(Err_p, start_p, Nothing, Nothing, sqlex)
+                procResult.Finalise(webUserName, start_p, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                procResult.Finalise(Err_p, start_p, Nothing, ex)
+                procResult.Finalise(webUserName, start_p, Nothing, ex)
             Finally
                 'Expire the relevant cache
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -198,7 +198,7 @@ Public Class API
     ''' </summary>
     Function Delete(ActionID As Integer?) As ProcResult
         Dim SQLParams As List(Of SqlParameter) = New List(Of SqlParameter)
-        Dim Err_p As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -219,11 +219,11 @@ Public Class API
                 sqlCMD1.Parameters.AddRange(SQLParams.ToArray)
                 'Execute the stored procedure
                 sqlCMD1.ExecuteNonQuery()
-                procResult.Finalise(Err_p, start_p)
+                procResult.Finalise(webUserName, start_p)
             Catch sqlex As SqlException
-                procResult.Finalise(Err_p, start_p, Nothing, Nothing, sqlex)
+                procResult.Finalise(webUserName, start_p, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                procResult.Finalise(Err_p, start_p, Nothing, ex)
+                procResult.Finalise(webUserName, start_p, Nothing, ex)
             Finally
                 'Expire the relevant cache
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -52,7 +52,7 @@ Namespace Silos.IssueAction_List
 			MasterItem.RootDisplayName = "IssueAction_List"
 
 			'ItemSpecific Variables
-			Dim usid As String = Nothing
+			Dim webUserName As String = Nothing
 
 			'Setup Error Context
 			APSV.LastActivityDateTime = DateTime.Now
@@ -160,12 +160,12 @@ Namespace Silos.IssueAction_List
 						'Add Item to Collection
 						CacheItemList.Add(MasterItem)
 
-						MasterItem.Finalise(usid, t)
+						MasterItem.Finalise(webUserName, t)
 
 					Catch ex1 As SqlException
-						MasterItem.Finalise(usid, t, , , ex1)
+						MasterItem.Finalise(webUserName, t, , , ex1)
 					Catch ex2 As Exception
-						MasterItem.Finalise(usid, t, , ex2)
+						MasterItem.Finalise(webUserName, t, , ex2)
 					Finally
 						If Not cn Is Nothing Then cn.CloseConn()
 						cn.Dispose()

@@ -25,7 +25,7 @@ Public Class API
         item.ProcName = "usp_GetIssueStatus"
         item.RootName = "IssueStatus"
         item.RootDisplayName = "IssueStatus"
-        Dim strLastError As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             'purge expired cache items
@@ -79,11 +79,11 @@ Public Class API
                     ' Added only after a successful fill, so failed reads are never cached.
                     CacheItemList.Add(item)
 
-                    item.Finalise(strLastError, lngStartTicks)
+                    item.Finalise(webUserName, lngStartTicks)
                 Catch sqlEx As SqlClient.SqlException
-                    item.Finalise(strLastError, lngStartTicks, , , sqlEx)
+                    item.Finalise(webUserName, lngStartTicks, , , sqlEx)
                 Catch ex As Exception
-                    item.Finalise(strLastError, lngStartTicks, , ex)
+                    item.Finalise(webUserName, lngStartTicks, , ex)
                 Finally
                     conn.CloseConn()
                     conn.Dispose()

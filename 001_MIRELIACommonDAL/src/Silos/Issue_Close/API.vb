@@ -34,7 +34,7 @@ ByVal appDbCredentials As DAL.Framework.AppDBCredentials)
         Public Function Execute(
 Optional ByVal IssueID As Integer? = Nothing) As DAL.Framework.ProcResult
             Dim params As New List(Of SqlParameter)
-            Dim errMessage As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = DateTime.Now
             Try
                 params.Add(Helpers.ParameterHelper.CreateParameter("IssueID", SqlDbType.Int, ParameterDirection.Input, IssueID))
@@ -70,11 +70,11 @@ Optional ByVal IssueID As Integer? = Nothing) As DAL.Framework.ProcResult
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
-                    procResult.Finalise(errMessage, ticks)
+                    procResult.Finalise(webUserName, ticks)
                 Catch sqEx As SqlException
-                    procResult.Finalise(errMessage, ticks, , , sqEx)
+                    procResult.Finalise(webUserName, ticks, , , sqEx)
                 Catch ex As Exception
-                    procResult.Finalise(errMessage, ticks, , ex)
+                    procResult.Finalise(webUserName, ticks, , ex)
                 Finally
                     ' Set on success and on failure, so messages printed before an error are still
                     ' returned.

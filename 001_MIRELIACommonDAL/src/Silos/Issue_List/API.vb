@@ -49,7 +49,7 @@ Optional ByVal FilterIssueStatusID As Integer? = Nothing) As CacheItem
             cacheItem.RootName = "Issue_List"
             cacheItem.RootDisplayName = "Issue_List"
 
-            Dim errMessage As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = DateTime.Now
 
             Try
@@ -156,12 +156,12 @@ Optional ByVal FilterIssueStatusID As Integer? = Nothing) As CacheItem
                         '** add to the cache
                         CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(errMessage, ticks)
+                        cacheItem.Finalise(webUserName, ticks)
 
                     Catch sqEx As SqlException
-                        cacheItem.Finalise(errMessage, ticks, , , sqEx)
+                        cacheItem.Finalise(webUserName, ticks, , , sqEx)
                     Catch ex As Exception
-                        cacheItem.Finalise(errMessage, ticks, , ex)
+                        cacheItem.Finalise(webUserName, ticks, , ex)
                     Finally
                         '* release connections, adapters etc
                         If conn IsNot Nothing Then conn.CloseConn()

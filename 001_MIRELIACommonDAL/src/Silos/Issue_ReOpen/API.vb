@@ -33,7 +33,7 @@ Public Class API
     Public Function Execute(Optional ByVal IssueID As Integer? = Nothing) As Framework.ProcResult
         Dim params As New List(Of SqlParameter)
 
-        Dim infoMessage As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = Date.Now()
         Dim result As ProcResult
 
@@ -68,14 +68,14 @@ Public Class API
 
                     .ExecuteNonQuery()
 
-                    result.Finalise(infoMessage, start, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                 End With
 
             Catch sqlEx As SqlException
-                result.Finalise(infoMessage, start, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, start, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(infoMessage, start, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
             Finally
                 ' Set in Finally so messages gathered before a failure are still returned.
                 result.Information = _infoMessage

@@ -26,7 +26,7 @@ Public Class API
 		cachedItem.RootDisplayName = "Issue_SimpleList"
 
 		'run a DB call if there is not a valid cached Item
-		Dim errorMessage As String = Nothing
+		Dim webUserName As String = Nothing
 
 		ApSv.LastActivityDateTime = DateTime.Now
 		Try
@@ -115,12 +115,12 @@ Public Class API
 					' ApplyLinq.
 					CacheItemList.Add(cachedItem)
 
-					cachedItem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+					cachedItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch sqlEx As SqlException
-					cachedItem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx, False)
+					cachedItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					cachedItem.Finalise(errorMessage, startTicks, Nothing, ex, Nothing, False)
+					cachedItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					If conn IsNot Nothing Then
 						conn.CloseConn()

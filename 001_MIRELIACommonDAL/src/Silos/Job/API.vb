@@ -42,7 +42,7 @@ Namespace Silos.Job
       'All Database API functions are enclosed in a try / finally block with APSV.HideDALHourGlass
       'called in the finally block.
 
-      Dim cacheKey As String = Nothing
+      Dim webUserName As String = Nothing
 
       'It is essential to reset the time of last activity before a database call.
       'This prevents the app shutting down if the end-user is busy doing other things in the app.
@@ -135,19 +135,19 @@ Namespace Silos.Job
             CacheItemList.Add(cacheItem)
 
             cacheItem.Finalise(
-                    cacheKey,
+                    webUserName,
                     startDateTime)
 
           Catch sqlEX As SqlException
             cacheItem.Finalise(
-                    cacheKey,
+                    webUserName,
                     startDateTime,
                     Nothing,
                     Nothing,
                     sqlEX)
           Catch ex As Exception
             cacheItem.Finalise(
-                    cacheKey,
+                    webUserName,
                     startDateTime,
                     Nothing,
                     ex,

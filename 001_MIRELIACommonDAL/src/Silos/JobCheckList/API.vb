@@ -37,7 +37,7 @@ Public Class API
         result.RootName = "JobCheckList"
         result.RootDisplayName = "JobCheckList"
 
-        Dim Identity As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -128,12 +128,12 @@ Public Class API
                     ' This is only reached after a successful fill, so failed loads are never
                     ' cached.
                     CacheItemList.Add(result)
-                    result.Finalise(Identity, PopulateCacheItemTimer, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, PopulateCacheItemTimer, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    result.Finalise(Identity, PopulateCacheItemTimer, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, PopulateCacheItemTimer, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(Identity, PopulateCacheItemTimer, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, PopulateCacheItemTimer, Nothing, ex, Nothing, False)
                 Finally
                     ' The connection is closed and the adapter disposed whether or not the query
                     ' succeeded.
@@ -169,7 +169,7 @@ Public Class API
 
         Dim result As ProcResult
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim Identity As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -220,12 +220,12 @@ Public Class API
                     result.ReturnValue = DirectCast(sqlCmd.Parameters("@JobChecklistID").Value, Integer?)
                 End If
 
-                result.Finalise(Identity, SaveRecordTimer, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, SaveRecordTimer, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                result.Finalise(Identity, SaveRecordTimer, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, SaveRecordTimer, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(Identity, SaveRecordTimer, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, SaveRecordTimer, Nothing, ex, Nothing, False)
             Finally
                 ' Caches are cleared in Finally, so they are cleared even when the save fails or
                 ' the connection never opens.
@@ -248,7 +248,7 @@ Public Class API
 
         Dim result As ProcResult
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim Identity As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -289,12 +289,12 @@ Public Class API
 
                 sqlCmd.ExecuteNonQuery()
 
-                result.Finalise(Identity, SaveRecordTimer, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, SaveRecordTimer, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                result.Finalise(Identity, SaveRecordTimer, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, SaveRecordTimer, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(Identity, SaveRecordTimer, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, SaveRecordTimer, Nothing, ex, Nothing, False)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
                 If _conn IsNot Nothing Then _conn.CloseConn()

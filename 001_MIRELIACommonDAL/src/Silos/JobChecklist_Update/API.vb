@@ -35,7 +35,7 @@ Public Class API
 
         Dim result As ProcResult
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim Identity As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -83,12 +83,12 @@ Public Class API
 
                 sqlCmd.ExecuteNonQuery()
 
-                result.Finalise(Identity, ProcessRecordTimer, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, ProcessRecordTimer, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                result.Finalise(Identity, ProcessRecordTimer, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, ProcessRecordTimer, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(Identity, ProcessRecordTimer, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, ProcessRecordTimer, Nothing, ex, Nothing, False)
             Finally
                 ' This is set on every path, and holds only this call's messages.
                 result.Information = _infoMessage

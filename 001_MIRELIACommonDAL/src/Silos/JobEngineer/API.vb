@@ -65,7 +65,7 @@ Public Class API
         cacheResult.RootName = "JobEngineer"
         cacheResult.RootDisplayName = "JobEngineer"
 
-        Dim successMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' This is set on every call, including pure cache hits, so it records any activity, not
         ' only database work.
@@ -217,16 +217,16 @@ Public Class API
                     CacheItemList.Add(cacheResult)
 
                     'Additional processing
-                    cacheResult.Finalise(successMessage, t, Nothing, Nothing, Nothing, False)
+                    cacheResult.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
 
 
                 Catch ExSQL As SqlException
 
-                    cacheResult.Finalise(successMessage, t, Nothing, Nothing, ExSQL, False)
+                    cacheResult.Finalise(webUserName, t, Nothing, Nothing, ExSQL, False)
 
                 Catch ex As Exception
 
-                    cacheResult.Finalise(successMessage, t, Nothing, ex, Nothing, False)
+                    cacheResult.Finalise(webUserName, t, Nothing, ex, Nothing, False)
 
                 Finally
 
@@ -292,7 +292,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlParameter)
 
-        Dim successMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = Date.Now
 
@@ -359,15 +359,15 @@ Public Class API
 
                 End With
 
-                procResult.Finalise(successMessage, t, Nothing, Nothing, Nothing, False)
+                procResult.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
 
             Catch ExSQL As SqlException
 
-                procResult.Finalise(successMessage, t, Nothing, Nothing, ExSQL, False)
+                procResult.Finalise(webUserName, t, Nothing, Nothing, ExSQL, False)
 
             Catch ex As Exception
 
-                procResult.Finalise(successMessage, t, Nothing, ex, Nothing, False)
+                procResult.Finalise(webUserName, t, Nothing, ex, Nothing, False)
 
             Finally
 
@@ -402,7 +402,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlParameter)
 
-        Dim successMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = Date.Now
 
@@ -443,15 +443,15 @@ Public Class API
 
                 End With
 
-                procResult.Finalise(successMessage, t, Nothing, Nothing, Nothing, False)
+                procResult.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
 
             Catch ExSQL As SqlException
 
-                procResult.Finalise(successMessage, t, Nothing, Nothing, ExSQL, False)
+                procResult.Finalise(webUserName, t, Nothing, Nothing, ExSQL, False)
 
             Catch ex As Exception
 
-                procResult.Finalise(successMessage, t, Nothing, ex, Nothing, False)
+                procResult.Finalise(webUserName, t, Nothing, ex, Nothing, False)
 
             Finally
 

@@ -40,7 +40,7 @@ Namespace Silos.JobEngineer_List
             cache.ProcName = "usp_GetJobEngineer_List"
             cache.RootName = "JobEngineer_List"
             cache.RootDisplayName = "JobEngineer_List"
-            Dim sqlException As String = Nothing
+            Dim webUserName As String = Nothing
 
             'record activity datetime
             APSV.LastActivityDateTime = DateTime.Now
@@ -142,16 +142,16 @@ Namespace Silos.JobEngineer_List
                             ' cached and the next call queries again.
                             CacheItemList.Add(cache)
 
-                            cache.Finalise(sqlException, start, Nothing, Nothing, Nothing, False)
+                            cache.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                         Else
                             Throw New Exception(conn.ConnectionError)
                         End If
 
                     Catch ex As SqlClient.SqlException
-                        cache.Finalise(sqlException, start, Nothing, Nothing, ex, False)
+                        cache.Finalise(webUserName, start, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cache.Finalise(sqlException, start, Nothing, ex, Nothing, False)
+                        cache.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                     Finally
                         'close connection
                         If conn IsNot Nothing Then conn.CloseConn()

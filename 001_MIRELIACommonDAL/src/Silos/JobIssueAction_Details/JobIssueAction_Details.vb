@@ -40,7 +40,7 @@ Namespace Silos.JobIssueAction_Details
             cache.ProcName = "usp_GetJobIssueAction_Details"
             cache.RootName = "JobIssueAction_Details"
             cache.RootDisplayName = "JobIssueAction_Details"
-            Dim sqlException As String = Nothing
+            Dim webUserName As String = Nothing
 
             'record activity datetime
             APSV.LastActivityDateTime = DateTime.Now
@@ -141,7 +141,7 @@ Namespace Silos.JobIssueAction_Details
                             ' cached and is retried on the next call.
                             CacheItemList.Add(cache)
 
-                            cache.Finalise(sqlException, start, Nothing, Nothing, Nothing, False)
+                            cache.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                         Else
                             Throw New Exception(conn.ConnectionError)
@@ -150,9 +150,9 @@ Namespace Silos.JobIssueAction_Details
                     Catch ex As SqlClient.SqlException
                         ' SqlException has to be caught ahead of Exception and is passed in its
                         ' own Finalise argument.
-                        cache.Finalise(sqlException, start, Nothing, Nothing, ex, False)
+                        cache.Finalise(webUserName, start, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cache.Finalise(sqlException, start, Nothing, ex, Nothing, False)
+                        cache.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                     Finally
                         'close connection
                         If conn IsNot Nothing Then conn.CloseConn()

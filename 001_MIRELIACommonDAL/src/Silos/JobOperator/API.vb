@@ -41,7 +41,7 @@ As CacheItem
     result.RootName = "JobOperator"
     result.RootDisplayName = "JobOperator"
 
-    Dim ExecutedBy As String = Nothing
+    Dim webUserName As String = Nothing
 
     APSV.LastActivityDateTime = DateTime.Now  ' compare any operation to this value in the Autlogout timer
 
@@ -132,14 +132,14 @@ As CacheItem
                     ' the cache.
                     CacheItemList.Add(result)
 
-                    result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, executionStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors and other errors go in different argument positions, so the two
                     ' kinds stay apart in the result.
-                    result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, executionStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(ExecutedBy, executionStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, executionStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs on every path, before Using disposes the connection.
                     conn?.CloseConn()
@@ -177,7 +177,7 @@ Public Function Save(
 As ProcResult
 
     Dim params As New List(Of SqlClient.SqlParameter)
-    Dim ExecutedBy As String = Nothing
+    Dim webUserName As String = Nothing
 
     APSV.LastActivityDateTime = DateTime.Now  ' compare any operation to this value in the Autlogout timer
 
@@ -220,12 +220,12 @@ As ProcResult
                     result.ReturnValue = proc.Parameters("@OperatorID").Value
                 End If
 
-                result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, executionStart, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
-                result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, executionStart, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(ExecutedBy, executionStart, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, executionStart, Nothing, ex, Nothing, False)
             Finally
                 ' always expire related caches take note on what to expire on a save
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -248,7 +248,7 @@ Public Function Delete(
 As ProcResult
 
     Dim params As New List(Of SqlClient.SqlParameter)
-    Dim ExecutedBy As String = Nothing
+    Dim webUserName As String = Nothing
 
     APSV.LastActivityDateTime = DateTime.Now  ' compare any operation to this value in the Autlogout timer
 
@@ -280,12 +280,12 @@ As ProcResult
                 proc.Parameters.AddRange(params.ToArray)
                 proc.ExecuteNonQuery()
 
-                result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, executionStart, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
-                result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, executionStart, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(ExecutedBy, executionStart, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, executionStart, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether or not the procedure succeeded, so a failed delete still clears the
                 ' cache.

@@ -41,7 +41,7 @@ As CacheItem
     result.RootName = "JobPMService_Details"
     result.RootDisplayName = "JobPMService_Details"
 
-    Dim ExecutedBy As String = Nothing
+    Dim webUserName As String = Nothing
 
     APSV.LastActivityDateTime = DateTime.Now  ' compare any operation to this value in the Autlogout timer
 
@@ -129,12 +129,12 @@ As CacheItem
                     result.MasterData = dt
                     CacheItemList.Add(result)
 
-                    result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, executionStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(ExecutedBy, executionStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, executionStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(ExecutedBy, executionStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, executionStart, Nothing, ex, Nothing, False)
                 Finally
                     conn?.CloseConn()
                 End Try

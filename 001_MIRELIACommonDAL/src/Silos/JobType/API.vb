@@ -31,7 +31,7 @@ Public Class API
                 .RootDisplayName = "JobType"
             }
 
-        Dim userName As String = Nothing
+        Dim webUserName As String = Nothing
 
     
         ' Updated on every call, whether the data comes from the cache or from a new load.
@@ -110,14 +110,14 @@ Public Class API
                     CacheItemList.Add(cacheItem)
 
                     ' Post process (set success, record end finish stamp, calc duration)
-                    cacheItem.Finalise(userName, startTicks, Nothing, Nothing, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
                     ' This catch must stay before the general Exception catch, or SQL errors would
                     ' go to the wrong Finalise argument.
-                    cacheItem.Finalise(userName, startTicks, Nothing, Nothing, ex, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    cacheItem.Finalise(userName, startTicks, Nothing, ex, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()

@@ -51,7 +51,7 @@ Namespace Silos.Job_Close
 
 		Public Function Execute(Optional JobID As Integer? = Nothing) As ProcResult
 			Dim parameters As New List(Of SqlParameter)
-			Dim runningInformation As String = Nothing
+			Dim webUserName As String = Nothing
 			' Updated on every call, including calls that fail.
 			APSV.LastActivityDateTime = Date.Now
 			Try
@@ -76,7 +76,7 @@ Namespace Silos.Job_Close
 						' procedure runs are captured.
 						AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 						dbCmd.ExecuteNonQuery()
-						result.Finalise(runningInformation, localStartingTicks, Nothing, Nothing, Nothing, False)
+						result.Finalise(webUserName, localStartingTicks, Nothing, Nothing, Nothing, False)
 
 
 					Else 'Failed to open a connection
@@ -85,9 +85,9 @@ Namespace Silos.Job_Close
 						Throw New Exception(dBConn.ConnectionError)
 					End If
 				Catch ex As SqlException
-					result.Finalise(runningInformation, localStartingTicks, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, localStartingTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(runningInformation, localStartingTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, localStartingTicks, Nothing, ex, Nothing, False)
 				Finally
 					result.Information = _infoMessage
 					' Connection is only set after a successful open. Detaching here stops later

@@ -53,7 +53,7 @@ Namespace Silos.Job_Complete
 		''' </summary>
 		Public Function Execute(Optional IsComplete As Boolean = False, Optional JobID As Integer? = Nothing) As ProcResult
 			Dim parameters As New List(Of SqlParameter)
-			Dim runningInformation As String = Nothing
+			Dim webUserName As String = Nothing
 			APSV.LastActivityDateTime = Date.Now
 			Try
 				parameters.Add(ParameterHelper.CreateParameter("IsComplete", SqlDbType.Bit, ParameterDirection.Input, IsComplete))
@@ -90,7 +90,7 @@ Namespace Silos.Job_Complete
 							result.ReturnValue = CType(dbCmd.Parameters("@JobID").Value, Integer?)
 						End If
 						' ReturnValue is set before Finalise so it is present on success.
-						result.Finalise(runningInformation, localStartingTicks, Nothing, Nothing, Nothing, False)
+						result.Finalise(webUserName, localStartingTicks, Nothing, Nothing, Nothing, False)
 
 					Else 'Failed to open a connection
 						' Thrown so the general Exception catch records the open failure in the
@@ -98,9 +98,9 @@ Namespace Silos.Job_Complete
 						Throw New Exception(dBConn.ConnectionError)
 					End If
 				Catch ex As SqlException
-					result.Finalise(runningInformation, localStartingTicks, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, localStartingTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(runningInformation, localStartingTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, localStartingTicks, Nothing, ex, Nothing, False)
 				Finally
 					result.Information = _infoMessage
 					' Connection is only set after a successful open. Detaching here stops later

@@ -39,7 +39,7 @@ Namespace Silos.Job_FullDetails
 			item.RootName = "Job_FullDetails"
 			item.RootDisplayName = "Job_FullDetails"
 
-			Dim ErrorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			APSV.LastActivityDateTime = Now
 
@@ -138,12 +138,12 @@ Namespace Silos.Job_FullDetails
 						' Only a successful fill reaches this line, so a failed load is never
 						' cached and the next call retries it.
 						CacheItemList.Add(item)
-						item.Finalise(ErrorMessage, AccessDateTime, Nothing, Nothing, Nothing, False)
+						item.Finalise(webUserName, AccessDateTime, Nothing, Nothing, Nothing, False)
 
 					Catch ex As SqlClient.SqlException
-						item.Finalise(ErrorMessage, AccessDateTime, Nothing, Nothing, ex, False)
+						item.Finalise(webUserName, AccessDateTime, Nothing, Nothing, ex, False)
 					Catch ex As Exception
-						item.Finalise(ErrorMessage, AccessDateTime, Nothing, ex, Nothing, False)
+						item.Finalise(webUserName, AccessDateTime, Nothing, ex, Nothing, False)
 					Finally
 						'' close connection
 						If conn IsNot Nothing Then

@@ -37,7 +37,7 @@ Namespace Silos.Job_IssueReport
 			 Optional JobID As Integer? = Nothing) As ProcResult
 
 			Dim Params As New List(Of SqlClient.SqlParameter)
-			Dim ErrorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			APSV.LastActivityDateTime = Now
 
@@ -91,12 +91,12 @@ Namespace Silos.Job_IssueReport
 						result.ReturnValue = DirectCast(cmd.Parameters("@EngineerUID").Value, Integer?)
 					End If
 
-					result.Finalise(ErrorMessage, AccessDateTime, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, AccessDateTime, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlClient.SqlException
-					result.Finalise(ErrorMessage, AccessDateTime, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, AccessDateTime, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(ErrorMessage, AccessDateTime, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, AccessDateTime, Nothing, ex, Nothing, False)
 				Finally
 					'' persist messages
 					result.Information = infoMessage

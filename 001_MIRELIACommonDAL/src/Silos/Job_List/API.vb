@@ -40,7 +40,7 @@ Public Class API
         cacheItemFound.ProcName = "usp_GetJob_List"
         cacheItemFound.RootName = "Job_List"
         cacheItemFound.RootDisplayName = "Job_List"
-        Dim errorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
         Try
             For i As Integer = 1 To CacheItemList.Count
@@ -139,16 +139,16 @@ Public Class API
                         ' Only a load that reaches this point is cached; a failed query is never
                         ' added to the list.
                         CacheItemList.Add(cacheItemFound)
-                        cacheItemFound.Finalise(errorMsg, StartDateTime)
+                        cacheItemFound.Finalise(webUserName, StartDateTime)
                     Else
                         ' Sends a connection failure to the general catch, so it is reported
                         ' through Finalise like any other error.
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch sqlerr As SqlException
-                    cacheItemFound.Finalise(errorMsg, StartDateTime, Nothing, Nothing, sqlerr)
+                    cacheItemFound.Finalise(webUserName, StartDateTime, Nothing, Nothing, sqlerr)
                 Catch exp As Exception
-                    cacheItemFound.Finalise(errorMsg, StartDateTime, Nothing, exp)
+                    cacheItemFound.Finalise(webUserName, StartDateTime, Nothing, exp)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()

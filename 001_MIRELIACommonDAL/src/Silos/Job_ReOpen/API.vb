@@ -49,7 +49,7 @@ Namespace Silos.Job_ReOpen
         Public Function Execute(Optional JobID? As Integer = Nothing) As ProcResult
 
             Dim parms As New List(Of SqlParameter)
-            Dim auditID As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -94,12 +94,12 @@ Namespace Silos.Job_ReOpen
                     AddHandler sqlCMD.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     sqlCMD.ExecuteNonQuery()
 
-                    item.Finalise(auditID, processStartTicks, Nothing, Nothing, Nothing, False)
+                    item.Finalise(webUserName, processStartTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex1 As SqlException
-                    item.Finalise(auditID, processStartTicks, Nothing, Nothing, ex1, False)
+                    item.Finalise(webUserName, processStartTicks, Nothing, Nothing, ex1, False)
                 Catch ex2 As Exception
-                    item.Finalise(auditID, processStartTicks, Nothing, ex2, Nothing, False)
+                    item.Finalise(webUserName, processStartTicks, Nothing, ex2, Nothing, False)
                 Finally
                     item.Information = _infoMessage
 

@@ -47,7 +47,7 @@ Namespace Silos.Job_SimpleList
                 .RootDisplayName = "Job_SimpleList"
             }
 
-            Dim auditID As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -146,12 +146,12 @@ Namespace Silos.Job_SimpleList
                         ' Only reached when the load succeeded, so failed loads are never cached.
                         CacheItemList.Add(item)
 
-                        item.Finalise(auditID, processStartTicks, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, processStartTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex1 As SqlClient.SqlException
-                        item.Finalise(auditID, processStartTicks, Nothing, Nothing, ex1, False)
+                        item.Finalise(webUserName, processStartTicks, Nothing, Nothing, ex1, False)
                     Catch ex2 As Exception
-                        item.Finalise(auditID, processStartTicks, Nothing, ex2, Nothing, False)
+                        item.Finalise(webUserName, processStartTicks, Nothing, ex2, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
