@@ -40,7 +40,7 @@ Namespace Silos.LocalDateTime
       result.RootName = "LocalDateTime"
       result.RootDisplayName = "LocalDateTime"
       '-------------------------------------------------------------------------------------------'
-      Dim processID As String = Nothing
+      Dim webUserName As String = Nothing
       ' Updated on every call, cache hits included.
       APSV.LastActivityDateTime = DateTime.Now
       '-------------------------------------------------------------------------------------------'
@@ -119,14 +119,14 @@ Namespace Silos.LocalDateTime
             CacheItemList.Add(result)
             '-------------------------------------------------------------------------------------------'
             '...cache the result
-            result.Finalise(processID, timeIn, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, timeIn, Nothing, Nothing, Nothing, False)
             '-------------------------------------------------------------------------------------------'
           Catch sEx As SqlClient.SqlException
             ' Errors are not rethrown; SqlException and other exceptions reach Finalise in
             ' separate arguments.
-            result.Finalise(processID, timeIn, Nothing, Nothing, sEx, False)
+            result.Finalise(webUserName, timeIn, Nothing, Nothing, sEx, False)
           Catch ex As Exception
-            result.Finalise(processID, timeIn, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, timeIn, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then conn.CloseConn()
             conn.Dispose()

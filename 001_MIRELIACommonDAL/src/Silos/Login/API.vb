@@ -28,7 +28,7 @@ Namespace Silos.Login
         Public Function Execute(Optional DBUserID As Integer? = Nothing, Optional IsTwoFactorLogin As Boolean = False, Optional MachineName As String = Nothing, Optional ProcessID As Integer? = Nothing) As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
-            Dim item As String = Nothing
+            Dim webUserName As String = Nothing
 
             Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -78,12 +78,12 @@ Namespace Silos.Login
 
                     ' ReturnValue is only set when the command completes. On any failure it stays
                     ' unset.
-                    proc.Finalise(item, startTicks, Nothing, Nothing, Nothing, False)
+                    proc.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    proc.Finalise(item, startTicks, Nothing, Nothing, ex, False)
+                    proc.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch e As Exception
-                    proc.Finalise(item, startTicks, Nothing, e, Nothing, False)
+                    proc.Finalise(webUserName, startTicks, Nothing, e, Nothing, False)
                 Finally
                     proc.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -40,7 +40,7 @@ Namespace Silos.LoginSession
       result.RootName = "LoginSession"
       result.RootDisplayName = "LoginSession"
       '-------------------------------------------------------------------------------------------'
-      Dim processID As String = Nothing
+      Dim webUserName As String = Nothing
       ' Updated on every call, cache hits included.
       APSV.LastActivityDateTime = DateTime.Now
       '-------------------------------------------------------------------------------------------'
@@ -134,14 +134,14 @@ Namespace Silos.LoginSession
             CacheItemList.Add(result)
             '-------------------------------------------------------------------------------------------'
             '...cache the result
-            result.Finalise(processID, timeIn, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, timeIn, Nothing, Nothing, Nothing, False)
             '-------------------------------------------------------------------------------------------'
           Catch sEx As SqlClient.SqlException
             ' Errors are not rethrown; SqlException and other exceptions reach Finalise in
             ' separate arguments.
-            result.Finalise(processID, timeIn, Nothing, Nothing, sEx, False)
+            result.Finalise(webUserName, timeIn, Nothing, Nothing, sEx, False)
           Catch ex As Exception
-            result.Finalise(processID, timeIn, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, timeIn, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then conn.CloseConn()
             conn.Dispose()

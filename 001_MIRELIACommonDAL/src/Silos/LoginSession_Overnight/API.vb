@@ -31,7 +31,7 @@ Namespace Silos.LoginSession_Overnight
         Public Function Execute() As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
-            Dim item As String = Nothing
+            Dim webUserName As String = Nothing
 
             Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -62,12 +62,12 @@ Namespace Silos.LoginSession_Overnight
 
                     cmd.ExecuteNonQuery()
 
-                    proc.Finalise(item, startTicks, Nothing, Nothing, Nothing, False)
+                    proc.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    proc.Finalise(item, startTicks, Nothing, Nothing, ex, False)
+                    proc.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch e As Exception
-                    proc.Finalise(item, startTicks, Nothing, e, Nothing, False)
+                    proc.Finalise(webUserName, startTicks, Nothing, e, Nothing, False)
                 Finally
                     proc.Information = infoMessage
                     ' cmd.Connection is still Nothing when OpenConn fails, so the handler is only

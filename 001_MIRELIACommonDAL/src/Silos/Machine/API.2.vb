@@ -44,7 +44,7 @@ Partial Public Class API
         result.ProcName = "usp_GetMachine"
         result.RootName = "Machine"
         result.RootDisplayName = "Machine"
-        Dim message As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
         Try
             ' An entry counts as expired once its expiry time is equal to or earlier than now.
@@ -111,13 +111,13 @@ Partial Public Class API
                     ' The entry is cached only after its table is in place, so a load that throws
                     ' is never added.
                     CacheItemList.Add(result)
-                    result.Finalise(message, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
                     ' The SqlException goes in its own argument slot, kept apart from other
                     ' exceptions.
-                    result.Finalise(message, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(message, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If connection IsNot Nothing Then connection.CloseConn()
                     connection.Dispose()
@@ -139,7 +139,7 @@ Partial Public Class API
     Public Function Save(DefaultEngineerUID As Integer?, DeliveryOptionID As Integer?, InstallationPack As String, InstallationPackSentDate As Date?, MachineControlSystemID As Integer?, MachineCustomerPrice As Decimal?, MachineDiscountPercent As Decimal?, MachineID As Integer?, MachineModelID As Integer?, MachineSupplierPrice As Decimal?, MazakPO As String, SalesOrderID As Integer?, SaleTypeID As Integer?, SerialNo As String, SpecificationDetails As String, SupplierID As Integer?, WarrantyEndDate As Date?, WarrantyPeriod As Integer?, WarrantyStartDate As Date?) As ProcResult
         Dim result As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim message As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = DateTime.Now
         Try
             parameters.Add(ParameterHelper.CreateParameter("DefaultEngineerUID", SqlDbType.Int, ParameterDirection.Input, DefaultEngineerUID))
@@ -179,11 +179,11 @@ Partial Public Class API
                 ' failure.
                 If command.Parameters("@MachineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for MachineID")
                 result.ReturnValue = DirectCast(command.Parameters("@MachineID").Value, Integer?)
-                result.Finalise(message, startTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                result.Finalise(message, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(message, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' This runs whether the save succeeded or failed.
                 CacheExpiry.ExpireSaveRelatedCache()

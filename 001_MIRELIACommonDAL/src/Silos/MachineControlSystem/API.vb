@@ -41,7 +41,7 @@ Namespace Silos.MachineControlSystem
 			currentCacheItem.RootName = "MachineControlSystem"
 			currentCacheItem.RootDisplayName = "MachineControlSystem"
 
-			Dim LastException As String = Nothing
+			Dim webUserName As String = Nothing
 
 			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -143,15 +143,15 @@ Namespace Silos.MachineControlSystem
 						' leaves the cache as it was.
 						CacheItemList.Add(currentCacheItem)
 
-						currentCacheItem.Finalise(LastException, startDateTime, Nothing, Nothing, Nothing, False)
+						currentCacheItem.Finalise(webUserName, startDateTime, Nothing, Nothing, Nothing, False)
 
 					Catch sqlex As SqlException
 						' SqlException derives from Exception, so this Catch must stay before the
 						' general one. It passes the error as the fifth argument of Finalise, not
 						' the fourth.
-						currentCacheItem.Finalise(LastException, startDateTime, Nothing, Nothing, sqlex, False)
+						currentCacheItem.Finalise(webUserName, startDateTime, Nothing, Nothing, sqlex, False)
 					Catch ex As Exception
-						currentCacheItem.Finalise(LastException, startDateTime, Nothing, ex, Nothing, False)
+						currentCacheItem.Finalise(webUserName, startDateTime, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
@@ -192,7 +192,7 @@ Namespace Silos.MachineControlSystem
 
 			Dim parameters As New List(Of SqlParameter)
 
-			Dim LastException As String = Nothing
+			Dim webUserName As String = Nothing
 
 			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -247,12 +247,12 @@ Namespace Silos.MachineControlSystem
 						res.ReturnValue = CType(cmd.Parameters("@MachineControlSystemID").Value, Integer?)
 					End If
 
-					res.Finalise(LastException, startDateTime, Nothing, Nothing, Nothing, False)
+					res.Finalise(webUserName, startDateTime, Nothing, Nothing, Nothing, False)
 
 				Catch sqlex As SqlException
-					res.Finalise(LastException, startDateTime, Nothing, Nothing, sqlex, False)
+					res.Finalise(webUserName, startDateTime, Nothing, Nothing, sqlex, False)
 				Catch ex As Exception
-					res.Finalise(LastException, startDateTime, Nothing, ex, Nothing, False)
+					res.Finalise(webUserName, startDateTime, Nothing, ex, Nothing, False)
 				Finally
 					' This runs in Finally, so related caches are cleared even when the save
 					' fails. It also clears this record type's own cache.
@@ -274,7 +274,7 @@ Namespace Silos.MachineControlSystem
 
 			Dim parameters As New List(Of SqlParameter)
 
-			Dim LastException As String = Nothing
+			Dim webUserName As String = Nothing
 
 			Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -319,12 +319,12 @@ Namespace Silos.MachineControlSystem
 
 					cmd.ExecuteNonQuery()
 
-					res.Finalise(LastException, startDateTime, Nothing, Nothing, Nothing, False)
+					res.Finalise(webUserName, startDateTime, Nothing, Nothing, Nothing, False)
 
 				Catch sqlex As SqlException
-					res.Finalise(LastException, startDateTime, Nothing, Nothing, sqlex, False)
+					res.Finalise(webUserName, startDateTime, Nothing, Nothing, sqlex, False)
 				Catch ex As Exception
-					res.Finalise(LastException, startDateTime, Nothing, ex, Nothing, False)
+					res.Finalise(webUserName, startDateTime, Nothing, ex, Nothing, False)
 				Finally
 					' This runs in Finally, so related caches are cleared even when the delete
 					' fails.

@@ -55,7 +55,7 @@ Public Class API
 
     Dim params As New List(Of SqlClient.SqlParameter)
     Dim r As ProcResult
-    Dim ShowError As String = Nothing
+    Dim webUserName As String = Nothing
     LastActivityDateTime = Date.Now
 
     Try
@@ -104,15 +104,15 @@ Public Class API
           r.ReturnValue = DirectCast(cmd.Parameters("@MachineControlSystemID").Value, Integer?)
         End If
 
-        r.Finalise(ShowError, started, Nothing, Nothing, Nothing, False)
+        r.Finalise(webUserName, started, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlClient.SqlException
 
-        r.Finalise(ShowError, started, Nothing, Nothing, ex, False)
+        r.Finalise(webUserName, started, Nothing, Nothing, ex, False)
 
       Catch ex As Exception
 
-        r.Finalise(ShowError, started, Nothing, ex, Nothing, False)
+        r.Finalise(webUserName, started, Nothing, ex, Nothing, False)
 
       Finally
 

@@ -29,7 +29,7 @@ Namespace Silos.MachineInstallation
 
 		Public Function [Save](ByVal MachineID As Integer?, ByVal MachineInstallationID As Integer?, ByVal MachineInstallationKeyID As Integer?, ByVal MachineInstallationValue As String) As ProcResult
 			Dim params As New List(Of SqlParameter)
-			Dim errStr As String = Nothing
+			Dim webUserName As String = Nothing
 
 			' Set before anything can fail, so a failed save still counts as activity.
 			APSV.LastActivityDateTime = Date.Now()
@@ -79,11 +79,11 @@ Namespace Silos.MachineInstallation
 						result.ReturnValue = cmd.Parameters("@MachineInstallationID").Value
 					End If
 
-					result.Finalise(errStr, startTick, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlException
-					result.Finalise(errStr, startTick, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(errStr, startTick, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
 				Finally
 					' Runs whether the save succeeded or not, so related caches are cleared even
 					' after a failed save.

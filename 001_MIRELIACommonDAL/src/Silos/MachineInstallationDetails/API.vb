@@ -60,7 +60,7 @@ Public Class API
     item.RootName = "MachineInstallationDetails"
     item.RootDisplayName = "MachineInstallationDetails"
 
-    Dim ShowError As String = Nothing
+    Dim webUserName As String = Nothing
     LastActivityDateTime = Date.Now
 
     Try
@@ -145,15 +145,15 @@ Public Class API
           ' cache.
           CacheItemList.Add(item)
 
-          item.Finalise(ShowError, started, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, started, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlClient.SqlException
 
-          item.Finalise(ShowError, started, Nothing, Nothing, ex, False)
+          item.Finalise(webUserName, started, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
 
-          item.Finalise(ShowError, started, Nothing, ex, Nothing, False)
+          item.Finalise(webUserName, started, Nothing, ex, Nothing, False)
 
         Finally
 

@@ -38,7 +38,7 @@ Namespace Silos.MachineIssue
 			result.RootName = "MachineIssue"
 			result.RootDisplayName = "MachineIssue"
 
-			Dim errStr As String = Nothing
+			Dim webUserName As String = Nothing
 
 			APSV.LastActivityDateTime = Date.Now()
 
@@ -131,11 +131,11 @@ Namespace Silos.MachineIssue
 						' cached.
 						CacheItemList.Add(result)
 
-						result.Finalise(errStr, startTick, Nothing, Nothing, Nothing, False)
+						result.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
 					Catch ex As SqlException
-						result.Finalise(errStr, startTick, Nothing, Nothing, ex, False)
+						result.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
 					Catch ex As Exception
-						result.Finalise(errStr, startTick, Nothing, ex, Nothing, False)
+						result.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
 					Finally
 						If (Not conn Is Nothing) Then
 							conn.CloseConn()

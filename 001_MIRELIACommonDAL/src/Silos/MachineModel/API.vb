@@ -44,7 +44,7 @@ Namespace Silos.MachineModel
 							.RootDisplayName = "MachineModel"
 					}
 
-			Dim ErrorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			Const EntityType As Int32 = 2185
 
@@ -149,11 +149,11 @@ Namespace Silos.MachineModel
 						' line, so it is retried on the next call.
 						CacheItemList.Add(Results)
 
-						Results.Finalise(ErrorMessage, QueryTime, Nothing, Nothing, Nothing, False)
+						Results.Finalise(webUserName, QueryTime, Nothing, Nothing, Nothing, False)
 					Catch sqlEx As SqlException
-						Results.Finalise(ErrorMessage, QueryTime, Nothing, Nothing, sqlEx, False)
+						Results.Finalise(webUserName, QueryTime, Nothing, Nothing, sqlEx, False)
 					Catch ex As Exception
-						Results.Finalise(ErrorMessage, QueryTime, Nothing, ex, Nothing, False)
+						Results.Finalise(webUserName, QueryTime, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
@@ -185,7 +185,7 @@ Namespace Silos.MachineModel
 			Const EntityType As Integer = 2187
 
 			Dim Parameters As New List(Of SqlParameter)
-			Dim ErrorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			APSV.LastActivityDateTime = Date.Now
 
@@ -224,11 +224,11 @@ Namespace Silos.MachineModel
 					If cmd.Parameters("@MachineModelID").Value Is DBNull.Value Then Throw New Exception("No value was returned for MachineModelID")
 					Result.ReturnValue = DirectCast(cmd.Parameters("@MachineModelID").Value, Integer?)
 
-					Result.Finalise(ErrorMessage, QueryTime, Nothing, Nothing, Nothing, False)
+					Result.Finalise(webUserName, QueryTime, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlException
-					Result.Finalise(ErrorMessage, QueryTime, Nothing, Nothing, ex, False)
+					Result.Finalise(webUserName, QueryTime, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					Result.Finalise(ErrorMessage, QueryTime, Nothing, ex, Nothing, False)
+					Result.Finalise(webUserName, QueryTime, Nothing, ex, Nothing, False)
 				Finally
 					' Related caches are expired even when the save fails, so stale rows are not
 					' served.
@@ -248,7 +248,7 @@ Namespace Silos.MachineModel
 			Const EntityType As Integer = 2183
 
 			Dim Parameters As New List(Of SqlParameter)
-			Dim ErrorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			APSV.LastActivityDateTime = Date.Now
 
@@ -278,11 +278,11 @@ Namespace Silos.MachineModel
 					}
 					cmd.Parameters.AddRange(Parameters.ToArray)
 					cmd.ExecuteNonQuery()
-					Result.Finalise(ErrorMessage, QueryTime, Nothing, Nothing, Nothing, False)
+					Result.Finalise(webUserName, QueryTime, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlException
-					Result.Finalise(ErrorMessage, QueryTime, Nothing, Nothing, ex, False)
+					Result.Finalise(webUserName, QueryTime, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					Result.Finalise(ErrorMessage, QueryTime, Nothing, ex, Nothing, False)
+					Result.Finalise(webUserName, QueryTime, Nothing, ex, Nothing, False)
 				Finally
 					' Related caches are expired even when the delete fails.
 					CacheExpiry.ExpireDeleteRelatedCache()

@@ -59,7 +59,7 @@ Namespace Silos.MachineModel_MergeDuplicate
     Public Function Execute(Optional MachineModelID As Integer? = Nothing, Optional NewMachineModelID As Integer? = Nothing) As DAL.Framework.ProcResult
 
       Dim paramList As New List(Of SqlClient.SqlParameter)()
-      Dim ErrorMessage As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Set before the call, so it is updated even when the call fails.
       APSV.LastActivityDateTime = Date.Now
@@ -105,11 +105,11 @@ Namespace Silos.MachineModel_MergeDuplicate
           End If
 
           ' Set properties for result of procedure
-          procResult.Finalise(ErrorMessage, executionStartTicks, Nothing, Nothing, Nothing, False)
+          procResult.Finalise(webUserName, executionStartTicks, Nothing, Nothing, Nothing, False)
         Catch sex As SqlClient.SqlException
-          procResult.Finalise(ErrorMessage, executionStartTicks, Nothing, Nothing, sex, False)
+          procResult.Finalise(webUserName, executionStartTicks, Nothing, Nothing, sex, False)
         Catch ex As Exception
-          procResult.Finalise(ErrorMessage, executionStartTicks, Nothing, ex, Nothing, False)
+          procResult.Finalise(webUserName, executionStartTicks, Nothing, ex, Nothing, False)
         Finally
           procResult.Information = Me._infoMessage
           If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -66,7 +66,7 @@ Public Class API
 
 #Region " Prepare Error Handling "
 
-    Dim errorSource As String = Nothing
+    Dim webUserName As String = Nothing
 
 #End Region
 
@@ -200,15 +200,15 @@ Public Class API
           CacheItemList.Add(resultItem)
 
 
-          resultItem.Finalise(errorSource, startTicks, Nothing, Nothing, Nothing, False)
+          resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlClient.SqlException
 
-          resultItem.Finalise(errorSource, startTicks, Nothing, Nothing, ex, False)
+          resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
 
-          resultItem.Finalise(errorSource, startTicks, Nothing, ex, Nothing, False)
+          resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
 
@@ -268,7 +268,7 @@ Public Class API
 
 #Region " Prepare Error Handling "
 
-    Dim errorSource As String = Nothing
+    Dim webUserName As String = Nothing
 
 #End Region
 
@@ -341,16 +341,16 @@ Public Class API
         End If
 
 
-        result.Finalise(errorSource, startTicks, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
       Catch ex As SqlClient.SqlException
 
-        result.Finalise(errorSource, startTicks, Nothing, Nothing, ex, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
       Catch ex As Exception
 
-        result.Finalise(errorSource, startTicks, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
       Finally
 
@@ -387,7 +387,7 @@ Public Class API
 
 #Region " Prepare Error Handling "
 
-    Dim errorSource As String = Nothing
+    Dim webUserName As String = Nothing
 
 #End Region
 
@@ -446,16 +446,16 @@ Public Class API
         cmd.ExecuteNonQuery()
 
 
-        result.Finalise(errorSource, startTicks, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
       Catch ex As SqlClient.SqlException
 
-        result.Finalise(errorSource, startTicks, Nothing, Nothing, ex, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
       Catch ex As Exception
 
-        result.Finalise(errorSource, startTicks, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
       Finally
 

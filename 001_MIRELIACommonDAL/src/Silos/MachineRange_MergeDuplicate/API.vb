@@ -28,7 +28,7 @@ Namespace Silos.MachineRange_MergeDuplicate
 		                        Optional ByVal NewMachineRangeID As Integer? = Nothing
 		                        ) As ProcResult
 			Dim pms As New List(Of SqlParameter)
-			Dim ErrorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			APSV.LastActivityDateTime = DateTime.Now
 
@@ -64,12 +64,12 @@ Namespace Silos.MachineRange_MergeDuplicate
 						result.ReturnValue = CType(cmd.Parameters("@MachineRangeID").Value, Integer?)
 					End If
 
-					result.Finalise(ErrorMsg, startTime, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					result.Finalise(ErrorMsg, startTime, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(ErrorMsg, startTime, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
 				Finally
 					result.Information = _infoMessage
 					If cmd.Connection IsNot Nothing Then

@@ -44,7 +44,7 @@ Namespace Silos.Machine_List
             item.RootName = "Machine_List"
             item.RootDisplayName = "Machine_List"
             '
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
             '
             APSV.LastActivityDateTime = Date.Now
             '
@@ -189,15 +189,15 @@ Namespace Silos.Machine_List
                         ' entry in the cache and the next call queries again.
                         CacheItemList.Add(item)
                         '
-                        item.Finalise(errMsg, timeInMs, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, timeInMs, Nothing, Nothing, Nothing, False)
                         '
                     Catch sqlEx As SqlClient.SqlException
                         '
-                        item.Finalise(errMsg, timeInMs, Nothing, Nothing, sqlEx, False)
+                        item.Finalise(webUserName, timeInMs, Nothing, Nothing, sqlEx, False)
                         '
                     Catch ex As Exception
                         '
-                        item.Finalise(errMsg, timeInMs, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, timeInMs, Nothing, ex, Nothing, False)
                         '
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()

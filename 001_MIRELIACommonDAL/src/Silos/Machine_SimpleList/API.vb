@@ -51,7 +51,7 @@ Namespace Silos.Machine_SimpleList
 				.RootName = "Machine_SimpleList",
 				.RootDisplayName = "Machine_SimpleList"}
 
-			Dim infoMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			' Set before the cache lookup, so a call served from the cache also counts as
 			' activity.
@@ -155,15 +155,15 @@ Namespace Silos.Machine_SimpleList
 						' and the next call queries again.
 						Me.CacheItemList.Add(returnCacheItem)
 
-						returnCacheItem.Finalise(infoMessage, dalTimer, Nothing, Nothing, Nothing, Nothing)
+						returnCacheItem.Finalise(webUserName, dalTimer, Nothing, Nothing, Nothing, Nothing)
 
 					Catch ex As SqlClient.SqlException
 						' SqlException goes into its own Finalise argument, separate from other
 						' exceptions.
-						returnCacheItem.Finalise(infoMessage, dalTimer, Nothing, Nothing, ex, Nothing)
+						returnCacheItem.Finalise(webUserName, dalTimer, Nothing, Nothing, ex, Nothing)
 
 					Catch ex As Exception
-						returnCacheItem.Finalise(infoMessage, dalTimer, Nothing, ex, Nothing, Nothing)
+						returnCacheItem.Finalise(webUserName, dalTimer, Nothing, ex, Nothing, Nothing)
 
 					Finally
 						' Runs on success and failure, so the connection is closed even when the

@@ -56,7 +56,7 @@ Namespace Silos.Machine_Transfer
 
 			' Stays Nothing when handed to Finalise. Server messages are gathered in _infoMessage
 			' instead.
-			Dim infoMessage As String = Nothing
+			Dim webUserName As String = Nothing
 
 			MIRELIA.Common.Helpers.APSV.LastActivityDateTime = Date.Now
 
@@ -107,13 +107,13 @@ Namespace Silos.Machine_Transfer
 						returnValue.ReturnValue = DirectCast(command.Parameters("@ToMachineID").Value, Integer?)
 					End If
 
-					returnValue.Finalise(infoMessage, dalTimer, Nothing, Nothing, Nothing, Nothing)
+					returnValue.Finalise(webUserName, dalTimer, Nothing, Nothing, Nothing, Nothing)
 
 				Catch ex As SqlClient.SqlException
-					returnValue.Finalise(infoMessage, dalTimer, Nothing, Nothing, ex, Nothing)
+					returnValue.Finalise(webUserName, dalTimer, Nothing, Nothing, ex, Nothing)
 
 				Catch ex As Exception
-					returnValue.Finalise(infoMessage, dalTimer, Nothing, ex, Nothing, Nothing)
+					returnValue.Finalise(webUserName, dalTimer, Nothing, ex, Nothing, Nothing)
 
 				Finally
 					' Set in Finally, so messages gathered before a failure are still returned.

@@ -38,7 +38,7 @@ Public Class API
                                             .RootDisplayName = "OrderStatus"
                                             }
 
-        Dim sourceCodeExtract As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' set current last activity 
         APSV.LastActivityDateTime = DateTime.Now()
@@ -125,14 +125,14 @@ Public Class API
                     ' Only a successful fill is cached, so a failed query is retried on the next
                     ' call.
                     CacheItemList.Add(CacheItem)
-                    CacheItem.Finalise(sourceCodeExtract, queryStart)
+                    CacheItem.Finalise(webUserName, queryStart)
 
                 Catch ex As SqlException
                     ' SqlException goes into a different argument slot from other exceptions,
                     ' which keeps the two cases apart in Finalise.
-                    CacheItem.Finalise(sourceCodeExtract, queryStart, , , ex)
+                    CacheItem.Finalise(webUserName, queryStart, , , ex)
                 Catch ex As Exception
-                    CacheItem.Finalise(sourceCodeExtract, queryStart, , ex)
+                    CacheItem.Finalise(webUserName, queryStart, , ex)
                 Finally
 
                     If clsConnection IsNot Nothing Then

@@ -39,7 +39,7 @@ Public Class API
                                                                        .RootDisplayName = "OrderType"
                                                                        }
 
-        Dim sourceCodeExtract As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' set current last activity 
         LastActivityDateTime = DateTime.Now()
@@ -142,12 +142,12 @@ Public Class API
                     ' Only a successful fill is cached, so a failed query is retried on the next
                     ' call.
                     CacheItemList.Add(CacheItem)
-                    CacheItem.Finalise(sourceCodeExtract, queryStart)
+                    CacheItem.Finalise(webUserName, queryStart)
 
                 Catch ex As SqlException
-                    CacheItem.Finalise(sourceCodeExtract, queryStart, , , ex)
+                    CacheItem.Finalise(webUserName, queryStart, , , ex)
                 Catch ex As Exception
-                    CacheItem.Finalise(sourceCodeExtract, queryStart, , ex)
+                    CacheItem.Finalise(webUserName, queryStart, , ex)
                 Finally
 
                     If clsConnection IsNot Nothing Then

@@ -49,7 +49,7 @@ Public Class API
     Public Function Execute() As ProcResult
 
         Dim params As New List(Of SqlParameter)
-        Dim dbErrorNumbers As String = Nothing
+        Dim webUserName As String = Nothing
 
         'record current time as last activity
         MIRELIA.Common.Helpers.APSV.LastActivityDateTime = DateTime.Now
@@ -95,15 +95,15 @@ Public Class API
                     dbComm.ExecuteNonQuery()
 
                     'Store proc audit, IF NO ERROR OCCURS
-                    proc.Finalise(dbErrorNumbers, callTime, Nothing, Nothing, Nothing, False)
+                    proc.Finalise(webUserName, callTime, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     'store proc audit, IF SQL ERROR OCCURS
-                    proc.Finalise(dbErrorNumbers, callTime, Nothing, Nothing, sqlEx, False)
+                    proc.Finalise(webUserName, callTime, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
                     'store proc audit, IF EXCEPTION OCCURS
-                    proc.Finalise(dbErrorNumbers, callTime, Nothing, ex, Nothing, False)
+                    proc.Finalise(webUserName, callTime, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Set in Finally so server messages are kept on failure as well as success.

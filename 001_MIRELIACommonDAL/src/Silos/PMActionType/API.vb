@@ -40,7 +40,7 @@ Namespace Silos.PMActionType
       DataItem.RootName = "PMActionType"
       DataItem.RootDisplayName = "PMActionType"
 
-      Dim sqlMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       'Track last activity date
       APSV.LastActivityDateTime = DateTime.Now
@@ -117,13 +117,13 @@ Namespace Silos.PMActionType
 
             End If
 
-            DataItem.Finalise(sqlMsg, tsql, Nothing, Nothing, Nothing, False)
+            DataItem.Finalise(webUserName, tsql, Nothing, Nothing, Nothing, False)
 
           Catch sqlEx As SqlException
-            DataItem.Finalise(sqlMsg, tsql, Nothing, Nothing, sqlEx, False)
+            DataItem.Finalise(webUserName, tsql, Nothing, Nothing, sqlEx, False)
 
           Catch ex As Exception
-            DataItem.Finalise(sqlMsg, tsql, Nothing, ex, Nothing, False)
+            DataItem.Finalise(webUserName, tsql, Nothing, ex, Nothing, False)
 
           Finally
             If cn IsNot Nothing Then

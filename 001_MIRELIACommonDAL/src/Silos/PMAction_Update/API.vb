@@ -55,7 +55,7 @@ Namespace Silos.PMAction_Update
                             Optional ByVal ReplaceActionTypeID As Integer? = Nothing) As ProcResult
       Dim params = New List(Of SqlParameter)
 
-      Dim sqlMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       'Track last activity date
       APSV.LastActivityDateTime = DateTime.Now
@@ -110,13 +110,13 @@ Namespace Silos.PMAction_Update
             End If
 
           End If
-          res.Finalise(sqlMsg, tsql, Nothing, Nothing, Nothing, False)
+          res.Finalise(webUserName, tsql, Nothing, Nothing, Nothing, False)
 
         Catch sqlEx As SqlException
-          res.Finalise(sqlMsg, tsql, Nothing, Nothing, sqlEx, False)
+          res.Finalise(webUserName, tsql, Nothing, Nothing, sqlEx, False)
 
         Catch ex As Exception
-          res.Finalise(sqlMsg, tsql, Nothing, ex, Nothing, False)
+          res.Finalise(webUserName, tsql, Nothing, ex, Nothing, False)
 
         Finally
           ' Everything in this Finally runs on success and failure alike: gathered messages are

@@ -34,7 +34,7 @@ Namespace Silos.Part
             Dim item As New CacheItem(PartID) With {.ProcName = "usp_GetPart",
                                                     .RootName = "Part",
                                                     .RootDisplayName = "Part"}
-            Dim message As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Activity time is stamped on every call, including cache hits.
             APSV.LastActivityDateTime = Date.Now
@@ -132,13 +132,13 @@ Namespace Silos.Part
                         CacheItemList.Add(item)
 
                         ' Finalise the cache item with success stats
-                        item.Finalise(message, ticks)
+                        item.Finalise(webUserName, ticks)
 
                     Catch ex As SqlClient.SqlException
                         ' A SqlException goes in a separate argument from other exceptions.
-                        item.Finalise(message, ticks, Nothing, Nothing, ex)
+                        item.Finalise(webUserName, ticks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        item.Finalise(message, ticks, Nothing, ex)
+                        item.Finalise(webUserName, ticks, Nothing, ex)
 
                     Finally
                         ' Runs whether the read succeeded or not.
@@ -174,7 +174,7 @@ Namespace Silos.Part
                                        ByVal IsActive As Boolean) As ProcResult
 
             Dim parameters As New List(Of SqlClient.SqlParameter)
-            Dim message As String = Nothing
+            Dim webUserName As String = Nothing
 
             APSV.LastActivityDateTime = Date.Now
 
@@ -226,13 +226,13 @@ Namespace Silos.Part
 
                     procResult.ReturnValue = DirectCast(command.Parameters.Item("@" & "PartID").Value, Integer?)
 
-                    procResult.Finalise(message, ticks)
+                    procResult.Finalise(webUserName, ticks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(message, ticks, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex)
 
                 Catch ex As Exception
-                    procResult.Finalise(message, ticks, Nothing, ex)
+                    procResult.Finalise(webUserName, ticks, Nothing, ex)
 
                 Finally
                     ' Related caches are cleared on every outcome, failure included, before the
@@ -255,7 +255,7 @@ Namespace Silos.Part
         ''' </summary>
         Public Function Delete(ByVal PartID As Integer?) As ProcResult
             Dim parameters As New List(Of SqlClient.SqlParameter)
-            Dim message As String = Nothing
+            Dim webUserName As String = Nothing
 
             APSV.LastActivityDateTime = Date.Now
 
@@ -291,13 +291,13 @@ Namespace Silos.Part
                     command.Parameters.AddRange(parameters.ToArray)
                     command.ExecuteNonQuery()
 
-                    procResult.Finalise(message, ticks)
+                    procResult.Finalise(webUserName, ticks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(message, ticks, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex)
 
                 Catch ex As Exception
-                    procResult.Finalise(message, ticks, Nothing, ex)
+                    procResult.Finalise(webUserName, ticks, Nothing, ex)
 
                 Finally
                     ' Cleared on every outcome, as in Save.

@@ -55,7 +55,7 @@ Public Class API
             .RootName = "Part_Search"
             .RootDisplayName = "Part_Search"
         End With
-        Dim LogonEmail As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = Now
 
@@ -155,14 +155,14 @@ Public Class API
                     ' A query that throws before this point leaves the cache list unchanged.
                     CacheItemList.Add(cacheItem)
 
-                    cacheItem.Finalise(LogonEmail, spStartTime)
+                    cacheItem.Finalise(webUserName, spStartTime)
 
                 Catch sqlEx As SqlClient.SqlException
                     ' Database errors are not rethrown; they reach the caller only through
                     ' Finalise and the returned item.
-                    cacheItem.Finalise(LogonEmail, spStartTime, Nothing, Nothing, sqlEx)
+                    cacheItem.Finalise(webUserName, spStartTime, Nothing, Nothing, sqlEx)
                 Catch ex As Exception
-                    cacheItem.Finalise(LogonEmail, spStartTime, Nothing, ex, Nothing)
+                    cacheItem.Finalise(webUserName, spStartTime, Nothing, ex, Nothing)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()

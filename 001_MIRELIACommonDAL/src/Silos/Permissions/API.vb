@@ -40,7 +40,7 @@ Namespace Silos.Permissions
         .RootName       = "Permissions"
         .RootDisplayName  = "Permissions"
 
-        Dim errorText As String = Nothing
+        Dim webUserName As String = Nothing
 
         'core code
         APSV.LastActivityDateTime = Date.Now
@@ -123,13 +123,13 @@ Namespace Silos.Permissions
               ' The item is cached only when the load gets this far. If an exception occurs,
               ' nothing is added, so the next call queries the database again.
               CacheItemList.Add(requestItem)
-              requestItem.Finalise(errorText, dalStart, , , ,
+              requestItem.Finalise(webUserName, dalStart, , , ,
                                  False)
             Catch sqlEx As SqlClient.SqlException
-              requestItem.Finalise(errorText, dalStart, , , sqlEx,
+              requestItem.Finalise(webUserName, dalStart, , , sqlEx,
                                  False)
             Catch ex As Exception
-              requestItem.Finalise(errorText, dalStart, , ex, ,
+              requestItem.Finalise(webUserName, dalStart, , ex, ,
                                  False)
 
             Finally

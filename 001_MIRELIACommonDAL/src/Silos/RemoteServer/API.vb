@@ -40,7 +40,7 @@ Namespace Silos.RemoteServer
             cacheitem.RootName = "RemoteServer"
             cacheitem.RootDisplayName = "RemoteServer"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -107,12 +107,12 @@ Namespace Silos.RemoteServer
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -140,7 +140,7 @@ Namespace Silos.RemoteServer
         Public Function Save(AdminName As String, DisplayName As String, EmailSignature As String, IsSecure As Boolean, LoginPassword As String, Port As Integer?, RemoteServerID As Integer?, RemoteServerTypeID As Integer?, RootFolder As String, ServerName As String, UNCFolder As String, UserName As String) As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -192,12 +192,12 @@ Namespace Silos.RemoteServer
                         procResult.ReturnValue = DirectCast(objCmd.Parameters("@RemoteServerID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     CacheExpiry.ExpireSaveRelatedCache()
                     conn?.CloseConn()

@@ -50,7 +50,7 @@ Public Class API
     Rtn.RootDisplayName = "RemoteServerType"
 
     'Used for Caching and userActivity
-    Dim UserName As String = Nothing 'to support Admin Screen User Activity, add "Dim UserName As String", so we can insert Log Rows when NOT using a cache item.
+    Dim webUserName As String = Nothing 'to support Admin Screen User Activity, add "Dim webUserName As String", so we can insert Log Rows when NOT using a cache item.
 
     ' The activity time is stamped even when the cache answers the call.
     APSV.LastActivityDateTime = Date.Now
@@ -110,11 +110,11 @@ Public Class API
           ' Only a fill that completes is cached. Failures go to Finalise with their exception and
           ' are never added.
           CacheItemList.Add(Rtn)
-          Rtn.Finalise(UserName, Elapsed, Nothing, Nothing, Nothing, False)
+          Rtn.Finalise(webUserName, Elapsed, Nothing, Nothing, Nothing, False)
         Catch SQLEx As SqlException
-          Rtn.Finalise(UserName, Elapsed, Nothing, Nothing, SQLEx, False)
+          Rtn.Finalise(webUserName, Elapsed, Nothing, Nothing, SQLEx, False)
         Catch ex As Exception
-          Rtn.Finalise(UserName, Elapsed, Nothing, ex, Nothing, False)
+          Rtn.Finalise(webUserName, Elapsed, Nothing, ex, Nothing, False)
         Finally
           ' The connection and adapter are released on every path, including SQL errors.
           If Conn IsNot Nothing Then Conn.CloseConn()
