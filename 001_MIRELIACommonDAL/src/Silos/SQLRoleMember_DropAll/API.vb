@@ -36,7 +36,7 @@ Namespace Silos.SQLRoleMember_DropAll
         Public Function Execute() As ProcResult
 
             Dim params As New List(Of SqlParameter)
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -73,12 +73,12 @@ Namespace Silos.SQLRoleMember_DropAll
 
                     objCmd.ExecuteNonQuery()
 
-                    procResult.Finalise(errorMessages, start)
+                    procResult.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessages, start, , , ex)
+                    procResult.Finalise(webUserName, start, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessages, start, , ex)
+                    procResult.Finalise(webUserName, start, , ex)
                 Finally
                     procResult.Information = _infoMessage
                     If objCmd?.Connection IsNot Nothing Then RemoveHandler objCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -43,7 +43,7 @@ Public Class API
             .RootName = "SaleType_BySalesOrder",
             .RootDisplayName = "SaleType_BySalesOrder"
         }
-        Dim methodName As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
         Try
@@ -103,11 +103,11 @@ Public Class API
                     ' Only a successful fill reaches this line, so failed loads are never cached
                     ' and are retried on the next call.
                     CacheItemList.Add(result)
-                    result.Finalise(methodName, start)
+                    result.Finalise(webUserName, start)
                 Catch eX As SqlException
-                    result.Finalise(methodName, start, , , eX)
+                    result.Finalise(webUserName, start, , , eX)
                 Catch ex As Exception
-                    result.Finalise(methodName, start, , ex)
+                    result.Finalise(webUserName, start, , ex)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

@@ -31,7 +31,7 @@ Namespace Silos.SalesOrder
             response.ProcName = "usp_GetSalesOrder"
             response.RootName = "SalesOrder"
             response.RootDisplayName = "SalesOrder"
-            Dim success As String = Nothing
+            Dim webUserName As String = Nothing
             ' Activity time is recorded on every call, including calls answered from cache.
             APSV.LastActivityDateTime = Date.Now
             Try
@@ -103,13 +103,13 @@ Namespace Silos.SalesOrder
                             ' Only a successful fill reaches this line, so a failed query is never
                             ' cached.
                             Me.CacheItemList.Add(response)
-                            response.Finalise(success, timerStart)
+                            response.Finalise(webUserName, timerStart)
                         End If
 
                     Catch ex As SqlException
-                        response.Finalise(success, timerStart, , , ex)
+                        response.Finalise(webUserName, timerStart, , , ex)
                     Catch ex As Exception
-                        response.Finalise(success, timerStart, , ex)
+                        response.Finalise(webUserName, timerStart, , ex)
                     Finally
                         ' The connection is closed and disposed on every path, including when
                         ' opening it failed.
@@ -145,7 +145,7 @@ Namespace Silos.SalesOrder
 
 
             Dim parameters As New List(Of SqlParameter)
-            Dim success As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
             Try
                 parameters.Add(ParameterHelper.CreateParameter("ActualDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ActualDeliveryDate))
@@ -206,12 +206,12 @@ Namespace Silos.SalesOrder
                         If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
                         ' The saved order's id comes back to the caller in ReturnValue.
                         response.ReturnValue = cmd.Parameters("@SalesOrderID").Value
-                        response.Finalise(success, timerStart)
+                        response.Finalise(webUserName, timerStart)
                     End If
                 Catch ex As SqlException
-                    response.Finalise(success, timerStart, , , ex)
+                    response.Finalise(webUserName, timerStart, , , ex)
                 Catch ex As Exception
-                    response.Finalise(success, timerStart, , ex)
+                    response.Finalise(webUserName, timerStart, , ex)
                 Finally
                     ' This runs in Finally, so related caches are cleared even when the save fails
                     ' or the connection never opens. This silo's own SalesOrder cache is cleared

@@ -51,7 +51,7 @@ Namespace Silos.SalesOrderLine
             result.ProcName = "usp_GetSalesOrderLine"
             result.RootName = "SalesOrderLine"
             result.RootDisplayName = "SalesOrderLine"
-            Dim qs As String = Nothing
+            Dim webUserName As String = Nothing
             ' Recorded on every call, including cache hits.
             APSV.LastActivityDateTime = Now
 
@@ -128,12 +128,12 @@ Namespace Silos.SalesOrderLine
                         ' Only a successful fill is cached, so after a failure the next call
                         ' queries again.
                         CacheItemList.Add(result)
-                        result.Finalise(qs, start, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                     Catch sqlEx As SqlException
-                        result.Finalise(qs, start, Nothing, Nothing, sqlEx, False)
+                        result.Finalise(webUserName, start, Nothing, Nothing, sqlEx, False)
                     Catch ex As Exception
-                        result.Finalise(qs, start, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                     Finally
                         cn?.CloseConn()
                         cn.Dispose()
@@ -171,7 +171,7 @@ Namespace Silos.SalesOrderLine
                     ByVal SupplierUnitPrice As Decimal?) As ProcResult
 
             Dim procParams As New List(Of SqlParameter)
-            Dim qs As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Now
 
             ' This Try has no Catch, so an error while building parameters reaches the caller
@@ -222,12 +222,12 @@ Namespace Silos.SalesOrderLine
                     If cmd.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
                     result.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
 
-                    result.Finalise(qs, start, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
-                    result.Finalise(qs, start, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, start, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(qs, start, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs in Finally, so related caches, including this class's own list, are
                     ' cleared even when the save fails.
@@ -245,7 +245,7 @@ Namespace Silos.SalesOrderLine
         Public Function Delete(SalesOrderLineID As Integer?
         ) As ProcResult
             Dim procParams As New List(Of SqlParameter)
-            Dim qs As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Now
 
             Try
@@ -276,12 +276,12 @@ Namespace Silos.SalesOrderLine
 
                     cmd.Parameters.AddRange(procParams.ToArray)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(qs, start, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
-                    result.Finalise(qs, start, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, start, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(qs, start, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs in Finally, so related caches are cleared even when the delete fails.
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -43,7 +43,7 @@ Public Class API
         cacheItem.RootName = "SalesOrderLine_AncillaryList"
         cacheItem.RootDisplayName = "SalesOrderLine_AncillaryList"
 
-        Dim exMsg As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.APSV.LastActivityDateTime = DateTime.Now
 
         Try
@@ -143,15 +143,15 @@ Public Class API
                     CacheItemList.Add(cacheItem)
 
                     '### log success
-                    cacheItem.Finalise(exMsg,recentDate,Nothing,Nothing,Nothing,False)
+                    cacheItem.Finalise(webUserName,recentDate,Nothing,Nothing,Nothing,False)
 
                 Catch sEx As SqlClient.SqlException
                     '### log SqlException
-                    cacheItem.Finalise(exMsg,recentDate,Nothing,Nothing,sEx,False)
+                    cacheItem.Finalise(webUserName,recentDate,Nothing,Nothing,sEx,False)
 
                 Catch ex As Exception
                     '### log exception
-                    cacheItem.Finalise(exMsg,recentDate,Nothing,ex,Nothing,False)
+                    cacheItem.Finalise(webUserName,recentDate,Nothing,ex,Nothing,False)
 
                 Finally
                     If conn IsNot Nothing Then

@@ -30,7 +30,7 @@ Public Class API
         result.ProcName = "usp_GetSalesOrderLine_GridList"
         result.RootName = "SalesOrderLine_GridList"
         result.RootDisplayName = "SalesOrderLine_GridList"
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
         APSV.LastActivityDateTime = Date.Now
         Try
             For i As Integer = 1 To CacheItemList.Count
@@ -98,11 +98,11 @@ Public Class API
                     ' Only a successful fetch is cached; a failure goes to Finalise from a Catch
                     ' without being added.
                     CacheItemList.Add(result)
-                    result.Finalise(errMsg, execStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, execStartTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errMsg, execStartTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, execStartTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(errMsg, execStartTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, execStartTicks, Nothing, ex, Nothing, False)
                 Finally
                     sqlConnection?.CloseConn()
                     sqlConnection.Dispose()

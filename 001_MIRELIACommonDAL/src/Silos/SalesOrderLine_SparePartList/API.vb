@@ -62,7 +62,7 @@ Public Class API
         newCacheItem.RootDisplayName = "SalesOrderLine_SparePartList"
 
         'def
-        Dim exMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         'activity
         APSV.LastActivityDateTime = DateTime.Now
@@ -166,12 +166,12 @@ Public Class API
                     Me.CacheItemList.Add(newCacheItem)
 
                     'finalisation
-                    newCacheItem.Finalise(exMessage, executionCode, Nothing, Nothing, Nothing, False)
+                    newCacheItem.Finalise(webUserName, executionCode, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    newCacheItem.Finalise(exMessage, executionCode, Nothing, Nothing, ex, False)
+                    newCacheItem.Finalise(webUserName, executionCode, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    newCacheItem.Finalise(exMessage, executionCode, Nothing, ex, Nothing, False)
+                    newCacheItem.Finalise(webUserName, executionCode, Nothing, ex, Nothing, False)
                 Finally
                     dbConnectionPool?.CloseConn()
                     dbConnectionPool.Dispose()

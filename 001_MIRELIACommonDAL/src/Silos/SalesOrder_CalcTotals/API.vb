@@ -52,7 +52,7 @@ Namespace Silos.SalesOrder_CalcTotals
 
             Dim fn_return_value As ProcResult
             Dim sqlParameterList As New List(Of SqlParameter)()
-            Dim resultMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set before any work, so a call that fails still counts as activity.
             APSV.LastActivityDateTime = System.DateTime.Now
@@ -105,15 +105,15 @@ Namespace Silos.SalesOrder_CalcTotals
 
                     cmd.ExecuteNonQuery()
 
-                    fn_return_value.Finalise(resultMessage, start, Nothing, Nothing, Nothing, False)
+                    fn_return_value.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
 
-                    fn_return_value.Finalise(resultMessage, start, Nothing, Nothing, sqlEx, False)
+                    fn_return_value.Finalise(webUserName, start, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
 
-                    fn_return_value.Finalise(resultMessage, start, Nothing, ex, Nothing, False)
+                    fn_return_value.Finalise(webUserName, start, Nothing, ex, Nothing, False)
 
                 Finally
 

@@ -22,7 +22,7 @@ Public Class API
 
   Public Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
     Dim parameters As New List(Of SqlParameter)
-    Dim JSONData As String = Nothing
+    Dim webUserName As String = Nothing
 
     APSV.LastActivityDateTime = Date.Now
 
@@ -58,13 +58,13 @@ Public Class API
           ' running are collected into the new builder.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          result.Finalise(JSONData, start, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
         Catch xsql As SqlException
           ' This catch must stay ahead of the general Exception catch, or SQL errors would never
           ' reach Finalise in their own argument slot.
-          result.Finalise(JSONData, start, Nothing, Nothing, xsql, False)
+          result.Finalise(webUserName, start, Nothing, Nothing, xsql, False)
         Catch ex As Exception
-          result.Finalise(JSONData, start, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
         Finally
           ' The messages are assigned in Finally, so any received before an error still reach the
           ' caller.

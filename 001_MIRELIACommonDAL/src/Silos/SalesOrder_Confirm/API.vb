@@ -34,7 +34,7 @@ Public Class API
 
   Public Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
     Dim parameters As New List(Of SqlParameter)
-    Dim JSONData As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' This is set before the call, so activity is recorded even when the connection or the
     ' procedure fails.
@@ -66,13 +66,13 @@ Public Class API
           cmd.Parameters.AddRange(parameters.ToArray)
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          result.Finalise(JSONData, start, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
         Catch xsql As SqlException
           ' This catch must stay ahead of the general Exception catch, or SQL errors would never
           ' reach Finalise in their own argument slot.
-          result.Finalise(JSONData, start, Nothing, Nothing, xsql, False)
+          result.Finalise(webUserName, start, Nothing, Nothing, xsql, False)
         Catch ex As Exception
-          result.Finalise(JSONData, start, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
         Finally
           result.Information = _infoMessage
           If cmd.Connection IsNot Nothing Then

@@ -46,7 +46,7 @@ Namespace Silos.SalesOrder_Quotation
             Dim conn As Framework.Connection
             Dim params As List(Of SqlParameter) = New List(Of SqlParameter)
             Dim procResult As ProcResult
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
             Dim startTicks As Long
 
             'Set the last activity date to now
@@ -105,15 +105,15 @@ Namespace Silos.SalesOrder_Quotation
                         procResult.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(errMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sex As SqlException
                     ' SqlException goes into a different Finalise argument than other exceptions,
                     ' so keep the two handlers in this order.
-                    procResult.Finalise(errMsg, startTicks, Nothing, Nothing, sex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
 
                 Catch ex As Exception
-                    procResult.Finalise(errMsg, startTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' This block runs on success and on failure alike. Server messages collected

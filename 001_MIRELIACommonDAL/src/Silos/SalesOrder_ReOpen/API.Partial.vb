@@ -46,7 +46,7 @@ Namespace Silos.SalesOrder_ReOpen
             Dim conn As Framework.Connection
             Dim params As List(Of SqlParameter) = New List(Of SqlParameter)
             Dim procResult As ProcResult
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
             Dim startTicks As Long
 
             'Set the last activity date to now
@@ -96,14 +96,14 @@ Namespace Silos.SalesOrder_ReOpen
 
                     cmd.ExecuteNonQuery                  'Execute the command
 
-                    procResult.Finalise(errMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sex As SqlException
                     ' SqlException and other exceptions go into different Finalise arguments.
-                    procResult.Finalise(errMsg, startTicks, Nothing, Nothing, sex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
 
                 Catch ex As Exception
-                    procResult.Finalise(errMsg, startTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' This block runs on success and on failure. Messages and cache clearing

@@ -42,7 +42,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional SalesOrderID As Int32? = Nothing) As ProcResult
         Dim SQLParameters As New List(Of SqlParameter)
-        Dim methodName As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
         Try
@@ -80,11 +80,11 @@ Public Class API
                 Else
                     result.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Int32?)
                 End If
-                result.Finalise(methodName, start)
+                result.Finalise(webUserName, start)
             Catch eX As SqlException
-                result.Finalise(methodName, start, , , eX)
+                result.Finalise(webUserName, start, , , eX)
             Catch ex As Exception
-                result.Finalise(methodName, start, , ex)
+                result.Finalise(webUserName, start, , ex)
             Finally
                 ' Set on success and on failure, so callers still get the server messages that
                 ' arrived before an error.

@@ -31,7 +31,7 @@ Public Class API
         result.ProcName = "usp_GetSupplier_List"
         result.RootName = "Supplier_List"
         result.RootDisplayName = "Supplier_List"
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -116,13 +116,13 @@ Public Class API
                     ' The item is cached only after Fill succeeds. A failed query is never added.
                     CacheItemList.Add(result)
 
-                    result.Finalise(errorMessage, cmdTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, cmdTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errorMessage, cmdTime, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, cmdTime, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    result.Finalise(errorMessage, cmdTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, cmdTime, Nothing, ex, Nothing, False)
 
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()

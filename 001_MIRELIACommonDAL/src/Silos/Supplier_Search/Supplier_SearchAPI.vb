@@ -28,7 +28,7 @@ Public Class API
         result.ProcName = "usp_GetSupplier_Search"
         result.RootName = "Supplier_Search"
         result.RootDisplayName = "Supplier_Search"
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = DateTime.Now
 
@@ -107,13 +107,13 @@ Public Class API
                     ' Only successfully filled results enter the cache.
                     CacheItemList.Add(result)
 
-                    result.Finalise(errorMessage, cmdTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, cmdTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errorMessage, cmdTime, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, cmdTime, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    result.Finalise(errorMessage, cmdTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, cmdTime, Nothing, ex, Nothing, False)
 
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()

@@ -38,7 +38,7 @@ Public Class API
         myCacheEntry.RootName = "SysDate"
         myCacheEntry.RootDisplayName = "SysDate"
 
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         APSV.LastActivityDateTime = Date.Now
         Try
@@ -118,12 +118,12 @@ Public Class API
                     ' the next call retries.
                     CacheItemList.Add(myCacheEntry)
 
-                    myCacheEntry.Finalise(errMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    myCacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    myCacheEntry.Finalise(errMsg, startTicks, Nothing, Nothing, ex, False)
+                    myCacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myCacheEntry.Finalise(errMsg, startTicks, Nothing, ex, Nothing, False)
+                    myCacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()

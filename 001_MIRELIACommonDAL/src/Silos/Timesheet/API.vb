@@ -30,7 +30,7 @@ Public Class API
     sCacheItem.ProcName = "usp_GetTimesheet"
     sCacheItem.RootName = "Timesheet"
     sCacheItem.RootDisplayName = "Timesheet"
-    Dim applicationCode As String = Nothing
+    Dim webUserName As String = Nothing
     APSV.LastActivityDateTime = Date.Now
     Try
 
@@ -92,11 +92,11 @@ Public Class API
           sCacheItem.MasterData = sTable
           CacheItemList.Add(sCacheItem)
 
-          sCacheItem.Finalise(applicationCode, beginTime, Nothing, Nothing, Nothing, False)
+          sCacheItem.Finalise(webUserName, beginTime, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
-          sCacheItem.Finalise(applicationCode, beginTime, Nothing, Nothing, sqlEx, False)
+          sCacheItem.Finalise(webUserName, beginTime, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          sCacheItem.Finalise(applicationCode, beginTime, Nothing, ex, Nothing, False)
+          sCacheItem.Finalise(webUserName, beginTime, Nothing, ex, Nothing, False)
         Finally
           If cSql IsNot Nothing Then
             cSql.CloseConn()
@@ -128,7 +128,7 @@ Public Class API
 
   Public Function Save(EngineerUID As Int32?, JobID As Int32?, TimeIn As Date?, TimeOut As Date?, TimesheetDate As Date?, TimesheetID As Int32?, TravelHours As Decimal?, WorkHours As Decimal?) As ProcResult
     Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-    Dim applicationCode As String = Nothing
+    Dim webUserName As String = Nothing
     APSV.LastActivityDateTime = Date.Now
     Try
       sqlParameters.Add(ParameterHelper.CreateParameter("EngineerUID", SqlDbType.Int, ParameterDirection.Input, EngineerUID))
@@ -169,11 +169,11 @@ Public Class API
           retVal.ReturnValue = sqlComm.Parameters("@TimesheetID").Value
         End If
 
-        retVal.Finalise(applicationCode, beginTime, Nothing, Nothing, Nothing, False)
+        retVal.Finalise(webUserName, beginTime, Nothing, Nothing, Nothing, False)
       Catch sqlEx As SqlClient.SqlException
-        retVal.Finalise(applicationCode, beginTime, Nothing, Nothing, sqlEx, False)
+        retVal.Finalise(webUserName, beginTime, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
-        retVal.Finalise(applicationCode, beginTime, Nothing, ex, Nothing, False)
+        retVal.Finalise(webUserName, beginTime, Nothing, ex, Nothing, False)
       Finally
         ' Clearing happens in Finally, so related caches are emptied whether or not the save
         ' succeeded.
@@ -193,7 +193,7 @@ Public Class API
 
   Public Function Delete(TimesheetID As Int32?) As ProcResult
     Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-    Dim applicationCode As String = Nothing
+    Dim webUserName As String = Nothing
     APSV.LastActivityDateTime = Date.Now
     Try
       sqlParameters.Add(ParameterHelper.CreateParameter("TimesheetID", SqlDbType.Int, ParameterDirection.Input, TimesheetID))
@@ -219,11 +219,11 @@ Public Class API
         sqlComm.Parameters.AddRange(sqlParameters.ToArray)
         sqlComm.ExecuteNonQuery()
 
-        retVal.Finalise(applicationCode, beginTime, Nothing, Nothing, Nothing, False)
+        retVal.Finalise(webUserName, beginTime, Nothing, Nothing, Nothing, False)
       Catch sqlEx As SqlClient.SqlException
-        retVal.Finalise(applicationCode, beginTime, Nothing, Nothing, sqlEx, False)
+        retVal.Finalise(webUserName, beginTime, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
-        retVal.Finalise(applicationCode, beginTime, Nothing, ex, Nothing, False)
+        retVal.Finalise(webUserName, beginTime, Nothing, ex, Nothing, False)
       Finally
         ' Same as Save: the related caches are emptied even when the delete throws.
         Timesheet.CacheExpiry.ExpireDeleteRelatedCache()

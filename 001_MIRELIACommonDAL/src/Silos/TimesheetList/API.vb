@@ -47,7 +47,7 @@ Public Class API
         ' and a Nothing MasterData is what marks the miss.
         Dim myCacheEntry As New CacheItem(FromDate, ToDate, ClientID, EngineerUID, JobNumber, MachineID)
         Dim olditem As CacheItem
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         myCacheEntry.ProcName = "usp_GetTimesheetList"
 
@@ -180,14 +180,14 @@ Public Class API
                     ' leaves nothing cached, so the next call tries the database again.
                     CacheItemList.Add(myCacheEntry)
 
-                    myCacheEntry.Finalise(errMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    myCacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' A SqlException goes to Finalise in its own argument, kept apart from other
                     ' exceptions.
-                    myCacheEntry.Finalise(errMsg, startTicks, Nothing, Nothing, ex, False)
+                    myCacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myCacheEntry.Finalise(errMsg, startTicks, Nothing, ex, Nothing, False)
+                    myCacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     'Close the connection whether the open was successful or not
                     'otherwise subsequent connection attempts may fail depending on
                     'pooling settings.

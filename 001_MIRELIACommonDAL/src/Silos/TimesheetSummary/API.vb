@@ -58,7 +58,7 @@ Public Class API
         myCacheItem.RootName = "TimesheetSummary"
         myCacheItem.RootDisplayName = "TimesheetSummary"
 
-        Dim sourceIP As String = Nothing
+        Dim webUserName As String = Nothing
 
         'set last activity date time
         APSV.LastActivityDateTime = DateTime.Now
@@ -161,15 +161,15 @@ Public Class API
                     ' passed to Finalise instead.
                     CacheItemList.Add(myCacheItem)
 
-                    myCacheItem.Finalise(sourceIP, startDate)
+                    myCacheItem.Finalise(webUserName, startDate)
 
                 Catch sqlEx As SqlClient.SqlException
 
-                    myCacheItem.Finalise(sourceIP, startDate, Nothing, Nothing, sqlEx)
+                    myCacheItem.Finalise(webUserName, startDate, Nothing, Nothing, sqlEx)
 
                 Catch generalEx As Exception
 
-                    myCacheItem.Finalise(sourceIP, startDate, Nothing, generalEx)
+                    myCacheItem.Finalise(webUserName, startDate, Nothing, generalEx)
 
                 Finally
 

@@ -40,7 +40,7 @@ Namespace Silos.Title
             cacheitem.RootName = "Title"
             cacheitem.RootDisplayName = "Title"
 
-            Dim errorMessages As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = Date.Now
 
             Try
@@ -107,12 +107,12 @@ Namespace Silos.Title
                         ' Add the cache item successfully
                         cacheitem.MasterData = dt
                         CacheItemList.Add(cacheitem)
-                        cacheitem.Finalise(errorMessages, start)
+                        cacheitem.Finalise(webUserName, start)
 
                     Catch ex As SqlException
-                        cacheitem.Finalise(errorMessages, start, , , ex)
+                        cacheitem.Finalise(webUserName, start, , , ex)
                     Catch ex As Exception
-                        cacheitem.Finalise(errorMessages, start, , ex)
+                        cacheitem.Finalise(webUserName, start, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -139,7 +139,7 @@ Namespace Silos.Title
 
             Dim params As New List(Of SqlParameter)
             Dim ret As ProcResult
-            Dim keyUsed As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = DateTime.Now
 
             Try
@@ -176,12 +176,12 @@ Namespace Silos.Title
                         ret.ReturnValue = CType(cmd.Parameters("@TitleID").Value, Integer?)
                     End If
 
-                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+                    ret.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
                 Catch e As SqlException
-                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, e, False)
+                    ret.Finalise(webUserName, startTime, Nothing, Nothing, e, False)
                 Catch e As Exception
-                    ret.Finalise(keyUsed, startTime, Nothing, e, Nothing, False)
+                    ret.Finalise(webUserName, startTime, Nothing, e, Nothing, False)
                 Finally
                     ' In Finally, so related caches are cleared even when the save fails.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -201,7 +201,7 @@ Namespace Silos.Title
 
             Dim params As New List(Of SqlParameter)
             Dim ret As ProcResult
-            Dim keyUsed As String = Nothing
+            Dim webUserName As String = Nothing
             APSV.LastActivityDateTime = DateTime.Now
 
             Try
@@ -226,12 +226,12 @@ Namespace Silos.Title
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
 
-                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, Nothing, False)
+                    ret.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
                 Catch e As SqlException
-                    ret.Finalise(keyUsed, startTime, Nothing, Nothing, e, False)
+                    ret.Finalise(webUserName, startTime, Nothing, Nothing, e, False)
                 Catch e As Exception
-                    ret.Finalise(keyUsed, startTime, Nothing, e, Nothing, False)
+                    ret.Finalise(webUserName, startTime, Nothing, e, Nothing, False)
                 Finally
                     ' In Finally, so related caches are cleared even when the delete fails.
                     CacheExpiry.ExpireDeleteRelatedCache()
