@@ -1207,19 +1207,19 @@ Namespace SalesOrder.Details
 				' a missing MachineID in the next line instead.
 				Dim OUTState_NoLineItem As Boolean = (Not GeneralHelpers.ExactMatch(.OrderTypeID, 1) AndAlso Not .HasSalesOrderLine)
 				Dim OUTState_NoMachineID As Boolean = (GeneralHelpers.ExactMatch(.OrderTypeID, 1) AndAlso .MachineID Is Nothing)
-				' Statuses 3, 4 and 5 are Cancelled, Installed and Confirmed, as the flags below
+				' Statuses 3, 4 and 5 are Confirmed, Installed and Cancelled, as the flags below
 				' show. Any other status, for example 1 or 6, makes this True.
-				Dim OUTState_OrderStatusIsOpenOrRequest As Boolean = (Not GeneralHelpers.ExactMatch(.OrderStatusID, 3) AndAlso .OrderStatusID <> 4 AndAlso .OrderStatusID <> 5)
-				Dim OUTState_OrderStatusID_Confirmed As Boolean = GeneralHelpers.ExactMatch(.OrderStatusID, 5)
-				Dim OUTState_OrderStatusID_Cancelled As Boolean = GeneralHelpers.ExactMatch(.OrderStatusID, 3)
+				Dim OUTState_Open As Boolean = (Not GeneralHelpers.ExactMatch(.OrderStatusID, 3) AndAlso .OrderStatusID <> 4 AndAlso .OrderStatusID <> 5)
+				Dim OUTState_OrderStatusID_Cancelled As Boolean = GeneralHelpers.ExactMatch(.OrderStatusID, 5)
+				Dim OUTState_OrderStatusID_Confirmed As Boolean = GeneralHelpers.ExactMatch(.OrderStatusID, 3)
 				Dim OUTState_OrderStatusID_Installed As Boolean = GeneralHelpers.ExactMatch(.OrderStatusID, 4)
-				' Open needs both parts: an order of type 2 or 3 with status 6 or 1. For example,
-				' type 1 with status 1 is not Open.
-				Dim OUTState_Open As Boolean = ((.OrderTypeID = 3 OrElse .OrderTypeID = 2) AndAlso (.OrderStatusID = 6 OrElse .OrderStatusID = 1))
+				' OrderStatusIsOpenOrRequest needs both parts: an order of type 2 or 3 with status 6 or 1.
+				' For example, type 1 with status 1 leaves it False.
+				Dim OUTState_OrderStatusIsOpenOrRequest As Boolean = ((.OrderTypeID = 3 OrElse .OrderTypeID = 2) AndAlso (.OrderStatusID = 6 OrElse .OrderStatusID = 1))
 				' The arguments are positional. The last three are order types 2, 1 and 3 in that
 				' order, and they must keep the order the State constructor expects.
 				OUTState = New State(
-				 OUTState_IsAdd, OUTState_IsUpdate, OUTState_IsNotServiceExchange, OUTState_NoLineItem, OUTState_NoMachineID, OUTState_OrderStatusIsOpenOrRequest, OUTState_OrderStatusID_Confirmed, OUTState_OrderStatusID_Cancelled, OUTState_OrderStatusID_Installed, OUTState_Open, GeneralHelpers.ExactMatch(.OrderTypeID, 2), GeneralHelpers.ExactMatch(.OrderTypeID, 1), GeneralHelpers.ExactMatch(.OrderTypeID, 3))
+				 OUTState_IsAdd, OUTState_IsUpdate, OUTState_IsNotServiceExchange, OUTState_NoLineItem, OUTState_NoMachineID, OUTState_Open, OUTState_OrderStatusID_Cancelled, OUTState_OrderStatusID_Confirmed, OUTState_OrderStatusID_Installed, OUTState_OrderStatusIsOpenOrRequest, GeneralHelpers.ExactMatch(.OrderTypeID, 2), GeneralHelpers.ExactMatch(.OrderTypeID, 1), GeneralHelpers.ExactMatch(.OrderTypeID, 3))
 			End With
 
 			Return OUTState
