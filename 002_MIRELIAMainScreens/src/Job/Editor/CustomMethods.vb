@@ -26,11 +26,11 @@ Namespace Job.Editor
       ''Exit if the tab failed to save
       If Not isTabSuccess Then Return New MIRELIA.Common.Structures.CustomMethodCancel
 
-      Dim IsScheduleRepair As Boolean? = fields.JobTypeIDComboBox.SelectedValue = 1
-      Dim IsMaintenance As Boolean? = fields.JobTypeIDComboBox.SelectedValue = 2
+      Dim IsInstallation As Boolean? = fields.JobTypeIDComboBox.SelectedValue = 1
+      Dim IsDemonstration As Boolean? = fields.JobTypeIDComboBox.SelectedValue = 2
       ' A Nothing result from either comparison counts as False, so the checklist is not
       ' refreshed.
-      If IsScheduleRepair OrElse IsMaintenance Then
+      If IsInstallation OrElse IsDemonstration Then
 
         Dim JobChecklistUpdate As Framework.ProcResult = Common.Helpers.APSV.DataLayer.JobChecklist_Update.Execute(fields.JobID)
 
@@ -40,10 +40,10 @@ Namespace Job.Editor
 
       If fields.JobTypeIDComboBox.SelectedValue = 3 OrElse fields.JobTypeIDComboBox.SelectedValue = 4 Then
 
-        Dim UpdateMeterReadingResult As Framework.ProcResult = Common.Helpers.APSV.DataLayer.PMAction_Update.Execute(1, 1, _
+        Dim pmActionUpdateResult As Framework.ProcResult = Common.Helpers.APSV.DataLayer.PMAction_Update.Execute(1, 1, _
                                                                                   1, False, False, False, fields.JobID, , , 1)
 
-        If Not UpdateMeterReadingResult.Success Then Return New CustomMethodError(UpdateMeterReadingResult)
+        If Not pmActionUpdateResult.Success Then Return New CustomMethodError(pmActionUpdateResult)
 
       End If
 
