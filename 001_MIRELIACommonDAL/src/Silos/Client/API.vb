@@ -120,10 +120,10 @@ Public Class API
         Dim da As SqlDataAdapter = New SqlDataAdapter()
         Dim cmd As SqlCommand
         Dim dt As DataTable = New DataTable()
-        Dim iel As Long
+        Dim startTicks As Long
         Dim iNumberReturnedRows As Integer
 
-        iel = Date.Now.Ticks
+        startTicks = Date.Now.Ticks
         item.Parameters = item.SQLParameters
         Try
           '#############################################################################################################
@@ -172,15 +172,15 @@ Public Class API
           '--------------------------
           CacheItemList.Add(item)
           '----------------------------------------------
-          item.Finalise(webUserName, iel, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
           ' On either failure path the item was never added to the cache, so the next call with
           ' the same criteria queries again. The failed item is returned before the max-rows
           ' handler and ApplyLinq run.
-          item.Finalise(webUserName, iel, Nothing, Nothing, ex, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          item.Finalise(webUserName, iel, Nothing, ex, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If cnn IsNot Nothing Then cnn.CloseConn()
           cnn.Dispose()
@@ -234,7 +234,7 @@ Public Class API
       sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TelephoneNumber", SqlDbType.VarChar, ParameterDirection.Input, TelephoneNumber))
       sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATNumber", SqlDbType.VarChar, ParameterDirection.Input, VATNumber))
 
-      Const imResourceUID As Integer = 2302
+      Const procID As Integer = 2302
 
       Dim retResultObject As New ProcResult With {
           .ProcName = "usp_SaveClient",
@@ -249,16 +249,16 @@ Public Class API
       '----------------------------------------------------------------------------------------
       Dim cnn As Connection = New Connection()
       Dim cmd As SqlCommand
-      Dim iel As Long
+      Dim startTicks As Long
 
-      iel = Date.Now.Ticks
+      startTicks = Date.Now.Ticks
       Try
 
         If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
         cmd = New SqlCommand
         cmd.Connection = cnn.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(imResourceUID)
+        cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(procID)
         cmd.CommandText = retResultObject.ProcName
         cmd.Parameters.AddRange(sqlParameters.ToArray)
         '----------------------------------------------------------------------------------------
@@ -272,12 +272,12 @@ Public Class API
 
 
         '-----------------------------------------------------------------------------
-        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, Nothing, False)
+        retResultObject.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, ex, False)
+        retResultObject.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        retResultObject.Finalise(webUserName, iel, Nothing, ex, Nothing, False)
+        retResultObject.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether the save succeeded or failed, and before the connection is closed.
         CacheExpiry.ExpireSaveRelatedCache()
@@ -308,7 +308,7 @@ Public Class API
 
       sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
-      Const imResourceUID As Integer = 2300
+      Const procID As Integer = 2300
 
       Dim retResultObject As New ProcResult With {
           .ProcName = "usp_DeleteClient",
@@ -323,16 +323,16 @@ Public Class API
       '----------------------------------------------------------------------------------------
       Dim cnn As Connection = New Connection()
       Dim cmd As SqlCommand
-      Dim iel As Long
+      Dim startTicks As Long
 
-      iel = Date.Now.Ticks
+      startTicks = Date.Now.Ticks
       Try
 
         If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
         cmd = New SqlCommand
         cmd.Connection = cnn.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(imResourceUID)
+        cmd.CommandTimeout = APSV.DataLayer.GetQueryTimeout(procID)
         cmd.CommandText = retResultObject.ProcName
         cmd.Parameters.AddRange(sqlParameters.ToArray)
         '----------------------------------------------------------------------------------------
@@ -340,12 +340,12 @@ Public Class API
 
 
         '-----------------------------------------------------------------------------
-        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, Nothing, False)
+        retResultObject.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        retResultObject.Finalise(webUserName, iel, Nothing, Nothing, ex, False)
+        retResultObject.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        retResultObject.Finalise(webUserName, iel, Nothing, ex, Nothing, False)
+        retResultObject.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether the delete succeeded or failed, and before the connection is closed.
         CacheExpiry.ExpireDeleteRelatedCache()
