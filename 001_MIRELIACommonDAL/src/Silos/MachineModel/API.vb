@@ -46,7 +46,7 @@ Namespace Silos.MachineModel
 
 			Dim webUserName As String = Nothing
 
-			Const EntityType As Int32 = 2185
+			Const procID As Int32 = 2185
 
 			APSV.LastActivityDateTime = Date.Now
 
@@ -104,9 +104,9 @@ Namespace Silos.MachineModel
 					' The current tick count becomes the cache ID, and CacheExists looks items up
 					' by it.
 					Results.CacheItemID = Date.Now.Ticks
-					Results.QueryTimeout = APSV.DataLayer.GetQueryTimeout(EntityType)
-					Results.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(EntityType)
-					Results.MaxRows = APSV.DataLayer.GetMaxRows(EntityType)
+					Results.QueryTimeout = APSV.DataLayer.GetQueryTimeout(procID)
+					Results.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(procID)
+					Results.MaxRows = APSV.DataLayer.GetMaxRows(procID)
 
 					Dim conn As New Connection
 
@@ -182,7 +182,7 @@ Namespace Silos.MachineModel
 		End Function
 
 		Public Overloads Function Save(IsActive As Boolean, MachineModelID As Integer?, MachineModelNumber As String, MachineRangeID As Integer?) As ProcResult
-			Const EntityType As Integer = 2187
+			Const procID As Integer = 2187
 
 			Dim Parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
@@ -214,7 +214,7 @@ Namespace Silos.MachineModel
 					cmd = New SqlCommand With {
 							.Connection = Conn.Conn,
 							.CommandType = CommandType.StoredProcedure,
-							.CommandTimeout = APSV.DataLayer.GetQueryTimeout(EntityType),
+							.CommandTimeout = APSV.DataLayer.GetQueryTimeout(procID),
 							.CommandText = Result.ProcName
 					}
 					cmd.Parameters.AddRange(Parameters.ToArray)
@@ -245,7 +245,7 @@ Namespace Silos.MachineModel
 		End Function
 
 		Public Function Delete(MachineModelID As Integer?) As ProcResult
-			Const EntityType As Integer = 2183
+			Const procID As Integer = 2183
 
 			Dim Parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
@@ -273,7 +273,7 @@ Namespace Silos.MachineModel
 					cmd = New SqlCommand With {
 							.Connection = Conn.Conn,
 							.CommandType = CommandType.StoredProcedure,
-							.CommandTimeout = APSV.DataLayer.GetQueryTimeout(EntityType),
+							.CommandTimeout = APSV.DataLayer.GetQueryTimeout(procID),
 							.CommandText = Result.ProcName
 					}
 					cmd.Parameters.AddRange(Parameters.ToArray)
