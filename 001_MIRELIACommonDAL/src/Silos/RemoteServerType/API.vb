@@ -85,7 +85,7 @@ Public Class API
 
         'We are firing this ticks so as it gets set consistently even if there are errors, rather than when it occurs.
         'If using Sync load, then set it to when the call comes back
-        Dim Elapsed As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         'Add code to amend relevent Parameters for DB calls
         Rtn.Parameters = Rtn.SQLParameters
         Try
@@ -98,11 +98,11 @@ Public Class API
           Tbl.BeginLoadData()
           Adt.Fill(Tbl)
           Tbl.EndLoadData()
-          Dim MaxRows As Integer = Tbl.Rows.Count
+          Dim rowCount As Integer = Tbl.Rows.Count
           ' Rows beyond MaxRows are dropped and IsMaxRows is flagged. For example, with MaxRows
           ' 500 and 620 rows returned, the first 500 are kept. If MaxRows has no value, the
           ' comparison yields Nothing and no cap applies.
-          If MaxRows > Rtn.MaxRows Then
+          If rowCount > Rtn.MaxRows Then
             Rtn.IsMaxRows = True
             Tbl = If(Rtn.MaxRows.Value <= 0, Tbl.Clone(), Tbl.AsEnumerable.Take(Rtn.MaxRows.Value).CopyToDataTable)
           End If
@@ -110,11 +110,11 @@ Public Class API
           ' Only a fill that completes is cached. Failures go to Finalise with their exception and
           ' are never added.
           CacheItemList.Add(Rtn)
-          Rtn.Finalise(webUserName, Elapsed, Nothing, Nothing, Nothing, False)
+          Rtn.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch SQLEx As SqlException
-          Rtn.Finalise(webUserName, Elapsed, Nothing, Nothing, SQLEx, False)
+          Rtn.Finalise(webUserName, startTicks, Nothing, Nothing, SQLEx, False)
         Catch ex As Exception
-          Rtn.Finalise(webUserName, Elapsed, Nothing, ex, Nothing, False)
+          Rtn.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' The connection and adapter are released on every path, including SQL errors.
           If Conn IsNot Nothing Then Conn.CloseConn()
