@@ -48,7 +48,7 @@ Public Class API
 			ParameterList.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 			ParameterList.Add(Helpers.ParameterHelper.CreateParameter("Subject", SqlDbType.VarChar, ParameterDirection.Input, Subject))
 
-			Dim l As New ProcResult With {
+			Dim procResult As New ProcResult With {
 				.ProcName = "usp_SaveContactLog_Client",
 				.RootName = "ContactLog_Client",
 				.Parameters = ParameterList,
@@ -59,9 +59,9 @@ Public Class API
 
 			Using c As New Connection
 
-				Dim newT As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 
-				' Every failure in this block is recorded on l through Finalise instead of being
+				' Every failure in this block is recorded on procResult through Finalise instead of being
 				' thrown. The Finally clears the related caches and closes the connection whether
 				' the save succeeded or not.
 				Try
@@ -70,7 +70,7 @@ Public Class API
 						.Connection = c.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = APSV.DataLayer.GetQueryTimeout(15514),
-						.CommandText = l.ProcName
+						.CommandText = procResult.ProcName
 					}
 
 					cmd.Parameters.AddRange(ParameterList.ToArray)
@@ -78,14 +78,14 @@ Public Class API
 					cmd.ExecuteNonQuery()
 
 					If cmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
-					l.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
+					procResult.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
 
-					l.Finalise(webUserName, newT, Nothing, Nothing, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					l.Finalise(webUserName, newT, Nothing, Nothing, ex, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					l.Finalise(webUserName, newT, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					CacheExpiry.ExpireSaveRelatedCache()
 					If c IsNot Nothing Then
@@ -93,7 +93,7 @@ Public Class API
 					End If
 				End Try
 			End Using
-			Return l
+			Return procResult
 
 		Finally
 			HideDALHourGlass?.Invoke

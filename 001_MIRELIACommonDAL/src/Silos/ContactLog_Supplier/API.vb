@@ -58,7 +58,7 @@ Public Class API
 			ParameterList.Add(Helpers.ParameterHelper.CreateParameter("Subject", SqlDbType.VarChar, ParameterDirection.Input, Subject))
 			ParameterList.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
-			Dim l As New ProcResult With {
+			Dim procResult As New ProcResult With {
 				.ProcName = "usp_SaveContactLog_Supplier",
 				.RootName = "ContactLog_Supplier",
 				.Parameters = ParameterList,
@@ -70,9 +70,9 @@ Public Class API
 			Using c As New Connection
 
 				' Start ticks shared by every Finalise call below, whichever path ends the save.
-				Dim newT As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 
-				' Every failure in this block is recorded on l through Finalise instead of being
+				' Every failure in this block is recorded on procResult through Finalise instead of being
 				' thrown. The Finally clears the related caches and closes the connection whether
 				' the save succeeded or not.
 				Try
@@ -83,10 +83,10 @@ Public Class API
 						.Connection = c.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = APSV.DataLayer.GetQueryTimeout(15515),
-						.CommandText = l.ProcName
+						.CommandText = procResult.ProcName
 					}
 
-					' These are the same SqlParameter objects held in l.Parameters, so they
+					' These are the same SqlParameter objects held in procResult.Parameters, so they
 					' receive the output value. Once they are in cmd's collection they cannot be
 					' added to another command.
 					cmd.Parameters.AddRange(ParameterList.ToArray)
@@ -95,19 +95,19 @@ Public Class API
 
 					'' Get the output values...
 					If cmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
-					' A DBNull output is turned into an exception above and reported through l, so
+					' A DBNull output is turned into an exception above and reported through procResult, so
 					' ReturnValue is set only when the procedure supplied an ID.
-					l.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
+					procResult.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
 
-					l.Finalise(webUserName, newT, Nothing, Nothing, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
 					'' DB error
 					''	 Do not log to the Error table because a DB error will only repeat itself........
-					l.Finalise(webUserName, newT, Nothing, Nothing, ex, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
 					'' General error
-					l.Finalise(webUserName, newT, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					'' *********************************************************************************
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -117,9 +117,9 @@ Public Class API
 					End If
 				End Try
 			End Using
-			' Failures inside the connection block come back only through l. Exceptions raised
+			' Failures inside the connection block come back only through procResult. Exceptions raised
 			' while building the parameters propagate to the caller.
-			Return l
+			Return procResult
 
 		Finally
 			' Runs even when parameter building throws, so the hourglass shown above is always
