@@ -31,10 +31,10 @@ Namespace Silos.DBUser_SimpleList
 				Optional IsEngineer As Boolean = Nothing,
 				Optional IsRelationshipContact As Boolean = Nothing
 		) As CacheItem
-			Dim acheitm As New CacheItem(IsActive, IsEngineer, IsRelationshipContact)
-			acheitm.ProcName = "usp_Permissions_GetDBUser_SimpleList"
-			acheitm.RootName = "DBUser_SimpleList"
-			acheitm.RootDisplayName = "DBUser_SimpleList"
+			Dim cacheItem As New CacheItem(IsActive, IsEngineer, IsRelationshipContact)
+			cacheItem.ProcName = "usp_Permissions_GetDBUser_SimpleList"
+			cacheItem.RootName = "DBUser_SimpleList"
+			cacheItem.RootDisplayName = "DBUser_SimpleList"
 
 			Dim webUserName As String = Nothing
 
@@ -59,7 +59,7 @@ Namespace Silos.DBUser_SimpleList
 									item.IsEngineer, IsEngineer) Then Continue For
 						If Not Common.Helpers.GeneralHelpers.ExactMatch(
 									item.IsRelationshipContact, IsRelationshipContact) Then Continue For
-						acheitm = item
+						cacheItem = item
 						Exit For
 					Else
 						' An uncapped item whose flag is False holds rows for either value of that
@@ -70,18 +70,18 @@ Namespace Silos.DBUser_SimpleList
 								Not item.IsEngineer = IsEngineer Then Continue For
 						If item.IsRelationshipContact AndAlso
 								Not item.IsRelationshipContact = IsRelationshipContact Then Continue For
-						acheitm = item
+						cacheItem = item
 						Exit For
 					End If
 				Next
 				' MasterData is still Nothing only when no cached item matched, so the query must
 				' run.
-				If acheitm.MasterData Is Nothing Then
-					acheitm.CacheItemID = Date.Now.Ticks
+				If cacheItem.MasterData Is Nothing Then
+					cacheItem.CacheItemID = Date.Now.Ticks
 
-					acheitm.QueryTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(21140)
-					acheitm.CacheExpiryMins = Common.Helpers.APSV.DataLayer.GetCacheExpiryMins(21140)
-					acheitm.MaxRows = Common.Helpers.APSV.DataLayer.GetMaxRows(21140)
+					cacheItem.QueryTimeout = Common.Helpers.APSV.DataLayer.GetQueryTimeout(21140)
+					cacheItem.CacheExpiryMins = Common.Helpers.APSV.DataLayer.GetCacheExpiryMins(21140)
+					cacheItem.MaxRows = Common.Helpers.APSV.DataLayer.GetMaxRows(21140)
 
 					Dim appDB As New Framework.Connection()
 					Dim sqlcmd As SqlClient.SqlCommand
@@ -90,7 +90,7 @@ Namespace Silos.DBUser_SimpleList
 
 					Dim startdatetimeticks As Long = Date.Now.Ticks
 
-					acheitm.Parameters = acheitm.SQLParameters
+					cacheItem.Parameters = cacheItem.SQLParameters
 
 					Try
 						Common.Helpers.APSV.ShowDALHourGlass?.Invoke()
@@ -103,10 +103,10 @@ Namespace Silos.DBUser_SimpleList
 						sqlcmd = New SqlClient.SqlCommand() With {
 							.Connection = appDB.Conn,
 							.CommandType = CommandType.StoredProcedure,
-							.CommandTimeout = acheitm.QueryTimeout,
-							.CommandText = acheitm.ProcName
+							.CommandTimeout = cacheItem.QueryTimeout,
+							.CommandText = cacheItem.ProcName
 						}
-						sqlcmd.Parameters.AddRange(acheitm.SQLParameters.ToArray)
+						sqlcmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 						sqlda.SelectCommand = sqlcmd
 
 						dtbl.BeginLoadData()
@@ -116,17 +116,17 @@ Namespace Silos.DBUser_SimpleList
 						Dim intRows As Integer = dtbl.Rows.Count
 						' With MaxRows 500 and 620 rows returned, the first 500 are kept and the
 						' item is flagged as capped.
-						If intRows > acheitm.MaxRows Then
-							acheitm.IsMaxRows = True
-							dtbl = If(acheitm.MaxRows <= 0, dtbl.Clone(), dtbl.AsEnumerable.Take(acheitm.MaxRows).CopyToDataTable)
+						If intRows > cacheItem.MaxRows Then
+							cacheItem.IsMaxRows = True
+							dtbl = If(cacheItem.MaxRows <= 0, dtbl.Clone(), dtbl.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable)
 						End If
 
-						acheitm.MasterData = dtbl
+						cacheItem.MasterData = dtbl
 
 						' Added only after a successful fill, so a failed load is never cached.
-						CacheItemList.Add(acheitm)
+						CacheItemList.Add(cacheItem)
 
-						acheitm.Finalise(
+						cacheItem.Finalise(
 							webUserName,
 							startdatetimeticks,
 							Nothing,
@@ -136,7 +136,7 @@ Namespace Silos.DBUser_SimpleList
 						)
 
 					Catch sqlexp As SqlClient.SqlException
-						acheitm.Finalise(
+						cacheItem.Finalise(
 							webUserName,
 							startdatetimeticks,
 							Nothing,
@@ -145,7 +145,7 @@ Namespace Silos.DBUser_SimpleList
 							False
 						)
 					Catch exp As Exception
-						acheitm.Finalise(
+						cacheItem.Finalise(
 							webUserName,
 							startdatetimeticks,
 							Nothing,
@@ -161,18 +161,18 @@ Namespace Silos.DBUser_SimpleList
 
 					' A failed item is returned without filtering and without the max-rows
 					' handler.
-					If Not acheitm.Success Then
-						Return acheitm
+					If Not cacheItem.Success Then
+						Return cacheItem
 					End If
 
 				End If
 
-				If acheitm.IsMaxRows Then
-					Common.Helpers.APSV.HandleDALIsMaxRows?.Invoke(acheitm)
+				If cacheItem.IsMaxRows Then
+					Common.Helpers.APSV.HandleDALIsMaxRows?.Invoke(cacheItem)
 				End If
 
 				' Filters are applied on every return, so the cached item keeps its wider row set.
-				Return acheitm.ApplyLinq(
+				Return cacheItem.ApplyLinq(
 					IsActive,
 					IsEngineer,
 					IsRelationshipContact
