@@ -44,9 +44,9 @@ Namespace Silos.DBWebCacheExpiry
     ''' returns.
     ''' </summary>
     Public Function [Get]() As CacheItem
-      Dim dbo As New CacheItem
+      Dim cacheItem As New CacheItem
 
-      With dbo
+      With cacheItem
         .ProcName = "usp_System_GetDBWebCacheExpiry"
         .RootName = "DBWebCacheExpiry"
         .RootDisplayName = "DBWebCacheExpiry"
@@ -62,20 +62,20 @@ Namespace Silos.DBWebCacheExpiry
 
         'get latest cache
         For Each latestItem As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
-          dbo = latestItem
+          cacheItem = latestItem
           Exit For
         Next
 
         'if cache not found then generate new data
-        If dbo.MasterData Is Nothing Then
+        If cacheItem.MasterData Is Nothing Then
           ' The ID is the current tick count. Two loads in the same tick would get the same ID,
           ' and CacheExists then returns False for it.
-          dbo.CacheItemID = DateTime.Now.Ticks
+          cacheItem.CacheItemID = DateTime.Now.Ticks
           ' Get reads its timeout, expiry and row limit under key 18627. Save uses 18628 and
           ' Delete uses 18626.
-          dbo.QueryTimeout = APSV.DataLayer.GetQueryTimeout(18627)
-          dbo.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(18627)
-          dbo.MaxRows = APSV.DataLayer.GetMaxRows(18627)
+          cacheItem.QueryTimeout = APSV.DataLayer.GetQueryTimeout(18627)
+          cacheItem.CacheExpiryMins = APSV.DataLayer.GetCacheExpiryMins(18627)
+          cacheItem.MaxRows = APSV.DataLayer.GetMaxRows(18627)
 
           Dim connection = New Connection()
           Dim cmd As SqlCommand
@@ -84,7 +84,7 @@ Namespace Silos.DBWebCacheExpiry
           'get start time for latency calc
           Dim startDateTicks As Long = DateTime.Now.Ticks
 
-          dbo.Parameters = dbo.SQLParameters
+          cacheItem.Parameters = cacheItem.SQLParameters
 
           Try
             'show the hourglass if necessary
@@ -95,9 +95,9 @@ Namespace Silos.DBWebCacheExpiry
             cmd = New SqlCommand
             cmd.Connection = connection.Conn
             cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandTimeout = dbo.QueryTimeout
-            cmd.CommandText = dbo.ProcName
-            cmd.Parameters.AddRange(dbo.SQLParameters.ToArray) 'pass parameters into query
+            cmd.CommandTimeout = cacheItem.QueryTimeout
+            cmd.CommandText = cacheItem.ProcName
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray) 'pass parameters into query
 
             da.SelectCommand = cmd
             dt.BeginLoadData()
@@ -109,20 +109,20 @@ Namespace Silos.DBWebCacheExpiry
             ' MaxRows is nullable. When it is Nothing the comparison is not True, so no rows are
             ' cut. For example, 1200 rows with MaxRows 1000 keeps the first 1000 and sets
             ' IsMaxRows.
-            If rowCount > dbo.MaxRows Then
-              dbo.IsMaxRows = True
-              dt = If(dbo.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable().Take(dbo.MaxRows.Value).CopyToDataTable())
+            If rowCount > cacheItem.MaxRows Then
+              cacheItem.IsMaxRows = True
+              dt = If(cacheItem.MaxRows.Value <= 0, dt.Clone(), dt.AsEnumerable().Take(cacheItem.MaxRows.Value).CopyToDataTable())
             End If
-            dbo.MasterData = dt
+            cacheItem.MasterData = dt
 
             ' Only a load that finished without an exception reaches this line. A failed load is
             ' never cached, so the next Get tries the database again.
-            CacheItemList.Add(dbo)
-            dbo.Finalise(Nothing, startDateTicks, Nothing, Nothing, Nothing, False)
+            CacheItemList.Add(cacheItem)
+            cacheItem.Finalise(Nothing, startDateTicks, Nothing, Nothing, Nothing, False)
           Catch ex1 As SqlException
-            dbo.Finalise(Nothing, startDateTicks, Nothing, Nothing, ex1, False)
+            cacheItem.Finalise(Nothing, startDateTicks, Nothing, Nothing, ex1, False)
           Catch ex1 As Exception
-            dbo.Finalise(Nothing, startDateTicks, Nothing, ex1, Nothing, False)
+            cacheItem.Finalise(Nothing, startDateTicks, Nothing, ex1, Nothing, False)
           Finally
             If connection IsNot Nothing Then
 
@@ -133,17 +133,17 @@ Namespace Silos.DBWebCacheExpiry
           End Try
 
           ' A failed load returns here without calling the max-rows handler.
-          If Not dbo.Success Then
-            Return dbo
+          If Not cacheItem.Success Then
+            Return cacheItem
           End If
 
         End If
         ' A cached item that was truncated fires this handler again on every cache hit, not only
         ' on the first load.
-        If dbo.IsMaxRows Then
-          APSV.HandleDALIsMaxRows?.Invoke(dbo)
+        If cacheItem.IsMaxRows Then
+          APSV.HandleDALIsMaxRows?.Invoke(cacheItem)
         End If
-        Return dbo
+        Return cacheItem
       Finally
         'hide the hourglass
         APSV.HideDALHourGlass?.Invoke()
