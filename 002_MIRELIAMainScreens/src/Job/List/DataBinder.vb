@@ -58,18 +58,18 @@ Namespace Job.List
                 If .Grid.ErrorData IsNot Nothing Then
                     Dim error_rows_not_updated As List(Of String) = New List(Of String)
                     For Each erow As DataRow In .Grid.ErrorData.Rows
-                        Dim jm = erow.Field(Of Integer?)(Fields.Grid_Columns.JobID.ColumnName)
-                        If jm IsNot Nothing Then
-                            Dim rows As IEnumerable(Of DataRow) = dt.Rows.Cast(Of Object).[Select](Function(row) DirectCast(row, DataRow)).Where(Function(row) row.Field(Of Integer?)(Fields.Grid_Columns.JobID.ColumnName) = jm).[Select](Of DataRow)(Function(row) row)
+                        Dim jobID = erow.Field(Of Integer?)(Fields.Grid_Columns.JobID.ColumnName)
+                        If jobID IsNot Nothing Then
+                            Dim rows As IEnumerable(Of DataRow) = dt.Rows.Cast(Of Object).[Select](Function(row) DirectCast(row, DataRow)).Where(Function(row) row.Field(Of Integer?)(Fields.Grid_Columns.JobID.ColumnName) = jobID).[Select](Of DataRow)(Function(row) row)
                             ' The job is no longer in the fetched list, so its error can't be
                             ' shown on the grid. It is gathered here and reported to the user once
                             ' the loop has finished.
                             If Not rows.Any Then
-                                Dim ssss = erow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
+                                Dim errorText = erow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 ' The message keeps only the text from the first '*' onward
                                 ' (nothing where there is none).
-                                Dim sddd = If(ssss?.Contains("*"), ssss.Substring(ssss.IndexOf("*")), "")
-                                error_rows_not_updated.Add($"{Fields.Grid_Columns.JobID.ColumnName}: {jm}{vbCrLf}{sddd + vbCrLf}")
+                                Dim errorMessage = If(errorText?.Contains("*"), errorText.Substring(errorText.IndexOf("*")), "")
+                                error_rows_not_updated.Add($"{Fields.Grid_Columns.JobID.ColumnName}: {jobID}{vbCrLf}{errorMessage + vbCrLf}")
                             Else
                                 ' Overwrites the fetched row in place with the error row, so the
                                 ' user sees their rejected edit and its error text instead of the
