@@ -70,8 +70,8 @@ Namespace Title.List
                             'Update the existing row with the errored data.
                             data.Rows(data.Rows.IndexOf(keyQuery(0))).ItemArray = row.ItemArray
                         Else
-                            Dim ek As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
-                            keysNotFound.Add($"{Fields.Grid_Columns.TitleID.ColumnName}: {recNo}{vbNewLine}{If(ek?.Contains("*"), ek.Substring(ek.IndexOf("*")) + vbNewLine, "")}")
+                            Dim errorText As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
+                            keysNotFound.Add($"{Fields.Grid_Columns.TitleID.ColumnName}: {recNo}{vbNewLine}{If(errorText?.Contains("*"), errorText.Substring(errorText.IndexOf("*")) + vbNewLine, "")}")
                         End If
                     End If
                 Next
