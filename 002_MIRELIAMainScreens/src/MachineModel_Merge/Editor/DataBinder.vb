@@ -137,12 +137,12 @@ Namespace MachineModel_Merge.Editor
             'Auto-Generated Template Type: VBNetFormEditor.txt
 
             With _cfg.Fields
-                Dim umm As New List(Of String)
+                Dim errors As New List(Of String)
 
-                If umm.Count > 0 Then _
-                    MessageBoxHelper.ShowOK(String.Join(vbNewLine, umm), False)
+                If errors.Count > 0 Then _
+                    MessageBoxHelper.ShowOK(String.Join(vbNewLine, errors), False)
 
-                Return umm.Count = 0
+                Return errors.Count = 0
 
             End With
 
