@@ -425,9 +425,9 @@ Public Module CustomJobHelper
     rng = wks.Cells(63, 10) : rng.Style.Font.Name = "Arial" : rng.Style.Font.Size = 10
 
     ' Lets re-order the sheets because they come out in reverse-ish
-    Dim hwg = wkb.Worksheets.Count
-    For i1 = 1 To hwg
-      For i2 = i1 To hwg
+    Dim sheetCount = wkb.Worksheets.Count
+    For i1 = 1 To sheetCount
+      For i2 = i1 To sheetCount
         If wkb.Worksheets(i2).Name.ToUpper < wkb.Worksheets(i1).Name.ToUpper Then
           wkb.Worksheets.MoveBefore(i2, i1)
         End If
