@@ -70,7 +70,7 @@ Public Class BusinessLogic
             ' Any result other than Cancel is taken as a pick.
             If res.Result <> System.Windows.Forms.DialogResult.Cancel Then
                 ' user had a return - have we changed something
-                Dim x As Integer? = .ClientID
+                Dim previousClientID As Integer? = .ClientID
                 ' Events are suppressed so setting the client text does not run
                 ' ClientIDSelector_TextChanged here; it is called explicitly below, and only when
                 ' the ID really changed.
@@ -79,7 +79,7 @@ Public Class BusinessLogic
                 .ClientIDSelector.Value = DirectCast(res.Fields, Screens.Client.Selector.Fields).ClientName
                 WFSV.IsSuppressEvents = False
                 ' has the value changed; WARNING Does not cover a rollback or a resetting of the parent value to avoid refresh
-                If x <> .ClientID OrElse (Not x.HasValue AndAlso .ClientID.HasValue) OrElse (x.HasValue AndAlso Not .ClientID.HasValue) Then
+                If previousClientID <> .ClientID OrElse (Not previousClientID.HasValue AndAlso .ClientID.HasValue) OrElse (previousClientID.HasValue AndAlso Not .ClientID.HasValue) Then
                     _cfg.BusinessLogic.ClientIDSelector_TextChanged(sender, e)
                 End If
             End If
