@@ -292,10 +292,10 @@ Namespace SalesOrder.Details
 				Dim result As ScreenResult = MainForm.OpenDialog(GetType(Supplier.Selector.Configuration), New Supplier.Selector.SpawnParameters() With {.SupplierID = Nothing})
 
 				If (result.Result <> DialogResult.Cancel) Then
-					Dim WASSupplierID As System.Nullable(Of Integer) = .SupplierID
+					Dim previousSupplierID As System.Nullable(Of Integer) = .SupplierID
 					' Events are suppressed so that setting the ID and the selector text does not
 					' raise the change handlers on their own. The handler is called once below,
-					' and only when the ID actually differs from WASSupplierID.
+					' and only when the ID actually differs from previousSupplierID.
 					WFSV.IsSuppressEvents = True
 					.SupplierID = CType(result.Fields, Supplier.Selector.Fields).SupplierID
 					.SupplierIDSelector.Value = CType(result.Fields, Supplier.Selector.Fields).SupplierName
@@ -305,7 +305,7 @@ Namespace SalesOrder.Details
 					' Nothing, and If treats that as False. The two extra tests catch a change
 					' from no supplier or to no supplier. For example, going from Nothing to 7
 					' gives Nothing from the first test and True from the second.
-					If (WASSupplierID <> .SupplierID) OrElse (WASSupplierID Is Nothing AndAlso .SupplierID IsNot Nothing) OrElse (WASSupplierID IsNot Nothing AndAlso .SupplierID Is Nothing) Then _cfg.BusinessLogic.SupplierIDSelector_TextChanged(sender, e)
+					If (previousSupplierID <> .SupplierID) OrElse (previousSupplierID Is Nothing AndAlso .SupplierID IsNot Nothing) OrElse (previousSupplierID IsNot Nothing AndAlso .SupplierID Is Nothing) Then _cfg.BusinessLogic.SupplierIDSelector_TextChanged(sender, e)
 				End If
 
 			End With
