@@ -107,11 +107,11 @@ Namespace Job.Details
                 Dim IsJobClosed As Boolean = .IsJobClosed.Value
                 ' BoolCount gives how many flags are true. Only a count of exactly 1 picks an
                 ' action, so at most one of the two branches below ever runs.
-                Dim aTrues As Integer = BoolCount(IsNotClosed, IsJobClosed)
-                If aTrues <> 1 Then
+                Dim trueCount As Integer = BoolCount(IsNotClosed, IsJobClosed)
+                If trueCount <> 1 Then
                     Dim errorString As String = String.Empty
-                    If aTrues = 0 Then errorString = "There is no valid action for this button"
-                    If aTrues > 1 Then errorString = "There is more than one valid action for this button"
+                    If trueCount = 0 Then errorString = "There is no valid action for this button"
+                    If trueCount > 1 Then errorString = "There is more than one valid action for this button"
                     MainForm.LogScreenRuntimeError(errorString)
                     CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(errorString, False)
                 Else
@@ -139,11 +139,11 @@ Namespace Job.Details
                 Dim IsCompleteCheckBox As Boolean = .IsCompleteCheckBox.IsChecked.Value
                 ' Exactly one of the two flags must be true for the button to act. With none or
                 ' both set, the error is logged and shown and no job action runs.
-                Dim aTrues As Integer = BoolCount(IsNotComplete, IsCompleteCheckBox)
-                If aTrues <> 1 Then
+                Dim trueCount As Integer = BoolCount(IsNotComplete, IsCompleteCheckBox)
+                If trueCount <> 1 Then
                     Dim errorString As String = String.Empty
-                    If aTrues = 0 Then errorString = "There is no valid action for this button"
-                    If aTrues > 1 Then errorString = "There is more than one valid action for this button"
+                    If trueCount = 0 Then errorString = "There is no valid action for this button"
+                    If trueCount > 1 Then errorString = "There is more than one valid action for this button"
                     MainForm.LogScreenRuntimeError(errorString)
                     CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(errorString, False)
                 Else
@@ -171,11 +171,11 @@ Namespace Job.Details
                 ' Same one-of rule across three flags. For example, if both
                 ' IsNotCompleteAndService and IsCompleteCheckBox are true, the count is 2, so no
                 ' report is issued and the "more than one valid action" message appears.
-                Dim aTrues As Integer = BoolCount(IsNotCompleteAndPMService, IsNotCompleteAndService, IsCompleteCheckBox)
-                If aTrues <> 1 Then
+                Dim trueCount As Integer = BoolCount(IsNotCompleteAndPMService, IsNotCompleteAndService, IsCompleteCheckBox)
+                If trueCount <> 1 Then
                     Dim errorString As String = String.Empty
-                    If aTrues = 0 Then errorString = "There is no valid action for this button"
-                    If aTrues > 1 Then errorString = "There is more than one valid action for this button"
+                    If trueCount = 0 Then errorString = "There is no valid action for this button"
+                    If trueCount > 1 Then errorString = "There is more than one valid action for this button"
                     MainForm.LogScreenRuntimeError(errorString)
                     CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(errorString, False)
                 Else
