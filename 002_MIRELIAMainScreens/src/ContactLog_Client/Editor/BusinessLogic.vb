@@ -360,10 +360,10 @@ Namespace ContactLog_Client.Editor
             With _cfg.Fields
 
                 '  2.   Generate the current state definitions
-                Dim amState As Boolean = Not .ContactLogID.HasValue
+                Dim isAddState As Boolean = Not .ContactLogID.HasValue
                 ' Add and existing states are exclusive: a log is new exactly when it has no ID.
                 Dim isExistingState As Boolean = .ContactLogID.HasValue
-                Dim state As New State(amState, isExistingState)
+                Dim state As New State(isAddState, isExistingState)
 
                 '  4.  Return state
                 Return state
