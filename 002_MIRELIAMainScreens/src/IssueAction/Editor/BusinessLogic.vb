@@ -307,11 +307,11 @@ Public Class BusinessLogic
     ''' flag comes from the IsComplete field.
     ''' </summary>
     Protected Function GetState() As State
-        Dim mf As Fields = _cfg.Fields
+        Dim fields As Fields = _cfg.Fields
         Return New State(
-            mf.ActionID Is Nothing,
-            mf.ActionID IsNot Nothing,
-            GeneralHelpers.ExactMatch(mf.IsComplete, True))
+            fields.ActionID Is Nothing,
+            fields.ActionID IsNot Nothing,
+            GeneralHelpers.ExactMatch(fields.IsComplete, True))
     End Function
 
     Public Sub RefreshState()
