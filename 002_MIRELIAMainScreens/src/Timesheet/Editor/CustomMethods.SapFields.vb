@@ -61,11 +61,11 @@ Public Class CustomMethods
                 Dim workSpan As TimeSpan = (.TimeOutTimeTimePicker.Value - .TimeInTimeTimePicker.Value).Value
                 ' Only hours and minutes count, so seconds and whole days are dropped. For
                 ' example, 08:00 to 16:45 gives 8.75.
-                Dim tgHours As Decimal = (workSpan.Hours + (workSpan.Minutes / 60))
+                Dim workHours As Decimal = (workSpan.Hours + (workSpan.Minutes / 60))
                 ' A zero or negative span, such as time out before time in, records 0 hours and
                 ' clears the work-hours picker rather than storing a negative value.
-                If tgHours > 0 Then
-                    .WorkHours = tgHours
+                If workHours > 0 Then
+                    .WorkHours = workHours
                     .WorkHoursTimeTimePicker.Value = workSpan
                 Else
                     .WorkHours = 0
