@@ -264,10 +264,10 @@ Public Class DataBinder
             If .ClientID IsNot Nothing Then
                 Dim clientResult = APSV.DataLayer.Client_Search.Get(Nothing, .ClientID)
                 If Not clientResult.Success Then Throw New ScreenDataException(clientResult, False, False)
-                Dim bf = clientResult.Data
-                If GeneralHelpers.IsNotEmpty(bf) Then
+                Dim clientData = clientResult.Data
+                If GeneralHelpers.IsNotEmpty(clientData) Then
                     ' Only the first matching row is used for the client name.
-                    .ClientIDFilterSelector.Value = bf.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
+                    .ClientIDFilterSelector.Value = clientData.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
                 Else
                     .ClientIDFilterSelector.Value = Nothing
                 End If
