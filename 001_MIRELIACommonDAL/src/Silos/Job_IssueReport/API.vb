@@ -12,12 +12,6 @@ Namespace Silos.Job_IssueReport
 	''' </summary>
 	Public Class API
 		Private ReadOnly _appDbCredentials As AppDBCredentials
-		''' <summary>
-		''' Execute collects server messages in a builder of its own for each call, so concurrent
-		''' calls on one instance do not write to this builder.
-		''' </summary>
-		Private _infoMessage As System.Text.StringBuilder
-
 		Friend Property CacheItemList As New Concurrent.BlockingCollection(Of Framework.CacheItem)
 
 		Friend Property CacheName As String = "Job_IssueReport"
@@ -123,13 +117,6 @@ Namespace Silos.Job_IssueReport
 				APSV.HideDALHourGlass?.Invoke()
 			End Try
 		End Function
-
-		''' <summary>
-		''' Each server message goes on its own line.
-		''' </summary>
-		Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
-			_infoMessage.AppendLine(e.Message)
-		End Sub
 	End Class
 
 	''' <summary>

@@ -9,7 +9,6 @@ Namespace Silos.LoginSession_Overnight
     Public Class API
 
         Private ReadOnly _appDbCredentials As AppDBCredentials
-        Private _infoMessage As Text.StringBuilder
         Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem) = New Concurrent.BlockingCollection(Of CacheItem)
         Friend Property CacheName As String = "LoginSession_Overnight"
         Public ReadOnly Property CacheExists(id As Long) As Boolean
@@ -86,10 +85,6 @@ Namespace Silos.LoginSession_Overnight
             End Try
 
         End Function
-
-        Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
-            _infoMessage.AppendLine(e.Message)
-        End Sub
 
     End Class
 End Namespace
