@@ -29,9 +29,7 @@ Namespace Framework
         Public Shadows Function Clone() As Object Implements System.ICloneable.Clone
             ' Clone the members that should be copies.
             'Clone the base class
-            Dim o As ProcResult = CType(MyBase.Clone(), ProcResult)
-
-            Return o
+            Return MyBase.Clone()
         End Function
 
         ''' <summary>
