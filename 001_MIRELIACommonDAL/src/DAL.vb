@@ -224,9 +224,9 @@ Namespace Framework
             End Get
             Set(value As Integer?)
                 If value.HasValue Then
-                    ' The value is added as seconds, not minutes: 90 puts ExpiryDateTime 90
-                    ' seconds from now. Nothing leaves ExpiryDateTime unchanged.
-                    ExpiryDateTime = Date.Now.AddSeconds(value.Value)
+                    ' 90 puts ExpiryDateTime 90 minutes from now. Nothing leaves ExpiryDateTime
+                    ' unchanged.
+                    ExpiryDateTime = Date.Now.AddMinutes(value.Value)
                 End If
                 _cacheExpiryMins = value
             End Set

@@ -55,6 +55,8 @@ Public Class DataLayerTests
         Dim partID As Integer? = APSV.DataLayer.Part.Save(2, code, Nothing, Nothing, "Chuck " & code, Nothing, True).ReturnValue
         Dim first = APSV.DataLayer.Part.Get(partID)
         Assert.Same(first, APSV.DataLayer.Part.Get(partID))
+        ' usp_GetPart's CACHEEXPIRYMINS is 900: fifteen hours.
+        Assert.InRange(first.ExpiryDateTime, Date.Now.AddMinutes(899), Date.Now.AddMinutes(900))
 
         Assert.True(APSV.DataLayer.Part.Save(2, code, Nothing, partID, "Collet chuck " & code, Nothing, True).Success)
         Dim afterSave = APSV.DataLayer.Part.Get(partID)
