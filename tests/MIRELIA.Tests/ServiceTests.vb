@@ -147,6 +147,10 @@ Partial Public Class ScreenTests
                 Dim pmActionID = APSV.DataLayer.JobPMService_Details.Get(jobID, 22, 6).Data.Rows(0).Field(Of Integer)(JobPMService_Details.Fields.PMACTIONID)
                 Assert.True(APSV.DataLayer.PMAction_Update.Execute(IsCheckAdjust:=True, IsClean:=True, JobID:=jobID, PMActionID:=pmActionID).Success)
             End If
+            If report.Item1 = 5 Then
+                ' An action of 50 lines: 22 on the first page, 21 on a continuation sheet, the rest on a third.
+                TestDatabase.RunAsAdministrator($"INSERT INTO IssueAction (JobID, ActionDetails) VALUES ({jobID}, '{String.Join("\r\n", Enumerable.Range(1, 50).Select(Function(n) "L" & n))}');")
+            End If
             Assert.True(APSV.DataLayer.Job_IssueReport.Execute(fixture.EngineerUID, jobID).Success)
             Dim row = APSV.DataLayer.Job_FullDetails.Get(fixture.EngineerUID, jobID).Data.Rows(0)
             Dim output = IO.Path.Combine(IO.Path.GetTempPath(), $"service-report-{jobID}.xlsx")
@@ -173,6 +177,11 @@ Partial Public Class ScreenTests
                 Else
                     Assert.StartsWith("Service client", CStr(sheet.Cells(report.Item3, If(report.Item1 = 5, 3, 5)).Value))
                     Assert.Equal(fullJobNumber, CStr(sheet.Cells(report.Item3, report.Item4).Value))
+                    If report.Item1 = 5 Then
+                        Dim pages = written.Workbook.Worksheets
+                        Assert.Equal({"2. L1", "... continued overleaf ...", "- Continuation sheet 2 -", "L23", "... continued overleaf ...", "- Continuation sheet 3 -", "L44"},
+                                     {sheet.Cells("B19").Value, sheet.Cells("B41").Value, pages(2).Cells("B19").Value, pages(2).Cells("B20").Value, pages(2).Cells("B41").Value, pages(3).Cells("B19").Value, pages(3).Cells("B20").Value})
+                    End If
                 End If
             End Using
             IO.File.Delete(output)

@@ -644,19 +644,20 @@ Public Module CustomJobHelper
 
   ''' <summary>
   ''' Writes a continuation marker at the given cell, then builds the next page from a copy of
-  ''' whatever sheet is first in the workbook. The copy is named after that sheet with "_Copy"
-  ''' appended, and its lower area and action column are blanked. The counters are ByRef, so the
-  ''' caller's page and row counts change. The first continuation is headed "Continuation sheet 2"
+  ''' whatever sheet is first in the workbook. The copy is named after that sheet with "_Copy" and
+  ''' the page count appended, goes after the last page, and its lower area and action column are
+  ''' blanked. The sheet, cursor and counters are ByRef, so the caller writes on from the new page's
+  ''' B20. The first continuation is headed "Continuation sheet 2"
   ''' because actionPagesPrinted starts at 1 and is incremented before the heading is written.
   ''' </summary>
-  Private Sub StartNewPage(wkb As ExcelWorkbook, wks As ExcelWorksheet, rng As ExcelRange, ByRef actionPagesPrinted As Integer, ByRef actionRowsPrinted As Integer)
+  Private Sub StartNewPage(wkb As ExcelWorkbook, ByRef wks As ExcelWorksheet, ByRef rng As ExcelRange, ByRef actionPagesPrinted As Integer, ByRef actionRowsPrinted As Integer)
     rng.Style.Font.Name = "Courier New"
     rng.Style.Font.Size = 9
     rng.Style.Font.Italic = True
     rng.Value = "... continued overleaf ..."
-    wkb.Worksheets.Copy(wkb.Worksheets(1).Name, wkb.Worksheets(1).Name & "_Copy")
-    wkb.Worksheets.MoveAfter("Copy", wkb.Worksheets(1).Name)
-    wks = wkb.Worksheets(2)
+    wkb.Worksheets.Copy(wkb.Worksheets(1).Name, wkb.Worksheets(1).Name & "_Copy" & actionPagesPrinted)
+    wkb.Worksheets.MoveAfter(wkb.Worksheets(1).Name & "_Copy" & actionPagesPrinted, wkb.Worksheets(actionPagesPrinted).Name)
+    wks = wkb.Worksheets(actionPagesPrinted + 1)
     ' Rows 42 to 71 are emptied so the continuation keeps only rows 1 to 41, the header and the
     ' action block.
     rng = wks.Cells("A42:P71")
