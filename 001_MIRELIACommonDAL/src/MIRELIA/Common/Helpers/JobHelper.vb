@@ -120,9 +120,9 @@ Public Class JobHelper
 		If Not isDeployment Then
 			AddInfo($"Creating compressed file ... @{APSV.LocalDateTime}", False)
 			Dim compressionResult = CompressFile(New FileInfo(fileName))
-			' Compression and delete failures are only reported through AddInfo and the method
-			' still returns Nothing. The .bak is deleted even if compression failed.
-			If compressionResult.IsCriticalError Then AddInfo(compressionResult.CriticalErrorMessage, False)
+			' A compression failure keeps the .bak and is returned. A delete failure is only
+			' reported through AddInfo and the method still returns Nothing.
+			If compressionResult.IsCriticalError Then Return compressionResult
 			Dim deleteResult = DeleteFile(fileName)
 			If deleteResult.IsCriticalError Then AddInfo(deleteResult.CriticalErrorMessage, False)
 		End If
