@@ -75,12 +75,15 @@ Public Class MachineTests
         Dim clientID As Integer?
         Dim serialNo = "RP" & (Date.Now.Ticks Mod 100000000).ToString
         Dim machineID = NewMachine(serialNo, clientID)
+        TestDatabase.RunAsAdministrator($"UPDATE Machine SET Ladder = 'LD-{serialNo}', MainBSoftware = 'MB-{serialNo}' WHERE MachineID = {machineID};")
 
         Dim machines As New CloudStreet.Reporting.EmailReportAttachment(New MIRELIA.Common.Reports.Machine.Custom.Report(clientID, Nothing, Nothing), CloudStreet.Reporting.EmailReportAttachment.FileTypeOption.PDF)
         Assert.Contains(serialNo, SalesTests.PdfText(machines.ByteData))
 
         Dim history As New CloudStreet.Reporting.EmailReportAttachment(New MIRELIA.Common.Reports.MachineHistory.Custom.Report(machineID.Value), CloudStreet.Reporting.EmailReportAttachment.FileTypeOption.PDF)
-        Assert.Contains("VTC-" & serialNo, SalesTests.PdfText(history.ByteData))
+        Dim historyText = SalesTests.PdfText(history.ByteData)
+        Assert.Contains("VTC-" & serialNo, historyText)
+        Assert.Contains("LD-" & serialNo, historyText)
 
         Dim list As New CloudStreet.Reporting.EmailReportAttachment(New MIRELIA.Common.Reports.MachineExport.Excel.Report(clientID, Nothing, Nothing, True), CloudStreet.Reporting.EmailReportAttachment.FileTypeOption.XLSX)
         Using package As New ExcelPackage(list.MemoryStream)

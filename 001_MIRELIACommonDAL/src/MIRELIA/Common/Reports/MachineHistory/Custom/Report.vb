@@ -155,7 +155,7 @@ Namespace Global.MIRELIA.Common.Reports.MachineHistory.Custom
       col2.AddItem("COA No:", DAL.Silos.Machine.Fields.COANO)
       col2.AddItem("Main A Software:", DAL.Silos.Machine.Fields.MAINASOFTWARE)
       col2.AddItem("Main B Software:", DAL.Silos.Machine.Fields.MAINBSOFTWARE)
-      col2.AddItem("Ladder:", DAL.Silos.Machine.Fields.MAINBSOFTWARE)
+      col2.AddItem("Ladder:", DAL.Silos.Machine.Fields.LADDER)
 
       _report.AddSection(machineSectionList, SpacerType.High)
 
