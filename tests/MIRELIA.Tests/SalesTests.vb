@@ -114,6 +114,24 @@ Public Class SalesTests
         Assert.Contains("To: test@example.com", message)
         Dim attachment = message.Split({vbLf}, StringSplitOptions.None).First(Function(l) l.StartsWith("Attachment: ")).Substring(12).Trim()
         Assert.Contains("Turret clamp ring", PdfText(IO.File.ReadAllBytes(IO.Path.Combine(outbox, attachment))))
+
+        ' An alert keeps its recipients under a test address; its BCC goes in its own field, not in CC.
+        APSV.AlertEmailAddress = "alerts@example.com"
+        Try
+            Dim alert As New EmailHelper With {.Subject = "MireLia alert", .Body = "A job failed."}
+            alert.AddRecipient("alerts@example.com")
+            alert.AddBCCRecipient("manager@example.com")
+            Assert.False(alert.OpenOutlookMessage().IsCriticalError)
+        Finally
+            APSV.AlertEmailAddress = Nothing
+        End Try
+        For attempt = 1 To 50
+            written = IO.Directory.GetFiles(outbox, "*.txt").OrderBy(Function(f) f).ToArray()
+            If written.Length > before + 1 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Dim alertLines = IO.File.ReadAllLines(written.Last())
+        Assert.Equal({"To: alerts@example.com", "CC: "}, alertLines.Take(2))
     End Sub
 
     Friend Shared Function PdfText(bytes As Byte()) As String

@@ -337,7 +337,7 @@ Namespace Global.MIRELIA.Common.Helpers
                 Dim testToBCC As String = ""
                 For Each adr As MailAddress In _bccList
                     If testToBCC = "" Then
-                        testToBCC = "cc="
+                        testToBCC = "&bcc="
                     Else
                         testToBCC = testToBCC & ";"
                     End If
@@ -355,10 +355,11 @@ Namespace Global.MIRELIA.Common.Helpers
 
                     testLine = testLine & String.Format($"{vbNewLine}This email has only been sent to: {testEmailAddress.Address}")
 
-                    ' In the note, a space after each ";" lets the addresses wrap, and the "?" and
-                    ' "cc=" markers are removed so the lists read plainly.
+                    ' In the note, a space after each ";" lets the addresses wrap, and the "?",
+                    ' "&bcc=" and "cc=" markers are removed so the lists read plainly.
                     testLine = testLine.Replace(";", ";%20")
                     testLine = testLine.Replace("?", "")
+                    testLine = testLine.Replace("&bcc=", "")
                     testLine = testLine.Replace("cc=", "")
 
                     body = body & testLine
