@@ -655,9 +655,8 @@ Public Module CustomJobHelper
     rng.Style.Font.Size = 9
     rng.Style.Font.Italic = True
     rng.Value = "... continued overleaf ..."
-    wkb.Worksheets.Copy(wkb.Worksheets(1).Name, wkb.Worksheets(1).Name & "_Copy" & actionPagesPrinted)
-    wkb.Worksheets.MoveAfter(wkb.Worksheets(1).Name & "_Copy" & actionPagesPrinted, wkb.Worksheets(actionPagesPrinted).Name)
-    wks = wkb.Worksheets(actionPagesPrinted + 1)
+    wks = wkb.Worksheets.Copy(wkb.Worksheets(1).Name, wkb.Worksheets(1).Name & "_Copy" & actionPagesPrinted)
+    wkb.Worksheets.MoveAfter(wks.Name, wkb.Worksheets(actionPagesPrinted).Name)
     ' Rows 42 to 71 are emptied so the continuation keeps only rows 1 to 41, the header and the
     ' action block.
     rng = wks.Cells("A42:P71")
