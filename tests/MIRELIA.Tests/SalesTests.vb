@@ -102,12 +102,17 @@ Public Class SalesTests
         email.AttachPDFReport(New MIRELIA.Common.Reports.PartQuotation.Custom.Report(salesOrderID, "Administrator"))
         Dim result = email.OpenOutlookMessage()
         Assert.False(result.IsCriticalError, result.CriticalErrorMessage)
-        Dim written As String() = Nothing
-        For attempt = 1 To 50
-            written = If(IO.Directory.Exists(outbox), IO.Directory.GetFiles(outbox, "*.txt").OrderBy(Function(f) f).ToArray(), {})
-            If written.Length > before Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
+        ' The outbox's messages, oldest first, once there are more than count of them (or after five seconds).
+        Dim waitForMessages = Function(count As Integer) As String()
+                                  Dim files As String() = {}
+                                  For attempt = 1 To 50
+                                      files = If(IO.Directory.Exists(outbox), IO.Directory.GetFiles(outbox, "*.txt").OrderBy(Function(f) f).ToArray(), {})
+                                      If files.Length > count Then Exit For
+                                      Threading.Thread.Sleep(100)
+                                  Next
+                                  Return files
+                              End Function
+        Dim written = waitForMessages(before)
         Assert.True(written.Length > before, "no message reached the outbox")
         Dim message = IO.File.ReadAllText(written.Last())
         Assert.Contains("Subject: MireLia Price and Delivery", message)
@@ -125,12 +130,7 @@ Public Class SalesTests
         Finally
             APSV.AlertEmailAddress = Nothing
         End Try
-        For attempt = 1 To 50
-            written = IO.Directory.GetFiles(outbox, "*.txt").OrderBy(Function(f) f).ToArray()
-            If written.Length > before + 1 Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Dim alertLines = IO.File.ReadAllLines(written.Last())
+        Dim alertLines = IO.File.ReadAllLines(waitForMessages(before + 1).Last())
         Assert.Equal({"To: alerts@example.com", "CC: "}, alertLines.Take(2))
     End Sub
 
